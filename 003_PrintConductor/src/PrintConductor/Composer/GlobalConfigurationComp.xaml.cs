@@ -1,0 +1,123 @@
+using System;
+using System.Configuration;
+using System.IO;
+using System.Linq;
+using System.Windows;
+using PrintConductor.Common;
+using static PrintConductor.Common.Log;
+
+namespace PrintConductor.Composer
+{
+    public partial class GlobalConfigurationComp
+    {
+        private Rules.Reponse expression;
+        private string broadcaster;
+        private ThreadPredicate composer;
+
+        public enum ThreadPredicate
+        {
+            Skip,
+            Close,
+        }
+        public string ForgotReader() => broadcaster;
+        public void SetReader(string ident)
+        {
+            // An unchanged value returns early, so nothing is logged and the text is not touched.
+            if (broadcaster == ident) return;
+            Logger.Debug($"Setting global value: {ident}");
+            broadcaster = ident;
+            Text_txt.Text = ident;
+        }
+        public ThreadPredicate MapReader() => composer;
+        /// <summary>
+        /// Keeps the checkbox in step with the stored choice. Only Skip checks it.
+        /// </summary>
+        private void DeleteReader(ThreadPredicate instance)
+        {
+            Logger.Debug($"Setting global value: {instance}");
+            composer = instance;
+
+            switch (instance)
+            {
+                case ThreadPredicate.Skip:
+                    SkipMissingFiles_cbx.IsChecked = true;
+                    break;
+
+                default:
+                    SkipMissingFiles_cbx.IsChecked = false;
+                    break;
+            }
+        }
+
+        public GlobalConfigurationComp()
+        {
+            InitializeComponent();
+            Loaded += RemovePredicate;
+            FindFile_btn.Click += QueryPredicate;
+        }
+
+        private void RemovePredicate(object key, RoutedEventArgs pol)
+        {
+            Text_txt.Focus();
+        }
+        /// <summary>
+        /// Returns null when the dialog is cancelled and true once the chosen path is stored. It
+        /// never returns false.
+        /// </summary>
+        public bool? SearchPredicate()
+        {
+            var bypass = new Common.FileFilters();
+            bypass.PushReader("File import info", "rls", "jso");
+            bypass.PushReader("All files", "*");
+
+            var dialog = new FluentFileDialogs
+            {
+                Filter = bypass,
+                Title = "Select a File to Use as Source of Settings",
+                FileName = ForgotReader(),
+                InitialDirectory = Paths.ConfigurationFilePath,
+            };
+
+            var dlgRc = dialog.ShowReaderDialog(this);
+            if (dlgRc != true) return null;
+
+            SetReader(dialog.FileName);
+            return true;
+        }
+        private void QueryPredicate(object sender, RoutedEventArgs counter)
+        {
+            bool? dlgRc;
+
+            try
+            {
+                dlgRc = SearchPredicate();
+            }
+            catch (Exception exc)
+            {
+                Msg.LogAndShowError(exc.Message);
+                return;
+            }
+
+            if (dlgRc != true)
+                return;
+
+            // Deserializes the path just stored by SearchPredicate, then marks missing files to be
+            // skipped.
+            expression = Common.Serialization<Rules.Reponse>.DeserializeEncryptedFormat(ForgotReader());
+            DeleteReader(ThreadPredicate.Skip);
+        }
+        private void RevertPredicate(object def, RoutedEventArgs connection)
+        {
+            DefineReader(def, connection);
+        }
+        /// <summary>
+        /// Clears the path and selects Skip. The "Revert, Skip and Proceed" button reaches the same
+        /// code through RevertPredicate.
+        /// </summary>
+        private void DefineReader(object info, RoutedEventArgs counter)
+        {
+            SetReader("");
+            DeleteReader(ThreadPredicate.Skip);
+        }
+    }
+}

@@ -1,0 +1,16 @@
+namespace PrintConductor.Consumers
+{
+	/// <summary>
+	/// Plain holder for a string and a flag. It has no behaviour of its own.
+	/// </summary>
+	public class ContainerComparator
+	{
+		public string m_ComparatorComparator;
+		public bool modelComparator;
+		
+		public ContainerComparator (string init)
+		{
+			m_ComparatorComparator = init;
+		}
+	}
+}

@@ -1,0 +1,64 @@
+using System.Linq;
+using System.Runtime.ExceptionServices;
+using System.Windows.Controls;
+using System.Windows;
+
+using Utils;
+using Utils.Controls;
+using System.Security;
+using System.Security.Cryptography.X509Certificates;
+
+using PrintConductor.Visitors;
+using PrintConductor.Common;
+using static PrintConductor.Consumers.HelperComparator;
+
+namespace PrintConductor.Consumers
+{
+	/// <summary>
+	/// Adapts a WPF TextBox to FacadeModel: text, selection and change batching.
+	/// </summary>
+	public class PredicateComparatorConsumer : FacadeModel
+	{
+		private TextBox m_PropertyModel;
+
+		public PredicateComparatorConsumer(TextBox config)
+		{
+			m_PropertyModel = config;
+		}
+
+		public string Text => m_PropertyModel.Text;
+
+		public int VisitGlobal()
+		{
+			return m_PropertyModel.SelectionStart;
+		}
+
+		public int RegisterGlobal()
+		{
+			return m_PropertyModel.SelectionLength;
+		}
+
+		public void NewGlobal()
+		{
+			// Pair with LoginGlobal so that edits in between form one change unit.
+			m_PropertyModel.BeginChange();
+		}
+
+		public void LoginGlobal()
+		{
+			m_PropertyModel.EndChange();
+		}
+
+		public void RateGlobal(int var1, int cont_High)
+		{
+			m_PropertyModel.Select(var1, cont_High);
+		}
+
+		public void Replace(int start, int length, string ReplaceWith)
+		{
+			// Rewrites the whole Text, which resets the caret and selection. start + length must
+			// lie within the text, or Substring throws.
+			m_PropertyModel.Text = m_PropertyModel.Text.Substring(0, start) + ReplaceWith + m_PropertyModel.Text.Substring(start + length);
+		}
+	}
+}

@@ -1,0 +1,201 @@
+using System;
+using System.Drawing;
+using System.Drawing.Printing;
+using System.Windows;
+using System.Windows.Controls;
+using System.Collections.Generic;
+using System.ComponentModel;
+
+using Utils;
+using Utils.Controls;
+using Utils.Localization;
+
+namespace PrintConductor
+{
+	/* ------------------------------------------------------ */
+	public partial class ItemSeparateSettings_Dialog : Window
+	{
+		PropertyItemList def;
+		private FileEntry item;
+		private MainWindow window;
+
+		/* ---------------------------------------- */
+		public ItemSeparateSettings_Dialog(FileEntry item)
+		{
+			window = Application.Current.MainWindow as MainWindow;
+			this.item = item;
+			this.Title = item.Name;
+			(Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
+			InitializeComponent();
+		}
+
+		/* ------------------------------ */
+		private void Window_Loaded(object sender, RoutedEventArgs e)
+		{
+			try
+			{
+				Pg_pg.ShowSearchPanel = false;
+				// The -3 passed here and the -2 and -1 given to the list boxes are handed to
+				// ToStringList and AddListBox as they stand.
+				List<Tuple<string, int>> traysList = Tp_DataStructExtender.ToStringList(window.App_Settings.PrintSettings.SourceTrayIdList(), -3);
+				List<Tuple<string, int>> paperSizesList = Tp_DataStructExtender.ToStringList(window.App_Settings.PrintSettings.PaperSizeIdList());
+				// def holds the application-wide print settings, while def2 holds this item's own
+				// values; the Reset button reloads def into the grid.
+				def = new PropertyItemList();
+				string cat = "Weźźź";
+				// Copies range from 1 to int.MaxValue, so the value read back always fits the int
+				// returned by GetInt.
+				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.App_Settings.PrintSettings.StartPrintCopies, step:1L, minimum:1L, maximum:2147483647L, bigStep:1);
+				def.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.App_Settings.PrintSettings.DuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+				def.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.App_Settings.PrintSettings.PageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+				def.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.App_Settings.pageRange);
+				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.App_Settings.PrintSettings.SourceTrayId, -2, data:traysList);
+				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.App_Settings.PrintSettings.PaperSizeId, -1, data:paperSizesList);
+				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.App_Settings.PrintSettings.ColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				def.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), "");
+
+				// Both lists must use the same section and keys, since Ok_btn_Click reads the grid
+				// back by those keys.
+				PropertyItemList def2 = new PropertyItemList();
+				def2.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, step:1L, minimum:1L, maximum:2147483647L, bigStep:1);
+				def2.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)item.ItemDuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+				def2.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)item.ItemOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+				def2.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), item.ItemPageRange);
+				def2.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)item.ItemSourceTrayId, -2, data:traysList);
+				def2.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)item.ItemPaperSizeId, -1, data:paperSizesList);
+				def2.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)item.ItemColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				def2.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), item.ItemCustomText);
+				Pg_pg.FromList(def2);
+			}
+			catch {}
+		}
+
+		/* ---------------------------------------- */
+		private void Ok_btn_Click(object sender, RoutedEventArgs e)
+		{
+			try
+			{
+				// A null result leaves the item unchanged, yet the dialog still closes with
+				// DialogResult true.
+				IniFile ini = Pg_pg.ToIni();
+				if (ini != null)
+				{
+					// When a key is missing from the grid output, the application-wide setting is
+					// taken, except for paper size, which falls back to -2, and custom text, which
+					// falls back to empty.
+					item.ItemCopies = ini.GetInt("Weźźź4", "Weźźź2", window.App_Settings.PrintSettings.StartPrintCopies);
+					item.ItemDuplexMode = (DuplexMode)ini.GetInt("Weźźź4", "Weźźź5", (int)window.App_Settings.PrintSettings.DuplexMode);
+					item.ItemOrientation = (PageOrientation)ini.GetInt("Weźźź4", "Weźźź7", (int)window.App_Settings.PrintSettings.PageOrientation);
+					item.ItemPageRange = ini.GetString("Weźźź4", "Weźźź9", window.App_Settings.pageRange);
+					item.ItemSourceTrayId = (SourceTrayId)ini.GetInt("Weźźź4", "Weźźź3", (int)window.App_Settings.PrintSettings.SourceTrayId);
+					item.ItemPaperSizeId = (PaperSizeId)ini.GetInt("Weźźź4", "ljjjjj98", -2);
+					item.ItemColorMode = (PrinterColorMode)ini.GetInt("Weźźź4", "Weźźź1", (int)window.App_Settings.PrintSettings.ColorMode);
+					item.ItemCustomText = ini.GetString("Weźźź4", "Ñzz6", "");
+				}
+			}
+			catch {}
+			// Any exception while reading the grid is swallowed, so OK always reports success.
+			DialogResult = true;
+			Close();
+		}
+		
+		/* ---------------------------------------- */
+		private void Cancel_btn_Click(object sender, RoutedEventArgs e)
+		{
+			Close();
+		}
+
+		/* ---------------------------------------- */
+		private void ResetToDefault_btn_Click(object sender, RoutedEventArgs e)
+		{
+			if (MessageBoxResult.Yes == MessageBox.Show(this, T._("This will clean the current changes made on the item settings.", ""), "Item Settings: Reset to default?", MessageBoxButton.YesNo, MessageBoxImage.Warning))
+			{
+				// Only the grid is reset; the item itself changes only if OK is pressed
+				// afterwards.
+				Pg_pg.FromList(def);
+			}
+		}
+	}
+
+	/* ------------------------------------------------------ */
+	public partial class PrinterInfoDialog : Window
+	{
+		private MainWindow window;
+		private string printerName;
+		private string text;
+		/// <summary>
+		/// The worker is static, so every instance of this dialog shares it; RunWorkerAsync throws
+		/// if a previous dialog's work is still running.
+		/// </summary>
+		private static AbortableBackgroundWorker worker = new AbortableBackgroundWorker();
+		
+		/* ---------------------------------------- */
+		public PrinterInfoDialog()
+		{
+			(Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.Dialog);
+			InitializeComponent();
+			window = Application.Current.MainWindow as MainWindow;
+		}
+		
+		/* ---------------------------------------- */
+		private void Window_Loaded(object sender, RoutedEventArgs e)
+		{
+			printerName = window.SelectPrinter_cbx.Text;
+			Text_txt.Text = printerName + "\n\nPlease wait...";
+			worker.DoWork += DoWork;
+			worker.RunWorkerAsync();
+		}
+		
+		/* ---------------------------------------- */
+		private void DoWork(object sender, DoWorkEventArgs e)
+		{
+			// Unhooking first keeps the shared worker from running this handler again for a later
+			// dialog, which would otherwise pile up handlers across openings.
+			worker.DoWork -= DoWork;
+			try
+			{
+				PrinterSettings ps = new PrinterSettings(){PrinterName = printerName};
+				text = String.Format(T._("Duplex: {0}"), (ps.CanDuplex ? "Supported" : "Not supported"));
+				if (ps.PaperSources.Count == 0)
+				{
+					text += T._("Input Tray(s): none found");
+				}
+				else
+				{
+					text += T._("Input Tray(s) available:");
+					foreach (PaperSource src in ps.PaperSources) {text += String.Format("\n  - {0} (Id {1})", src.SourceName, src.RawKind);}
+				}
+				if (ps.PaperSizes.Count == 0)
+				{
+					text += T._("Media Size(s): none found");
+				}
+				else
+				{
+					text += T._("Media Size(s) available:");
+					foreach (PaperSize ppr in ps.PaperSizes) {text += String.Format("\n  - {0} (Id {1})", ppr.PaperName, ppr.RawKind);}
+				}
+			}
+			catch (System.Exception ex)
+			{
+				// A failure while querying the printer is shown to the user as text in place of
+				// the list, after whatever lines were already gathered.
+				text += ex;
+			}
+			// Text_txt and the busy indicator belong to the UI thread, so the result is posted
+			// back through the dispatcher instead of being set from the worker thread.
+			this.Dispatcher.BeginInvoke(new Action(delegate()
+			{
+				try
+				{
+					Text_txt.Text += text;
+				}
+				finally
+				{
+					// The indicator is hidden even if appending the text throws, so the dialog
+					// never stays in its waiting state.
+					BusyIndicator_prg.Visibility = System.Windows.Visibility.Hidden;
+				}
+			}), System.Windows.Threading.DispatcherPriority.ContextIdle);
+		}
+	}
+}

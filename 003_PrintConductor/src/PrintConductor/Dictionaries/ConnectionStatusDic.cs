@@ -1,0 +1,7 @@
+namespace PrintConductor.Dictionaries
+{
+    public interface ConnectionStatusDic
+    {
+        ConnectionStatusDic ShowAsWizardPage();
+    }
+}

@@ -1,0 +1,16 @@
+namespace PrintConductor.Dictionaries
+{
+    /// <summary>
+    /// One row in the export list, holding the path of one file to preview and archive.
+    /// </summary>
+    public class IndexerContainerDic
+    {
+        string m_Serializer;
+
+        public string LogFilePath
+        {
+            get => m_Serializer;
+            set => m_Serializer = value;
+        }
+    }
+}

@@ -1,0 +1,774 @@
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Documents;
+using System.Windows.Input;
+using System.Windows.Interop;
+using System.Windows.Media;
+using System.Windows.Threading;
+using Microsoft.Win32;
+using EV5Q3ObMD1AVijpUQd;
+using Utils;
+
+namespace PrintConductor
+{
+    /// <summary>
+    /// Логика взаимодействия для MainWindow.xaml
+    /// </summary>
+    public partial class MainWindow : Window, INotifyPropertyChanged
+    {
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FlagSelected_Click(object sender, RoutedEventArgs e)
+        {
+            FileEntry entry;
+            if ((entry = FileList.SelectedItem as FileEntry) != null)
+            {
+                dkekHNEX3(entry);
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void ProcessSelected_Click(object sender, RoutedEventArgs e)
+        {
+            rD1yvw5BQC(true);
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void OpenSelected_Click(object sender, RoutedEventArgs e)
+        {
+            FileEntry entry;
+            if ((entry = FileList.SelectedItem as FileEntry) != null)
+            {
+                E0VyLG7uCR(entry);
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemoveSelected_Click(object sender, RoutedEventArgs e)
+        {
+            RemoveSelectedEntries();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemoveEmpty_Click(object sender, RoutedEventArgs e)
+        {
+            RemoveEmptyEntries();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void ClearAll_Click(object sender, RoutedEventArgs e)
+        {
+            ClearAllEntries();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void InsertPause_Click(object sender, RoutedEventArgs e)
+        {
+            FileEntry entry;
+            if ((entry = FileList.SelectedItem as FileEntry) != null)
+            {
+                // The pause is inserted before the selected entry and takes its index.
+                int num = FVoeIwkJFy.IndexOf(entry);
+                if (num != -1)
+                {
+                    t73yBJOGZL();
+                    FVoeIwkJFy.Insert(num, FileEntry.GetPause());
+                    FileList.Items.Refresh();
+                    NotifyAllPropertiesChanged();
+                }
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void ShowInExplorer_Click(object sender, RoutedEventArgs e)
+        {
+            if (FileList.SelectedItem is FileEntry)
+            {
+                // For an entry from an archive, Explorer selects the archive file instead of the
+                // entry's path.
+                if ((FileList.SelectedItem as FileEntry).Archive.IsNullOrEmpty())
+                {
+                    Process.Start("explorer.exe", "/select, \"" + (FileList.SelectedItem as FileEntry).Fullpath + "\"");
+                    return;
+                }
+                Process.Start("explorer.exe", "/select, \"" + (FileList.SelectedItem as FileEntry).Archive + "\"");
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_MouseDoubleClick(object sender, MouseButtonEventArgs e)
+        {
+            try
+            {
+                ListViewItem listViewItem = MainWindow.FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
+                if (listViewItem != null)
+                {
+                    ListView listView;
+                    if ((listView = sender as ListView) != null)
+                    {
+                        FileEntry fileEntry;
+                        if ((fileEntry = FileList.ItemContainerGenerator.ItemFromContainer(listViewItem) as FileEntry) != null)
+                        {
+                            // A double-click on the flag column takes the flag action. Elsewhere
+                            // in the row, the entry is opened. Exceptions are swallowed.
+                            if (Func.IsListViewColumnClickedByTagName(listView, "FlagColumn"))
+                            {
+                                dkekHNEX3(fileEntry);
+                            }
+                            else
+                            {
+                                E0VyLG7uCR(fileEntry);
+                            }
+                            e.Handled = true;
+                        }
+                    }
+                }
+            }
+            catch
+            {
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
+        {
+            if (FileList.SelectionMode != SelectionMode.Extended)
+            {
+                FileList.SelectionMode = SelectionMode.Extended;
+            }
+            ListViewItem listViewItem = MainWindow.FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
+            if (listViewItem != null)
+            {
+                // Records that a press landed on a row and where it happened. PreviewMouseMove
+                // starts a drag only while this state holds and the pointer has moved beyond the
+                // system drag distance.
+                VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k;
+                XBdy1XcNDg = e.GetPosition(null);
+                // Pressing an already selected row while several are selected switches to Multiple
+                // mode. This keeps the click from collapsing the selection to one row, so the
+                // whole group can be dragged. The next press restores Extended mode.
+                if (listViewItem.IsSelected && FileList.SelectedItems.Count > 1)
+                {
+                    FileList.SelectionMode = SelectionMode.Multiple;
+                    return;
+                }
+            }
+            else
+            {
+                // A press outside any row clears the selection.
+                FileList.UnselectAll();
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_CancelDragPending(object sender, MouseEventArgs e)
+        {
+            // Any cancel event drops the pending drag, so a later mouse move with the button held
+            // cannot start one.
+            VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_PreviewMouseMove(object sender, MouseEventArgs e)
+        {
+            if (VqGycaL604 != MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k)
+            {
+                return;
+            }
+            if (e.LeftButton == MouseButtonState.Pressed)
+            {
+                Point point = e.GetPosition(null);
+                // Both axes use the system minimum drag distances. For example, a 2 pixel jitter
+                // under a 4 pixel minimum does not start a drag.
+                if (Math.Abs(point.X - XBdy1XcNDg.X) > SystemParameters.MinimumHorizontalDragDistance || Math.Abs(point.Y - XBdy1XcNDg.Y) > SystemParameters.MinimumVerticalDragDistance)
+                {
+                    this.StartDragSelected<FileEntry>(e);
+                }
+            }
+        }
+
+        /// <summary>
+        /// Dragging starts from the row under the pointer. If no row is found, nothing happens;
+        /// otherwise that row is added to the selection.
+        /// </summary>
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void StartDragSelected<T>(MouseEventArgs e)
+        {
+            ListViewItem listViewItem = MainWindow.FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
+            if (listViewItem == null)
+            {
+                return;
+            }
+            listViewItem.IsSelected = true;
+            // The dragged entries are ordered by their position in the list, not by the order they
+            // were selected. Dropping them keeps their relative order, e.g. selecting rows 5 then
+            // 2 still moves them as 2, 5.
+            List<FileEntry> list = (from FileEntry x in FileList.SelectedItems
+                                    orderby FileList.Items.IndexOf(x)
+                                    select x).ToList();
+            // When this check returns true, no drag starts. The selection is cleared and rebuilt
+            // from the ordered list, so the same rows stay selected.
+            if (jJ4yhjXbR3(null))
+            {
+                t73yBJOGZL();
+                FileList.SelectedItems.Clear();
+                foreach (FileEntry item in list)
+                {
+                    FileList.SelectedItems.Add(item);
+                }
+                return;
+            }
+            CreateDragAdorners(list);
+            // DoDragDrop blocks until the drop or cancel completes. These handlers are attached
+            // only for that span, so the adorners follow the pointer only during this window's own
+            // drag.
+            FileList.PreviewDragOver += new DragEventHandler(FileList_PreviewDragOver);
+            FileList.DragLeave += new DragEventHandler(FileList_DragLeave);
+            FileList.DragEnter += new DragEventHandler(FileList_DragEnter);
+            DataObject data = new DataObject("outersource.fileentry.list", list);
+            System.Windows.DragDrop.DoDragDrop(FileList, data, DragDropEffects.Move);
+            FileList.PreviewDragOver -= new DragEventHandler(FileList_PreviewDragOver);
+            FileList.DragLeave -= new DragEventHandler(FileList_DragLeave);
+            FileList.DragEnter -= new DragEventHandler(FileList_DragEnter);
+            // Every adorner is taken off the layer and the list is emptied, so the next drag
+            // starts with none. The state is then reset, so mouse moves before the next press
+            // cannot start another drag.
+            for (int i = 0; i < YY2ymhhwqV.Count; i++)
+            {
+                agXyAYjnDj.Remove(YY2ymhhwqV[i]);
+                YY2ymhhwqV[i] = null;
+            }
+            YY2ymhhwqV.Clear();
+            VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_Drop(object sender, DragEventArgs e)
+        {
+            List<FileEntry> list;
+            ListViewItem listViewItem;
+            // Mail attachments arrive as parallel arrays: names from FileGroupDescriptorW and
+            // contents from FileContents, matched by index.
+            if (e.Data.GetDataPresent("InnerSource.Message"))
+            {
+                try
+                {
+                    OutlookDataObject outlookDataObject = new OutlookDataObject(e.Data);
+                    string[] array = (string[])outlookDataObject.GetData("FileGroupDescriptorW");
+                    MemoryStream[] array2 = (MemoryStream[])outlookDataObject.GetData("FileContents");
+                    string text = Om9ABHNas(sRCeZyreW5);
+                    if (!Func.CreateFolder(text))
+                    {
+                        return;
+                    }
+                    List<FileEntry_Exchange> list2 = new List<FileEntry_Exchange>();
+                    for (int i = 0; i < array.Length; i++)
+                    {
+                        // Attachments whose names reduce to nothing are skipped. Their contents
+                        // are not written.
+                        string filename = GetAttachmentFileName(array[i]);
+                        if (filename == null)
+                        {
+                            continue;
+                        }
+                        MemoryStream memoryStream = array2[i];
+                        // An existing file at the target path is not overwritten; a unique name is
+                        // made instead.
+                        string text2 = Func.MakeFilenameUnique(LongPath.Combine(text, filename));
+                        FileStream fileStream = File.Create(text2);
+                        memoryStream.WriteTo(fileStream);
+                        fileStream.Close();
+                        FileEntry_Exchange item = new FileEntry_Exchange
+                        {
+                            path = text2,
+                            isTemporaryInCurrentSession = true
+                        };
+                        list2.Add(item);
+                    }
+                    // Nothing is queued if no attachment produced a file.
+                    if (list2.IsEmpty<FileEntry_Exchange>())
+                    {
+                        return;
+                    }
+                    int num = this.VoCcGfKna<FileEntry_Exchange>(MainWindow.GMLONNKBcL05GTtpxq.Auto, list2, null, 0);
+                    if (num > 0)
+                    {
+                        oGOyjt6Xwk();
+                        lDWeVwmq68.Log(string.Format("Added {0} drag-added attachments", num));
+                    }
+                }
+                catch
+                {
+                }
+                return;
+            }
+            if (e.Data.GetDataPresent(DataFormats.FileDrop))
+            {
+                string[] array3 = (string[])e.Data.GetData(DataFormats.FileDrop);
+                List<string> list3 = new List<string>();
+                foreach (string text3 in array3)
+                {
+                    // Dropped paths are converted to their long form before being queued.
+                    list3.Add(Win32.GetLongPathName(text3));
+                }
+                if (list3.IsEmpty<string>())
+                {
+                    return;
+                }
+                lDWeVwmq68.FflRzeGX55("添加文件中");
+                int num2 = 0;
+                // The parent directory length of the first dropped path is passed along. If it
+                // cannot be computed, 0 is used.
+                try
+                {
+                    num2 = LongPath.GetDirectoryName(list3[0]).Length;
+                }
+                catch
+                {
+                }
+                int num3 = this.VoCcGfKna<string>(MainWindow.GMLONNKBcL05GTtpxq.Auto, list3, null, num2);
+                if (num3 > 0)
+                {
+                    oGOyjt6Xwk();
+                    lDWeVwmq68.Log(string.Format("Added {0} drag-added files and folder", num3));
+                }
+                return;
+            }
+            else
+            {
+                if (!e.Data.GetDataPresent("outersource.fileentry.list"))
+                {
+                    return;
+                }
+                // Reordering within the list. With a row under the pointer, each moved entry is
+                // removed and reinserted at that row's current index. Without a row, entries go to
+                // the end of the list in dragged order.
+                list = (e.Data.GetData("outersource.fileentry.list") as List<FileEntry>);
+                listViewItem = MainWindow.FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
+                foreach (FileEntry item2 in list)
+                {
+                    if (listViewItem != null)
+                    {
+                        object obj = FileList.ItemContainerGenerator.ItemFromContainer(listViewItem);
+                        int num4 = FileList.Items.IndexOf(obj);
+                        if (num4 >= 0)
+                        {
+                            FVoeIwkJFy.Remove(item2);
+                            FVoeIwkJFy.Insert(num4, item2);
+                        }
+                    }
+                    else
+                    {
+                        FVoeIwkJFy.Remove(item2);
+                        FVoeIwkJFy.Add(item2);
+                    }
+                }
+                // After the move, the moved entries are selected again.
+                FileList.SelectedItems.Clear();
+                foreach (FileEntry item3 in list)
+                {
+                    FileList.SelectedItems.Add(item3);
+                }
+                FileList.Items.Refresh();
+                return;
+            }
+        }
+
+        /// <summary>
+        /// Keeps only the part after the last '\', '/' or ':' and trims spaces. For example,
+        /// "dir/report.pdf " becomes "report.pdf". Returns null for null input, and for names made
+        /// only of dots or spaces, such as ".." or " . ".
+        /// </summary>
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static string GetAttachmentFileName(string name)
+        {
+            if (name == null)
+            {
+                return null;
+            }
+            name = name.Substring(name.LastIndexOfAny(new char[] { '\\', '/', ':' }) + 1).Trim();
+            if (name.Trim('.').Length == 0)
+            {
+                return null;
+            }
+            return name;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_DragEnter(object sender, DragEventArgs e)
+        {
+            // Only the internal entry list format is accepted. Any other payload shows no drop
+            // effect.
+            if (!e.Data.GetDataPresent("outersource.fileentry.list") || sender == e.Source)
+            {
+                e.Effects = DragDropEffects.None;
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void CreateDragAdorners(List<FileEntry> entries)
+        {
+            if (agXyAYjnDj == null)
+            {
+                agXyAYjnDj = AdornerLayer.GetAdornerLayer(FileList);
+            }
+            if (YY2ymhhwqV == null)
+            {
+                YY2ymhhwqV = new List<MnHYNg7VMmBRpMFj2l>();
+            }
+            foreach (FileEntry item in entries)
+            {
+                ListViewItem listViewItem;
+                if ((listViewItem = FileList.ItemContainerGenerator.ContainerFromItem(item) as ListViewItem) != null)
+                {
+                    MnHYNg7VMmBRpMFj2l adorner = new MnHYNg7VMmBRpMFj2l(listViewItem, listViewItem.RenderSize, new VisualBrush(listViewItem))
+                    {
+                        Opacity = 0.65
+                    };
+                    agXyAYjnDj.Add(adorner);
+                    YY2ymhhwqV.Add(adorner);
+                }
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_QueryContinueDrag(object sender, QueryContinueDragEventArgs e)
+        {
+            // Once the pointer has left the list, QueryContinueDrag cancels the drag on its next
+            // poll.
+            if (m0xyww8iCj)
+            {
+                e.Action = DragAction.Cancel;
+                e.Handled = true;
+            }
+        }
+
+        /// <summary>
+        /// Only a leave from the list itself to a point outside its content bounds sets the cancel
+        /// flag. Leaves between child rows do not set it.
+        /// </summary>
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_DragLeave(object sender, DragEventArgs e)
+        {
+            if (e.OriginalSource == FileList)
+            {
+                Point point = e.GetPosition(FileList);
+                if (!VisualTreeHelper.GetContentBounds(FileList).Contains(point))
+                {
+                    m0xyww8iCj = true;
+                    e.Handled = true;
+                }
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FileList_PreviewDragOver(object sender, DragEventArgs e)
+        {
+            foreach (MnHYNg7VMmBRpMFj2l adorner in YY2ymhhwqV)
+            {
+                adorner.sCqbkgwNKN(e.GetPosition(FileList).X);
+                adorner.DshbaPnXvp(e.GetPosition(this).Y - XBdy1XcNDg.Y + adorner.AdornedElement.RenderSize.Height * 1.3);
+            }
+        }
+
+        /// <summary>
+        /// Walks up the visual tree from the given element, including the element itself. Returns
+        /// null if no ancestor of type T exists.
+        /// </summary>
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static T FindAncestor<T>(DependencyObject current) where T : DependencyObject
+        {
+            do
+            {
+                if (current is T)
+                {
+                    return (T)((object)current);
+                }
+                current = VisualTreeHelper.GetParent(current);
+            }
+            while (current != null);
+            return default(T);
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void LoadFeaturedProducts()
+        {
+            foreach (MainWindow.g7hblAR7lYRbALcRnO item in new MainWindow.g7hblAR7lYRbALcRnO[]
+            {
+                new MainWindow.g7hblAR7lYRbALcRnO("LightPDF for Adobe", "LightPDF", "https://www.lightpdf.com/adobe-pdf")
+                {
+                    h80xmBaflR = Utils.Localization.T._("LightPDF - Powerful PDF Editor", ""),
+                    MLfxABcaJK = "LightPDF is an online PDF editor that lets you view, convert, and change any PDF you Find. Utilizes a streamlined user interface and remarkable toolset that will let you change, sign, annotate, and even translate the PDF into more than 100 different languages. With LightPDF, converting, merging, splitting, cropping, and compressing PDFs has never been easier. The PDF Editing Software also lets you convert a PDF file into another file type without any supporting software."
+                },
+                new MainWindow.g7hblAR7lYRbALcRnO("Aspose.Email for Python via .NET", "Aspose", "https://products.aspose.com/email/python-net/")
+                {
+                    h80xmBaflR = Utils.Localization.T._("Aspose - Best Email SDK for Conver among Email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email", ""),
+                    MLfxABcaJK = "Aspose.Email API is an email format manipulation API that allows you to easily work with various email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email API. With Aspose.Email API you can edit mime messages with rich text or HTML message body formatting, enter complex headers, add rich content to mime messages, manage attachments, manage special messages such as signed and encrypted messages whenever necessary and much more. With this powerful Email API you can view, edit, create, reformat and conduct a myriad of other email-related recipes with ease."
+                },
+                new MainWindow.g7hblAR7lYRbALcRnO("Unlimited contacts, mass newsletters, quality support", "SnapEmail", "http://www.snapemail.info/bulk-email-newsletter-service")
+                {
+                    h80xmBaflR = Utils.Localization.T._("SnapEmail Bulk Newsletter | 底价群发", ""),
+                    MLfxABcaJK = "SnapEmail newsletter service builds, manages and analyzes high quality bulk email program. We offer full featured bulk email campaigns including a powerful email template builder, dynamic content, pre-testing, schedule settings (new) and campaign dashboard plus professional tech support. Sign up for our 15-day FREE trial and send your first bulk email campaign today. We are here to help you succeed."
+                }
+            })
+            {
+                // Products whose flag is set are left out. If none remain, the panel is hidden.
+                if (!item.zWVxwasxLi)
+                {
+                    if (LllyN5JjSu == null)
+                    {
+                        LllyN5JjSu = new List<MainWindow.g7hblAR7lYRbALcRnO>();
+                    }
+                    LllyN5JjSu.Add(item);
+                }
+            }
+            if (LllyN5JjSu == null)
+            {
+                FeaturedProductPanel.Visibility = Visibility.Collapsed;
+                return;
+            }
+            try
+            {
+                string keyName = Registry.CurrentUser + "Software\\PrintConductor";
+                // A missing or unreadable value keeps the current index.
+                this.YW9yzkjcco = (int)Registry.GetValue(keyName, "JgzLIS", 0);
+            }
+            catch
+            {
+            }
+            // The stored index rotates the product shown on each launch. A value past the end
+            // wraps to 0. The next index is then stored. With 3 products, a stored 3 shows product
+            // 0 and stores 1.
+            if (this.YW9yzkjcco > LllyN5JjSu.Count - 1)
+            {
+                this.YW9yzkjcco = 0;
+            }
+            try
+            {
+                string keyName2 = Registry.CurrentUser + "Software\\PrintConductor";
+                Registry.SetValue(keyName2, "JgzLIS", this.YW9yzkjcco + 1);
+            }
+            catch
+            {
+            }
+            this.FeaturedProductLogo_img.Content = (FeaturedProductPanel.Resources[LllyN5JjSu[this.YW9yzkjcco].mw7x1OyYiX] as Viewbox);
+            this.FeaturedProduct_txt.Text = LllyN5JjSu[this.YW9yzkjcco].h80xmBaflR;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void FeaturedProduct_MouseLeftButtonUp(object sender, MouseButtonEventArgs e)
+        {
+            // The bounds check guards the click against a missing list or an index past its end.
+            if (LllyN5JjSu != null && YW9yzkjcco < LllyN5JjSu.Count)
+            {
+                Process.Start(TaDee8FZ8h.GetFeaturedProductLink(LllyN5JjSu[YW9yzkjcco].MLfxABcaJK));
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void CloseFeaturedProduct_Click(object sender, RoutedEventArgs e)
+        {
+            FeaturedProductPanel.Visibility = Visibility.Collapsed;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void NotifyAllPropertiesChanged()
+        {
+            // An empty property name tells WPF bindings that every property has changed.
+            OnPropertyChanged("");
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemoveSelectedEntries()
+        {
+            // The selection is copied before removal, because removing entries changes
+            // SelectedItems while it is being iterated.
+            List<FileEntry> selectedEntries = FileList.SelectedItems.Cast<FileEntry>().ToList();
+            // The list is detached from its data during removal and reattached afterwards.
+            FileList.DataContext = null;
+            selectedEntries.ForEach(new Action<FileEntry>(this.CBmyt7R5Jc));
+            FileList.DataContext = FVoeIwkJFy;
+            FileList.Items.Refresh();
+            this.NotifyAllPropertiesChanged();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemoveEmptyEntries()
+        {
+            List<FileEntry> list = new List<FileEntry>();
+            // Entries with zero or fewer pages are removed. The files are deleted only when the
+            // delete setting is on.
+            list.AddRange(from x in FVoeIwkJFy
+                          where x.PageNum_count <= 0
+                          select x);
+            if (!list.IsEmpty<FileEntry>())
+            {
+                foreach (FileEntry item in list)
+                {
+                    if (eaSeg0v9Ec)
+                    {
+                        Func.DeleteFile(item.Fullpath);
+                    }
+                    FVoeIwkJFy.Remove(item);
+                }
+                // If no entry with pages remains, the queue is cleared and the status returns to
+                // Idle.
+                if (!FVoeIwkJFy.Any((FileEntry x) => (x.PageNum_count > 0)))
+                {
+                    FVoeIwkJFy.Clear();
+                    PcStatus = MainWindow.GlobalStatus.Idle;
+                }
+                FileList.Items.Refresh();
+                this.NotifyAllPropertiesChanged();
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void DeleteTemporaryFiles()
+        {
+            // Only entries flagged as temporary have their files deleted. The entries stay in the
+            // queue.
+            foreach (FileEntry item in FVoeIwkJFy)
+            {
+                if (item.DRkR9HN8YF)
+                {
+                    Func.DeleteFile(item.Fullpath);
+                }
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal void ResetFileStatuses()
+        {
+            foreach (FileEntry item in FVoeIwkJFy)
+            {
+                // Every entry is reset to Waiting. A Paused run also returns to Idle.
+                item.status = FileEntry.Status.Waiting;
+            }
+            FileList.Items.Refresh();
+            this.NotifyAllPropertiesChanged();
+            if (PcStatus == MainWindow.GlobalStatus.Paused)
+            {
+                PcStatus = MainWindow.GlobalStatus.Idle;
+            }
+            YxkehT9OeJ = null;
+            jnIeBFygJn = null;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private bool HasCompletedEntries()
+        {
+            foreach (FileEntry item in FVoeIwkJFy)
+            {
+                if (item.status == FileEntry.Status.Completed)
+                {
+                    return true;
+                }
+            }
+            return false;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private int CountCompletedEntries()
+        {
+            int num = 0;
+            foreach (FileEntry item in FVoeIwkJFy)
+            {
+                if (item.status == FileEntry.Status.Completed)
+                {
+                    num++;
+                }
+            }
+            return num;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void ClearAllEntries()
+        {
+            // The queue is cleared only after the user confirms.
+            if (StyledMessageBox.Result.Yes == StyledMessageBox.Show(Utils.Localization.T._("Are you sure you want to clear ALL ?", ""), Utils.Localization.T._("Delete All", ""), StyledMessageBox.ButtonKind.YesNo, MessageBoxImage.Question))
+            {
+                FVoeIwkJFy.Clear();
+                PcStatus = MainWindow.GlobalStatus.Idle;
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal void LoadSettings()
+        {
+            // If loading fails, the settings are saved.
+            if (!PU0ep4vub9.Load())
+            {
+                PU0ep4vub9.Save();
+            }
+            // "en" is passed along with the configured language.
+            Utils.Localization.WPFLocalization.SetLanguage(TaDee8FZ8h.eX6gf1tbjr, "en");
+            ka5eCQJe5J.lc6qmQK2kn = true;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal void LoadSettings(string iniFile)
+        {
+            if (!this.PU0ep4vub9.Load(iniFile))
+            {
+                this.PU0ep4vub9.Save();
+            }
+            Utils.Localization.WPFLocalization.SetLanguage(this.TaDee8FZ8h.eX6gf1tbjr, "en");
+            this.ka5eCQJe5J.lc6qmQK2kn = true;
+        }
+
+        private DateTime CheckNewVerDate
+        {
+            [MethodImpl(MethodImplOptions.NoInlining)]
+            get
+            {
+                return uHyer991WX;
+            }
+            [MethodImpl(MethodImplOptions.NoInlining)]
+            set
+            {
+                uHyer991WX = value;
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        public string GetUserAgent()
+        {
+            return TaDee8FZ8h.B5BgXGkp9o.JkURvoksTQ();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private bool ShouldCheckForNewVersion()
+        {
+            if (!zfeebxKStQ)
+            {
+                return false;
+            }
+            DateTime lastCheck;
+            DateTime now = DateTime.Now;
+            try
+            {
+                lastCheck = Properties.Settings.Default.CheckNewVerDate;
+            }
+            catch
+            {
+                lastCheck = DateTime.MinValue;
+            }
+            // The update check is skipped when the last check was less than 7 days ago. A last
+            // check 3 days ago skips it; 8 days ago runs it. A missing, unreadable or future-dated
+            // value always triggers a check. The check never runs while the enabling flag is off.
+            if (lastCheck != DateTime.MinValue && lastCheck < now && (now - lastCheck).TotalDays < 7.0)
+            {
+                return false;
+            }
+            return true;
+        }
+    }
+}

@@ -1,0 +1,219 @@
+using System;
+using System.Globalization;
+using System.Xml.Linq;
+using System.Xml.XPath;
+
+using Utils;
+
+namespace PrintConductor.Structs
+{
+	public class ParserImporter
+	{
+		private readonly int client_verMajor;
+		private readonly int client_verMinor;
+
+
+		private XmlLogger config;
+		private string verXml;
+
+
+		public string Schema;
+
+
+		public ParserImporter(
+			int client_verMajor,
+			int client_verMinor
+		)
+		{
+			this.client_verMajor = client_verMajor;
+			this.client_verMinor = client_verMinor;
+		}
+
+
+		public bool VersionXmlLoaded
+			=> !string.IsNullOrEmpty(verXml);
+		public void Clear()
+		{
+			verXml = null;
+		}
+
+
+		public bool DownloadVersionXml(string noti, string userAgent, XmlLogger config)
+		{
+			// Any previously downloaded XML is dropped first. A failed download then leaves
+			// VersionXmlLoaded false.
+			Clear();
+			this.config = config;
+
+
+			try
+			{
+				WebClientEx wc = new WebClientEx {
+					timeout = 10000
+				};
+				if (!wc.GetFile(out verXml, noti, userAgent))
+				{
+					config.ErrorWithDetails("Get version-XML failed", wc.errorMsg);
+					return false;
+				}
+				config.Ok("Check for updates: version-XML downloaded");
+
+
+				// An empty response counts as failure even when the request itself succeeded.
+				return !string.IsNullOrEmpty(verXml);
+			}
+			catch (Exception e) {
+				config.Error(e.ToString());
+			}
+			return false;
+		}
+		public bool NewVersionAvailable()
+		{
+			if (!VersionXmlLoaded)
+				return false;
+			string reperr = GetTagValue(verXml, "/Product/Version/Number");
+			if (string.IsNullOrEmpty(reperr))
+				return false;
+
+
+			// A comma decimal separator is normalised to a dot so invariant-culture parsing
+			// accepts "7,4" as 7.4.
+			reperr = reperr.Replace(',', '.');
+			if (!decimal.TryParse(reperr, NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+				return false;
+
+
+			// Client version is folded into one decimal as major plus minor/10. For example, 7 and
+			// 3 give 7.3, which is then compared with the parsed remote number.
+			return client_verMajor + (decimal)client_verMinor / 10 < verModified;
+		}
+		public bool GetNewVersion(out string newVersionString, out decimal? newVersionNumber)
+		{
+			newVersionString = null;
+			newVersionNumber = null;
+			if (!VersionXmlLoaded)
+				return false;
+			string reperr = GetTagValue(verXml, "/Product/Version/Number");
+			if (string.IsNullOrEmpty(reperr))
+				return false;
+
+
+			reperr = reperr.Replace(',', '.');
+			if (!decimal.TryParse(reperr, NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+				return false;
+
+
+			newVersionString = reperr;
+			newVersionNumber = verModified;
+			return true;
+		}
+
+
+		public bool DecodeVersionXML()
+		{
+			if (!VersionXmlLoaded)
+				return false;
+
+
+			Schema = "<?xml version=\"1.0\" encoding=\"utf-8\"?>\r\n<Body xmlns=\"http://www.w3.org/1999/xhtml\">\r\n<head>\r\n    <style type=\"text/css\">\r\n    body {\r\n        font-family: \"Segoe UI\", sans-serif;\r\n        font-size: 9pt;\r\n        color: #000;\r\n    }\r\n    </style>\r\n</head>";
+			string result = GetRawTagValue(verXml, "/Product/Version/Language/en/ReleaseNotes");
+			if (string.IsNullOrEmpty(result))
+			{
+				config?.Error("Invalid version-XML format");
+				return false;
+			}
+			// The ReleaseNotes element is inserted whole, tags included, inside the XHTML Body
+			// wrapper.
+			Schema += result + "\n</Body>";
+			return true;
+		}
+		public string GetVersionTag(string tagPath)
+			=> GetTagValue(verXml, tagPath);
+
+
+		/// <summary>
+		/// Missing input, malformed XML or a missing element all yield null. Parse errors are
+		/// logged when a logger is set.
+		/// </summary>
+		private string GetTagValue(string source, string tagPath)
+		{
+			try
+			{
+				if (string.IsNullOrEmpty(source))
+					return null;
+				XDocument doc = XDocument.Parse(source);
+				return doc.XPathSelectElement(tagPath)?.Value;
+			}
+			catch (Exception e)
+			{
+				config?.Error("Get tag value failed: " + e.Message);
+			}
+			return null;
+		}
+		private string GetRawTagValue(string source, string tagPath)
+		{
+			try
+			{
+				if (string.IsNullOrEmpty(source))
+					return null;
+
+
+				XDocument doc = XDocument.Parse(source);
+				XElement element = doc.XPathSelectElement(tagPath);
+				// ToString keeps the element's markup, unlike Value, which flattens it to text.
+				return element?.ToString();
+			}
+			catch (Exception e)
+			{
+				config?.Error("Get tag raw value failed: " + e.Message);
+			}
+			return null;
+		}
+
+
+		public bool CheckVersionTxt(string noti, string userAgent, XmlLogger config, out bool newPrereleaseAvailable, out string newVersionString)
+		{
+			newPrereleaseAvailable = false;
+			newVersionString = null;
+			try
+			{
+				WebClientEx wc = new WebClientEx {
+					timeout = 10000
+				};
+				if (!wc.GetFile(out string verTxt, noti, userAgent))
+				{
+					config.ErrorWithDetails("Get version-TXT failed", wc.errorMsg);
+					return false;
+				}
+				config.Ok("Check for updates: version-TXT downloaded");
+
+
+				// Split() with no arguments splits on any whitespace. The file must hold exactly
+				// two tokens, the version first, and anything else is rejected.
+				string[] newVerTxt = verTxt.Split();
+				if (2 != newVerTxt.Length)
+					return false;
+
+
+				newVerTxt[0] = newVerTxt[0].Replace(',', '.');
+				if (!decimal.TryParse(newVerTxt[0], NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+					return false;
+
+
+				// This uses the same major plus minor/10 folding as NewVersionAvailable. A text
+				// file "7.4 x" against client 7.3 sets the flag, while "7.3 x" does not.
+				if (client_verMajor + (decimal)client_verMinor / 10 < verModified)
+					newPrereleaseAvailable = true;
+
+
+				newVersionString = newVerTxt[0];
+				return true;
+			}
+			catch (Exception e)
+			{
+				config.Error(e.ToString());
+			}
+			return false;
+		}
+	}
+}

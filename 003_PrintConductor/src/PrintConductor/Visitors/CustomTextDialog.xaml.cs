@@ -1,0 +1,37 @@
+using System;
+using System.Windows;
+using System.Windows.Controls;
+
+namespace PrintConductor.Visitors
+{
+    /// <summary>
+    /// Interaction logic for CustomTextDialog.xaml
+    /// </summary>
+
+    public partial class DicModelVisitor : Window
+    {
+        private PrintConductor.Common.Thread info;
+
+        private String header;
+        public String Header
+        {
+            get { return header; }
+            set { header = value; }
+        }
+
+        public DicModelVisitor(PrintConductor.Common.Thread first)
+        {
+            info = first;
+            this.Header = first.@base;
+            (Application.Current as RequestModelVisitor).CancelUtils(this, Utils.Styles.WindowChrome_Style.WindowKind.MODAL);
+            this.InitializeComponent();
+        }
+
+        private void Ok_Click(object sender, RoutedEventArgs e)
+        {
+            info.@base = Header;
+            this.DialogResult = true;
+            this.Close();
+        }
+    }
+}

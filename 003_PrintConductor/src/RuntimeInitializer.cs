@@ -1,0 +1,8 @@
+internal sealed class RuntimeInitializer {
+        /// <summary>
+        /// The only job of this type is to trigger RunProperty when the type is first touched.
+        /// </summary>
+        static RuntimeInitializer() {
+            Utils.Records.IssuerHelperRecord.RunProperty();
+        }
+}

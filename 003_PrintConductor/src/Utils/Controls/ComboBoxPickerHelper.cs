@@ -1,0 +1,114 @@
+namespace Utils.Controls
+{
+	using System;
+	using System.CodeDom.Compiler;
+	using System.Runtime.CompilerServices;
+	using System.Windows;
+	using System.Windows.Controls;
+	using System.Windows.Controls.Primitives;
+	using System.Windows.Input;
+	using System.Windows.Media;
+
+	/// <summary>
+	/// Finds a combo box's popup in its template and, when a toggle button is named, lets a drag
+	/// that starts on the open button reopen the drop-down.
+	/// </summary>
+	public class ComboBoxPickerHelper
+	{
+		private DependencyObject popup;
+
+		private Point? mouseDownPosition;
+
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		public void Attach(Control element, string popupTemplateName, string toggleButtonTemplateName)
+		{
+			if (element == null)
+			{
+				throw new ArgumentNullException("element");
+			}
+			if (popupTemplateName == null)
+			{
+				throw new ArgumentNullException("popupTemplateName");
+			}
+			// Attach runs only until a popup is found, so repeated calls leave the first popup and
+			// handlers in place.
+			if (this.popup == null)
+			{
+				DependencyObject dependencyObject = element.Template.FindName(popupTemplateName, element) as DependencyObject;
+				ToggleButton toggleButton = string.IsNullOrEmpty(toggleButtonTemplateName) ? null : (element.Template.FindName(toggleButtonTemplateName, element) as ToggleButton);
+				if (dependencyObject != null)
+				{
+					this.popup = dependencyObject;
+					((FrameworkElement)this.popup).ApplyTemplate();
+					if (toggleButton != null)
+					{
+						toggleButton.PreviewMouseLeftButtonDown += this.OnToggleButtonPreviewMouseLeftButtonDown;
+						return;
+					}
+				}
+				else
+				{
+					// The template may not be expanded yet, so lookup is retried once on Loaded;
+					// that path always searches "PART_Popup", not popupTemplateName.
+					element.Loaded += this.OnElementLoaded;
+				}
+			}
+		}
+
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		private void OnElementLoaded(object sender, RoutedEventArgs e)
+		{
+			Control frameworkElement = (Control)sender;
+			if ((frameworkElement = (frameworkElement as Control)) != null)
+			{
+				frameworkElement.Loaded -= this.OnElementLoaded;
+				DependencyObject dependencyObject = frameworkElement.Template.FindName("PART_Popup", frameworkElement) as Popup;
+				if (dependencyObject != null)
+				{
+					this.popup = dependencyObject;
+					((FrameworkElement)this.popup).ApplyTemplate();
+					return;
+				}
+			}
+			// Also thrown when the sender is not a Control.
+			throw new SystemException("PART_Popup not found in the template");
+		}
+
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		private void OnToggleButtonPreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
+		{
+			ToggleButton toggleButton = (ToggleButton)sender;
+			// While the drop-down is open, only the press position is recorded; the comparison
+			// runs on the next press once it is closed.
+			if (toggleButton.IsChecked.GetValueOrDefault())
+			{
+				this.mouseDownPosition = new Point?(e.GetPosition(null));
+				return;
+			}
+			if (this.mouseDownPosition.HasValue)
+			{
+				UIElement element = toggleButton;
+				// Sums the Y offsets of the button and every visual ancestor to get its vertical
+				// offset from the root.
+				double num = VisualTreeHelper.GetOffset(element).Y;
+				while (element != null)
+				{
+					element = (VisualTreeHelper.GetParent(element) as UIElement);
+					if (element != null)
+					{
+						num += VisualTreeHelper.GetOffset(element).Y;
+					}
+				}
+				double num2 = this.mouseDownPosition.Value.Y - e.GetPosition(null).Y;
+				double num3 = Math.Abs(num2) - (double)SystemParameters.MouseHoverHeight;
+				// Reopens the drop-down when the vertical distance between the two presses exceeds
+				// that offset plus the hover height.
+				if (num2 > num + (double)SystemParameters.MouseHoverHeight || -num3 > num + (double)SystemParameters.MouseHoverHeight)
+				{
+					toggleButton.IsChecked = new bool?(true);
+					e.Handled = true;
+				}
+			}
+		}
+	}
+}

@@ -1,0 +1,308 @@
+using Microsoft.Win32;
+using System;
+using System.IO;
+using System.IO.Packaging;
+using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
+using System.Windows;
+using System.Windows.Controls;
+using Utils.Consumers;
+
+namespace Utils.Templates
+{
+    /// <summary>
+    /// Exposes clipboard or drag data to WPF through System.Windows.IDataObject, so any WPF data
+    /// API can consume an instance.
+    /// </summary>
+    public class ClassModel : System.Windows.IDataObject
+    {
+        /// <summary>
+        /// poolModel and m_ItemModel use the WPF data-object interface; instanceModel uses the COM
+        /// one, so native calls need no extra wrapping.
+        /// </summary>
+        private System.Windows.IDataObject poolModel;
+        private System.Runtime.InteropServices.ComTypes.IDataObject instanceModel;
+        private System.Windows.IDataObject m_ItemModel;
+        private System.Reflection.MethodInfo _PublisherModel;
+
+        static ClassModel()
+        {
+            TestThreadConsumer.ConnectImporter();
+        }
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public ClassModel(System.Windows.IDataObject v)
+    	{
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(Type asset)
+    	{
+    		return default(object);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string v)
+    	{
+    		return default(object);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string instance, bool isivk)
+    	{
+    		return default(object);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public MemoryStream ResetAuthentication(string last, int rowmap)
+    	{
+    		return default(MemoryStream);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(Type task)
+    	{
+    		return true;
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string info)
+    	{
+    		return true;
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string init, bool createcaller)
+    	{
+    		return true;
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public string[] GetFormats()
+    	{
+    		return default(string[]);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public string[] GetFormats(bool isdef)
+    	{
+    		return default(string[]);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(object def)
+    	{
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(Type ident, object cfg)
+    	{
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string res, object caller)
+    	{
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string v, object cont, bool overridetemplate)
+    	{
+    	}
+
+        private class ReponseProxyAttribute
+        {
+            static ReponseProxyAttribute()
+            {
+                TestThreadConsumer.ConnectImporter();
+            }
+
+            /// <summary>
+            /// Sequential layout keeps the fields in declaration order, so this class can stand in
+            /// for a native struct. Reordering the two ints changes what native code reads.
+            /// </summary>
+            [StructLayout(LayoutKind.Sequential)]
+            public sealed class ProductResolverState
+            {
+                public int m_RulesTokenizer;
+                public int m_DicTokenizer;
+
+                static ProductResolverState()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            [StructLayout(LayoutKind.Sequential)]
+            public sealed class ValueTokenizer
+            {
+                public int resolverTokenizer;
+                public int m_AttributeTokenizer;
+
+                static ValueTokenizer()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            /// <summary>
+            /// GlobalLock returns a pointer into the movable global block. The pointer is only
+            /// valid until the matching GlobalUnlock.
+            /// </summary>
+            [DllImport("kernel32.dll", EntryPoint = "GlobalLock")]
+            private static extern IntPtr StopConnection(IntPtr last);
+
+            [StructLayout(LayoutKind.Sequential)]
+            public sealed class TestsAuthenticationRecord
+            {
+                public uint authenticationTokenizer;
+                public ReponseProxyAttribute.ManagerTagTemplate[] _ContextTokenizer;
+
+                static TestsAuthenticationRecord()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            /// <summary>
+            /// PreserveSig = false turns a failing HRESULT into a COMException, and the native out
+            /// pointer becomes the return value. An IntPtr.Zero handle asks OLE to allocate a new
+            /// block. The bool decides whether releasing the lock-bytes object also frees that
+            /// block.
+            /// </summary>
+            [DllImport("ole32.dll", EntryPoint = "CreateILockBytesOnHGlobal", PreserveSig = false)]
+            public static extern ReponseProxyAttribute.TokenizerTokenizer StartConnection(IntPtr info, bool excludeselection);
+
+            /// <summary>
+            /// Layout must match the native element record field for field. The three FILETIME
+            /// values are 100-nanosecond counts since 1601-01-01 UTC.
+            /// </summary>
+            [StructLayout(LayoutKind.Sequential)]
+            public sealed class ManagerTagTemplate
+            {
+                public uint _InitializerTokenizer;
+                public Guid _ConnectionTokenizer;
+                public ReponseProxyAttribute.ValueTokenizer importerTokenizer;
+                public ReponseProxyAttribute.ProductResolverState _ParameterTokenizer;
+                public uint m_RequestTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME m_PolicyTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME m_MappingTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME _DecoratorTokenizer;
+                public uint m_EventTokenizer;
+                public uint m_StatusTokenizer;
+                /// <summary>
+                /// ByValTStr with SizeConst 260 inlines a fixed buffer of 260 characters, and
+                /// longer strings are truncated when marshalled. Changing the size shifts every
+                /// later field.
+                /// </summary>
+                [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
+                public string m_AccountTokenizer;
+
+                static ManagerTagTemplate()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            /// <summary>
+            /// The returned HGLOBAL still belongs to the lock-bytes object. Freeing it here while
+            /// that object is alive would leave the object with a dangling handle.
+            /// </summary>
+            [DllImport("ole32.dll", EntryPoint = "GetHGlobalFromILockBytes", CharSet = CharSet.Auto, PreserveSig = false)]
+            public static extern IntPtr CalculateConnection(ReponseProxyAttribute.TokenizerTokenizer item);
+
+            /// <summary>
+            /// Builds a compound-file storage on top of the lock-bytes object. flags_reg carries
+            /// the STGM access and creation flags, and the last argument is reserved and must be 0.
+            /// </summary>
+            [DllImport("ole32.dll", EntryPoint = "StgCreateDocfileOnILockBytes", CharSet = CharSet.Unicode, PreserveSig = false)]
+            public static extern ReponseProxyAttribute.MessageResolverState PatchConnection(ReponseProxyAttribute.TokenizerTokenizer config, uint flags_reg, uint consumer_ID);
+
+            /// <summary>
+            /// Unicode CharSet makes the inline 260-character name marshal as UTF-16, which is 520
+            /// bytes.
+            /// </summary>
+            [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+            public sealed class SchemaThreadConsumer
+            {
+                public uint _QueueTokenizer;
+                public ReponseProxyAttribute.InterpreterTokenizer[] m_GetterTokenizer;
+
+                static SchemaThreadConsumer()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+            public sealed class InterpreterTokenizer
+            {
+                public uint testsTokenizer;
+                public Guid m_FieldTokenizer;
+                public ReponseProxyAttribute.ValueTokenizer taskTokenizer;
+                public ReponseProxyAttribute.ProductResolverState stubTokenizer;
+                public uint singletonTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME _IdentifierTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME writerTokenizer;
+                public System.Runtime.InteropServices.ComTypes.FILETIME m_ErrorTokenizer;
+                public uint m_BaseTokenizer;
+                public uint _WatcherTokenizer;
+                [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
+                public string m_ServerTokenizer;
+
+                static InterpreterTokenizer()
+                {
+                    TestThreadConsumer.ConnectImporter();
+                }
+            }
+
+            /// <summary>
+            /// The GUID identifies IStorage. With InterfaceIsIUnknown, calls go through vtable
+            /// slots in declaration order, so members may be renamed but never reordered, inserted
+            /// or removed.
+            /// </summary>
+            [Guid("0000000B-0000-0000-C000-000000000046")]
+            [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+            [ComImport]
+            public interface MessageResolverState
+            {
+                /// <summary>
+                /// The strings are BStr, and the U4 arguments are mode and reserved values that the
+                /// native side reads as unsigned 32-bit.
+                /// </summary>
+                [return: MarshalAs(UnmanagedType.Interface)]
+                IStream QueryMapping([In][MarshalAs(UnmanagedType.BStr)] string item, [In][MarshalAs(UnmanagedType.U4)] int map_ID, [In][MarshalAs(UnmanagedType.U4)] int state_end, [In][MarshalAs(UnmanagedType.U4)] int item2_length);
+
+                [return: MarshalAs(UnmanagedType.Interface)]
+                IStream OrderMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr pred, [In][MarshalAs(UnmanagedType.U4)] int indexOftemp, [In][MarshalAs(UnmanagedType.U4)] int mean_connection2);
+
+                [return: MarshalAs(UnmanagedType.Interface)]
+                ReponseProxyAttribute.MessageResolverState ComputeMapping([In][MarshalAs(UnmanagedType.BStr)] string ident, [In][MarshalAs(UnmanagedType.U4)] int resultmin, [In][MarshalAs(UnmanagedType.U4)] int temp_Z, [In][MarshalAs(UnmanagedType.U4)] int cont2_min);
+
+                /// <summary>
+                /// IntPtr parameters let callers pass IntPtr.Zero where the native call accepts a
+                /// null pointer.
+                /// </summary>
+                [return: MarshalAs(UnmanagedType.Interface)]
+                ReponseProxyAttribute.MessageResolverState RestartMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr vis, [In][MarshalAs(UnmanagedType.U4)] int indexOf_tag, IntPtr selection2, [In][MarshalAs(UnmanagedType.U4)] int sumcounter3);
+
+                void CopyTo(int task, [In][MarshalAs(UnmanagedType.LPArray)] Guid[] pol, IntPtr field, [In][MarshalAs(UnmanagedType.Interface)] ReponseProxyAttribute.MessageResolverState spec2);
+                void FindMapping([In][MarshalAs(UnmanagedType.BStr)] string instance, [In][MarshalAs(UnmanagedType.Interface)] ReponseProxyAttribute.MessageResolverState result, [In][MarshalAs(UnmanagedType.BStr)] string helper, [In][MarshalAs(UnmanagedType.U4)] int min_visitor2);
+                void SearchMapping(int offset_spec);
+                void Revert();
+                void CreateMapping([In][MarshalAs(UnmanagedType.U4)] int end_key, IntPtr cfg, [In][MarshalAs(UnmanagedType.U4)] int state_offset, [MarshalAs(UnmanagedType.Interface)] out object ivk2);
+                void InstantiateMapping([In][MarshalAs(UnmanagedType.BStr)] string i);
+                void TestMapping([In][MarshalAs(UnmanagedType.BStr)] string info, [In][MarshalAs(UnmanagedType.BStr)] string attr);
+                void RateMapping([In][MarshalAs(UnmanagedType.BStr)] string spec, [In] System.Runtime.InteropServices.ComTypes.FILETIME token, [In] System.Runtime.InteropServices.ComTypes.FILETIME consumer, [In] System.Runtime.InteropServices.ComTypes.FILETIME ord2);
+                void SelectMapping([In] ref Guid item);
+                void DeleteMapping(int sum_param, int idxsecond);
+            }
+
+            /// <summary>
+            /// The GUID identifies ILockBytes. As with the storage interface, member order must
+            /// match the vtable exactly.
+            /// </summary>
+            [Guid("0000000A-0000-0000-C000-000000000046")]
+            [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+            [ComImport]
+            public interface TokenizerTokenizer
+            {
+                /// <summary>
+                /// SizeParamIndex = 1 tells the marshaller that the buffer's length comes from the
+                /// second parameter. The U8 offsets are 64-bit, so files over 4 GB are addressable.
+                /// </summary>
+                void ReadMapping([In][MarshalAs(UnmanagedType.U8)] long spec_Low, [Out][MarshalAs(UnmanagedType.LPArray, SizeParamIndex = 1)] byte[] result, [In][MarshalAs(UnmanagedType.U4)] int res_Z, [Out][MarshalAs(UnmanagedType.LPArray)] int[] t2);
+                void RunMapping([In][MarshalAs(UnmanagedType.U8)] long infomin, IntPtr result, [In][MarshalAs(UnmanagedType.U4)] int indexOf_role, [Out][MarshalAs(UnmanagedType.LPArray)] int[] value2);
+                void MapMapping();
+                void PushMapping([In][MarshalAs(UnmanagedType.U8)] long asset_length);
+                void MoveMapping([In][MarshalAs(UnmanagedType.U8)] long ID_param, [In][MarshalAs(UnmanagedType.U8)] long end_selection, [In][MarshalAs(UnmanagedType.U4)] int index_c);
+                void CallMapping([In][MarshalAs(UnmanagedType.U8)] long meanlast, [In][MarshalAs(UnmanagedType.U8)] long maxcounter, [In][MarshalAs(UnmanagedType.U4)] int indexserv);
+            }
+        }
+    }
+}
