@@ -74,7 +74,7 @@ namespace Utils.Controls {
         }
 
         private void Combo_OnLoaded(object sender, System.Windows.RoutedEventArgs e) {
-            helper.AttachColorSwatches( ColorPickerCombo, "SwatchesGrid", "CustomColorsGrid" );
+            helper.Attach( ColorPickerCombo, "SwatchesGrid", "CustomColorsGrid" );
             swatchesGrid = ColorPickerCombo.Template.FindName( "SwatchesGrid", ColorPickerCombo ) as Grid;
             customColorsGrid = ColorPickerCombo.Template.FindName( "CustomColorsGrid", ColorPickerCombo ) as Grid;
             SelectedColor_rct = ColorPickerCombo.Template.FindName( "SelectedColor_rct", ColorPickerCombo ) as Rectangle;

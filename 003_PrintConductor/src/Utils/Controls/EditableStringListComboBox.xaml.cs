@@ -74,7 +74,7 @@ namespace Utils.Controls
 
         private void OnLoaded(object sender, RoutedEventArgs e)
         {
-            m_PickerHelper.AddSelectionChangedHandler(EditableStringListCombo,
+            m_PickerHelper.Attach(EditableStringListCombo,
                 "PART_Popup",
                 "PART_ListBox");
             // Template parts exist only after the template is applied, so they are looked up on

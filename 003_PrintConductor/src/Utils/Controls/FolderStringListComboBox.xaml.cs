@@ -69,7 +69,7 @@ namespace Utils.Controls
 
         private void OnLoaded(object sender, RoutedEventArgs e)
         {
-            m_PickerHelper.AddSelectionChangedHandler(FolderStringListCombo,
+            m_PickerHelper.Attach(FolderStringListCombo,
                 "PART_Popup",
                 "PART_ListBox");
             m_EditBox = (FolderStringListCombo.Template.FindName("PART_EditableTextBox", FolderStringListCombo) as TextBox);

@@ -9,52 +9,6 @@ using System.Windows.Data;
 namespace Utils.Controls
 {
     /// <summary>
-    /// Keeps a template popup's height in step with the panel grid inside it.
-    /// </summary>
-    public class ComboBoxPickerHelper
-    {
-        internal Popup popup;
-        internal Grid grid;
-        bool isFirstTimeOpen = true;
-
-        internal void Setup(ComboBox comboBox, string popupName, string gridName)
-        {
-            popup = comboBox.Template.FindName(popupName, comboBox) as Popup;
-            grid = comboBox.Template.FindName(gridName, comboBox) as Grid;
-            // If the template lacks either named part, no handlers are attached and the helper
-            // does nothing.
-            if (popup != null && grid != null)
-            {
-                grid.SizeChanged += new SizeChangedEventHandler(grid_SizeChanged);
-                popup.Opened += new EventHandler(popup_Opened);
-            }
-        }
-
-        void popup_Opened(object sender, EventArgs e)
-        {
-            // On the first open the grid has been measured but not yet resized, so its desired
-            // height is used once. After that, grid_SizeChanged takes over with the actual height.
-            if (isFirstTimeOpen)
-            {
-                popup.Height = grid.DesiredSize.Height;
-                // Runs once. Later opens keep whatever height the size handler last set.
-                popup.Opened -= new EventHandler(popup_Opened);
-                isFirstTimeOpen = false;
-            }
-        }
-
-        void grid_SizeChanged(object sender, SizeChangedEventArgs e)
-        {
-            // Size changes before the first open are ignored, leaving the first height to
-            // popup_Opened.
-            if (!isFirstTimeOpen)
-            {
-                popup.Height = grid.ActualHeight;
-            }
-        }
-    }
-
-    /// <summary>
     /// Builds the preview text from family, size and the three style flags.
     /// </summary>
     public class FontPickerConverter : IMultiValueConverter

@@ -86,7 +86,7 @@ namespace Utils.Controls
         {
             // Runs on Loaded rather than in the constructor, because the named combo box must
             // exist and be loaded before the helper binds to it.
-            comboboxPickerHelper.Bind(this.MarginPickerCombo, qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(81306), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(81994));
+            comboboxPickerHelper.Attach(this.MarginPickerCombo, qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(81306), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(81994));
         }
 
 

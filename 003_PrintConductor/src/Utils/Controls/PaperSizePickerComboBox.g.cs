@@ -174,7 +174,7 @@ namespace Utils.Controls {
         }
         
         private void ComboBox_Loaded(object sender, System.Windows.RoutedEventArgs e) {
-            this.comboBoxPickerHelper.Initialize(this.PaperSizePickerCombo, "Default margins", "Custom margins");
+            this.comboBoxPickerHelper.Attach(this.PaperSizePickerCombo, "Default margins", "Custom margins");
             this.PaperWidth_edt = (this.PaperSizePickerCombo.Template.FindName("PaperSize_edt", this.PaperSizePickerCombo) as System.Windows.Controls.TextBox);
             this.PaperHeight_edt = (this.PaperSizePickerCombo.Template.FindName("PaperSizeRestriced_edt", this.PaperSizePickerCombo) as System.Windows.Controls.TextBox);
             this.Default_rbt = (this.PaperSizePickerCombo.Template.FindName("Default_rbt", this.PaperSizePickerCombo) as System.Windows.Controls.RadioButton);

@@ -139,7 +139,7 @@ namespace Utils.Controls
 
         private void OnLoaded (object sender, RoutedEventArgs e)
         {
-            helper.Init_OpenDropDown (RootCombobox_cbx, "comboBox", "");
+            helper.Attach (RootCombobox_cbx, "comboBox", "");
             Editable_tbx = RootCombobox_cbx.Template.FindName ("PART_EditableTextBox", RootCombobox_cbx) as TextBox;
             Eye_btn = RootCombobox_cbx.Template.FindName ("Eye_btn", RootCombobox_cbx) as IconButton;
         }

@@ -64,7 +64,7 @@ namespace Utils.Controls
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private void RecurseSubfoldersCombo_Loaded(object sender, RoutedEventArgs e)
 		{
-			this.pickerHelper.AvjFc9H4g5(this.RecurseSubfoldersCombo, "", "");
+			this.pickerHelper.Attach(this.RecurseSubfoldersCombo, "", "");
 			return;
 		}
 
