@@ -16,6 +16,12 @@ namespace Utils.Controls
     /// </summary>
     public class DecimalUpDown : Control, INotifyPropertyChanged
     {
+        static DecimalUpDown()
+        {
+            // The template with the parts named below is the default style in Themes/Generic.xaml.
+            DefaultStyleKeyProperty.OverrideMetadata(typeof(DecimalUpDown), new FrameworkPropertyMetadata(typeof(DecimalUpDown)));
+        }
+
         private TextBox Text_txt;
         private bool inited;
 

@@ -10,6 +10,12 @@ namespace Utils.Controls
     /// </summary>
     public class IconButton : Button
     {
+        static IconButton()
+        {
+            // The template that shows the icon is the default style in Themes/Generic.xaml.
+            DefaultStyleKeyProperty.OverrideMetadata(typeof(IconButton), new FrameworkPropertyMetadata(typeof(IconButton)));
+        }
+
         #region Enums
 
         /// <summary>

@@ -6,6 +6,12 @@ namespace Utils.Controls
 {
 	public class PasswordEdit : TextBox
 	{
+		static PasswordEdit()
+		{
+			// The template with the parts named in OnApplyTemplate is the default style in Themes/Generic.xaml.
+			DefaultStyleKeyProperty.OverrideMetadata(typeof(PasswordEdit), new FrameworkPropertyMetadata(typeof(PasswordEdit)));
+		}
+
 		private Button _changeVisualStateButton;
 		private PasswordBox _passwordBox;
 		private TextBox _textBox;

@@ -21,7 +21,12 @@ namespace Utils.Controls {
 		    		// Clearing the inner box raises its TextChanged, which switches the icon back
 		    		// to the magnifier.
 		    		txtMain.Text = "";
+		    		OnClearTextBtnClicked?.Invoke();
 				     }
+				/// <summary>
+				/// Called after the cross button has cleared the text.
+				/// </summary>
+				public Action OnClearTextBtnClicked;
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]  
  private  void txtMain_TextChanged(object sender,EventArgs e) {
 		    		// An empty box shows the magnifier in the configured fills; any text switches
@@ -102,6 +107,8 @@ namespace Utils.Controls {
 				
 				[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)] 
  static SearchTextEdit(){
+			// The template with the PART_ parts is the default style in Themes/Generic.xaml.
+			DefaultStyleKeyProperty.OverrideMetadata(typeof(SearchTextEdit), new FrameworkPropertyMetadata(typeof(SearchTextEdit)));
 			IconFillProperty = DependencyProperty.Register("IconFill", typeof(SolidColorBrush), typeof(SearchTextEdit), new PropertyMetadata(Brushes.Green));
 			IconFillHotProperty = DependencyProperty.Register("IconFillHot", typeof(SolidColorBrush), typeof(SearchTextEdit), new PropertyMetadata(Brushes.Red));
 			IconFillDisabledProperty = DependencyProperty.Register("IconFillDisabled", typeof(SolidColorBrush), typeof(SearchTextEdit), new PropertyMetadata(Brushes.Gray));
