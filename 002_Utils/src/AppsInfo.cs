@@ -7,7 +7,7 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Text;
 using Microsoft.Win32;
-using Utils.Win32;
+using static Utils.Win32;
 
 namespace Utils
 {
@@ -95,7 +95,7 @@ namespace Utils
 			{
 				string path;
 			    try {
-			        if ((path = Win32.Win32.RegGetValue(RegistryHive.LocalMachine, "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\App Paths\\" + exename, "", "", RegistryView.Default) as string) != null)
+			        if ((path = Win32.RegGetValue(RegistryHive.LocalMachine, "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\App Paths\\" + exename, "", "", RegistryView.Default) as string) != null)
 			            return path;
 			    } catch {}
 				return "";

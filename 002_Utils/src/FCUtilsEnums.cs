@@ -98,6 +98,7 @@ namespace Utils {
     // DICOM, DICOM-GPL
     Dicom,
     CalsRaster,
+    WebP,
     // CAD
     Dwf = 1000,
     Dwfx,
@@ -127,6 +128,9 @@ namespace Utils {
     /// </summary>
     GZip = 32772,
     P7m,
+    // ETSI signature containers (detached signature, ASiC)
+    EtsiSig,
+    EtsiAsics,
     // 7.Personal Folder (*.pst), Offline Folder File (*.ost) 
     Pst = 1100,
     Ost,

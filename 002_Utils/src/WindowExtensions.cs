@@ -1,7 +1,6 @@
 using System;
 
 using SharpCompress.Common;
-using SharpCompress.Compressor.Deflate;
 
 using System.Windows;
 using System.Windows.Media;

@@ -540,7 +540,7 @@ namespace Utils
 		{
 			selectedFolder = null;
 			bool success = false;
-			if (OSVersionInfo.VersionNumber >= OSVERSION.WIN_VISTA)
+			if (OSVersionInfo.VersionNumber >= OSVersionInfo.WinVersion.WinVista)
 			{
 				VistaFolderBrowser browser = new VistaFolderBrowser();
 				browser.Title = title;

@@ -85,7 +85,7 @@ namespace Utils.Localization
 			return (false);
 		}
 
-		public string GetString(string text, string context)
+		public string GetString(string text, string context = "")
 		{
 			string result;
 

@@ -1,0 +1,30 @@
+using System.Globalization;
+
+// Holders that the obfuscated files call and that no file of the tree defines. The strings
+// themselves are hidden by the obfuscator and are not in the tree: nothing here decodes them.
+// Each lookup returns a stable token made from its argument (the number as text), so that the
+// writer and the reader of the same key agree; the start-up calls do nothing.
+namespace qd23nVa2ECv42aGH5RM
+{
+	public static class WxUMarak6ii3JK1icmJ
+	{
+		public static void t4UCW99Wo8()
+		{
+		}
+
+		public static string jF2CPSJuwa(int id)
+		{
+			return id.ToString(CultureInfo.InvariantCulture);
+		}
+	}
+}
+
+namespace VEwPd4aV1D6Mq6t4sPW
+{
+	public static class CfOKQnaAwTtEhKuMrwI
+	{
+		public static void YHd3QHuzk2ZJG()
+		{
+		}
+	}
+}
