@@ -105,7 +105,7 @@ namespace GPInterfaceNET
             var paperFormat = Paper.GetPaperByName(ini.GetString("Collage", "PaperFormat"));
             // A named paper other than USER overrides CollageWidth and CollageHeight. Those two
             // are taken as pixels, while gaps and padding are converted from Unit.
-            if (paperFormat != null && paperFormat.format != PaperFormat.USER)
+            if (paperFormat != null && paperFormat.format != Paper.Format.Custom)
             {
                 var mm = new Measurement { DPI = m.DPI, ValueUnit = Measurement.Unit.Inch };
                 collageWidth = mm.ToPixelInt(paperFormat.inchX);

@@ -222,18 +222,18 @@ namespace GPInterfaceNET
                 {
                     pictureFormat = (UInt64)((FileType)ini.GetInt("Image", "PictureFormat", 901)).ToPictureFormat(),
                     pixelType = (UInt32)ini.GetInt("Image", "PixelType", 50397960),
-                    xres = ini.GetFloat("Image", "XRes", 92M),
-                    yres = ini.GetFloat("Image", "YRes", 92M),
+                    xres = (float)ini.GetFloat("Image", "XRes", 92M),
+                    yres = (float)ini.GetFloat("Image", "YRes", 92M),
                     dither = (byte)(ini.GetBool("Image", "Dithering", true) ? 1 : 0),
                     appendToFile = (byte)(ini.GetBool("Image", "Append", false) ? 1 : 0),
                 };
 
                 switch ((PictureFormat)p.pictureFormat)
                 {
-                    case PictureFormat.PF_JPEG:
+                    case PictureFormat.pfJPEG:
                         p.formatDetails = new GPInterface.JPEG_Details(192) { quality = ini.GetInt("Image", "JpegQuality", 85) }.StructToPtr();
                         break;
-                    case PictureFormat.PF_TIFF:
+                    case PictureFormat.pfTIFF:
                         p.formatDetails = new GPInterface.TIFF_Details(ini.GetInt("Image", "TiffCompression", 8)).StructToPtr();
                         break;
                     default:

@@ -200,8 +200,8 @@ namespace GPInterfaceNET
                 // default position"; SaveToFileViaGP overrides pagesNumber to 1 for each frame.
                 this.pagesNumber = UInt64.MaxValue;
                 this.insertAtPos = UInt64.MaxValue;
-                this.pictureFormat = (UInt64)PictureFormat.PNG;
-                this.pixelType = (UInt32)PixelType.BGR888;
+                this.pictureFormat = (UInt64)PictureFormat.pfPNG;
+                this.pixelType = (UInt32)PixelType.PT_RGB_24;
                 this.xres = this.yres = 0;
                 this.dither = 1;
                 this.appendToFile = 0;
@@ -504,9 +504,9 @@ namespace GPInterfaceNET
             public Data_GetInfo(bool empty = true)
             {
                 this = new Data_GetInfo();
-                // Unnormalized and UInt64.MaxValue mark "not yet reported", so a caller can tell
+                // PT_Unknown and UInt64.MaxValue mark "not yet reported", so a caller can tell
                 // whether the native side filled these fields in.
-                this.pixelType = (uint)PixelType.Unnormalized;
+                this.pixelType = (uint)PixelType.PT_Unknown;
                 this.pictureFormat = UInt64.MaxValue;
                 this.isEmpty = empty ? (byte)1 : (byte)0;
                 this.pal = new UInt32[256];
@@ -542,7 +542,7 @@ namespace GPInterfaceNET
                 this.srcY = srcY;
                 this.srcRegWidth = srcRegWidth;
                 this.srcRegHeight = srcRegHeight;
-                this.scaleType = ScaleType.NearestNeighbour;
+                this.scaleType = ScaleType.NearestNeighbor;
                 this.proportionally = 1;
                 this.formatBGR = 1;
             }
@@ -578,7 +578,7 @@ namespace GPInterfaceNET
             public Data_Scale(int width, int height)
                 : this()
             {
-                this.scaleType = ScaleType.NearestNeighbour;
+                this.scaleType = ScaleType.NearestNeighbor;
                 this.proportionally = 1;
 
                 // Casting an int to IntPtr widens it to pointer size, so negative values such as
@@ -761,10 +761,10 @@ namespace GPInterfaceNET
                 // Any failure, including a missing DLL or entry point (DllNotFoundException or
                 // EntryPointNotFoundException), is reported as a provider initialisation error
                 // rather than thrown.
-                return ERetcode.UnableToInitializeProvider;
+                return ERetcode.rc_FailedToLoadProductDll;
             }
 
-            return ERetcode.Ok;
+            return ERetcode.rc_Ok;
         }
 
         /// <summary>
@@ -786,7 +786,7 @@ namespace GPInterfaceNET
             // targetStruct stays null unless the native call returns Ok and an input struct was
             // given.
             targetStruct = null;
-            ERetcode rc = ERetcode.NotDefinedYet;
+            ERetcode rc = ERetcode.rc_UndefinedError;
 
             IntPtr ptr = IntPtr.Zero;
             try
@@ -807,7 +807,7 @@ namespace GPInterfaceNET
                 else
                     rc = (ERetcode)GP32.ProcessImage(image, (int)taskid, ptr);
 
-                if (rc == ERetcode.Ok && taskDataStruct != null)
+                if (rc == ERetcode.rc_Ok && taskDataStruct != null)
                 {
                     // Reads the block back into a new boxed struct of the input's type, so output
                     // fields the native side wrote become visible. The caller's original struct is
@@ -819,7 +819,7 @@ namespace GPInterfaceNET
             {
                 // A marshalling exception, for example from a struct with an unsupported field, is
                 // mapped to InternalError.
-                rc = ERetcode.InternalError;
+                rc = ERetcode.rc_InternalError;
             }
             finally
             {
@@ -844,43 +844,43 @@ namespace GPInterfaceNET
             switch (pf)
             {
                 case PixelFormat.Format24bppRgb:
-                    return PixelType.BGR888;
+                    return PixelType.PT_RGB_24;
 
                 case PixelFormat.Format32bppRgb:
-                    return PixelType.BGRX8888;
+                    return PixelType.PT_RGBX_32;
 
                 case PixelFormat.Format1bppIndexed:
-                    return PixelType.R1;
+                    return PixelType.PT_INDEXED_1;
 
                 case PixelFormat.Format4bppIndexed:
-                    return PixelType.R4;
+                    return PixelType.PT_INDEXED_4;
 
                 case PixelFormat.Format8bppIndexed:
-                    return PixelType.R8;
+                    return PixelType.PT_INDEXED_8;
 
                 case PixelFormat.Format16bppGrayScale:
-                    return PixelType.R16;
+                    return PixelType.PT_GRAY_16;
 
                 case PixelFormat.Format48bppRgb:
-                    return PixelType.BGR161616;
+                    return PixelType.PT_RGB_48;
 
                 case PixelFormat.Format32bppPArgb:
                 case PixelFormat.Format32bppArgb:
-                    return PixelType.BGRA8888;
+                    return PixelType.PT_RGBA_32;
 
                 case PixelFormat.Format64bppPArgb:
                 case PixelFormat.Format64bppArgb:
-                    return PixelType.BGRA16161616;
+                    return PixelType.PT_RGBA_64;
 
                 // GDI+ has no named member for 32bpp CMYK, so the raw value 0x200F is cast to
                 // PixelFormat.
                 case (PixelFormat)GPInterface.PixelFormat32bppCMYK:
-                    return PixelType.Format32bppCMYK;
+                    return PixelType.PT_CMYK_32;
 
                 default:
-                    // Any format not listed, such as 16bpp RGB555/565, yields Unnormalized, which
+                    // Any format not listed, such as 16bpp RGB555/565, yields PT_Unknown, which
                     // callers treat as not supported.
-                    return PixelType.Unnormalized;
+                    return PixelType.PT_Unknown;
             }
         }
 
@@ -891,26 +891,26 @@ namespace GPInterfaceNET
         {
             switch (pt)
             {
-                // Inverse of PixelFormat2PixelType. Gray1 and Gray8 are not listed and fall
+                // Inverse of PixelFormat2PixelType. PT_MONO and PT_GRAY_8 are not listed and fall
                 // through to Undefined.
-                case PixelType.BGR888: return PixelFormat.Format24bppRgb;                       // 24
-                case PixelType.BGRX8888: return PixelFormat.Format32bppRgb;                     // 32
+                case PixelType.PT_RGB_24: return PixelFormat.Format24bppRgb;                       // 24
+                case PixelType.PT_RGBX_32: return PixelFormat.Format32bppRgb;                     // 32
 
-                case PixelType.R1: return PixelFormat.Format1bppIndexed;                        // 1
-                case PixelType.R4: return PixelFormat.Format4bppIndexed;                        // 4
-                case PixelType.R8: return PixelFormat.Format8bppIndexed;                        // 8
+                case PixelType.PT_INDEXED_1: return PixelFormat.Format1bppIndexed;                        // 1
+                case PixelType.PT_INDEXED_4: return PixelFormat.Format4bppIndexed;                        // 4
+                case PixelType.PT_INDEXED_8: return PixelFormat.Format8bppIndexed;                        // 8
 
-                case PixelType.R16: return PixelFormat.Format16bppGrayScale;                    // 16
+                case PixelType.PT_GRAY_16: return PixelFormat.Format16bppGrayScale;                    // 16
 
-                case PixelType.BGR161616: return PixelFormat.Format48bppRgb;                    // 48
+                case PixelType.PT_RGB_48: return PixelFormat.Format48bppRgb;                    // 48
 
-                case PixelType.BGRA8888:                                                        // 32
+                case PixelType.PT_RGBA_32:                                                        // 32
                     return PixelFormat.Format32bppArgb;
 
-                case PixelType.BGRA16161616:                                                    // 64
+                case PixelType.PT_RGBA_64:                                                    // 64
                     return PixelFormat.Format64bppArgb;
 
-                case PixelType.Format32bppCMYK: return (PixelFormat)GPInterface.PixelFormat32bppCMYK;
+                case PixelType.PT_CMYK_32: return (PixelFormat)GPInterface.PixelFormat32bppCMYK;
 
                 default: return PixelFormat.Undefined;
             }
@@ -969,8 +969,8 @@ namespace GPInterfaceNET
         }
 
         /// <summary>
-        /// Writes the pixmap as a PAM (P7) file. Returns UnknownFormat when there is no pixel
-        /// buffer and IOError on any exception; the file is closed on every path.
+        /// Writes the pixmap as a PAM (P7) file. Returns rc_FileFormatNotSupported when there is no pixel
+        /// buffer and rc_FileIOError on any exception; the file is closed on every path.
         /// </summary>
         public static ERetcode Mpx_SaveToFile(string filepath, Data_MemoryPixmap mpx)
         {
@@ -979,7 +979,7 @@ namespace GPInterfaceNET
             try
             {
                 if (mpx.scan0 == IntPtr.Zero)
-                    return ERetcode.UnknownFormat;
+                    return ERetcode.rc_FileFormatNotSupported;
 
                 // The file is opened only after the scan0 check, so a pixmap without pixels never
                 // creates or truncates the target file.
@@ -988,10 +988,10 @@ namespace GPInterfaceNET
                 switch ((PixelType)mpx.pixelType)
                 {
                     // 1-bit gray or palettized images: only the header is written
-                    case PixelType.Gray1:   // 1 bpp gray
-                    case PixelType.R1:      // 1 bpp, 2 color pallette
-                    case PixelType.R4:      // 4 bpp, 16 color pallette
-                    case PixelType.R8:      // 8 bpp, 256 color pallette
+                    case PixelType.PT_MONO:   // 1 bpp gray
+                    case PixelType.PT_INDEXED_1:      // 1 bpp, 2 color pallette
+                    case PixelType.PT_INDEXED_4:      // 4 bpp, 16 color pallette
+                    case PixelType.PT_INDEXED_8:      // 8 bpp, 256 color pallette
                         // For these types only this fixed RGB header is written and the method
                         // returns Ok without writing any pixel rows.
                         byte[] header_GRE = Encoding.ASCII.GetBytes(
@@ -1004,18 +1004,18 @@ namespace GPInterfaceNET
                             "ENDHDR\n");
 
                         fs.Write(header_GRE, 0, header_GRE.Length);
-                        return ERetcode.Ok;
+                        return ERetcode.rc_Ok;
 
-                    case PixelType.Gray8:   // 8 bpp gray
-                    case PixelType.R16:     // 16 bpp
+                    case PixelType.PT_GRAY_8:   // 8 bpp gray
+                    case PixelType.PT_GRAY_16:     // 16 bpp
                         tupltype = "GRAYSCALE"; break;
 
-                    case PixelType.BGR888:      // 24 bpp RGB
-                    case PixelType.BGR161616:   // 48 bpp RGB
+                    case PixelType.PT_RGB_24:      // 24 bpp RGB
+                    case PixelType.PT_RGB_48:   // 48 bpp RGB
                         tupltype = "RGB"; break;
 
-                    case PixelType.BGRA8888: // 32 bpp ARGB	
-                    case PixelType.BGRA16161616: // 64 bpp ARGB
+                    case PixelType.PT_RGBA_32: // 32 bpp ARGB	
+                    case PixelType.PT_RGBA_64: // 64 bpp ARGB
                         tupltype = "RGB_ALPHA";
                         break;
 
@@ -1023,8 +1023,8 @@ namespace GPInterfaceNET
                         break;
                 }
 
-                // DEPTH is the sample count and MAXVAL is 2^bitsPerSample - 1. Example: BGR888
-                // gives DEPTH 3 and MAXVAL 255; BGR161616 gives MAXVAL 65535. Unlisted types get
+                // DEPTH is the sample count and MAXVAL is 2^bitsPerSample - 1. Example: PT_RGB_24
+                // gives DEPTH 3 and MAXVAL 255; PT_RGB_48 gives MAXVAL 65535. Unlisted types get
                 // TUPLTYPE "?".
                 byte[] header_RGB = Encoding.ASCII.GetBytes(
                     "P7" + '\n' +
@@ -1053,11 +1053,11 @@ namespace GPInterfaceNET
                         srcOffset += mpx.stride;
                     }
                 }
-                return ERetcode.Ok;
+                return ERetcode.rc_Ok;
             }
             catch
             {
-                return ERetcode.IOError;
+                return ERetcode.rc_FileIOError;
             }
             finally
             {
@@ -1081,19 +1081,19 @@ namespace GPInterfaceNET
         {
             // rc is always assigned before any return; a null result always comes with an rc other
             // than Ok, except after a non-memory exception, which is swallowed.
-            rc = ERetcode.NotDefinedYet;
+            rc = ERetcode.rc_UndefinedError;
             Bitmap bmpDst = null;
             PixelType targetPixelType = GPInterface.PixelFormat2PixelType(pf);
-            if (targetPixelType == PixelType.Unnormalized)
+            if (targetPixelType == PixelType.PT_Unknown)
             {
-                rc = ERetcode.NotSupported;
+                rc = ERetcode.rc_UnsupportedFeature;
                 return null;
             }
 
-            // A 1 bpp target is produced as Gray1 rather than the palette type R1; the destination
+            // A 1 bpp target is produced as PT_MONO rather than the palette type PT_INDEXED_1; the destination
             // Bitmap is still created with the caller's pf.
-            if (targetPixelType == PixelType.R1)
-                targetPixelType = PixelType.Gray1; // force monochrome image instead color one for palettized one_bpp bitmap
+            if (targetPixelType == PixelType.PT_INDEXED_1)
+                targetPixelType = PixelType.PT_MONO; // force monochrome image instead color one for palettized one_bpp bitmap
 
             #region check source image
             Bitmap bmpSrc = image as Bitmap;
@@ -1101,7 +1101,7 @@ namespace GPInterfaceNET
             // before any native object is created.
             if (bmpSrc == null) // only bitmaps are supported
             {
-                rc = ERetcode.ParameterNotInitialized;
+                rc = ERetcode.rc_InvalidParameter;
                 return null;
             }
             #endregion
@@ -1116,7 +1116,7 @@ namespace GPInterfaceNET
                     bmpSrc = bmpSrc.Clone(new Rectangle(0, 0, bmpSrc.Width, bmpSrc.Height), PixelFormat.Format24bppRgb);
 
                 rc = GPInterface.CreateImage(out image__);
-                if (rc != ERetcode.Ok)
+                if (rc != ERetcode.rc_Ok)
                     return null;
 
                 // An empty IniFile is created so later code never has to check for null.
@@ -1136,7 +1136,7 @@ namespace GPInterfaceNET
                     Data_SetCallback data4SettingCallback = new Data_SetCallback() { clbFun = clbObjInstance.Callback, clbParam = clbObjInstance.Pointer };
                     object o;
                     rc = GPInterface.ProcessImage(image__, TaskId.SetCallback, data4SettingCallback, out o);
-                    if (rc != ERetcode.Ok)
+                    if (rc != ERetcode.rc_Ok)
                         return null;
                 }
 
@@ -1159,9 +1159,9 @@ namespace GPInterfaceNET
                 // into it.
                 switch ((PixelType)data2create.mpx.pixelType)
                 {
-                    case PixelType.R1:
-                    case PixelType.R4:
-                    case PixelType.R8:
+                    case PixelType.PT_INDEXED_1:
+                    case PixelType.PT_INDEXED_4:
+                    case PixelType.PT_INDEXED_8:
                         // if source image is palletized -> copy palette from source image (available for GIF images)
                         data2create.mpx.palette = new UInt32[256];
                         // Capped at 256 because the marshalled palette array holds exactly 256
@@ -1172,11 +1172,11 @@ namespace GPInterfaceNET
                         }
                         break;
 
-                    case PixelType.Unnormalized:
+                    case PixelType.PT_Unknown:
                         // The lock must be released before returning, since finally only destroys
                         // the native image.
                         bmpSrc.UnlockBits(bmpDataSrc);
-                        rc = ERetcode.NotSupported;
+                        rc = ERetcode.rc_UnsupportedFeature;
                         return null;
                 }
 
@@ -1187,7 +1187,7 @@ namespace GPInterfaceNET
                     // UnlockBits comes after CreateFromMemoryPixmap because the native call reads
                     // pixels through scan0, which is valid only while the bits are locked.
                     bmpSrc.UnlockBits(bmpDataSrc);
-                    if (rc != ERetcode.Ok)
+                    if (rc != ERetcode.rc_Ok)
                         return null;
                 }
 
@@ -1198,7 +1198,7 @@ namespace GPInterfaceNET
                     Data_ConvertColorspace data2convertColorspace = new Data_ConvertColorspace(targetPixelType);
                     object o;
                     rc = GPInterface.ProcessImage(image__, TaskId.ConvertColorspace, data2convertColorspace, out o);
-                    if (rc != ERetcode.Ok)
+                    if (rc != ERetcode.rc_Ok)
                         return null;
                 }
                 #endregion
@@ -1208,7 +1208,7 @@ namespace GPInterfaceNET
                 data2getRawTile.mpx.width = bmpSrc.Width;
                 data2getRawTile.mpx.height = bmpSrc.Height;
                 // The stride is computed from targetPixelType and padded to 4 bytes. Example: a
-                // 10-pixel BGR888 row is 32 bytes.
+                // 10-pixel PT_RGB_24 row is 32 bytes.
                 data2getRawTile.mpx.stride = (Int32)GetLineBytes(data2getRawTile.mpx.width, targetPixelType, true);
                 data2getRawTile.mpx.pixelType = (uint)targetPixelType;
                 byte[] rawImage = new byte[data2getRawTile.mpx.stride * data2getRawTile.mpx.height];
@@ -1219,7 +1219,7 @@ namespace GPInterfaceNET
                 object rawTileData;
                 {   // mem bitmap copy #3
                     rc = GPInterface.ProcessImage(image__, TaskId.GetRawTile, data2getRawTile, out rawTileData);
-                    if (rc != ERetcode.Ok)
+                    if (rc != ERetcode.rc_Ok)
                         return null;
                 }
                 #endregion
@@ -1260,7 +1260,7 @@ namespace GPInterfaceNET
                 }
                 #endregion
             }
-            catch (OutOfMemoryException) { rc = ERetcode.NotEnoughMemory; }
+            catch (OutOfMemoryException) { rc = ERetcode.rc_OutOfMemory; }
             catch { }
             finally
             {
@@ -1291,18 +1291,18 @@ namespace GPInterfaceNET
             // last SaveToFile has used them.
             List<IntPtr> pointers = new List<IntPtr>();
             UnmanagedCallbackHolder<GPCallback> clbObjInstance = null;
-            ERetcode final_result = ERetcode.NotDefinedYet;
+            ERetcode final_result = ERetcode.rc_UndefinedError;
 
             try
             {
-                // A null image yields 0 frames and UnknownFormat; frames are counted along the
+                // A null image yields 0 frames and rc_FileFormatNotSupported; frames are counted along the
                 // page dimension.
                 int frames = image?.GetFrameCount(FrameDimension.Page) ?? 0;
                 if (frames == 0)
-                    return ERetcode.UnknownFormat;
+                    return ERetcode.rc_FileFormatNotSupported;
 
                 ERetcode rc = GPInterface.CreateImage(out image__);
-                if (rc != ERetcode.Ok)
+                if (rc != ERetcode.rc_Ok)
                     return rc;
 
                 if (ini == null)
@@ -1316,7 +1316,7 @@ namespace GPInterfaceNET
                     Data_SetCallback data4SettingCallback = new Data_SetCallback() { clbFun = clbObjInstance.Callback, clbParam = clbObjInstance.Pointer };
                     object storage;
                     rc = GPInterface.ProcessImage(image__, TaskId.SetCallback, data4SettingCallback, out storage);
-                    if (rc != ERetcode.Ok)
+                    if (rc != ERetcode.rc_Ok)
                         return rc;
                 }
 
@@ -1357,9 +1357,9 @@ namespace GPInterfaceNET
 
                             switch ((PixelType)data2create.mpx.pixelType)
                             {
-                                case PixelType.R1:
-                                case PixelType.R4:
-                                case PixelType.R8:
+                                case PixelType.PT_INDEXED_1:
+                                case PixelType.PT_INDEXED_4:
+                                case PixelType.PT_INDEXED_8:
                                     // if source image is palletized -> copy palette from source image (available for GIF images)
                                     data2create.mpx.palette = new UInt32[256];
                                     for (int s = 0; s < Math.Min(bmp.Palette.Entries.Length, 256); s++)
@@ -1368,11 +1368,11 @@ namespace GPInterfaceNET
                                     }
                                     break;
 
-                                case PixelType.Unnormalized:
+                                case PixelType.PT_Unknown:
                                     bmp.UnlockBits(bmpData);
                                     // The lock is released before returning because finally does
                                     // not track bitmap locks.
-                                    return ERetcode.NotSupported;
+                                    return ERetcode.rc_UnsupportedFeature;
                             }
 
                             #region load from memory
@@ -1382,7 +1382,7 @@ namespace GPInterfaceNET
                                 // Unlocked only after CreateFromMemoryPixmap has read the pixels
                                 // through scan0.
                                 bmp.UnlockBits(bmpData);
-                                if (rc != ERetcode.Ok)
+                                if (rc != ERetcode.rc_Ok)
                                     return rc;
                             }
                             #endregion
@@ -1390,8 +1390,8 @@ namespace GPInterfaceNET
                             Data_SaveToFile data2save = new Data_SaveToFile(filepath)
                             {
                                 pictureFormat = (UInt64)picFormat,
-                                pixelType = (UInt32)ini.GetInt("Image", "PixelType", (int)PixelType.BGR888),
-                                appendToFile = (byte)(appendToFile || (picFormat == PictureFormat.TIFF && i > 0) ? 1 : 0), // multi-page TIFF: further frames are appended
+                                pixelType = (UInt32)ini.GetInt("Image", "PixelType", (int)PixelType.PT_RGB_24),
+                                appendToFile = (byte)(appendToFile || (picFormat == PictureFormat.pfTIFF && i > 0) ? 1 : 0), // multi-page TIFF: further frames are appended
                                 xres = (float)ini.GetFloat("Image", "XRes", (decimal)image.HorizontalResolution),
                                 yres = (float)ini.GetFloat("Image", "YRes", (decimal)image.VerticalResolution),
                                 dither = (byte)(ini.GetBool("Image", "Dithering", true) ? 1 : 0),
@@ -1401,7 +1401,7 @@ namespace GPInterfaceNET
 
                             switch (picFormat)
                             {
-                                case PictureFormat.JPG:
+                                case PictureFormat.pfJPEG:
                                     // 0xC0 is passed as the JPEG mode; only quality is read from
                                     // the ini.
                                     GPInterface.JPEG_Details format_details_JPEG = new GPInterface.JPEG_Details(0xC0)
@@ -1411,7 +1411,7 @@ namespace GPInterfaceNET
                                     data2save.formatDetails = Func.StructToPtr(format_details_JPEG);
                                     break;
 
-                                case PictureFormat.TIFF:
+                                case PictureFormat.pfTIFF:
                                     // 8 is the default compression code passed into TIFF_Details
                                     // when the ini has none.
                                     int compression_TIFF = ini.GetInt("Image", "TiffCompression", 8);
@@ -1429,7 +1429,7 @@ namespace GPInterfaceNET
                             {
                                 Object o;
                                 rc = GPInterface.ProcessImage(image__, TaskId.SaveToFile, data2save, out o);
-                                if (rc != ERetcode.Ok)
+                                if (rc != ERetcode.rc_Ok)
                                     return rc;
                             }
                             #endregion
@@ -1439,7 +1439,7 @@ namespace GPInterfaceNET
 
                 // Reached only when every selected frame was saved; early returns carry their own
                 // error code.
-                final_result = ERetcode.Ok;
+                final_result = ERetcode.rc_Ok;
             }
             catch { }
             finally
