@@ -201,8 +201,8 @@ Class CCorelDrawHelper : Implements IDisposable
             Case ITaskProc.EProcID.ConvertFile
                 dataExchange.externalAppsIDs = New List(Of ITaskProc.EAppID) From {ITaskProc.EAppID.CorelDRAW}
                 If dataExchange.checkInstalledApps Then
-                    Dim aii = appInfo.GetAppInfo(Utils.AppId.ApplicationId_COREL_DRAW)
-                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.ApplicationStatus_INSTALLED Then
+                    Dim aii = appInfo.GetAppInfo(Utils.AppId.CorelDRAW)
+                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

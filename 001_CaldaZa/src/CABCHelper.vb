@@ -1255,14 +1255,14 @@ Inherits CPrintingBase
                 AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Text)
 
                 If dataExchange.checkInstalledApps Then
-                    Dim wordAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.Microsoft_Word_Viewer)
-                    Dim excelAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.Microsoft_Excel_Viewer)
-                    Dim powerpointAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.Microsoft_Powerpoint_Viewer)
-                    Dim libreAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.LibreOffice)
+                    Dim wordAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.Word)
+                    Dim excelAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.Excel)
+                    Dim powerpointAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.PowerPoint)
+                    Dim libreAppInfo As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.OpenOffice)
                     Dim minOfficeVersion As Version = New Version(12, 0)
                     Dim minOfficeServicePack As Integer = 2
                     If Not IsNothing(wordAppInfo) Then
-                        If Utils.AppStatus.Installed = wordAppInfo.status Then
+                        If Utils.AppStatus.CanUsed = wordAppInfo.status Then
                             ' An Office viewer qualifies from version 12.0 with service pack 2, or
                             ' at any later version. Example: 12.0 SP1 is rejected, while 14.0 with
                             ' no service pack is accepted.
@@ -1276,7 +1276,7 @@ Inherits CPrintingBase
                         End If
                     End If
                     If Not IsNothing(excelAppInfo) Then
-                        If Utils.AppStatus.Installed = excelAppInfo.status Then
+                        If Utils.AppStatus.CanUsed = excelAppInfo.status Then
                             If minOfficeVersion < excelAppInfo.version Or (minOfficeVersion = excelAppInfo.version AndAlso minOfficeServicePack <= excelAppInfo.servicePack) Then
                                 AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Xls)
                                 AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.XlsX)
@@ -1286,7 +1286,7 @@ Inherits CPrintingBase
                         End If
                     End If
                     If Not IsNothing(powerpointAppInfo) Then
-                        If Utils.AppStatus.Installed = powerpointAppInfo.status Then
+                        If Utils.AppStatus.CanUsed = powerpointAppInfo.status Then
                             If minOfficeVersion < powerpointAppInfo.version Or (minOfficeVersion = powerpointAppInfo.version AndAlso minOfficeServicePack <= powerpointAppInfo.servicePack) Then
                                 AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Ppt)
                                 AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.PptX)
@@ -1295,7 +1295,7 @@ Inherits CPrintingBase
                     End If
                     ' LibreOffice is accepted at any version.
                     If Not IsNothing(libreAppInfo) Then
-                        If Utils.AppStatus.Installed = libreAppInfo.status Then
+                        If Utils.AppStatus.CanUsed = libreAppInfo.status Then
                             AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Odf)
                             AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Odg)
                             AddItem2Dict(dictFilesCanBeProcessed, ITaskProc.EFileType.Odp)

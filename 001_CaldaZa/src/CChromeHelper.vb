@@ -96,7 +96,7 @@ Public Class CChromeHelper
                 ' as not installed.
                 If dataExchange.checkInstalledApps Then
                     Dim appInfoItem = appInfo.GetAppInfo(Utils.AppId.Chrome)
-                    If IsNothing(appInfoItem) OrElse appInfoItem.status <> Utils.AppStatus.Installed Then
+                    If IsNothing(appInfoItem) OrElse appInfoItem.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

@@ -85,9 +85,10 @@ Friend Class CDIHelper
 #Region "Public functional"
 
     ''' <summary>
-    ''' gs is read on the first line, so it must not be Nothing.
+    ''' Without global settings the defaults of CGlobalSettings apply.
     ''' </summary>
     Public Sub New(ByVal gs As CGlobalSettings)
+        If IsNothing(gs) Then gs = New CGlobalSettings
         m_sLogFilePath = gs.m_sLogFilePath
         CLogging.SpannedMsgToLog(m_sLogFilePath, "CDIHelper::New() entry point")
         '1. Helpers' initialization
@@ -216,7 +217,7 @@ Friend Class CDIHelper
         Dim PDFiumHlp As CPDFiumHelper = m_HelpersDict(EHelperID.PatagamesPdfium)
         Dim gpHlp = CType(m_HelpersDict(EHelperID.GPHelper), CGPHelper)
         Dim rebexHlp = CType(m_HelpersDict(EHelperID.Rebex), CRebexHelper)
-        Dim nFileType As Utils.FileType = Utils.FileType.None
+        Dim nFileType As Utils.FileType = Utils.FileType.Unknown
         ' The type is taken by extension, as in GetFileTypeByExt, and the returned code is
         ' ignored. If nFileType stays None, the call ends as rc_UnsupportedFileType.
         m_FileInfo.GetFileType(dataExchange.sFile, nFileType, False)
@@ -227,7 +228,7 @@ Friend Class CDIHelper
                     rc = rebexHlp.GetFileMetadata(dataExchange, ls)
                 Case Utils.FileType.PDF
                     rc = PDFiumHlp.GetFileMetadata(dataExchange, ls)
-                Case Utils.FileType.CAD_DWG, Utils.FileType.CAD_DXF, Utils.FileType.CAD_DWF
+                Case Utils.FileType.Dwg, Utils.FileType.Dxf, Utils.FileType.Dwf
                     rc = gpHlp.GetFileMetadata(dataExchange, ls)
                 Case Else
                     rc = ERetCode.rc_UnsupportedFileType

@@ -1,5 +1,5 @@
-Imports FCUtils.Logging
-Imports FCUtils.FileTools
+Imports CaldaZa.CLogging
+Imports CaldaZa.CFileTools
 Imports System.Drawing
 
 ''' <summary>

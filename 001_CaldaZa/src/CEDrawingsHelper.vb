@@ -1,5 +1,5 @@
-Imports FCUtils.Logging
-Imports FCUtils.FileTools
+Imports CaldaZa.CLogging
+Imports CaldaZa.CFileTools
 Imports System.Drawing
 
 ''' <summary>
@@ -125,8 +125,8 @@ Public Class CEDrawingsHelper
                 'avoid unexpected system errors caused by making sure that we are working with a valid version of .exe file
                 If dataExchange.checkInstalledApps Then
                     ' A missing app entry is treated the same as an app that is not installed.
-                    Dim ai As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.idAppEDR)
-                    If IsNothing(ai) OrElse ai.status <> Utils.AppStatus.State_Installed Then
+                    Dim ai As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.EDrawings)
+                    If IsNothing(ai) OrElse ai.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

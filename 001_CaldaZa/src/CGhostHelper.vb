@@ -1,7 +1,7 @@
 Imports System.IO
 Imports ABCpdf
-Imports FileConverter
-Imports FCUtils
+Imports CaldaZa.CCommon
+Imports CaldaZa.CFileTools, CaldaZa.CLogging
 Imports ITaskProc
 Imports Microsoft.Win32
 ''' <summary>
@@ -134,8 +134,8 @@ Public Class CGhostHelper
                 {EAppID.GhostScript}
 
                 If dataExchange.checkInstalledApps Then
-                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.GhostScriptPdf)
-                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.isInstalled Then
+                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.GhostScript)
+                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

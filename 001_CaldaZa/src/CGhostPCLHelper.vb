@@ -1,5 +1,5 @@
-Imports FileConverter
-Imports FCUtils
+Imports CaldaZa.CCommon
+Imports CaldaZa.CFileTools, CaldaZa.CLogging
 Imports ITaskProc
 ''' <summary>
 ''' Converts PCL to PDF or TIFF with GhostPCL, whose executable path comes from the loading
@@ -31,8 +31,8 @@ Public Class CGhostPCLHelper
                 {EAppID.GhostPCL}
 
                 If dataExchange.checkInstalledApps Then
-                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.GhostScriptPcl)
-                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.isInstalled Then
+                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.GhostPCL)
+                    If IsNothing(aii) OrElse aii.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

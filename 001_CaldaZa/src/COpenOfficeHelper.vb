@@ -393,8 +393,8 @@ Friend Class COpenOfficeHelper
                 dataExchange.externalAppsIDs = New List(Of ITaskProc.EAppID) From {ITaskProc.EAppID.OpenOffice}
                 ' Installation is checked only on request.
                 If (dataExchange.checkInstalledApps) Then
-                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.OpenOfficeApp)
-                    If (IsNothing(aii) OrElse aii.status <> Utils.AppStatus.Installed) Then
+                    Dim aii As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.OpenOffice)
+                    If (IsNothing(aii) OrElse aii.status <> Utils.AppStatus.CanUsed) Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If

@@ -20,7 +20,7 @@ Public Class CP7MHelper
         Dim fType As Utils.FileType = Utils.FileType.Unknown
         ' A failed type check returns before any file is written or listed.
         Dim retCRes As Utils.ERetcode = m_FileInfo.GetFileType(fileData, fType)
-        If (retCRes <> Utils.ERetcode.rcOK) Then
+        If (retCRes <> Utils.ERetcode.rc_Ok) Then
             Return retCRes
         End If
 
@@ -48,7 +48,7 @@ Public Class CP7MHelper
         Dim sOrigFileName As String = CFileTools.GetFileName(dataExchange.sFile)
         Dim fType As Utils.FileType = Utils.FileType.Unknown
         Dim retCRes As Utils.ERetcode = m_FileInfo.GetFileType(fileData, fType)
-        If (retCRes <> Utils.ERetcode.rcOK) Then
+        If (retCRes <> Utils.ERetcode.rc_Ok) Then
             Return retCRes
         End If
 

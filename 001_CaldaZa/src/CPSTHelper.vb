@@ -11,23 +11,23 @@ Friend Class CPSTHelper
    Private m_LoadingSettings As ITaskProc.CLoadingSettings = Nothing
    Private m_sLogFilePath As String = Nothing
 
-   Public Overrides Function CalculateColorPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function CalculateColorPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       Return ERetCode.rc_UnsupportedFeature 'not implemented method
    End Function
 
-   Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       Return ERetCode.rc_UnsupportedFeature 'not implemented method
    End Function
 
-   Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       Return ERetCode.rc_UnsupportedFeature 'not implemented method
    End Function
 
-   Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       Return ERetCode.rc_UnsupportedFeature 'not implemented method
    End Function
 
-   Public Overrides Function CombineFilesList(ByRef dataExchange As ITaskProc.Combine_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function CombineFilesList(ByRef dataExchange As ITaskProc.Combine_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       Return ERetCode.rc_UnsupportedFeature 'not implemented method
    End Function
 
@@ -111,7 +111,7 @@ Friend Class CPSTHelper
       Return dict
    End Function
 
-   Private Function GetEmbeddedFilesListInternal(ByRef pst As PstFile, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As FCUtils.ERetCode
+   Private Function GetEmbeddedFilesListInternal(ByRef pst As PstFile, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
       CLogging.SpannedMsgToLog(m_sLogFilePath, "CPSTHelper::GetEmbeddedFilesListInternal() entry point")
       ' The list is cleared outside the Try, so a later exception leaves only the entries added
       ' before the failure.
@@ -147,7 +147,7 @@ Friend Class CPSTHelper
       Return sFilePath
    End Function
 
-   Private Function ExtractEmbeddedFilesInternal(ByRef pst As PstFile, ByRef dataExchange As ITaskProc.Extract_DataExchange) As FCUtils.ERetCode
+   Private Function ExtractEmbeddedFilesInternal(ByRef pst As PstFile, ByRef dataExchange As ITaskProc.Extract_DataExchange) As ERetCode
       CLogging.SpannedMsgToLog(m_sLogFilePath, "CPSTHelper::ExtractEmbeddedFilesInternal() entry point")
       ' The list is cleared outside the Try, so a later exception leaves only the files
       ' extracted before the failure.
@@ -186,7 +186,7 @@ Friend Class CPSTHelper
       Return ERetCode.rc_FileLoadingFailed
    End Function
 
-   Private Function ProcessFile(ByRef dataExchange As ITaskProc.CDataExchange, ByVal fpf As CCOMHelper.FileProcessingFunc) As FCUtils.ERetCode
+   Private Function ProcessFile(ByRef dataExchange As ITaskProc.CDataExchange, ByVal fpf As CCOMHelper.FileProcessingFunc) As ERetCode
       ' This stays rc_UndefinedError if the callback holder or the archive fails to open.
       Dim res As ERetCode = ERetCode.rc_UndefinedError
       Try
@@ -207,17 +207,17 @@ Friend Class CPSTHelper
       Return res
    End Function
 
-   Public Overrides Function GetEmbeddedFilesList(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function GetEmbeddedFilesList(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       m_LoadingSettings = ls
       Return ProcessFile(dataExchange, AddressOf GetEmbeddedFilesListInternal)
    End Function
 
-   Public Overrides Function ExtractEmbeddedFiles(ByRef dataExchange As ITaskProc.Extract_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As FCUtils.ERetCode
+   Public Overrides Function ExtractEmbeddedFiles(ByRef dataExchange As ITaskProc.Extract_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
       m_LoadingSettings = ls
       Return ProcessFile(dataExchange, AddressOf ExtractEmbeddedFilesInternal)
    End Function
 
-   Public Overrides Function FillHelperInfo(ByVal appInfo As AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As FCUtils.ERetCode
+   Public Overrides Function FillHelperInfo(ByVal appInfo As AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
       ' Only embedded-file extraction declares PST and OST as source types.
       Select Case dataExchange.procedureID
          Case ITaskProc.EProcID.ExtractEmbeddedFiles

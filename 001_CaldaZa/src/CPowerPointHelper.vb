@@ -77,9 +77,9 @@ Partial Class CPowerPointHelper
         dataExchange.externalAppsIDs = New List(Of EAppID)(New EAppID() {EAppID.PowerPoint})
 
         If dataExchange.checkInstalledApps Then
-          Dim appItem As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.appID_PowerPoint)
+          Dim appItem As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.PowerPoint)
 
-          If IsNothing(appItem) OrElse appItem.status <> Utils.AppStatus.asInstalled Then
+          If IsNothing(appItem) OrElse appItem.status <> Utils.AppStatus.CanUsed Then
             Return ERetCode.rc_ApplicationIsNotInstalled
           End If
 

@@ -221,9 +221,9 @@ Partial Friend                   Class CPublisherHelper : Implements IDisposable
 
                 ' When checkInstalledApps is False, neither installation nor version is checked.
                 If dataExchange.checkInstalledApps Then
-                    Dim appInfoItem = appInfo.GetAppInfo(Utils.AppId.Publisher2010)
+                    Dim appInfoItem = appInfo.GetAppInfo(Utils.AppId.Publisher)
 
-                    If IsNothing(appInfoItem) OrElse appInfoItem.status <> Utils.AppStatus.Installed Then
+                    If IsNothing(appInfoItem) OrElse appInfoItem.status <> Utils.AppStatus.CanUsed Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
 

@@ -421,7 +421,7 @@ Friend Class CRebexHelper
 	End Function
 #End Region
 
-	Public Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As CHelperInfo) As ITaskProc.ERetCode
+	Public Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As CHelperInfo) As ERetCode
 		Dim retVal As ERetCode
 
 		Select Case dataExchange.procedureID
@@ -430,7 +430,7 @@ Friend Class CRebexHelper
 
 				If dataExchange.checkInstalledApps Then
 					Dim smallestAppInfo = appInfo.GetAppInfo(Utils.AppId.Word)
-					If (IsNothing(smallestAppInfo)) OrElse (smallestAppInfo.status <> AppStatus.Installed) Then
+					If (IsNothing(smallestAppInfo)) OrElse (smallestAppInfo.status <> AppStatus.CanUsed) Then
 						retVal = ERetCode.rc_ApplicationIsNotInstalled
 						' Exit Select skips the rc_Ok assignment, so this return code stands.
 						Exit Select
@@ -460,7 +460,7 @@ Friend Class CRebexHelper
 
 				If dataExchange.checkInstalledApps Then
 					Dim smallestAppInfo = appInfo.GetAppInfo(Utils.AppId.Word)
-					If (IsNothing(smallestAppInfo)) OrElse (smallestAppInfo.status <> AppStatus.Installed) Then
+					If (IsNothing(smallestAppInfo)) OrElse (smallestAppInfo.status <> AppStatus.CanUsed) Then
 						retVal = ERetCode.rc_ApplicationIsNotInstalled
 						Exit Select
 					End If

@@ -107,7 +107,7 @@ Class CSharpCompressHelper
                 If Not zReader.Entry.IsDirectory Then
                     If CCommon.CheckFileByMasks(zReader.Entry.Key, dataExchange.saAttachmentFilesIncludeMasks, dataExchange.saAttachmentFilesExcludeMasks) Then
                         Dim sExtractedFilename As String = dataExchange.mw.GetExtractedFilename(dataExchange.sFile, zReader.Entry.Key)
-                        Dim sSavingFilePath As String = FCUtils.CFileTools.CombinePath(dataExchange.sOutFolder, sExtractedFilename)
+                        Dim sSavingFilePath As String = CFileTools.CombinePath(dataExchange.sOutFolder, sExtractedFilename)
                         ' Entries whose key resolves outside sOutFolder (for example through "..")
                         ' are logged and skipped, and the remaining entries are still processed.
                         If Not IsPathInsideFolder(sSavingFilePath, dataExchange.sOutFolder) Then
@@ -116,7 +116,7 @@ Class CSharpCompressHelper
                         End If
                         ' The file is written under a unique name, so existing files are not
                         ' overwritten. The recorded path is this unique name, not sSavingFilePath.
-                        Dim sSavingUniFilePath As String = FCUtils.CFileTools.CreateUnicueFileName(sSavingFilePath, False)
+                        Dim sSavingUniFilePath As String = CFileTools.CreateUnicueFileName(sSavingFilePath, False)
                         Using fileStrm As FileStream = File.Create(sSavingUniFilePath)
                             zReader.WriteEntryTo(fileStrm)
                             dataExchange.saExtractedFilesList.Add(New ITaskProc.CFileData(sSavingUniFilePath, zReader.Entry.Size, Nothing, dataExchange.mw.Clone, 0, Nothing))

@@ -237,7 +237,7 @@ Class CSolidEdgeHelper : Implements IDisposable
                 If dataExchange.checkInstalledApps = True Then
                     'check if requared app installed
                     Dim appII As AppsInfo.AppItemInfo = appInfo.GetAppInfo(AppId.SolidEdge)
-                    If IsNothing(appII) OrElse appII.status <> AppStatus.Installed Then Return ERetCode.rc_ApplicationIsNotInstalled
+                    If IsNothing(appII) OrElse appII.status <> AppStatus.CanUsed Then Return ERetCode.rc_ApplicationIsNotInstalled
                 End If
 
                 ' Only DFT drawings are accepted as input, and PDF is the only output.

@@ -3,7 +3,7 @@
 ''' single CDIHelper, which does the work.
 ''' </summary>
 Public Class CTaskProc
-    Implements ITaskProc
+    Implements ITaskProc.ITaskProc
 
     '************************************************************************************************
     Private m_DIHelper As CDIHelper
@@ -21,7 +21,7 @@ Public Class CTaskProc
     End Sub
 
     '************************************************************************************************
-    Public Sub Init(Optional ByVal gs As CaldaZa.ITaskProc.CGlobalSettings = Nothing) Implements ITaskProc.Init
+    Public Sub Init(Optional ByVal gs As CaldaZa.ITaskProc.CGlobalSettings = Nothing) Implements ITaskProc.ITaskProc.Init
         'check init state
         If (IsNothing(m_DIHelper)) Then
             'create di helper
@@ -35,7 +35,7 @@ Public Class CTaskProc
     ''' The same object is handed to every helper call. Changes made to it, or a replacement, apply
     ''' from the next request onward. GetHelperInfo does not use it.
     ''' </summary>
-    Public Property LoadingSettings() As ITaskProc.CLoadingSettings Implements ITaskProc.LoadingSettings
+    Public Property LoadingSettings() As ITaskProc.CLoadingSettings Implements ITaskProc.ITaskProc.LoadingSettings
         Get
             Return _LoadingSettings
         End Get
@@ -45,7 +45,7 @@ Public Class CTaskProc
     End Property
 
     '************************************************************************************************
-    Public Sub Release() Implements ITaskProc.Release
+    Public Sub Release() Implements ITaskProc.ITaskProc.Release
         ' Calling Release twice, or before Init, does nothing.
         If (Not IsNothing(m_DIHelper)) Then
             'free di helper
@@ -60,7 +60,7 @@ Public Class CTaskProc
 #Region "Interfaces"
 
     '************************************************************************************************
-    Public Function GetDocInfo(ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode Implements ITaskProc.GetDocInfo
+    Public Function GetDocInfo(ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.GetDocInfo
         'check init state
         If (IsNothing(m_DIHelper)) Then
             ' The state check runs before the argument check, so an uninitialized processor
@@ -76,7 +76,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode Implements ITaskProc.ConvertFile
+    Public Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.ConvertFile
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -96,7 +96,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function ExtractEmbeddedFiles(ByRef dataExchange As ITaskProc.Extract_DataExchange) As ERetCode Implements ITaskProc.ExtractEmbeddedFiles
+    Public Function ExtractEmbeddedFiles(ByRef dataExchange As ITaskProc.Extract_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.ExtractEmbeddedFiles
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -113,7 +113,7 @@ Public Class CTaskProc
     ''' Only the id and exchange object are passed on; the loading settings play no part in helper
     ''' information.
     ''' </summary>
-    Public Function GetHelperInfo(ByVal id As ITaskProc.EHelperID, ByRef dataExchange As ITaskProc.CHelperInfo) As ERetCode Implements ITaskProc.GetHelperInfo
+    Public Function GetHelperInfo(ByVal id As ITaskProc.EHelperID, ByRef dataExchange As ITaskProc.CHelperInfo) As ERetCode Implements ITaskProc.ITaskProc.GetHelperInfo
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -127,7 +127,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function OCRFile(ByRef dataExchange As ITaskProc.OCR_DataExchange) As ERetCode Implements ITaskProc.OCRFile
+    Public Function OCRFile(ByRef dataExchange As ITaskProc.OCR_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.OCRFile
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -144,10 +144,10 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode Implements ITaskProc.PrintFile
-        ' This is set before any check, so every error code returned below also tells the caller
-        ' not to try another helper.
-        dataExchange.bCanTryAnotherHelper = False
+    Public Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.PrintFile
+        ' This is set before any other check, so every error code returned below also tells the
+        ' caller not to try another helper.
+        If Not IsNothing(dataExchange) Then dataExchange.bCanTryAnotherHelper = False
 
         'check init state
         If (IsNothing(m_DIHelper)) Then
@@ -165,7 +165,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function CombineFilesList(ByRef dataExchange As ITaskProc.Combine_DataExchange) As ERetCode Implements ITaskProc.CombineFilesList
+    Public Function CombineFilesList(ByRef dataExchange As ITaskProc.Combine_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.CombineFilesList
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -182,7 +182,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function CollageFilesList(ByRef dataExchange As ITaskProc.Collage_DataExchange) As ERetCode Implements ITaskProc.CollageFilesList
+    Public Function CollageFilesList(ByRef dataExchange As ITaskProc.Collage_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.CollageFilesList
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -196,7 +196,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function GetFilesList(ByRef dataExchange As ITaskProc.GetList_DataExchange) As ERetCode Implements ITaskProc.GetFilesList
+    Public Function GetFilesList(ByRef dataExchange As ITaskProc.GetList_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.GetFilesList
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized
@@ -210,7 +210,7 @@ Public Class CTaskProc
     End Function
 
     '************************************************************************************************
-    Public Function PrintFiles(ByRef dataExchange As ITaskProc.PrintList_DataExchange) As ERetCode Implements ITaskProc.PrintFiles
+    Public Function PrintFiles(ByRef dataExchange As ITaskProc.PrintList_DataExchange) As ERetCode Implements ITaskProc.ITaskProc.PrintFiles
         'check init state
         If (IsNothing(m_DIHelper)) Then
             Return ERetCode.rc_NotInitialized

@@ -1,5 +1,5 @@
 Imports FCUtils
-Imports CaldaZa.Utils
+Imports Utils
 Imports System.Net
 Imports System.IO
 

@@ -257,8 +257,8 @@ Partial Friend Class CSolidWorksHelper
                 ' The installation check runs only on request. Without it the type lists are
                 ' filled whether or not the application is registered.
                 If (dataExchange.checkInstalledApps) Then
-                    Dim ai As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId._2019SOLIDWORKS)
-                    If (IsNothing(ai) OrElse (ai.status <> Utils.AppStatus.Registered)) Then
+                    Dim ai As Utils.AppsInfo.AppItemInfo = appInfo.GetAppInfo(Utils.AppId.SolidWorks)
+                    If (IsNothing(ai) OrElse (ai.status <> Utils.AppStatus.CanUsed)) Then
                         Return ERetCode.rc_ApplicationIsNotInstalled
                     End If
                 End If
