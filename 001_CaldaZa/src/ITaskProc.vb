@@ -71,10 +71,13 @@ Namespace ITaskProc
         Pub = Utils.FileType.Pub
         Msg = Utils.FileType.Msg
         Eml = Utils.FileType.Eml
+        Vsd = Utils.FileType.Vsd
+        Mpp = Utils.FileType.Mpp
         Xps = Utils.FileType.Xps
         DocX = Utils.FileType.DocX
         XlsX = Utils.FileType.XlsX
         PptX = Utils.FileType.PptX
+        VsdX = Utils.FileType.VsdX
         Odt = Utils.FileType.Odt
         Ods = Utils.FileType.Ods
         Odp = Utils.FileType.Odp
@@ -123,9 +126,15 @@ Namespace ITaskProc
         Pcx = Utils.FileType.Pcx
         Tga = Utils.FileType.Tga
         Psd = Utils.FileType.Psd
+        Idw = Utils.FileType.Idw
+        Ipt = Utils.FileType.Ipt
+        Iam = Utils.FileType.Iam
+        Ipn = Utils.FileType.Ipn
         Cdr = Utils.FileType.Cdr
         Swf = Utils.FileType.Swf
         Zpl = Utils.FileType.Zpl
+        Mcdx = Utils.FileType.Mcdx
+        Xmcd = Utils.FileType.Xmcd
         Dft = Utils.FileType.Dft
         Zip = Utils.FileType.Zip
         Rar = Utils.FileType.Rar
@@ -139,6 +148,14 @@ Namespace ITaskProc
 
     Public Enum EAppID
         Word = Utils.AppId.Word
+        Excel = Utils.AppId.Excel
+        Visio = Utils.AppId.Visio
+        Outlook = Utils.AppId.Outlook
+        MsProject = Utils.AppId.MsProject
+        Notepad = Utils.AppId.Notepad
+        Acrobat = Utils.AppId.Acrobat
+        AutodeskInventorView = Utils.AppId.AutodeskInventorView
+        MathCADPrime = Utils.AppId.MathCADPrime
         PowerPoint = Utils.AppId.PowerPoint
         Publisher = Utils.AppId.Publisher
         CorelDRAW = Utils.AppId.CorelDRAW

@@ -1,0 +1,96 @@
+''' <summary>
+''' Visio drawings through the Visio COM server (no window): page count (foreground pages),
+''' conversion to PDF and XPS, and printing.
+''' </summary>
+Friend Class CVisioHelper
+    Inherits CCOMDocHelperBase
+
+    Dim m_PrintersAbilities As CPrintersAbilities = Nothing
+
+    Public Sub New(ByVal sLogFilePath As String, ByVal pa As CPrintersAbilities)
+        m_sLogFilePath = sLogFilePath
+        m_PrintersAbilities = pa
+    End Sub
+
+    Protected Overrides ReadOnly Property COMServerID As String = "Visio.InvisibleApp"
+
+    Protected Overrides Sub ConfigureServer(ByVal appServer As Object)
+        ' 7 = IDOK: message boxes are answered without showing them.
+        appServer.AlertResponse = 7
+    End Sub
+
+    Protected Overrides Function OpenDoc(ByVal sFile As String, ByVal sPassword As String) As Object
+        ' visOpenRO (2) + visOpenDontList (8)
+        Return m_COMSrv.Documents.OpenEx(sFile, 2 + 8)
+    End Function
+
+    Protected Overrides Sub CloseDoc(ByVal doc As Object)
+        doc.Saved = True
+        doc.Close()
+    End Sub
+
+    Private Shared Function CountPages(ByVal vsDoc As Object) As Integer
+        Dim nPages As Integer = 0
+        For Each pg As Object In vsDoc.Pages
+            If pg.Background = 0 Then nPages += 1
+        Next
+        Return nPages
+    End Function
+
+    Private Function CalculateTotalPagesQuantityInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+        dataExchange.nPages = CCommon.CalculateTotalPagesQuantity(CountPages(vsDoc), dataExchange.sPageRange, 1)
+        dataExchange.nPaperSheets = CCommon.GetPaperSheetsQuantity(dataExchange.nPages, dataExchange.nDuplexMode, dataExchange.sPrinterName, m_PrintersAbilities)
+        Return ERetCode.rc_Ok
+    End Function
+
+    Private Function ConvertFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
+        ' visFixedFormatPDF = 1, visFixedFormatXPS = 2
+        Dim nFormat As Integer
+        Select Case dataExchange.SaveSettings.GetType()
+            Case GetType(ITaskProc.CPDFSaveSettings)
+                nFormat = 1
+            Case GetType(ITaskProc.CXPSSaveSettings)
+                nFormat = 2
+            Case Else
+                Return ERetCode.rc_UnsupportedFileType
+        End Select
+        Dim sOutFile As String = Nothing
+        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
+        ' visDocExIntentPrint (1), visPrintAll (0)
+        vsDoc.ExportAsFixedFormat(nFormat, sOutFile, 1, 0)
+        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
+        Return ERetCode.rc_Ok
+    End Function
+
+    Private Function PrintFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
+        Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
+        If Not String.IsNullOrEmpty(ps.sPrinterName) Then vsDoc.Printer = ps.sPrinterName
+        For i As Integer = 1 To ps.nCopies
+            vsDoc.Print()
+        Next
+        dataExchange.nPrintedPages = CountPages(vsDoc) * ps.nCopies
+        Return ERetCode.rc_Ok
+    End Function
+
+    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        m_LoadingSettings = ls
+        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
+    End Function
+
+    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        m_LoadingSettings = ls
+        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
+    End Function
+
+    Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        m_LoadingSettings = ls
+        Return ProcessFile(dataExchange, AddressOf PrintFileInternal)
+    End Function
+
+    Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
+        Return FillConvertPrintInfo(appInfo, dataExchange, ITaskProc.EAppID.Visio,
+                                    New List(Of ITaskProc.EFileType) From {ITaskProc.EFileType.Vsd, ITaskProc.EFileType.VsdX},
+                                    New List(Of ITaskProc.EFileType) From {ITaskProc.EFileType.Pdf, ITaskProc.EFileType.Xps}, True)
+    End Function
+
+End Class
