@@ -158,10 +158,10 @@ Friend Class CCadLibHelper
     Public Class MyPDFExporter
         Implements IDisposable
 
-        Private m_strm As IO.FileStream = Nothing
+        Private m_strm As System.IO.FileStream = Nothing
         Private m_pdfExporter As PdfExporter = Nothing
 
-        Public Sub New(ByVal strm As IO.FileStream, Optional ByVal bEmbedFonts As Boolean = True)
+        Public Sub New(ByVal strm As System.IO.FileStream, Optional ByVal bEmbedFonts As Boolean = True)
             Me.m_strm = strm
             Me.m_pdfExporter = New PdfExporter(Me.m_strm) With {.EmbedFonts = bEmbedFonts}
         End Sub
@@ -395,7 +395,7 @@ Friend Class CCadLibHelper
                         Return ERetCode.rc_Ok
                     End If
 
-                    Using expObj As New MyPDFExporter(IO.File.Create(sOutFile))
+                    Using expObj As New MyPDFExporter(System.IO.File.Create(sOutFile))
                         If AddLayoutToPdfExporter(expObj.GetExporterInstance(), cfg, myModel, Nothing, layout) Then
                             nTotalFilesCreated += 1
                         End If
@@ -427,7 +427,7 @@ Friend Class CCadLibHelper
                                 dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, 0, Date.MinValue, dataExchange.mw.Clone()))
                                 eCode = ERetCode.rc_Ok
                             Else
-                                Using expObj As New MyPDFExporter(IO.File.Create(sOutFile))
+                                Using expObj As New MyPDFExporter(System.IO.File.Create(sOutFile))
                                     If AddLayoutToPdfExporter(expObj.GetExporterInstance(), cfg, myModel, Nothing, layout) Then
                                         nTotalFilesCreated += 1
                                         eCode = ERetCode.rc_Ok
@@ -457,7 +457,7 @@ Friend Class CCadLibHelper
                         End If
 
                         ' The combined file is kept if at least one layout was drawn into it.
-                        Using expObj As New MyPDFExporter(IO.File.Create(sOutFile))
+                        Using expObj As New MyPDFExporter(System.IO.File.Create(sOutFile))
                             For Each layout As DxfLayout In myModel.OrderedLayouts
                                 If AddLayoutToPdfExporter(expObj.GetExporterInstance(), cfg, myModel, Nothing, layout) Then
                                     nTotalFilesCreated += 1
@@ -490,7 +490,7 @@ Friend Class CCadLibHelper
                                 eCode1 = ERetCode.rc_Ok
                                 dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile1, 0, Date.MinValue, dataExchange.mw.Clone()))
                             Else
-                                Using expObj As New MyPDFExporter(IO.File.Create(sOutFile1))
+                                Using expObj As New MyPDFExporter(System.IO.File.Create(sOutFile1))
                                     If AddLayoutToPdfExporter(expObj.GetExporterInstance(), cfg, myModel, Nothing, layout1) Then
                                         nTotalFilesCreated += 1
                                         eCode1 = ERetCode.rc_Ok

@@ -84,7 +84,7 @@ Public Class CGhostHelper
             If PDFType.pdfa = pdfSaveSettings.nPDFType Then
                 cmdLine += " -dPDFA"
             End If
-            Dim sExt = GetFileExt(dataExchange.SaveSettings)
+            Dim sExt = CCommon.GetFileExt(dataExchange.SaveSettings)
 
             If IsNothing(sExt) Then
                 Return ERetCode.rc_UnsupportedFileType

@@ -72,7 +72,7 @@ Public Class CGhostPCLHelper
             cmdLine += " -J""@PJL SET FORMLINES=" & nLinesPerPage.ToString & """"
         End If
 
-        Dim sExt = GetFileExt(dataExchange.SaveSettings)
+        Dim sExt = CCommon.GetFileExt(dataExchange.SaveSettings)
         If IsNothing(sExt) Then
             Return ERetCode.rc_UnsupportedFileType
         End If

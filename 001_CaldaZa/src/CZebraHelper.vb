@@ -68,14 +68,20 @@ Class CZebraHelper
 
         ' Create a request using a URL that can receive a post. 
         Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(srcStr)
-        Dim sAPIIURL As String = "https://api.labelary.com/v1/printers/8dpmm/labels/4x6/"
+        ' The label service's address is the setting ZPL.ServiceUrl, the public Labelary service
+        ' when it is not set.
+        Dim sServiceUrl As String = "https://api.labelary.com/v1/printers/"
+        If Not IsNothing(m_LoadingSettings) AndAlso Not String.IsNullOrEmpty(m_LoadingSettings.GetValue("ZPL.ServiceUrl")) Then
+            sServiceUrl = CStr(m_LoadingSettings.GetValue("ZPL.ServiceUrl"))
+        End If
+        Dim sAPIIURL As String = sServiceUrl + "8dpmm/labels/4x6/"
         If Not IsNothing(m_LoadingSettings) Then
             Dim dpmm As Integer = CInt(m_LoadingSettings.GetValue("ZPL.dpmm"))
             Dim w = m_LoadingSettings.GetValue("ZPL.Width")
             Dim h = m_LoadingSettings.GetValue("ZPL.Height")
             ' Width and height are set in millimetres and converted to inches for the URL.
             ' InvariantCulture keeps the decimal point a '.' whatever the machine locale.
-            sAPIIURL = "https://api.labelary.com/v1/printers/" + _
+            sAPIIURL = sServiceUrl + _
                 dpmm.ToString + "dpmm/labels/" + _
                 CCommon.MM2Inch(CDec(w)).ToString(Globalization.CultureInfo.InvariantCulture) + "x" + _
                 CCommon.MM2Inch(CDec(h)).ToString(Globalization.CultureInfo.InvariantCulture) + "/"
