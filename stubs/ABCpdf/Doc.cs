@@ -371,7 +371,8 @@ namespace WebSupergoo.ABCpdf10
 
         public void Save(string path)
         {
-            if (!string.Equals(Path.GetExtension(path), ".pdf", StringComparison.OrdinalIgnoreCase))
+            // As in ABCpdf the extension picks the format; XPS is a renderer's output.
+            if (string.Equals(Path.GetExtension(path), ".xps", StringComparison.OrdinalIgnoreCase))
                 throw new NotSupportedException("This ABCpdf stand-in writes PDF only.");
             if (Encryption.Type != 0 && (Encryption.Password.Length > 0 || Encryption.OwnerPassword.Length > 0))
             {
