@@ -11,14 +11,32 @@ namespace PrintConductor
 {
 	/// <summary>
 	/// Binding converter that picks button glyph colours from the six brushes set up in the static
-	/// constructor.
+	/// constructor: the orange shades while a run is going (the button stops it), the green ones
+	/// otherwise (it starts one). The value is the window's status, or a bool "running"; the
+	/// parameter picks the shade, 0 (default) to 2 from darkest to lightest.
 	/// </summary>
 	public class ButtonGlyphConverter : IValueConverter
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public object Convert(object value, Type TargetType, object parameter, CultureInfo culture)
 		{
-			return null;
+			bool running;
+			if (value is MainWindow.GlobalStatus status)
+				running = status == MainWindow.GlobalStatus.Processing || status == MainWindow.GlobalStatus.Cancelling;
+			else if (value is bool b)
+				running = b;
+			else
+				return null;
+
+			int shade;
+			if (parameter == null || !int.TryParse(parameter.ToString(), NumberStyles.Integer, CultureInfo.InvariantCulture, out shade))
+				shade = 0;
+			switch (shade)
+			{
+				case 1: return running ? lightOrangeBrush : greenBrush;
+				case 2: return running ? amberBrush : lightGreenBrush;
+				default: return running ? orangeBrush : darkGreenBrush;
+			}
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

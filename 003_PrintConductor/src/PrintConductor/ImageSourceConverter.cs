@@ -3,30 +3,41 @@ using System.Windows.Data;
 
 using System.Globalization;
 using System.Windows.Media;
+using System.Windows.Media.Imaging;
 using PrintConductor.Licensing;
-using PrintConductor.Times;
-using PrintConductor.Stubs;
 
 namespace PrintConductor
 {
     /// <summary>
     /// Inside namespace PrintConductor, an unqualified ImageSourceConverter binds to this class
-    /// before the System.Windows.Media type of the same name.
+    /// before the System.Windows.Media type of the same name. Turns an image path or URI (a
+    /// string or Uri) into an ImageSource; an empty or unreadable one gives null. One way only.
     /// </summary>
     public class ImageSourceConverter : IValueConverter
     {
         /// <summary>
-        /// This field is public and static, so every converter instance shares it and any code can
-        /// replace it.
+        /// The settings dialog that is open (set by SettingsDialog).
         /// </summary>
-        public static PrintConductor.Mocks.PrototypeCollectionMock m_IssuerCandidate;
+        internal static SettingsDialog dlg;
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {
-
-            // Null is passed to the target as its value. No fallback applies.
-            return null;
+            Uri uri = value as Uri;
+            string s = value as string;
+            if (uri == null && !string.IsNullOrEmpty(s))
+                Uri.TryCreate(s, UriKind.RelativeOrAbsolute, out uri);
+            if (uri == null)
+                return null;
+            try
+            {
+                return new BitmapImage(uri);
+            }
+            catch
+            {
+                // A missing or unreadable image shows nothing.
+                return null;
+            }
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

@@ -10,6 +10,20 @@ namespace PrintConductor
     {
         App ap;
 
+        public InstallationHelper() : base("PrintConductor", "", "install.inf")
+        {
+            ap = Application.Current as App;
+        }
+
+        /// <summary>
+        /// The language a fresh install starts with: the UI culture's two-letter code, the same
+        /// default IniSettings.LoadImpl uses.
+        /// </summary>
+        internal static string CurrentCultureName()
+        {
+            return System.Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName;
+        }
+
         UserSeparationMode _lastEd1Selected;
         internal UserSeparationMode Ed1Selected
         {
@@ -132,7 +146,7 @@ namespace PrintConductor
 
                 // IsWritePerUserRS is read through App.Current rather than this instance, and its
                 // negation selects the system-wide settings location.
-                IniSettings iniSettings = new IniSettings(!((App.Current as App).Helper.IsWritePerUserRS));
+                IniSettings iniSettings = new IniSettings(!((App.Current as App).installHelper.IsWritePerUserRS));
                 // The settings folder is cleared first, so iniSettings.OnInstall starts from an
                 // empty folder and not from leftover files.
                 iniSettings.ClearFolder();

@@ -9,15 +9,21 @@ using System.CodeDom;
 namespace PrintConductor
 {
 	/// <summary>
-	/// Binding converter for list row numbers; Convert and ConvertBack as shown both return null
-	/// for any input.
+	/// Binding converter for list row numbers: bound to a ListViewItem, gives its 1-based position
+	/// in the list; anything else gives null. One way only.
 	/// </summary>
 	public class RowNumberConverter : IValueConverter
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public object Convert(object value, Type TargetType, object parameter, CultureInfo culture)
 		{
-			return null;
+			var item = value as ListViewItem;
+			if (item == null)
+				return null;
+			var list = ItemsControl.ItemsControlFromItemContainer(item);
+			if (list == null)
+				return null;
+			return (list.ItemContainerGenerator.IndexFromContainer(item) + 1).ToString(culture);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

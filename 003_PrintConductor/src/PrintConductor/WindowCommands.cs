@@ -15,19 +15,19 @@ namespace PrintConductor
 	{
 
 		/// <summary>
-		/// Ctrl+Alt+I. The getter and setter shown keep no value, so the result of a read does not
-		/// depend on the assignment made in the static constructor.
+		/// Ctrl+Alt+I.
 		/// </summary>
 		public static RoutedCommand EditIniFile_Command
 		{
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return editIniFileCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				editIniFileCommand = value;
 			}
 		}
 
@@ -39,11 +39,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return findCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				findCommand = value;
 			}
 		}
 
@@ -55,11 +56,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return viewLogCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				viewLogCommand = value;
 			}
 		}
 
@@ -71,11 +73,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return showTaskLauncherCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				showTaskLauncherCommand = value;
 			}
 		}
 
@@ -87,11 +90,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return showHistoryPaneCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				showHistoryPaneCommand = value;
 			}
 		}
 
@@ -100,11 +104,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return removeSelectedCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				removeSelectedCommand = value;
 			}
 		}
 
@@ -116,11 +121,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return debugCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				debugCommand = value;
 			}
 		}
 
@@ -129,11 +135,12 @@ namespace PrintConductor
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			get
 			{
-				return null;
+				return pasteFilesCommand;
 			}
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			set
 			{
+				pasteFilesCommand = value;
 			}
 		}
 
@@ -162,24 +169,24 @@ namespace PrintConductor
 				Utils.Bridges.CreatorProxy.CompareEvent();
 				// Each command is created first and given its key gestures right after, so a
 				// gesture is never added to a null command.
-				EditIniFile_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91524), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				EditIniFile_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91524), typeof(WindowCommands));
 				EditIniFile_Command.InputGestures.Add(new KeyGesture(Key.I, ModifierKeys.Control | ModifierKeys.Alt));
-				Find_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91566), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				Find_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91566), typeof(WindowCommands));
 				Find_Command.InputGestures.Add(new KeyGesture(Key.F, ModifierKeys.Control));
-				ViewLog_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91594), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				ViewLog_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91594), typeof(WindowCommands));
 				ViewLog_Command.InputGestures.Add(new KeyGesture(Key.L, ModifierKeys.Control | ModifierKeys.Alt));
-				ShowTaskLauncher_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91628), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				ShowTaskLauncher_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91628), typeof(WindowCommands));
 				ShowTaskLauncher_Command.InputGestures.Add(new KeyGesture(Key.T, ModifierKeys.Control | ModifierKeys.Alt));
-				ShowHistoryPane_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91680), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				ShowHistoryPane_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91680), typeof(WindowCommands));
 				ShowHistoryPane_Command.InputGestures.Add(new KeyGesture(Key.H, ModifierKeys.Control));
 				// RemoveSelected gets no key gesture here, so it runs only through whatever
 				// invokes it directly.
-				RemoveSelected_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91730), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
-				Debug_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91778), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				RemoveSelected_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91730), typeof(WindowCommands));
+				Debug_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91778), typeof(WindowCommands));
 				Debug_Command.InputGestures.Add(new KeyGesture(Key.D, ModifierKeys.Control | ModifierKeys.Alt));
 				// Paste has two gestures, Ctrl+V and Shift+Insert, so both paste shortcuts reach
 				// the same command.
-				PasteFiles_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91808), Type.GetTypeFromHandle(PrintConductor.Visitors.RecordSchemaVisitor.MapEvent(33554454)));
+				PasteFiles_Command = new RoutedCommand(Utils.Records.IssuerHelperRecord.VerifyProperty(91808), typeof(WindowCommands));
 				PasteFiles_Command.InputGestures.Add(new KeyGesture(Key.V, ModifierKeys.Control));
 				PasteFiles_Command.InputGestures.Add(new KeyGesture(Key.Insert, ModifierKeys.Shift));
 			}

@@ -1,0 +1,14 @@
+namespace PrintConductor.Licensing
+{
+    /// <summary>
+    /// The main window's activation state (MainWindow.activation, read by the activation wizard
+    /// pages): the product's key store and check, Utils.Activation.
+    /// </summary>
+    public class ActivationInfo : Utils.Activation
+    {
+        public ActivationInfo(string productName, int versionMajor, int versionMinor, bool forAllUsers)
+            : base(productName, versionMajor, versionMinor, forAllUsers)
+        {
+        }
+    }
+}
