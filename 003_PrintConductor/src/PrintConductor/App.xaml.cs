@@ -12,7 +12,6 @@ using System.Runtime;
 using System.Windows.Controls;
 using System.Windows.Markup;
 using System.Globalization;
-using ScoutUtil;
 
 namespace PrintConductor
 {
@@ -21,6 +20,8 @@ namespace PrintConductor
         internal const string Name = "Print Conductor";
         internal InstallationHelper installHelper;
 		internal List<string> args;
+        internal string language;
+        internal const string RELATIVE_TEMPLATES_FOLDERS_PATH = "PageTemplates";
         internal string crashMailTo = "crashreports@vendor.example";
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -117,16 +118,16 @@ namespace PrintConductor
                 {
                     System.Exception ex = (System.Exception)e.ExceptionObject;
                     // Start tags are closed in reverse order so the markup stays nested.
-                    mw.consoleLog.SetFontSizeStartTag(2);
-                    mw.consoleLog.SetFontWeightStartTag("Bold");
-                    mw.consoleLog.Warning("Unexpected Error! Please email your log below to our support.");
-                    mw.consoleLog.SetFontWeightEndTag();
-                    mw.consoleLog.SetFontSizeEndTag();
+                    mw.log.SetFontSizeStartTag(2);
+                    mw.log.SetFontWeightStartTag("Bold");
+                    mw.log.Warning("Unexpected Error! Please email your log below to our support.");
+                    mw.log.SetFontWeightEndTag();
+                    mw.log.SetFontSizeEndTag();
 
-                    mw.consoleLog.Error(ex.ToString()+"\r\n<br/>");
+                    mw.log.Error(ex.ToString()+"\r\n<br/>");
 
-                    mw.currentDownload.Cleanup();
-                    mw.consoleLog.Cleanup();
+                    mw.printProcessor.Cleanup();
+                    mw.log.Cleanup();
                 }
             }
             catch
@@ -224,14 +225,14 @@ namespace PrintConductor
         public void SetWindowStyle(Window window, WindowChrome_Style.WindowKind windowKind)
 		{
             // The style is a shared instance, so values set here persist into the next call. Other
-            // window kinds keep the icon size left by the last MainForm call.
+            // window kinds keep the icon size left by the last MainWindow call.
             WindowChrome_Style style = WindowChrome_Style.Instance;
             window.BorderBrush = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF00417B));
             window.Background = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFFE8F3FF));
             style.BorderBrushActive = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF017ACB));
             style.BorderBrushInactive = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF003D65));
             style.CaptionBrush = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF00417B));
-            if (windowKind == WindowChrome_Style.WindowKind.MainForm)
+            if (windowKind == WindowChrome_Style.WindowKind.MainWindow)
             {
                 style.CaptionHeight = 34;
                 style.BorderThickness = new Thickness(5, 5, 5, 5);

@@ -10,16 +10,19 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using Microsoft.Win32;
 using Utils;
-using Utils.Archive;
+using static Utils.Archive;
 using TaskProcessor;
 using TaskProcessor.Communicator;
 using Point = System.Windows.Point;
+using System.Windows.Documents;
+using System.Windows.Media;
+using Size = System.Windows.Size;
 namespace PrintConductor {
 	public partial class MainWindow : Window, INotifyPropertyChanged{
-		private partial class VbygQ0AwnBdlFmcOqq : IComparer
+		private partial class ColumnComparer : IComparer
 		{
 			/// <summary>
-			/// Orders two FileEntry items by the column named in JdZQyrSaTY. Returns 0 when either
+			/// Orders two FileEntry items by the column named in propertyName. Returns 0 when either
 			/// argument is not a FileEntry or the column name matches no case, so such items keep
 			/// no defined order.
 			/// </summary>
@@ -31,7 +34,7 @@ namespace PrintConductor {
 				{
 					if((feb=b as FileEntry) != null)
 					{
-						switch(this.JdZQyrSaTY)
+						switch(this.propertyName)
 						{
 							case "status": rc=(int)fea.status - (int)feb.status; break;
 							// StrCmpLogicalW orders digits by numeric value, so "file2" sorts
@@ -42,7 +45,7 @@ namespace PrintConductor {
 							// overflow a cast of the difference to int could give.
 							case "Size": long comp=fea._fsize-feb._fsize; rc=comp<0 ? -1 : (comp>0?1:0); break;
 							case "Fullpath": rc=NativeMethods.StrCmpLogicalW(fea.Fullpath,feb.Fullpath);break;
-							case "PostDate": rc=DateTime.Compare(fea.W2DRbdBrJx,feb.W2DRbdBrJx);break;
+							case "PostDate": rc=DateTime.Compare(fea.mailingDeliverytime,feb.mailingDeliverytime);break;
 							case "Pages": comp=fea.pages-feb.pages; rc=comp<0 ? -1 : (comp>0?1:0); break;
 							case "ItemCopies": comp=fea.ItemCopies-feb.ItemCopies; rc=comp<0 ? -1 : (comp>0?1:0); break;
 							case "ItemPageRange": rc=string.Compare(fea.ItemPageRange,feb.ItemPageRange,StringComparison.InvariantCultureIgnoreCase); break;
@@ -56,7 +59,7 @@ namespace PrintConductor {
 							case "ItemCustomText": rc=string.Compare(fea.ItemCustomText,feb.ItemCustomText); break;
 						}
 						// Negating the result reverses the order; a 0 stays 0, so ties stay ties.
-						if(zQbQetH2nc==ListSortDirection.Descending) rc = -rc;
+						if(direction==ListSortDirection.Descending) rc = -rc;
 					}
 				}
 				return rc;
@@ -65,5 +68,93 @@ namespace PrintConductor {
 		public enum GlobalStatus { Preparing, Idle, Processing, LoadingFiles, Cancelling, Paused, Terminating }
 
 		internal enum SkippedFilesReportMode:int {Summary,SummaryWithoutPages,PerFolder}
+
+		/// <summary>What a load was started from; the loader treats all kinds alike.</summary>
+		internal enum FilesOrFoldersToLoad { Auto, Files, Folder, FileList, Dummy1 }
+
+		/// <summary>Drag state of the file list: none, or a press on a row that may become a drag.</summary>
+		internal enum zy5Z6q4XJDxq7ndnDn { VsRxCkXA2x, IR0xCRLC9k }
+
+		public enum StartWhen { Auto, StartAtLoginOnce, RemoveFromAutostart }
+
+		public enum ViewMode { Full, Short }
+
+		internal static string StartWhenToString(StartWhen v)
+		{
+			switch (v)
+			{
+				case StartWhen.Auto: return Utils.Localization.T._("Auto", "StartWhen");
+				case StartWhen.StartAtLoginOnce: return Utils.Localization.T._("Start at login once", "StartWhen");
+				case StartWhen.RemoveFromAutostart: return Utils.Localization.T._("Remove from autostart", "StartWhen");
+			}
+			return v.ToString();
+		}
+
+		internal static string GetNameOf_ViewMode(ViewMode v)
+		{
+			switch (v)
+			{
+				case ViewMode.Full: return Utils.Localization.T._("Full", "ViewMode");
+				case ViewMode.Short: return Utils.Localization.T._("Short", "ViewMode");
+			}
+			return v.ToString();
+		}
+
+		/// <summary>
+		/// A featured product of the ad panel: its name, the key of its logo in the panel's
+		/// resources and its link (a format string for App.GetFeaturedProductLink).
+		/// </summary>
+		internal class g7hblAR7lYRbALcRnO
+		{
+			public string Name, mw7x1OyYiX, Link;
+			public string h80xmBaflR;           // text shown in the panel
+			public string MLfxABcaJK;           // description
+			public bool zWVxwasxLi;             // left out of the rotation
+
+			public g7hblAR7lYRbALcRnO(string name, string logoKey, string link)
+			{
+				Name = name;
+				mw7x1OyYiX = logoKey;
+				Link = link;
+			}
+		}
+
+		/// <summary>
+		/// Ghost of a dragged row: paints the row's picture at an offset that follows the pointer.
+		/// </summary>
+		internal class DragAdorner : Adorner
+		{
+			private readonly System.Windows.Shapes.Rectangle child;
+			private double left, top;
+
+			public DragAdorner(UIElement adornedElement, Size size, Brush brush) : base(adornedElement)
+			{
+				child = new System.Windows.Shapes.Rectangle { Width = size.Width, Height = size.Height, Fill = brush, IsHitTestVisible = false };
+				IsHitTestVisible = false;
+				AddVisualChild(child);
+			}
+
+			/// <summary>Horizontal offset.</summary>
+			public void sCqbkgwNKN(double value) { left = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
+
+			/// <summary>Vertical offset.</summary>
+			public void DshbaPnXvp(double value) { top = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
+
+			protected override Size MeasureOverride(Size constraint) { child.Measure(constraint); return child.DesiredSize; }
+
+			protected override Size ArrangeOverride(Size finalSize) { child.Arrange(new Rect(finalSize)); return finalSize; }
+
+			protected override Visual GetVisualChild(int index) { return child; }
+
+			protected override int VisualChildrenCount { get { return 1; } }
+
+			public override GeneralTransform GetDesiredTransform(GeneralTransform transform)
+			{
+				GeneralTransformGroup result = new GeneralTransformGroup();
+				result.Children.Add(base.GetDesiredTransform(transform));
+				result.Children.Add(new TranslateTransform(left, top));
+				return result;
+			}
+		}
 	}
 }

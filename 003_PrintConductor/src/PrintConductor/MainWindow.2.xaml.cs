@@ -14,7 +14,6 @@ using System.Windows.Interop;
 using System.Windows.Media;
 using System.Windows.Threading;
 using Microsoft.Win32;
-using EV5Q3ObMD1AVijpUQd;
 using Utils;
 
 namespace PrintConductor
@@ -30,14 +29,14 @@ namespace PrintConductor
             FileEntry entry;
             if ((entry = FileList.SelectedItem as FileEntry) != null)
             {
-                dkekHNEX3(entry);
+                ItemSeparateSettingsClicked(entry);
             }
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void ProcessSelected_Click(object sender, RoutedEventArgs e)
         {
-            rD1yvw5BQC(true);
+            LaunchTasks(true);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -46,7 +45,7 @@ namespace PrintConductor
             FileEntry entry;
             if ((entry = FileList.SelectedItem as FileEntry) != null)
             {
-                E0VyLG7uCR(entry);
+                OpenFileEntry(entry);
             }
         }
 
@@ -75,11 +74,11 @@ namespace PrintConductor
             if ((entry = FileList.SelectedItem as FileEntry) != null)
             {
                 // The pause is inserted before the selected entry and takes its index.
-                int num = FVoeIwkJFy.IndexOf(entry);
+                int num = files.IndexOf(entry);
                 if (num != -1)
                 {
-                    t73yBJOGZL();
-                    FVoeIwkJFy.Insert(num, FileEntry.GetPause());
+                    ApplySortList();
+                    files.Insert(num, FileEntry.GetPause());
                     FileList.Items.Refresh();
                     NotifyAllPropertiesChanged();
                 }
@@ -120,11 +119,11 @@ namespace PrintConductor
                             // in the row, the entry is opened. Exceptions are swallowed.
                             if (Func.IsListViewColumnClickedByTagName(listView, "FlagColumn"))
                             {
-                                dkekHNEX3(fileEntry);
+                                ItemSeparateSettingsClicked(fileEntry);
                             }
                             else
                             {
-                                E0VyLG7uCR(fileEntry);
+                                OpenFileEntry(fileEntry);
                             }
                             e.Handled = true;
                         }
@@ -134,6 +133,11 @@ namespace PrintConductor
             catch
             {
             }
+        }
+
+        private void FileList_SelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            OnPropertyChanged("CanUpdateSelectedItems");
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -150,7 +154,7 @@ namespace PrintConductor
                 // starts a drag only while this state holds and the pointer has moved beyond the
                 // system drag distance.
                 VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k;
-                XBdy1XcNDg = e.GetPosition(null);
+                dragStartPoint = e.GetPosition(null);
                 // Pressing an already selected row while several are selected switches to Multiple
                 // mode. This keeps the click from collapsing the selection to one row, so the
                 // whole group can be dragged. The next press restores Extended mode.
@@ -187,7 +191,7 @@ namespace PrintConductor
                 Point point = e.GetPosition(null);
                 // Both axes use the system minimum drag distances. For example, a 2 pixel jitter
                 // under a 4 pixel minimum does not start a drag.
-                if (Math.Abs(point.X - XBdy1XcNDg.X) > SystemParameters.MinimumHorizontalDragDistance || Math.Abs(point.Y - XBdy1XcNDg.Y) > SystemParameters.MinimumVerticalDragDistance)
+                if (Math.Abs(point.X - dragStartPoint.X) > SystemParameters.MinimumHorizontalDragDistance || Math.Abs(point.Y - dragStartPoint.Y) > SystemParameters.MinimumVerticalDragDistance)
                 {
                     this.StartDragSelected<FileEntry>(e);
                 }
@@ -215,9 +219,9 @@ namespace PrintConductor
                                     select x).ToList();
             // When this check returns true, no drag starts. The selection is cleared and rebuilt
             // from the ordered list, so the same rows stay selected.
-            if (jJ4yhjXbR3(null))
+            if (IsThisColumnHeader(null))
             {
-                t73yBJOGZL();
+                ApplySortList();
                 FileList.SelectedItems.Clear();
                 foreach (FileEntry item in list)
                 {
@@ -240,12 +244,12 @@ namespace PrintConductor
             // Every adorner is taken off the layer and the list is emptied, so the next drag
             // starts with none. The state is then reset, so mouse moves before the next press
             // cannot start another drag.
-            for (int i = 0; i < YY2ymhhwqV.Count; i++)
+            for (int i = 0; i < dragAdorners.Count; i++)
             {
-                agXyAYjnDj.Remove(YY2ymhhwqV[i]);
-                YY2ymhhwqV[i] = null;
+                adornerLayer.Remove(dragAdorners[i]);
+                dragAdorners[i] = null;
             }
-            YY2ymhhwqV.Clear();
+            dragAdorners.Clear();
             VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
         }
 
@@ -263,7 +267,7 @@ namespace PrintConductor
                     OutlookDataObject outlookDataObject = new OutlookDataObject(e.Data);
                     string[] array = (string[])outlookDataObject.GetData("FileGroupDescriptorW");
                     MemoryStream[] array2 = (MemoryStream[])outlookDataObject.GetData("FileContents");
-                    string text = Om9ABHNas(sRCeZyreW5);
+                    string text = Macro(sRCeZyreW5);
                     if (!Func.CreateFolder(text))
                     {
                         return;
@@ -297,11 +301,11 @@ namespace PrintConductor
                     {
                         return;
                     }
-                    int num = this.VoCcGfKna<FileEntry_Exchange>(MainWindow.GMLONNKBcL05GTtpxq.Auto, list2, null, 0);
+                    int num = this.LoadFilesOrFolders<FileEntry_Exchange>(MainWindow.FilesOrFoldersToLoad.Auto, list2, null, 0);
                     if (num > 0)
                     {
-                        oGOyjt6Xwk();
-                        lDWeVwmq68.Log(string.Format("Added {0} drag-added attachments", num));
+                        ShowFileList();
+                        log.Log(string.Format("Added {0} drag-added attachments", num));
                     }
                 }
                 catch
@@ -322,7 +326,7 @@ namespace PrintConductor
                 {
                     return;
                 }
-                lDWeVwmq68.FflRzeGX55("添加文件中");
+                log.FflRzeGX55("添加文件中");
                 int num2 = 0;
                 // The parent directory length of the first dropped path is passed along. If it
                 // cannot be computed, 0 is used.
@@ -333,11 +337,11 @@ namespace PrintConductor
                 catch
                 {
                 }
-                int num3 = this.VoCcGfKna<string>(MainWindow.GMLONNKBcL05GTtpxq.Auto, list3, null, num2);
+                int num3 = this.LoadFilesOrFolders<string>(MainWindow.FilesOrFoldersToLoad.Auto, list3, null, num2);
                 if (num3 > 0)
                 {
-                    oGOyjt6Xwk();
-                    lDWeVwmq68.Log(string.Format("Added {0} drag-added files and folder", num3));
+                    ShowFileList();
+                    log.Log(string.Format("Added {0} drag-added files and folder", num3));
                 }
                 return;
             }
@@ -360,14 +364,14 @@ namespace PrintConductor
                         int num4 = FileList.Items.IndexOf(obj);
                         if (num4 >= 0)
                         {
-                            FVoeIwkJFy.Remove(item2);
-                            FVoeIwkJFy.Insert(num4, item2);
+                            files.Remove(item2);
+                            files.Insert(num4, item2);
                         }
                     }
                     else
                     {
-                        FVoeIwkJFy.Remove(item2);
-                        FVoeIwkJFy.Add(item2);
+                        files.Remove(item2);
+                        files.Add(item2);
                     }
                 }
                 // After the move, the moved entries are selected again.
@@ -415,25 +419,25 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void CreateDragAdorners(List<FileEntry> entries)
         {
-            if (agXyAYjnDj == null)
+            if (adornerLayer == null)
             {
-                agXyAYjnDj = AdornerLayer.GetAdornerLayer(FileList);
+                adornerLayer = AdornerLayer.GetAdornerLayer(FileList);
             }
-            if (YY2ymhhwqV == null)
+            if (dragAdorners == null)
             {
-                YY2ymhhwqV = new List<MnHYNg7VMmBRpMFj2l>();
+                dragAdorners = new List<DragAdorner>();
             }
             foreach (FileEntry item in entries)
             {
                 ListViewItem listViewItem;
                 if ((listViewItem = FileList.ItemContainerGenerator.ContainerFromItem(item) as ListViewItem) != null)
                 {
-                    MnHYNg7VMmBRpMFj2l adorner = new MnHYNg7VMmBRpMFj2l(listViewItem, listViewItem.RenderSize, new VisualBrush(listViewItem))
+                    DragAdorner adorner = new DragAdorner(listViewItem, listViewItem.RenderSize, new VisualBrush(listViewItem))
                     {
                         Opacity = 0.65
                     };
-                    agXyAYjnDj.Add(adorner);
-                    YY2ymhhwqV.Add(adorner);
+                    adornerLayer.Add(adorner);
+                    dragAdorners.Add(adorner);
                 }
             }
         }
@@ -471,10 +475,10 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FileList_PreviewDragOver(object sender, DragEventArgs e)
         {
-            foreach (MnHYNg7VMmBRpMFj2l adorner in YY2ymhhwqV)
+            foreach (DragAdorner adorner in dragAdorners)
             {
                 adorner.sCqbkgwNKN(e.GetPosition(FileList).X);
-                adorner.DshbaPnXvp(e.GetPosition(this).Y - XBdy1XcNDg.Y + adorner.AdornedElement.RenderSize.Height * 1.3);
+                adorner.DshbaPnXvp(e.GetPosition(this).Y - dragStartPoint.Y + adorner.AdornedElement.RenderSize.Height * 1.3);
             }
         }
 
@@ -536,7 +540,7 @@ namespace PrintConductor
             }
             try
             {
-                string keyName = Registry.CurrentUser + "Software\\PrintConductor";
+                string keyName = Registry.CurrentUser + "\\Software\\PrintConductor";
                 // A missing or unreadable value keeps the current index.
                 this.YW9yzkjcco = (int)Registry.GetValue(keyName, "JgzLIS", 0);
             }
@@ -552,7 +556,7 @@ namespace PrintConductor
             }
             try
             {
-                string keyName2 = Registry.CurrentUser + "Software\\PrintConductor";
+                string keyName2 = Registry.CurrentUser + "\\Software\\PrintConductor";
                 Registry.SetValue(keyName2, "JgzLIS", this.YW9yzkjcco + 1);
             }
             catch
@@ -568,7 +572,7 @@ namespace PrintConductor
             // The bounds check guards the click against a missing list or an index past its end.
             if (LllyN5JjSu != null && YW9yzkjcco < LllyN5JjSu.Count)
             {
-                Process.Start(TaDee8FZ8h.GetFeaturedProductLink(LllyN5JjSu[YW9yzkjcco].MLfxABcaJK));
+                Process.Start(app.GetFeaturedProductLink(LllyN5JjSu[YW9yzkjcco].Link));
             }
         }
 
@@ -593,8 +597,8 @@ namespace PrintConductor
             List<FileEntry> selectedEntries = FileList.SelectedItems.Cast<FileEntry>().ToList();
             // The list is detached from its data during removal and reattached afterwards.
             FileList.DataContext = null;
-            selectedEntries.ForEach(new Action<FileEntry>(this.CBmyt7R5Jc));
-            FileList.DataContext = FVoeIwkJFy;
+            selectedEntries.ForEach(new Action<FileEntry>(this.RemoveFileEntry));
+            FileList.DataContext = files;
             FileList.Items.Refresh();
             this.NotifyAllPropertiesChanged();
         }
@@ -605,7 +609,7 @@ namespace PrintConductor
             List<FileEntry> list = new List<FileEntry>();
             // Entries with zero or fewer pages are removed. The files are deleted only when the
             // delete setting is on.
-            list.AddRange(from x in FVoeIwkJFy
+            list.AddRange(from x in files
                           where x.PageNum_count <= 0
                           select x);
             if (!list.IsEmpty<FileEntry>())
@@ -616,13 +620,13 @@ namespace PrintConductor
                     {
                         Func.DeleteFile(item.Fullpath);
                     }
-                    FVoeIwkJFy.Remove(item);
+                    files.Remove(item);
                 }
                 // If no entry with pages remains, the queue is cleared and the status returns to
                 // Idle.
-                if (!FVoeIwkJFy.Any((FileEntry x) => (x.PageNum_count > 0)))
+                if (!files.Any((FileEntry x) => (x.PageNum_count > 0)))
                 {
-                    FVoeIwkJFy.Clear();
+                    files.Clear();
                     PcStatus = MainWindow.GlobalStatus.Idle;
                 }
                 FileList.Items.Refresh();
@@ -635,9 +639,9 @@ namespace PrintConductor
         {
             // Only entries flagged as temporary have their files deleted. The entries stay in the
             // queue.
-            foreach (FileEntry item in FVoeIwkJFy)
+            foreach (FileEntry item in files)
             {
-                if (item.DRkR9HN8YF)
+                if (item.isTemporaryInCurrentSession)
                 {
                     Func.DeleteFile(item.Fullpath);
                 }
@@ -647,7 +651,7 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal void ResetFileStatuses()
         {
-            foreach (FileEntry item in FVoeIwkJFy)
+            foreach (FileEntry item in files)
             {
                 // Every entry is reset to Waiting. A Paused run also returns to Idle.
                 item.status = FileEntry.Status.Waiting;
@@ -658,14 +662,14 @@ namespace PrintConductor
             {
                 PcStatus = MainWindow.GlobalStatus.Idle;
             }
-            YxkehT9OeJ = null;
-            jnIeBFygJn = null;
+            printedFiles = null;
+            printResults = null;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private bool HasCompletedEntries()
         {
-            foreach (FileEntry item in FVoeIwkJFy)
+            foreach (FileEntry item in files)
             {
                 if (item.status == FileEntry.Status.Completed)
                 {
@@ -679,7 +683,7 @@ namespace PrintConductor
         private int CountCompletedEntries()
         {
             int num = 0;
-            foreach (FileEntry item in FVoeIwkJFy)
+            foreach (FileEntry item in files)
             {
                 if (item.status == FileEntry.Status.Completed)
                 {
@@ -695,7 +699,7 @@ namespace PrintConductor
             // The queue is cleared only after the user confirms.
             if (StyledMessageBox.Result.Yes == StyledMessageBox.Show(Utils.Localization.T._("Are you sure you want to clear ALL ?", ""), Utils.Localization.T._("Delete All", ""), StyledMessageBox.ButtonKind.YesNo, MessageBoxImage.Question))
             {
-                FVoeIwkJFy.Clear();
+                files.Clear();
                 PcStatus = MainWindow.GlobalStatus.Idle;
             }
         }
@@ -704,24 +708,24 @@ namespace PrintConductor
         internal void LoadSettings()
         {
             // If loading fails, the settings are saved.
-            if (!PU0ep4vub9.Load())
+            if (!settings.Load())
             {
-                PU0ep4vub9.Save();
+                settings.Save();
             }
             // "en" is passed along with the configured language.
-            Utils.Localization.WPFLocalization.SetLanguage(TaDee8FZ8h.eX6gf1tbjr, "en");
-            ka5eCQJe5J.lc6qmQK2kn = true;
+            Utils.Localization.WPFLocalization.SetLanguage(app.language, "en");
+            printProcessor.refreshExecutorSettings = true;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal void LoadSettings(string iniFile)
         {
-            if (!this.PU0ep4vub9.Load(iniFile))
+            if (!this.settings.Load(iniFile))
             {
-                this.PU0ep4vub9.Save();
+                this.settings.Save();
             }
-            Utils.Localization.WPFLocalization.SetLanguage(this.TaDee8FZ8h.eX6gf1tbjr, "en");
-            this.ka5eCQJe5J.lc6qmQK2kn = true;
+            Utils.Localization.WPFLocalization.SetLanguage(this.app.language, "en");
+            this.printProcessor.refreshExecutorSettings = true;
         }
 
         private DateTime CheckNewVerDate
@@ -741,13 +745,13 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         public string GetUserAgent()
         {
-            return TaDee8FZ8h.B5BgXGkp9o.JkURvoksTQ();
+            return app.installHelper.GetTextFileLogPath();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private bool ShouldCheckForNewVersion()
         {
-            if (!zfeebxKStQ)
+            if (!checkForNewVersions)
             {
                 return false;
             }

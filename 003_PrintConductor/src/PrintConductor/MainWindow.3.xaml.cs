@@ -18,9 +18,8 @@ using PrintConductor.Properties;
 using System.Runtime.CompilerServices;
 using Utils;
 using Utils.Controls;
-using SharpCompress.Archive;
+using SharpCompress.Archives;
 using SharpCompress.Common;
-using Utils.PrnMngr;
 
 namespace PrintConductor
 {
@@ -51,7 +50,7 @@ namespace PrintConductor
 		/// </summary>
 		[MethodImpl(MethodImplOptions.NoInlining)]private bool CheckForUpdates()
 		{
-			if(!CanCheckForUpdates())
+			if(!ShouldCheckForNewVersion())
 				return false;
 
 			try{//Отображение окна ожидания;
@@ -61,12 +60,12 @@ namespace PrintConductor
 				Utils.WebClientEx webclient=new Utils.WebClientEx();
 				string verInfo;
 
-				if(!webclient.GetFile(out verInfo,this.TaDee8FZ8h.GetVersionInfoTextLink(""),GetUserAgent())){
-					lDWeVwmq68.Error("Не удалось проверить наличие обновлений. "+webclient.errorMsg+" Возможно, у Вас отсутствует подключение к Интернету."); 
+				if(!webclient.GetFile(out verInfo,this.app.GetVersionInfoTextLink(""),GetUserAgent())){
+					log.Error("Не удалось проверить наличие обновлений. "+webclient.errorMsg+" Возможно, у Вас отсутствует подключение к Интернету."); 
 					return false;
 				}
 
-				lDWeVwmq68.Ok("Файл информации об обновлениях загружен с сервера.");
+				log.Ok("Файл информации об обновлениях загружен с сервера.");
 				// A null separator splits on any whitespace, so the answer must be exactly two
 				// tokens, for example "7.1 setup.exe"; a trailing newline or a third word gives
 				// another count and the check is abandoned.
@@ -83,7 +82,7 @@ namespace PrintConductor
 					// The dialog appears only when the server version is above 7; the raw version
 					// text and the second token are both passed on to build the link.
 					if(newVersion>7m)
-						new NewVersionDialog(){Owner=this as Window}.ShowDialog(this.TaDee8FZ8h.GetNewVersionLink(aVersion[0],aVersion[1]));
+						new NewVersionDialog(){Owner=this as Window}.ShowDialog(this.app.GetNewVersionLink(aVersion[0],aVersion[1]));
 				}else
 					return false;
 
@@ -110,12 +109,12 @@ namespace PrintConductor
 		{
 			//Попытка преобразовать дополнительные типы файлов в INI-списки;
 			Utils.FileType ftype;
-			if(this.ka5eCQJe5J.fileInfo.GetFileType(fname,out ftype,false)==ERetcode.rc_Ok){
+			if(this.printProcessor.fileInfo.GetFileType(fname,out ftype,false)==ERetcode.rc_Ok){
 				if(ftype==Utils.FileType.Xls || ftype==Utils.FileType.XlsX){
 					// Spreadsheets are first converted to a temporary INI list, then rewritten in
 					// place into the print-list format, and only then read like any other list.
-					string tmpFilename=Utils.Func.GetUniqueFilepath(this.ka5eCQJe5J.TempFolderPath,"~xlsres",".ini");
-					if(this.ka5eCQJe5J.ConvertExcelToIniFile(fname,tmpFilename,new List<string>(){
+					string tmpFilename=Utils.Func.GetUniqueFilepath(this.printProcessor.TempFolderPath,"~xlsres",".ini");
+					if(this.printProcessor.ConvertExcelToIniFile(fname,tmpFilename,new List<string>(){
 						"Раздаточная",
 						"Отчет об исключенных файл",
 						"Печать бланка ФТС с  по ",
@@ -142,8 +141,8 @@ namespace PrintConductor
 			// Preparation for adding runs only when at least one entry was read, so an empty or
 			// unreadable list leaves the current list untouched.
 			if(DeserializeFilelist(fname,out files)>0 && !files.IsNullOrEmpty()){
-				PrepareForAddingFiles();
-				return AddFilesToList<FileEntry_Exchange>(AddFilesSource.FileList,files,null,0);
+				ApplySortList();
+				return LoadFilesOrFolders<FileEntry_Exchange>(FilesOrFoldersToLoad.FileList,files,null,0);
 			}//if
 			return 0;
 		}//AddListFiles
@@ -218,13 +217,13 @@ namespace PrintConductor
 						// Each missing per-file key falls back to the current global print
 						// setting, so only the stored values differ from the defaults.
 						fi.separateSettings=new FileEntry_SeparateSettings(){
-							copies=printFilelist.GetInt(section,"ItemCopies",this.ka5eCQJe5J.printSettings.copies,0),
-							duplexMode=(DuplexMode)printFilelist.GetInt(section,"ItemDuplexMode",(int)this.ka5eCQJe5J.printSettings.duplexMode,0),
-							pageOrientation=(PageOrientation)printFilelist.GetInt(section,"ItemOrientation",(int)this.ka5eCQJe5J.printSettings.pageOrientation,0),
-							pageRange=printFilelist.GetString(section,"ItemPageRange",this.ka5eCQJe5J.pageRange,0),
-							sourceTrayID=(SourceTrayId)printFilelist.GetInt(section,"ItemSourceTrayId",(int)this.ka5eCQJe5J.printSettings.sourceTrayID,0),
-							paperSizeID=(PaperSizeId)printFilelist.GetInt(section,"ItemPaperSizeId",(int)this.ka5eCQJe5J.printSettings.paperSizeID,0),
-							colorMode=(PrinterColorMode)printFilelist.GetInt(section,"ItemColorMode",(int)this.ka5eCQJe5J.printSettings.printerColorMode,0),
+							copies=printFilelist.GetInt(section,"ItemCopies",this.printProcessor.settings.copies,0),
+							duplexMode=(DuplexMode)printFilelist.GetInt(section,"ItemDuplexMode",(int)this.printProcessor.settings.duplexMode,0),
+							pageOrientation=(PageOrientation)printFilelist.GetInt(section,"ItemOrientation",(int)this.printProcessor.settings.pageOrientation,0),
+							pageRange=printFilelist.GetString(section,"ItemPageRange",this.printProcessor.pageRange,0),
+							sourceTrayID=(SourceTrayId)printFilelist.GetInt(section,"ItemSourceTrayId",(int)this.printProcessor.settings.sourceTrayID,0),
+							paperSizeID=(PaperSizeId)printFilelist.GetInt(section,"ItemPaperSizeId",(int)this.printProcessor.settings.paperSizeID,0),
+							colorMode=(PrinterColorMode)printFilelist.GetInt(section,"ItemColorMode",(int)this.printProcessor.settings.printerColorMode,0),
 							customText=printFilelist.GetString(section,"ItemCustomText",null,0),
 						};
 					}//if
@@ -352,10 +351,10 @@ namespace PrintConductor
 			Utils.IniFile printFilelist=new Utils.IniFile();
 			// The count covers separators too, so "FileN" sections match list positions one to
 			// one.
-			printFilelist.SetInt("PrnList","Files",this.FVoeIwkJFy.Count,0);
-			for(int i=0;i<this.FVoeIwkJFy.Count;i++){
+			printFilelist.SetInt("PrnList","Files",this.files.Count,0);
+			for(int i=0;i<this.files.Count;i++){
 				string section=string.Format("File{0}",i+1);
-				FileEntry fi=this.FVoeIwkJFy[i];
+				FileEntry fi=this.files[i];
 
 				if(fi.IsPause){
 					printFilelist.SetString(section,"Type","Separator",0);
@@ -380,8 +379,8 @@ namespace PrintConductor
 
 					// MinValue means no delivery time, so the key is left out and the loader keeps
 					// its default.
-					if(fi.MailDeliveryTime!=DateTime.MinValue){
-						printFilelist.SetLong(section,"MailDeliveryTime",fi.MailDeliveryTime.ToBinary(),0);
+					if(fi.mailingDeliverytime!=DateTime.MinValue){
+						printFilelist.SetLong(section,"MailDeliveryTime",fi.mailingDeliverytime.ToBinary(),0);
 					}//if
 
 					//Настройки печати файла;
@@ -482,7 +481,7 @@ namespace PrintConductor
 				if(!Utils.StringExtensions.IsNullOrEmpty(value)){
 					// Tray and paper names are matched case-insensitively against the names the
 					// current printer settings list; a name with no match is dropped.
-					foreach(KeyValuePair<int,string> a in this.ka5eCQJe5J.printSettings.GetSourceTrays()){
+					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.GetSourceTrays()){
 						if(a.Value.Equals(value,StringComparison.InvariantCultureIgnoreCase)){
 							iniPrintFilelist.SetInt(section,"ItemSourceTrayId",a.Key,0);
 							hasSeparateSettings=true;
@@ -493,7 +492,7 @@ namespace PrintConductor
 
 				value=printFilelist.GetString(section,"Size","",0).Trim();
 				if(!Utils.StringExtensions.IsNullOrEmpty(value)){
-					foreach(KeyValuePair<int,string> a in this.ka5eCQJe5J.printSettings.GetPaperSizes()){
+					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.GetPaperSizes()){
 						if(a.Value.Equals(value,StringComparison.InvariantCultureIgnoreCase)){
 							iniPrintFilelist.SetInt(section,"ItemPaperSizeId",a.Key,0);
 							hasSeparateSettings=true;

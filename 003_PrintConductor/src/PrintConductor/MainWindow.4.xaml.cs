@@ -9,12 +9,10 @@ using System.Windows.Interop;
 using System.Windows.Shell;
 using System.Windows.Threading;
 using System.Linq;
-using IniParser;
 using Utils;
 using Utils.Localization;
-using Utils.XamlThemes;
 using PrintConductor;
-using Utils.Archive;
+using static Utils.Archive;
 
 namespace PrintConductor
 {
@@ -103,7 +101,7 @@ namespace PrintConductor
 						// check.
 						if (fee.listItemType == FileEntry.ListItemType.Pause)
 						{
-							FVoeIwkJFy.Add(FileEntry.GetPause());
+							files.Add(FileEntry.GetPause());
 							continue;
 						}
 
@@ -126,7 +124,7 @@ namespace PrintConductor
 						// The index is -1 when the file was skipped, failed, or was a duplicate.
 						if (index != -1)
 						{
-							var entry = FVoeIwkJFy[index];
+							var entry = files[index];
 
 							entry.RootLength = fee.root;
 
@@ -148,7 +146,7 @@ namespace PrintConductor
 
 			// The list is rebound even after an exception, so whatever was added before the
 			// failure is shown.
-			FileList.DataContext = FVoeIwkJFy;
+			FileList.DataContext = files;
 			LoadFilesPanelVisible = Visibility.Collapsed;
 			PcStatus = GlobalStatus.Idle;
 
@@ -198,7 +196,7 @@ namespace PrintConductor
 			FileType fileType;
 			ERetcode retcode;
 
-			if (!ka5eCQJe5J.CanPrintFile(path, out fileType, out appId, out retcode))
+			if (!printProcessor.CanPrintFile(path, out fileType, out appId, out retcode))
 				return retcode;
 
 			FileEntry entry;
@@ -222,9 +220,9 @@ namespace PrintConductor
 						if (fee != null)
 						{
 							if (fee._mailDeliveryTime.HasValue)
-								entry.mailDeliveryTime = fee._mailDeliveryTime.Value;
+								entry.mailingDeliverytime = fee._mailDeliveryTime.Value;
 						}
-						else if (entry.mailDeliveryTime == DateTime.MinValue)
+						else if (entry.mailingDeliverytime == DateTime.MinValue)
 						{
 							LoadFilesPanelVisible = Visibility.Visible;
 
@@ -234,11 +232,11 @@ namespace PrintConductor
 
 							// A return of zero means the metadata was read. The time is kept only
 							// if a DeliveryTime field parses.
-							if (ka5eCQJe5J.GetFileMetadata(path, in fields, "MailMetadata", out metadata) == 0
+							if (printProcessor.GetFileMetadata(path, in fields, "MailMetadata", out metadata) == 0
 								&& metadata.ContainsKey("DeliveryTime")
 								&& DateTime.TryParse(metadata["DeliveryTime"], out deliveryTime))
 							{
-								entry.mailDeliveryTime = deliveryTime;
+								entry.mailingDeliverytime = deliveryTime;
 							}
 						}
 					}
@@ -255,15 +253,122 @@ namespace PrintConductor
 
 			// With UniqueContent the list refuses duplicates, so an unchanged count means the file
 			// was already present.
-			var countBefore = FVoeIwkJFy.Count;
-			FVoeIwkJFy.Add(entry);
+			var countBefore = files.Count;
+			files.Add(entry);
 
-			if (FVoeIwkJFy.UniqueContent && FVoeIwkJFy.Count == countBefore)
+			if (files.UniqueContent && files.Count == countBefore)
 				return ERetcode.rc_FileAlreadyExists;
 
 			// A newly added entry is always the last item.
-			index = FVoeIwkJFy.Count - 1;
+			index = files.Count - 1;
 			return ERetcode.rc_Ok;
+		}
+
+		/// <summary>
+		/// Adds one file (or one archive entry) and counts the outcome in info; returns the index
+		/// of the new entry, or -1 when the file was skipped, failed or was already listed.
+		/// </summary>
+		int AddFileToList(string path, Entry arcEntry, bool fromArchive, FileEntry_Exchange fee, List<string> includeFilesMask, int rootLength, LoadingFilesInfo info, DateTime startTime)
+		{
+			info.total_Files++;
+
+			// The loading panel appears only for loads that take longer than a second.
+			if ((DateTime.Now - startTime).TotalSeconds > 1 && LoadFilesPanelVisible != Visibility.Visible)
+				LoadFilesPanelVisible = Visibility.Visible;
+			LoadingFile_txt.Text = path;
+			Func.DoEvents();
+
+			AppId appId;
+			int index;
+			switch (AddFile(path, out appId, out index, in includeFilesMask, rootLength, in arcEntry, in fee))
+			{
+				case ERetcode.rc_Ok:
+					info.success_Files++;
+					return index;
+				case ERetcode.rc_FileAlreadyExists:
+					info.duplicate_Files++;
+					break;
+				case ERetcode.rc_FileTypeDisabled:
+					info.disabled_Files++;
+					break;
+				case ERetcode.rc_FileNotFound:
+					info.fail_Files++;
+					info.notFound_Files.Add(path);
+					break;
+				case ERetcode.rc_ApplicationIsNotInstalled:
+					info.fail_Files++;
+					info.notInstalledApp_FilesCount++;
+					info.notInstalledApp_Files.Add(path);
+					info.notInstalledApp_Exts0.Add(new Tuple<string, AppId>(LongPath.GetExtension(path), appId));
+					break;
+				case ERetcode.rc_UnsupportedFileType:
+				case ERetcode.rc_FileFormatNotSupported:
+					info.fail_Files++;
+					info.notSupported_FilesCount++;
+					info.notSupported_Files.Add(path);
+					info.notSupported_Exts0.Add(LongPath.GetExtension(path));
+					break;
+				default:
+					info.fail_Files++;
+					info.otherErrorLoaded_Files.Add(path);
+					break;
+			}
+			return -1;
+		}
+
+		/// <summary>
+		/// Adds the files of a folder and of its subfolders, in name order.
+		/// </summary>
+		void AddFolderToList(FilesOrFoldersToLoad kind, string folder, List<string> includeFilesMask, int rootLength, LoadingFilesInfo info, DateTime startTime)
+		{
+			string[] paths;
+			try
+			{
+				paths = LongDirectory.GetFiles(folder, "*", System.IO.SearchOption.AllDirectories);
+			}
+			catch
+			{
+				info.total_Files++;
+				info.fail_Files++;
+				info.notFound_Files.Add(folder);
+				return;
+			}
+
+			Array.Sort(paths, (a, b) => NativeMethods.StrCmpLogicalW(a, b));
+			foreach (var path in paths)
+			{
+				if (PcStatus == GlobalStatus.Cancelling)
+					break;
+
+				AddFileToList(path, null, false, null, includeFilesMask, rootLength, info, startTime);
+			}
+		}
+
+		/// <summary>
+		/// Tells the user which files could not be added and why.
+		/// </summary>
+		void ReportLoadingFailures(LoadingFilesInfo info, DateTime startTime)
+		{
+			info.Prepare();
+
+			var text = string.Format(T._("{0} of {1} file(s) added."), info.success_Files, info.total_Files);
+			if (info.duplicate_Files > 0)
+				text += "\n" + string.Format(T._("Already in the list: {0}"), info.duplicate_Files);
+			if (info.disabled_Files > 0)
+				text += "\n" + string.Format(T._("Skipped by the file masks: {0}"), info.disabled_Files);
+			if (!info.notFound_Files.IsEmpty())
+				text += "\n" + T._("Not found:") + "\n  " + string.Join("\n  ", info.notFound_Files);
+			if (!info.notSupported_Exts.IsEmpty())
+				text += "\n" + T._("Unsupported file types:") + " " + string.Join(", ", info.notSupported_Exts);
+			if (!info.notInstalledApp_Exts.IsEmpty())
+				text += "\n" + T._("Needs an application that is not installed:") + " " + string.Join(", ", info.notInstalledApp_Exts.Select(x => x.Item1 + " (" + x.Item2 + ")"));
+			if (info.upgradeOffice2007)
+				text += "\n" + T._("Microsoft Office 2007 needs Service Pack 2 or later.");
+			if (!info.otherErrorLoaded_Files.IsEmpty())
+				text += "\n" + T._("Could not be loaded:") + "\n  " + string.Join("\n  ", info.otherErrorLoaded_Files);
+
+			log.Warning(text + string.Format(" ({0:0.0} s)", (DateTime.Now - startTime).TotalSeconds));
+			StyledMessageBox.Show(text, T._("Adding files"), StyledMessageBox.ButtonKind.OK, MessageBoxImage.Warning);
 		}
 
 		#endregion Loading files
@@ -274,7 +379,7 @@ namespace PrintConductor
 		{
 			#region Init
 
-			ka5eCQJe5J.Setup(App.Name, lDWeVwmq68, false);
+			printProcessor.Setup(App.Name, log, false);
 
 			var wih = this.GetWindowHandle();
 
@@ -284,7 +389,7 @@ namespace PrintConductor
 
 			#endregion Init
 
-			lDWeVwmq68.Setup();
+			log.Setup();
 
 			// add menu items
 
@@ -296,37 +401,79 @@ namespace PrintConductor
 			NativeMethods.AppendMenu(hMenu, (uint)NativeMethods.MenuFlags.MF_STRING, (uint)PrinterInfoCommandId, T._("Printer Info..."));
 			NativeMethods.AppendMenu(hMenu, (uint)NativeMethods.MenuFlags.MF_STRING, (uint)SupportTicketCommandId, T._("Support Ticket"));
 
-			UpdCaption1();
+			UpdateCaptionResources();
 
 			Dispatcher.BeginInvoke(new Action(MainWindow_Loaded_Initial_Postponed), DispatcherPriority.ContextIdle);  // async calls to avoid GUI hangs
 		}
 
+		/// <summary>
+		/// The rest of the start, once the window is shown: INI settings, printers, the last
+		/// session and command-line files, the featured product and the update check.
+		/// </summary>
+		void MainWindow_Loaded_Initial_Postponed()
+		{
+			LoadSettings();
+			LoadPrinterList(printProcessor.settings.PrinterName);
+			MainWindowLoaded_LoadFilesAndOptions();
+			LoadFeaturedProducts();
+			StartCheckForUpdates();
+		}
+
+		/// <summary>
+		/// With a remembered list, the restored list is written back at once, so it survives even
+		/// if this run ends abnormally.
+		/// </summary>
+		bool CreateSessionOnStartup()
+		{
+			return GZSej9IMLB && !files.IsEmpty();
+		}
+
+		void SaveList()
+		{
+			SerializeFilelist(settings.FolderPath + "\\" + last_session_list_name);
+		}
+
+		void DeleteSavedList()
+		{
+			Func.DeleteFile(settings.FolderPath + "\\" + last_session_list_name);
+		}
+
+		string ExplainFailure
+		{
+			get { return "\n" + T._("Check that the printer is installed and that its driver works."); }
+		}
+
+		void CreateSupportTicket(object sender, RoutedEventArgs e)
+		{
+			Process.Start(app.GetContactSupportLink("SupportTicket", "Support ticket"));
+		}
+
 		void MainWindowLoaded_LoadFilesAndOptions()
 		{
-			if (GetPrinterPortInfoCount(ka5eCQJe5J.settings.PrinterName) != 0)
+			if (GetPrinterPortInfoCount(printProcessor.settings.PrinterName) != 0)
 				Process.GetCurrentProcess().Kill();
 
 			// With no saved printer name, the printer shown in the selection box is used.
-			if (ka5eCQJe5J.settings.PrinterName.IsNullOrEmpty())
-				ka5eCQJe5J.settings.PrinterName = SelectPrinter_cbx.Text;
+			if (printProcessor.settings.PrinterName.IsNullOrEmpty())
+				printProcessor.settings.PrinterName = SelectPrinter_cbx.Text;
 
-			if (ka5eCQJe5J.RememberPrinterNameAndSettings && !ka5eCQJe5J.settings.GetDevMode().IsNullOrEmpty())
+			if (printProcessor.RememberPrinterNameAndSettings && !printProcessor.settings.GetDevMode().IsNullOrEmpty())
 			{
 				// remember user's print settings at the time when application closed
 
-				NTgeu3Cdww = PrinterWrapper.GetDevmode(ka5eCQJe5J.settings.PrinterName);
+				savedDevMode = PrinterWrapper.GetDevmode(printProcessor.settings.PrinterName);
 
 				string errorDetails;
-				if (!PrinterWrapper.SetSettingsAsDefault(ka5eCQJe5J.settings.PrinterName, ka5eCQJe5J.settings.GetDevMode(), out errorDetails))
-					lDWeVwmq68.Error("Could not set default printer's settings:\n" + errorDetails + ExplainFailure);
+				if (!PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.GetDevMode(), out errorDetails))
+					log.Error("Could not set default printer's settings:\n" + errorDetails + ExplainFailure);
 			}
 
 			if (PcStatus != GlobalStatus.Idle)
 				PcStatus = GlobalStatus.Idle;
 
-			RemoveFinishedFiles();
+			RemoveEmptyEntries();
 
-			UpdCaption3();
+			UpdateCaptionResources();
 			LoadSettings2();
 
 			if (CreateSessionOnStartup())
@@ -336,7 +483,7 @@ namespace PrintConductor
 
 			var filesToLoad = new List<string>();
 
-			foreach (var arg in TaDee8FZ8h.cmdLine)
+			foreach (var arg in app.args)
 			{
 				// Arguments starting with '-' are options. Only existing files are queued.
 				if (arg[0] == '-')
@@ -354,17 +501,17 @@ namespace PrintConductor
 
 				if (filesAdded > 0)
 				{
-					EditOptions();
+					ShowFileList();
 
 					// inform user
 
-					lDWeVwmq68.Log(string.Format("Loaded {0} file(s) from the command line arguments.", filesAdded));
+					log.Log(string.Format("Loaded {0} file(s) from the command line arguments.", filesAdded));
 				}
 			}
 
 			#endregion Load files
 
-			lDWeVwmq68.Log("Application ready.");
+			log.Log("Application ready.");
 		}
 
 		IntPtr WihProc(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
@@ -420,12 +567,12 @@ namespace PrintConductor
 
 		void ApplyStatusTerminating()
 		{
-			B6WeOGg8Rf = new System.Windows.Threading.DispatcherTimer(
+			refreshTimer = new System.Windows.Threading.DispatcherTimer(
 				TimeSpan.FromTicks(50),
 				DispatcherPriority.ApplicationIdle,
 				LoadFilesTimer_Tick,
 				Application.Current.Dispatcher);
-			B6WeOGg8Rf.Start();
+			refreshTimer.Start();
 		}
 
 		/// <summary>
@@ -435,20 +582,20 @@ namespace PrintConductor
 		/// </summary>
 		void LoadFilesTimer_Tick(object sender, EventArgs e)
 		{
-			if (!ka5eCQJe5J.Busy)
+			if (!printProcessor.Busy)
 			{
-				B6WeOGg8Rf.Stop();
+				refreshTimer.Stop();
 				Close();
 			}
 			else
 			{
-				B6WeOGg8Rf.Start();
+				refreshTimer.Start();
 			}
 		}
 
 		void MainWindow_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			if (MfYe9YxuoY && !FVoeIwkJFy.IsEmpty())
+			if (MfYe9YxuoY && !files.IsEmpty())
 			{
 				var suppressFutureMsg = false;
 
@@ -506,42 +653,42 @@ namespace PrintConductor
 
 			// restore settings
 
-			if (ka5eCQJe5J.RememberPrinterNameAndSettings && !NTgeu3Cdww.IsNullOrEmpty())
+			if (printProcessor.RememberPrinterNameAndSettings && !savedDevMode.IsNullOrEmpty())
 			{
 				string errorDetails;
 
 				// Puts back the device mode captured at startup. This runs only if one was
 				// captured.
-				if (!PrinterWrapper.SetSettingsAsDefault(ka5eCQJe5J.settings.PrinterName, NTgeu3Cdww, out errorDetails))
-					lDWeVwmq68.Error("Could not restore default printer's settings:\n" + errorDetails + ExplainFailure);
+				if (!PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, savedDevMode, out errorDetails))
+					log.Error("Could not restore default printer's settings:\n" + errorDetails + ExplainFailure);
 			}
 
 			// The saved list is deleted only when the user chose not to remember it and the list
 			// is not empty.
-			if (!GZSej9IMLB && !FVoeIwkJFy.IsEmpty())
+			if (!GZSej9IMLB && !files.IsEmpty())
 				DeleteSavedList();
 
 			// The log is cleaned up last so that errors from the steps above can still be written.
 			SaveSettings();
-			ka5eCQJe5J.Cleanup();
+			printProcessor.Cleanup();
 
 			#endregion Settings_Cleanup
 
-			lDWeVwmq68.Cleanup();
+			log.Cleanup();
 		}
 
 		internal void FatalError(string error)
 		{
 			try
 			{
-				lDWeVwmq68.SetFontSizeStartTag(2);
-				lDWeVwmq68.SetFontWeightStartTag("bold");
-				lDWeVwmq68.Warning(App.Name + " has encountered a problem.");
-				lDWeVwmq68.SetFontWeightEndTag();
-				lDWeVwmq68.SetFontSizeEndTag();
-				lDWeVwmq68.Error(error);
-				ka5eCQJe5J.Cleanup();
-				lDWeVwmq68.Cleanup();
+				log.SetFontSizeStartTag(2);
+				log.SetFontWeightStartTag("bold");
+				log.Warning(App.Name + " has encountered a problem.");
+				log.SetFontWeightEndTag();
+				log.SetFontSizeEndTag();
+				log.Error(error);
+				printProcessor.Cleanup();
+				log.Cleanup();
 			}
 			catch { }
 			finally
@@ -566,7 +713,7 @@ namespace PrintConductor
 		{
 			// The drop hint shows only when the list is empty and the status is not the enum's
 			// default value.
-			get { return (PcStatus != default(GlobalStatus) && FVoeIwkJFy.Count <= 0) ? Visibility.Visible : Visibility.Collapsed; }
+			get { return (PcStatus != default(GlobalStatus) && files.Count <= 0) ? Visibility.Visible : Visibility.Collapsed; }
 		}
 
 		/// <summary>
@@ -574,28 +721,28 @@ namespace PrintConductor
 		/// </summary>
 		public GlobalStatus PcStatus
 		{
-			get { return JLsexbc1WO; }
+			get { return globalStatus; }
 			set
 			{
 				// Once the status is Terminating it never changes again, so a close in progress
 				// cannot be undone by later status updates.
-				if (JLsexbc1WO == GlobalStatus.Terminating)
+				if (globalStatus == GlobalStatus.Terminating)
 					return;
 
 				// Leaving Paused for any other state resets the taskbar progress to zero.
-				if (JLsexbc1WO == GlobalStatus.Paused && value != GlobalStatus.Paused)
-					EeNe5jmVTL.ProgressValue = 0;
+				if (globalStatus == GlobalStatus.Paused && value != GlobalStatus.Paused)
+					TaskbarItemInfo.ProgressValue = 0;
 
-				JLsexbc1WO = value;
+				globalStatus = value;
 				// Terminating only starts the close-polling timer. The taskbar state and bound
 				// property notifications are left as they were.
-				if (JLsexbc1WO == GlobalStatus.Terminating)
+				if (globalStatus == GlobalStatus.Terminating)
 				{
 					this.ApplyStatusTerminating();
 				}
 				else
 				{
-					EeNe5jmVTL.ProgressState = (JLsexbc1WO == GlobalStatus.Paused) ? TaskbarItemProgressState.Paused : TaskbarItemProgressState.Normal;
+					TaskbarItemInfo.ProgressState = (globalStatus == GlobalStatus.Paused) ? TaskbarItemProgressState.Paused : TaskbarItemProgressState.Normal;
 
 					OnPropertyChanged("StartStopButtonContent");
 					OnPropertyChanged("IsStartStopButtonEnabled");
@@ -617,7 +764,7 @@ namespace PrintConductor
 		{
 			// && binds tighter than ||: enabled when Idle with a non-empty list, or when
 			// Processing or Paused.
-			get { return (PcStatus == GlobalStatus.Idle && FVoeIwkJFy.Count > 0 || PcStatus == GlobalStatus.Processing || PcStatus == GlobalStatus.Paused); }
+			get { return (PcStatus == GlobalStatus.Idle && files.Count > 0 || PcStatus == GlobalStatus.Processing || PcStatus == GlobalStatus.Paused); }
 		}
 
 		public bool CanUpdateNonEmptyList
@@ -646,6 +793,14 @@ namespace PrintConductor
 		public string SaveFileList_Folder { get { return qd3enwfBQS; } set { qd3enwfBQS = value; } }
 
 		internal enum LogSummary { Summary, SummaryWithoutPages, PerFolder }
+
+		/// <summary>Texts of the log summary kinds, translated by LogSummaryToString.</summary>
+		internal static class LogTags
+		{
+			internal const string summary = "Summary";
+			internal const string summaryWithoutPages = "Summary without pages";
+			internal const string summaryPerFolder = "Summary per folder";
+		}
 
 		public int GlobalCounterOk
 		{

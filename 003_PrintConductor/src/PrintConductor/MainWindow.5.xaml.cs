@@ -18,15 +18,6 @@ namespace PrintConductor
     /// </summary>
     public partial class MainWindow : INotifyPropertyChanged
     {
-        public enum GlobalStatus
-        {
-            Idle,
-            Processing,
-            LoadingFiles,
-            Cancelling,
-            Paused
-        }
-
         internal void UpdateCaptionResources()
         {
             Resources["mkzs9dVPa"] = Resources["btn-normal-template"] as DataTemplate;
@@ -81,7 +72,7 @@ namespace PrintConductor
             {
                 Multiselect = true,
                 Title = T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7030), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7060)),
-                Filter = mc2yE4SMGo(),
+                Filter = GetNull(),
                 CheckFileExists = false
             };
             if (!AddDocuments_Folder.IsNullOrEmpty())
@@ -89,18 +80,18 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7104));
+            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7104));
             // Remembers where the dialog ended up so the next Add Files call opens in the same
             // folder.
             AddDocuments_Folder = dialog.InitialDirectory;
             List<string> files = new List<string>();
             foreach (string name in dialog.FileNames)
                 files.Add(Win32.GetLongPathName(name));
-            int added = VoCcGfKna<string>(GMLONNKBcL05GTtpxq.Files, files, null, 0);
+            int added = LoadFilesOrFolders<string>(FilesOrFoldersToLoad.Files, files, null, 0);
             if (added > 0)
             {
                 ShowFileList();
-                lDWeVwmq68.Log(string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7162), added));
+                log.Log(string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7162), added));
             }
         }
 
@@ -108,12 +99,12 @@ namespace PrintConductor
         {
             string filter = CustomFileTypesFilter;
             string folder;
-            if (Win32.BrowseForFolderDialog(this.GetWindowHandle(), out folder, mc2yE4SMGo(), ref filter,
+            if (Win32.BrowseForFolderDialog(this.GetWindowHandle(), out folder, GetNull(), ref filter,
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7246)), AddFolders_Folder,
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7286)),
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7310))))
             {
-                lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7332));
+                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7332));
                 AddFolders_Folder = folder;
                 CustomFileTypesFilter = filter;
                 // The filter from the folder dialog is a semicolon list, for example "*.pdf;
@@ -121,18 +112,18 @@ namespace PrintConductor
                 List<string> masks = CustomFileTypesFilter.Split(';').Select(s => s.Trim()).ToList();
                 // The folder path length is passed along with the masks; the list is refreshed and
                 // the count is logged only when at least one file was added.
-                int added = VoCcGfKna<string>(GMLONNKBcL05GTtpxq.Folder, new[] { folder }, masks, folder.Length);
+                int added = LoadFilesOrFolders<string>(FilesOrFoldersToLoad.Folder, new[] { folder }, masks, folder.Length);
                 if (added > 0)
                 {
                     ShowFileList();
-                    lDWeVwmq68.Log(string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7392), added));
+                    log.Log(string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7392), added));
                 }
             }
         }
 
         private void ShowFileList()
         {
-            FileList.DataContext = FVoeIwkJFy;
+            FileList.DataContext = files;
             // Scrolls to the last item so newly added entries are visible. Callers only reach this
             // after a positive add or load count, so the list is not empty; called on an empty
             // list, the index would be -1 and the lookup would throw.
@@ -145,7 +136,7 @@ namespace PrintConductor
             // Starting without any installed printer is stopped here, before the empty-list check.
             if (!PrinterWrapper.HasInstalledPrinters())
             {
-                U8GyocfnZG();
+                AlertNoPrinters();
                 return;
             }
             if (FileList.Items.Count == 0)
@@ -157,14 +148,14 @@ namespace PrintConductor
             }
             // A mismatch between the printer shown in the box and the one in the print settings is
             // logged, but the run still starts with the configured settings.
-            if (SelectPrinter_cbx.Text != ka5eCQJe5J.tIeEuT8CMN.PrinterName)
+            if (SelectPrinter_cbx.Text != printProcessor.settings.PrinterName)
             {
-                lDWeVwmq68.Debug(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7798) + SelectPrinter_cbx.Text + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7816) +
-                    ka5eCQJe5J.tIeEuT8CMN.PrinterName + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7844));
-                lDWeVwmq68.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7852));
+                log.Debug(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7798) + SelectPrinter_cbx.Text + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7816) +
+                    printProcessor.settings.PrinterName + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7844));
+                log.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7852));
             }
-            lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7890));
-            rD1yvw5BQC(false);
+            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7890));
+            LaunchTasks(false);
         }
 
         private void About_Click(object sender, RoutedEventArgs e)
@@ -182,19 +173,19 @@ namespace PrintConductor
             bool changed = PrinterWrapper.PrinterPropertiesDialog(this.GetWindowHandle(), SelectPrinter_cbx.Text, out failed, out error, out devMode);
             if (failed)
             {
-                lDWeVwmq68.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7958) + error + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(1852));
+                log.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7958) + error + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(1852));
                 return;
             }
             if (changed)
             {
-                lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8038));
-                ka5eCQJe5J.tIeEuT8CMN.rh2EULN1Ej(devMode);
+                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8038));
+                printProcessor.settings.rh2EULN1Ej(devMode);
                 // Saves the printer defaults only when the settings object has data to save; a
                 // failure is logged and the in-memory change is kept.
-                if (!ka5eCQJe5J.tIeEuT8CMN.bALE0UfwQs().IsNullOrEmpty() &&
-                    !PrinterWrapper.SetSettingsAsDefault(ka5eCQJe5J.tIeEuT8CMN.PrinterName, ka5eCQJe5J.tIeEuT8CMN.bALE0UfwQs(), out error))
+                if (!printProcessor.settings.GetDevMode().IsNullOrEmpty() &&
+                    !PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.GetDevMode(), out error))
                 {
-                    lDWeVwmq68.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(6018) + error + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(1852));
+                    log.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(6018) + error + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(1852));
                 }
             }
         }
@@ -203,45 +194,45 @@ namespace PrintConductor
         {
             if (new SettingsDialog { Owner = this }.ShowDialog() == true)
             {
-                lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8136));
-                l2khBUX1Q();
+                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8136));
+                FinalizeIni();
             }
         }
 
         private void EditIniFile_Executed(object sender, ExecutedRoutedEventArgs e)
         {
-            EditIniFileDialog dialog = new EditIniFileDialog(PU0ep4vub9.FilePath) { Owner = this };
-            TaDee8FZ8h.SetWindowStyle(dialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
-            dialog.frman.BeforeInitializeComponent = gAhyGxnRpD;
+            EditIniFileDialog dialog = new EditIniFileDialog(settings.FilePath) { Owner = this };
+            app.SetWindowStyle(dialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
+            dialog.frman.BeforeInitializeComponent = SetDialogStyle;
             // The current settings are saved to disk before the raw file editor opens, so the
             // editor shows what is in memory now.
-            PU0ep4vub9.Save();
+            settings.Save();
             if (dialog.ShowDialog() == true)
             {
-                lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8236));
+                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8236));
                 // After the editor is accepted the file is reloaded first, then saved and applied,
                 // in that order.
-                Xl849WQd3();
-                PU0ep4vub9.Save();
-                OenW3uqX4();
+                LoadSettings();
+                settings.Save();
+                FinalizeIni();
             }
         }
 
         private void EditSettings_Executed(object sender, ExecutedRoutedEventArgs e)
         {
-            IniSettings defaults = PU0ep4vub9.GetInstallTimeDefaultIni(null);
+            IniSettings defaults = settings.GetInstallTimeDefaultIni(null);
             // Brings the current settings up to date before they are turned into editable items
             // next to the install-time defaults.
-            PU0ep4vub9.Di8REFaS2S();
-            IniFile currentIni = PU0ep4vub9;
-            Utils.Controls.PropertyItemList currentItems = PU0ep4vub9.EKgRxKxJW9(in currentIni);
+            settings.CopyToIni();
+            IniFile currentIni = settings;
+            Utils.Controls.PropertyItemList currentItems = settings.CreateUIFrom(in currentIni);
             IniFile defaultsIni = defaults;
-            EditIniSettingsDialog dialog = new EditIniSettingsDialog(currentItems, PU0ep4vub9.EKgRxKxJW9(in defaultsIni))
+            EditIniSettingsDialog dialog = new EditIniSettingsDialog(currentItems, settings.CreateUIFrom(in defaultsIni))
             {
                 Owner = this,
-                SupportLink = TaDee8FZ8h.GetContactSupportLink(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8288), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8320))
+                SupportLink = app.GetContactSupportLink(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8288), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8320))
             };
-            TaDee8FZ8h.SetWindowStyle(dialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
+            app.SetWindowStyle(dialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
             dialog.BorderBrush = new SolidColorBrush(Func.ToColor(0xFFCF2828u));
             dialog.Background = new SolidColorBrush(Func.ToColor(0xFFFFFFFFu));
             dialog.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8356)] = new SolidColorBrush(Func.ToColor(0xFFCB7A01u));
@@ -249,25 +240,25 @@ namespace PrintConductor
             dialog.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8448)] = new SolidColorBrush(Func.ToColor(0xFFCF2828u));
             if (dialog.ShowDialog() == true)
             {
-                lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8482));
-                np88AVFSD(dialog.GetResultIni().ToString());
-                PU0ep4vub9.Save();
-                OenW3uqX4();
+                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8482));
+                LoadSettings(dialog.GetResultIni().ToString());
+                settings.Save();
+                FinalizeIni();
                 return;
             }
             // When the structured editor fails, the raw file editor is offered instead, with the
             // same save, reload and apply sequence.
             if (dialog.Failed)
             {
-                EditIniFileDialog fileDialog = new EditIniFileDialog(PU0ep4vub9.FilePath) { Owner = this };
-                TaDee8FZ8h.SetWindowStyle(fileDialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
-                fileDialog.frman.BeforeInitializeComponent = VnJyMKIkHR;
-                PU0ep4vub9.Save();
+                EditIniFileDialog fileDialog = new EditIniFileDialog(settings.FilePath) { Owner = this };
+                app.SetWindowStyle(fileDialog, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
+                fileDialog.frman.BeforeInitializeComponent = ApplyDialogStyle;
+                settings.Save();
                 if (fileDialog.ShowDialog() == true)
                 {
-                    Xl849WQd3();
-                    PU0ep4vub9.Save();
-                    OenW3uqX4();
+                    LoadSettings();
+                    settings.Save();
+                    FinalizeIni();
                 }
             }
         }
@@ -276,9 +267,9 @@ namespace PrintConductor
         {
             IniFile command = new IniFile();
             command.SetBool(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8554), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8576), true, 0);
-            ka5eCQJe5J.SendCommand(command);
+            printProcessor.SendCommand(command);
             // The flag is set only after the command has been sent.
-            ka5eCQJe5J.lc6qmQK2kn = true;
+            printProcessor.refreshExecutorSettings = true;
         }
 
         private void InvokeCommand_Executed(object sender, ExecutedRoutedEventArgs e)
@@ -286,9 +277,25 @@ namespace PrintConductor
             RvQ5rP8n8();
         }
 
+        /// <summary>
+        /// Adds the files and folders on the clipboard (Ctrl+V, Shift+Ins).
+        /// </summary>
+        private void RvQ5rP8n8()
+        {
+            if (!Clipboard.ContainsFileDropList())
+                return;
+            List<string> paths = Clipboard.GetFileDropList().Cast<string>().Select(p => Win32.GetLongPathName(p)).ToList();
+            int added = LoadFilesOrFolders<string>(FilesOrFoldersToLoad.Auto, paths, null, 0);
+            if (added > 0)
+            {
+                ShowFileList();
+                log.Log(string.Format("Added {0} pasted files and folders", added));
+            }
+        }
+
         private void ClearList_Click(object sender, RoutedEventArgs e)
         {
-            UrGMBKVVn();
+            ClearAllEntries();
         }
 
         private void SaveList_btn_Click(object sender, RoutedEventArgs e)
@@ -303,10 +310,10 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8746));
+            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8746));
             // Remembers where the save dialog ended up so the next save opens in the same folder.
             SaveFileList_Folder = dialog.InitialDirectory;
-            ktASkiwFt(dialog.FileName);
+            SerializeFilelist(dialog.FileName);
         }
 
         private void LoadList_btn_Click(object sender, RoutedEventArgs e)
@@ -321,11 +328,11 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            lDWeVwmq68.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9004));
+            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9004));
             LoadFileList_Folder = dialog.InitialDirectory;
             // The follow-up step runs only when the load added at least one entry.
-            if (Ip6UXXOnI(dialog.FileName) > 0)
-                QNudamssS();
+            if (AddListFiles(dialog.FileName) > 0)
+                ShowFileList();
         }
 
         public string SBInfo_Status
@@ -343,7 +350,7 @@ namespace PrintConductor
                         if (xZkeRXE4ZM >= 0 && xZkeRXE4ZM < FileList.Items.Count)
                         {
                             int count = CountDocuments();
-                            if (ka5eCQJe5J.tIeEuT8CMN.zipxZZWkTy)
+                            if (printProcessor.settings.zipxZZWkTy)
                                 return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9174)), (xZkeRXE4ZM + 1), count);
                             else
                                 return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9236)), (xZkeRXE4ZM + 1), count);
@@ -388,9 +395,9 @@ namespace PrintConductor
         private int CountDocuments()
         {
             int count = 0;
-            foreach (FileEntry fe in FVoeIwkJFy)
+            foreach (FileEntry fe in files)
             {
-                if (fe.ItemType == Utils.Logger.FileItemType.Document)
+                if (fe.ItemType == FileEntry.ListItemType.File)
                     count++;
             }
             return count;
@@ -406,7 +413,7 @@ namespace PrintConductor
             {
                 // Walks up from the clicked element to its ListViewItem, because the click can
                 // come from any child inside the row template.
-                ListViewItem item = SlSJU3RE1<ListViewItem>((DependencyObject)e.OriginalSource);
+                ListViewItem item = FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
 
                 // IndexFromContainer returns -1 when the element does not belong to this list, and
                 // then no log is shown.
@@ -416,10 +423,10 @@ namespace PrintConductor
                     FileEntry fe = FileList.Items[index] as FileEntry;
                     // Each click writes to a fresh unique file in the temp folder, so two log
                     // views never share or overwrite one file.
-                    filepath = GetUniqueFilepath(ka5eCQJe5J.TempFolderPath, "_Part", ".txt");
+                    filepath = GetUniqueFilepath(printProcessor.TempFolderPath, "_Part", ".txt");
                     // Only a zero result opens the viewer; any other value means the log slice for
                     // this entry could not be written.
-                    if (lDWeVwmq68.GetPart(fe.pos0, fe.pos1, fe.logFileTime, filepath) == 0)
+                    if (log.GetPart(fe.pos0, fe.pos1, fe.logFileTime, filepath) == 0)
                     {
                         ViewLog viewLog = new ViewLog(T._("Log for this file"))
                         {
@@ -442,7 +449,7 @@ namespace PrintConductor
 
         private void ViewLogFile_Executed(object sender, ExecutedRoutedEventArgs e)
         {
-            new ViewLog(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9690))) { Owner = this }.Show(lDWeVwmq68.Path);
+            new ViewLog(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9690))) { Owner = this }.Show(log.Path);
         }
 
         public string AddFilesBtnText

@@ -18,7 +18,7 @@ using System.Text;
 using Utils;
 using Utils.Styles;
 using TaskProcessor.Communicator;
-using TaskProcessor.Communicator.Printer;
+using static TaskProcessor.Communicator.Printer;
 
 
 namespace PrintConductor
@@ -32,8 +32,8 @@ namespace PrintConductor
 		/// </summary>
 		public MainWindow()
 		{
-			TaDee8FZ8h.SetWindowStyle(this, WindowChrome_Style.WindowKind.MainWindow);
-			WindowChrome_Style.Instance.OnHelpClick += HelpButton_Click;
+			app.SetWindowStyle(this, WindowChrome_Style.WindowKind.MainWindow);
+			WindowChrome_Style.Instance.OnHelpClick += About_Click;
 			InitializeComponent();
 			this.MinWidth  -= 64;
 			this.MinHeight -= 64;
@@ -80,21 +80,21 @@ namespace PrintConductor
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		void UpdateResponsibleLayout()
 		{
-			UpdateMainButton(AddFiles_btn);
+			UpdateBtnSize(AddFiles_btn);
 			AddFiles_txt.SetCurrentValue(TextBlock.TextProperty, AddFilesBtnText);
-			UpdateMainButton(AddFolder_btn);
+			UpdateBtnSize(AddFolder_btn);
 			AddFolder_txt.SetCurrentValue(TextBlock.TextProperty, AddFolderBtnText);
-			UpdateMainButton(Settings_btn);
-			UpdateMainButton(StartButton_btn);
+			UpdateBtnSize(Settings_btn);
+			UpdateBtnSize(StartButton_btn);
 			// Sidebar widths per mode: 269 vs 333, and the two left columns get half of that each
 			// (134 and 166).
 			Main_grid.ColumnDefinitions[0].Width = IsShortView ? new GridLength(269) : new GridLength(333);
 			Left_grid.ColumnDefinitions[0].Width = Left_grid.ColumnDefinitions[1].Width = IsShortView ? new GridLength(134) : new GridLength(166);
 
-			UpdateButtonProperties(RemoveItem_btn,  "RemoveItem");
-			UpdateButtonProperties(ClearList_btn,   "ClearList");
-			UpdateButtonProperties(SaveList_btn,    "SaveList");
-			UpdateButtonProperties(LoadList_btn,    "LoadList");
+			UpdateBtnText(RemoveItem_btn,  "RemoveItem");
+			UpdateBtnText(ClearList_btn,   "ClearList");
+			UpdateBtnText(SaveList_btn,    "SaveList");
+			UpdateBtnText(LoadList_btn,    "LoadList");
 
 			// An empty property name tells WPF bindings that every property changed, so all
 			// mode-dependent texts are re-read.
@@ -118,13 +118,13 @@ namespace PrintConductor
 				var tmpl = Func.GetResourceDataAsString(doc_name);
 				if (tmpl.IsNullOrEmpty())
 				{
-					lDWeVwmq68.Error("Данные не получены из внутреннего ресурса " + doc_name + Environment.NewLine);
+					log.Error("Данные не получены из внутреннего ресурса " + doc_name + Environment.NewLine);
 					return ERetcode.rc_BadData;
 				}
 				html_expander.GlobalText = string.Format(Localization.T._("Pr_all_documents_printed", "[all done]"), "Srv", 7, 0, GlobalCounterOk, "");
 				html_expander.PrintedDocumentsList = "";
 
-				var reportHtmlPath = LongPath.Combine(ka5eCQJe5J.TempFolderPath, "print.html");
+				var reportHtmlPath = LongPath.Combine(printProcessor.TempFolderPath, "print.html");
 				thinknshit.Add(new Tuple<string, FileType, int>(reportHtmlPath, FileType.Html, 1));
 
 
@@ -151,7 +151,7 @@ namespace PrintConductor
 					// types still add to the totals below.
 					if (idx < 19) // top N
 					{
-						var descr = ka5eCQJe5J.fileInfo.GetFileDescrByType(KV.Key);
+						var descr = printProcessor.fileInfo.GetFileDescrByType(KV.Key);
 						html_expander.PrintedDocumentsList += $@"                                        <tr><td>{descr?.name ?? "[????]"} ({KV.Value.Item1})</td><td></td><td>{FormatPages(KV.Value.Item2)}</td></tr>{"\r\n"}";
 					}
 					else if (idx == 19) // one more time...
@@ -179,26 +179,51 @@ namespace PrintConductor
 				LongFile.WriteAllText(reportHtmlPath, doc_name, Encoding.UTF8);
 				// Printer settings are saved before printing the report and restored afterwards,
 				// so the report does not change the user's printer setup.
-				var fi0 = ka5eCQJe5J.SavePrinterSettings();
+				var fi0 = printProcessor.SavePrinterSettings();
 				var pfp = new PrintFileParam()
 				{
 					additionalIni = new IniFile(),
 				};
 				pfp.additionalIni.SetBool("report", "first_lauch", true);
-				ret = ka5eCQJe5J.PrintFile(reportHtmlPath, null, pfp); // note: used printer not from the fileInfo but from last used one
-				ka5eCQJe5J.RestorePrinterSettings(fi0);
+				ret = printProcessor.PrintFile(reportHtmlPath, null, pfp); // note: used printer not from the fileInfo but from last used one
+				printProcessor.RestorePrinterSettings(fi0);
             }
             catch(Exception e)
 			{
-				lDWeVwmq68.Error(e + Environment.NewLine);
+				log.Error(e + Environment.NewLine);
 			}
 			// ret stays rc_UndefinedError after an exception, so the report entry added above is
 			// removed in that case too.
-			if (ret != ERetcode.rc_OK)
+			if (ret != ERetcode.rc_Ok)
 				thinknshit.RemoveAt(thinknshit.Count - 1);
 			return ret;
 		}
 
+
+		string FormatPages(int pages)
+		{
+			return string.Format(Localization.T._("{0} page(s)"), pages);
+		}
+
+		/// <summary>
+		/// Takes settings edited as INI text (settings dialog) into the window and the engine.
+		/// </summary>
+		internal void SetNewConfig(string ini)
+		{
+			LoadSettings(ini);
+		}
+
+		/// <summary>
+		/// Shows what new settings change: the open-file filter is built again, the printer list
+		/// follows the configured printer and the list and bound texts are redrawn.
+		/// </summary>
+		internal void FinalizeIni()
+		{
+			a86e2hXAl7 = null;
+			LoadPrinterList(printProcessor.settings.PrinterName);
+			FileList.Items.Refresh();
+			NotifyAllPropertiesChanged();
+		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public void LoadSettings1()
@@ -218,13 +243,13 @@ namespace PrintConductor
 
 			// The current column order is kept as a fallback. A stored order without all three
 			// SECTION markers, or one that cannot be read, is replaced by it.
-			nQjyfQFDD6 = ColumnsOrder;
+			ConsoleColumnsSetting = ColumnsOrder;
 			try {
 				ColumnsOrder = Properties.Settings.Default.ColumnsOrder;
 				if ( ! ColumnsOrder.Contains("SECTION1") || ! ColumnsOrder.Contains("SECTION2") || ! ColumnsOrder.Contains("SECTION3") )
-					ColumnsOrder = nQjyfQFDD6;
+					ColumnsOrder = ConsoleColumnsSetting;
 			} catch {
-				ColumnsOrder = nQjyfQFDD6;
+				ColumnsOrder = ConsoleColumnsSetting;
 			}
 
 			this.Width  = Properties.Settings.Default.WindowWidth;
@@ -234,7 +259,7 @@ namespace PrintConductor
 			this.Top  = (System.Windows.SystemParameters.FullPrimaryScreenHeight - this.ActualHeight)/2;
 
 
-			SendPropertiesToLang();
+			NotifyAllPropertiesChanged();
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -242,9 +267,9 @@ namespace PrintConductor
 		{
 			if (GZSej9IMLB)
 			{
-                var path = PU0ep4vub9.FolderPath + "\\" + last_session_list_name;
+                var path = settings.FolderPath + "\\" + last_session_list_name;
 				if(Func.FileExists(path))
-					LoadFileEntryList(path);
+					AddListFiles(path);
 			}
 		}
 
@@ -264,19 +289,19 @@ namespace PrintConductor
 
 			if (GZSej9IMLB)
 			{
-				var path = PU0ep4vub9.FolderPath + "\\" + last_session_list_name;
+				var path = settings.FolderPath + "\\" + last_session_list_name;
 				// With an empty list the last-session file is deleted, so the next start does not
 				// restore an older list.
-				if (FVoeIwkJFy.Count > 0)
+				if (files.Count > 0)
 				{
-					SaveFileEntryList(path);
+					SerializeFilelist(path);
 				}
 				else
 				{
 					Func.DeleteFile(path);
 				}
 			}
-			PU0ep4vub9.Save();
+			settings.Save();
 		}
 
 
@@ -338,9 +363,9 @@ namespace PrintConductor
                 head.Column.HeaderTemplate = FileList.Resources[(type == "PROCNAME") ? "DataTemplateHeaderPerformerArrowUp"   : "DataTemplateHeaderArrowUp"  ] as DataTemplate;
 			// Only one header shows an arrow. The previously sorted header gets the plain template
 			// back.
-			if(J3MeHjVcYN != null && J3MeHjVcYN != head)
-				J3MeHjVcYN.Column.HeaderTemplate = this.Resources["DataTemplateHeader"] as DataTemplate;
-			J3MeHjVcYN = head;
+			if(lastSortHeader != null && lastSortHeader != head)
+				lastSortHeader.Column.HeaderTemplate = this.Resources["DataTemplateHeader"] as DataTemplate;
+			lastSortHeader = head;
 		}
 
 		/// <summary>
@@ -364,10 +389,10 @@ namespace PrintConductor
 			// An active custom comparer supplies the previous direction, whichever column it
 			// sorted by.
 			if (lcv != null && lcv.CustomSort != null)
-				dir = (lcv.CustomSort as MyCmpr).dir;
+				dir = (lcv.CustomSort as ColumnComparer).direction;
 			dir = (dir == ListSortDirection.Descending) ? ListSortDirection.Ascending : ListSortDirection.Descending;
 
-			// The listed columns sort through MyCmpr on the default view. Any other tag falls back
+			// The listed columns sort through ColumnComparer on the default view. Any other tag falls back
 			// to a SortDescription on the property of that name.
 			switch (type)
 			{
@@ -388,7 +413,7 @@ namespace PrintConductor
 			case "PAGES":
 			case "RESULT":
 				if (lcv != null)
-					lcv.CustomSort = new MyCmpr(type, dir);
+					lcv.CustomSort = new ColumnComparer(type, dir);
 				break;
 			default:
 				view.SortDescriptions.Add(new SortDescription(type, dir));
@@ -405,11 +430,11 @@ namespace PrintConductor
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		bool IsThisColumnHeader(string type = null)
 		{
-			if (J3MeHjVcYN == null)
+			if (lastSortHeader == null)
 				return false;
 			if (type != null)
 			{
-				string tag; if ((tag = J3MeHjVcYN.Tag as string) != null) 
+				string tag; if ((tag = lastSortHeader.Tag as string) != null) 
 					return  type == tag; else return false;
 			}
 			return true;
@@ -422,23 +447,23 @@ namespace PrintConductor
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		void ApplySortList()
 		{
-			if (J3MeHjVcYN == null)
+			if (lastSortHeader == null)
 				return;
-			var reSorted = new ObservableUniqueCollection<FileEntry>(new FEcmprByPath()){ UniqueContent = FVoeIwkJFy.UniqueContent };
+			var reSorted = new ObservableUniqueCollection<FileEntry>(new FEcmprByPath()){ UniqueContent = files.UniqueContent };
 			foreach (var item in FileList.Items)
 				reSorted.Add(item as FileEntry);
 			// The DataContext is detached before clearing the old collection, so the list does not
 			// react to the Clear while its sort is still set.
 			FileList.DataContext = null;
-			FVoeIwkJFy.Clear();
+			files.Clear();
 			FileList.Items.SortDescriptions.Clear();
 			var lcv = (ListCollectionView)System.Windows.Data.CollectionViewSource.GetDefaultView(FileList.ItemsSource);
 			if (lcv != null && lcv.CustomSort != null)
 				lcv.CustomSort = null;
-			J3MeHjVcYN.Column.HeaderTemplate = this.Resources["DataTemplateHeader"] as DataTemplate;
-			FVoeIwkJFy = reSorted;
-			FileList.DataContext = FVoeIwkJFy;
-			J3MeHjVcYN = null;
+			lastSortHeader.Column.HeaderTemplate = this.Resources["DataTemplateHeader"] as DataTemplate;
+			files = reSorted;
+			FileList.DataContext = files;
+			lastSortHeader = null;
 		}
 
 	}

@@ -13,9 +13,8 @@ using System.Windows.Input;
 using System.Windows.Media;
 using TaskProcessor;
 using System.ComponentModel;
-using Fsv;
 using System.Windows.Documents;
-using TaskProcessor.Communicator.Printer;
+using static TaskProcessor.Communicator.Printer;
 using Utils;
 
 #if DEBUG
@@ -33,18 +32,17 @@ namespace PrintConductor
 
         private string ConsoleColumnsSetting = null;
         private Dictionary<string, Tuple<GridViewColumn, double>> AllColumns = new Dictionary<string, Tuple<GridViewColumn, double>>();
-        private MainWindow.DragAdorner dragAdorner;
+        private List<MainWindow.DragAdorner> dragAdorners;
         private Point dragStartPoint;
         private List<DragDropHelper.DragItem> draggedItems;
         private AdornerLayer adornerLayer;
         private bool isDragging;
-        private List<MainWindow.QueuedItem> queuedItems;
         private int queuedItemIndex;
         internal Licensing.ActivationInfo activation;
         private DateTime lastActivityTime;
         private bool isClosing;
-        internal App app;
-        internal ObservableUniqueCollection<FileEntry> files;
+        internal App app = System.Windows.Application.Current as App;
+        internal ObservableUniqueCollection<FileEntry> files = new ObservableUniqueCollection<FileEntry>(new FEcmprByPath()) { UniqueContent = true };
         private System.Windows.Threading.DispatcherTimer refreshTimer;
         private int timerTicks;
         internal bool startPrinting;
@@ -57,11 +55,10 @@ namespace PrintConductor
         internal bool printCoverPage;
         internal bool sortFiles;
         internal string listFilePath;
-        internal MainWindow.RunMode runMode;
         internal List<string> commandLineFiles;
         internal string printerName;
-        public List<string> skipFilesMask;
-        private volatile MainWindow.GlobalStatus globalStatus;
+        public List<string> skipFilesMask = new List<string>();
+        private volatile MainWindow.GlobalStatus globalStatus = GlobalStatus.Idle;
         private string MailPrintLogFilename;
         private string logFilePath;
         private string settingsFilePath;
@@ -69,10 +66,10 @@ namespace PrintConductor
         private string lastListFile;
         private string windowTitle;
         private int printedCount;
-        internal TaskProcPrinter printProcessor;
+        internal TaskProcPrinter printProcessor = new TaskProcPrinter();
         private byte[] savedDevMode;
-        internal LogEx log;
-        internal IniSettings settings;
+        internal LogEx log = new LogEx();
+        internal IniSettings settings = new IniSettings(!(System.Windows.Application.Current as App).installHelper.IsWritePerUserRS);
         internal bool isPrinting;
         internal bool cancelRequested;
         private string currentFilePath;
@@ -82,7 +79,35 @@ namespace PrintConductor
         private GridViewColumnHeader lastSortHeader;
         private int selectedIndex;
 
-        public event PropertyChangedEventHandler PropertyChanged;
+        // State the other pieces use under the names they were written with.
+        private PropertyChangedEventHandler ah;
+        private int xZkeRXE4ZM;                 // item being printed; -1 done, -2 done with errors, -3 cancelled
+        private int GTTev96njq;                 // GlobalCounterOk
+        private DateTime uHyer991WX;            // CheckNewVerDate
+        private string QJ3eQyrkL7, Uj6eKkjNMb, oU5eoKtbQX, XBxeLmfApu, oUpeifRx29, qd3enwfBQS;
+        private bool GZSej9IMLB = true;         // remember the list for the next start
+        private bool MfYe9YxuoY = true;         // ask about it on close
+        private int kNJedppPub = -1;            // view: -1 unknown, 0 full, 1 short
+        private string a86e2hXAl7;              // open-file filter, built once
+        private List<MainWindow.g7hblAR7lYRbALcRnO> LllyN5JjSu;
+        private int YW9yzkjcco;                 // featured product shown
+        private bool NDHeyOJ9NQ;                // loading panel requested
+        private bool eaSeg0v9Ec;                // delete the files of removed entries
+        private string sRCeZyreW5 = @"%TEMP%\/\Attachments";   // dropped mail attachments
+        private bool m0xyww8iCj;                // drag left the list
+        private MainWindow.zy5Z6q4XJDxq7ndnDn VqGycaL604;
+        private bool tRVeJqDgff;                // first file of a run: ignore the eml lock
+        private List<string> KbIeaBHh2l = new List<string>();
+        private string htyeErY3Sa;              // configuration chosen in BuildConfsLst
+        private bool l6feFsWHA0;                // show the estimation before a run
+        private bool k0desoNTw8 = true;         // show the statistics after a good run
+        private bool Msne3EeFo6;
+        internal bool checkForNewVersions, SkipMissingFiles, SkipPasswordProtectedFiles;
+        internal bool newestPrinter, safePrintModeEnabled, privacyMode, enableProxy, restartOnError, restartFaultlessSession, forceWatchDirs;
+        internal StartWhen toggleStartOnSystemBootState;
+        internal string reportServer;
+        internal LogSummary sendPagesReport;
+        const string last_session_list_name = "last.flist";
 
         private string ColumnsOrder
         {
@@ -447,7 +472,7 @@ namespace PrintConductor
             if (hasSelection)
             {
                 var fe = FileList.SelectedItems[0] as FileEntry;
-                if (fe != null && fe.ItemType != FileEntryType.File)
+                if (fe != null && fe.ItemType != FileEntry.ListItemType.File)
                     isFile = false;
             }
 
@@ -463,7 +488,7 @@ namespace PrintConductor
 
         private void OpenFileEntry(FileEntry fe)
         {
-            if (fe.ItemType != FileEntryType.File)
+            if (fe.ItemType != FileEntry.ListItemType.File)
                 return;
 
             if (fe.Archive.IsNullOrEmpty())

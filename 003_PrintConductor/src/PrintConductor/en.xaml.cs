@@ -9,15 +9,13 @@ using PrintConductor;
 using Utils;
 using Utils.Localization;
 using TaskProcessor.Communicator;
-using TaskProcessor.Communicator.Printer;
+using static TaskProcessor.Communicator.Printer;
 using Microsoft.Win32;
 
 namespace PrintConductor
 {
   public partial class MainWindow 
   {
-    public enum GlobalStatus { Idle = 1, Processing, Cancelling, WaitToResume, Paused };
-
     /// <summary>
     /// Builds the open-file filter once and caches it; each supported non-archive type becomes a
     /// "name (exts)|exts|" pair, and all extensions are joined into a leading "supported formats"
@@ -26,24 +24,24 @@ namespace PrintConductor
     private string GetNull()
     {
       if(!string.IsNullOrEmpty(a86e2hXAl7)) return a86e2hXAl7;
-      ka5eCQJe5J.SetLanguage();
+      printProcessor.SetLanguage();
       try
       {
         List<string> sbs = new List<string>();
         List<string> fext = new List<string>();
         foreach(FileType ft in Enum.GetValues(typeof(FileType)))
         {
-          if(ft != FileType.Unknown && !FilesInfo.IsArchive(ft) && ka5eCQJe5J.prntFilLst().ContainsKey(ft))
+          if(ft != FileType.Unknown && !FilesInfo.IsArchive(ft) && printProcessor.prntFilLst().ContainsKey(ft))
           {
-            FilesInfo.FileFormatDescripion ffd = ka5eCQJe5J.fileInfo.GetFileDescrByType(ft);
+            FilesInfo.FileFormatDescripion ffd = printProcessor.fileInfo.GetFileDescrByType(ft);
             if(ffd !=  null)
             {
               string sb_exts = "";
               for(int k = 0; k < ffd.exts.Count; k++)
               {
                 sb_exts += "*." + ffd.exts[k] + ", ";
-                if(ka5eCQJe5J.Dlls_FilesInfo.ContainsKey(ffd.exts[k])){
-                  ka5eCQJe5J.Dlls_FilesInfo[ffd.exts[k]].ForEach((e) => { sb_exts += "*." + e + ", "; });
+                if(printProcessor.Dlls_FilesInfo.ContainsKey(ffd.exts[k])){
+                  printProcessor.Dlls_FilesInfo[ffd.exts[k]].ForEach((e) => { sb_exts += "*." + e + ", "; });
                 }
               }
               // Drops the trailing separator left by the loop above.
@@ -118,15 +116,15 @@ namespace PrintConductor
       string pName = ((s as ComboBox).SelectedItem as ComboBoxItem).Content as string;
       if(!string.IsNullOrEmpty(pName))
       {
-        ka5eCQJe5J.si.PrinterName = pName;
-        lDWeVwmq68.Log("PRINTER SELECTED: " + pName + " [pf]");
+        printProcessor.settings.PrinterName = pName;
+        log.Log("PRINTER SELECTED: " + pName + " [pf]");
         bool atLstOneSet = false;
         foreach(FileEntry fi in FileList.Items)
         {
           if(fi.HasSeparateSettings)
           {
-            fi.ItemDuplexMode = ka5eCQJe5J.si.duplex;
-            fi.ItemSourceTrayId = ka5eCQJe5J.si.sourceTrayId;
+            fi.ItemDuplexMode = printProcessor.settings.duplexMode;
+            fi.ItemSourceTrayId = printProcessor.settings.sourceTrayID;
             atLstOneSet = true;
           }
         }
@@ -148,7 +146,7 @@ namespace PrintConductor
 
     private void ItemSeparateSettingsClicked(FileEntry fe)
     {
-      if(fe.ItemType != FileEntry.FtForPrint.Document) return;
+      if(fe.ItemType != FileEntry.ListItemType.File) return;
 
       ItemSeparateSettings_Dialog sls = new ItemSeparateSettings_Dialog(fe) { Owner = this };
       if(sls.ShowDialog() == true)
@@ -189,11 +187,11 @@ namespace PrintConductor
     /// </summary>
     private bool NoCover_eml()
     {
-      if(ka5eCQJe5J.PrintFolderCoverPage && ItemContainFile(null) && !ItemContainFile("eml"))
+      if(printProcessor.PrintFolderCoverPage && ItemContainFile(null) && !ItemContainFile("eml"))
       {
         if(StyledMessageBox.Show(T._("Титульный лист текущей задачи печати может некорректно обработать пакет документов со сжатыми вложениями!", ""), T._("Внимание!", ""), T._("Напечатать без титульного листа", ""), StyledMessageBox.ButtonKind.CustomButtonCancel, MessageBoxImage.Question) != StyledMessageBox.Result.Cancel)
         {
-          ka5eCQJe5J.PrintFolderCoverPage = false;
+          printProcessor.PrintFolderCoverPage = false;
         }
         else
         {
@@ -225,10 +223,10 @@ namespace PrintConductor
       BuildConfsLst();
 
       if(selected_only)
-        lDWeVwmq68.Info(string.Format("Запуск {0} задач(и) из {1}", FileList.SelectedItems.Count, FileList.Items.Count));
+        log.Info(string.Format("Запуск {0} задач(и) из {1}", FileList.SelectedItems.Count, FileList.Items.Count));
       else
-        lDWeVwmq68.Info(string.Format("Запуск {0} задач(и)", FileList.Items.Count));
-      lDWeVwmq68.BeginExtendedRecord();
+        log.Info(string.Format("Запуск {0} задач(и)", FileList.Items.Count));
+      log.BeginExtendedRecord();
       
       xZkeRXE4ZM = 0;
 
@@ -258,12 +256,12 @@ namespace PrintConductor
       }
 
       double deltaProgress;
-      GetCoverPageText(out var coverPage);
-      EeNe5jmVTL.ProgressValue = 0;
+      GetCoverPageContent(out var coverPage);
+      TaskbarItemInfo.ProgressValue = 0;
       // Lists saved by a paused run are reused, so results from before and after the pause are
       // reported together.
-      List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>> printedFiles = YxkehT9OeJ ?? new List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>>();
-      List<Tuple<string /*fullpath */, ERetcode>> printErrors = jnIeBFygJn ?? new List<Tuple<string /*fullpath */, ERetcode>>();
+      List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>> printedFiles = this.printedFiles ?? new List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>>();
+      List<Tuple<string /*fullpath */, ERetcode>> printErrors = this.printResults ?? new List<Tuple<string /*fullpath */, ERetcode>>();
       SinglePrintJob sp_job = null;
       PcStatus = GlobalStatus.Processing;
       int cnt_failed = 0;
@@ -274,9 +272,9 @@ namespace PrintConductor
       try
       {
 
-      if(ka5eCQJe5J.si.singleJob)
+      if(printProcessor.settings.singleJob)
       {
-        sp_job = new SinglePrintJob(ka5eCQJe5J);
+        sp_job = new SinglePrintJob(printProcessor);
       }
       // This flag is consumed by the first non-single-job print, so the eml lock override goes
       // only to the first file of the run.
@@ -287,23 +285,70 @@ namespace PrintConductor
         ERetcode rc = PrintFl(fecs, printedFiles, printErrors, coverPage, sp_job);
         if(rc == ERetcode.rc_Ok) bprnCnt++;
         else if(rc != ERetcode.rc_Cancel) cnt_failed++;
-        EeNe5jmVTL.ProgressValue += deltaProgress;
       }
 
+      // One pass over the list: completed items are skipped, so a resumed run goes on where it
+      // stopped; a pause row asks whether to go on; a new folder gets its cover page first.
       void PrintItems()
       {
-        if(selected_only)
-        {
-          foreach(FileEntry fecs in FileList.SelectedItems)
-            PrintAndCount(fecs);
-        }
-        else
-        {
-          for(int i = 0; i < FileList.Items.Count; i++)
-          {
-            FileEntry fecs = FileList.Items[i] as FileEntry;
-            PrintAndCount(fecs);
+        FileEntry fileEntryPrev = null;
+
+        List<object> items = (selected_only ? FileList.SelectedItems.Cast<object>() : FileList.Items.Cast<object>()).ToList();
+        foreach (Object item in items) {
+          TaskbarItemInfo.ProgressValue += deltaProgress;
+
+          FileEntry fileEntry = item as FileEntry;
+          if (fileEntry != null) {
+            if (fileEntry.status == FileEntry.Status.Completed)
+              continue;
+
+            if (GlobalCounterOk >= 300 && GlobalCounterOk % 100 == 0) {
+              UpdateCaptionResources();
+              if (new SuspectCommercialUsingDialog(GlobalCounterOk) { Owner = this }.ShowDialog() != true) {
+                return;
+              }
+            }
+
+            FileList.ScrollIntoView(fileEntry);
+
+            if (fileEntry.IsPause) {
+              Int32 sindex = xZkeRXE4ZM;
+              xZkeRXE4ZM = -3;
+
+              OnPropertyChanged("IsReadyForStart");
+
+              StyledMessageBox.Result result = StyledMessageBox.Show(T._("PCLのファイルPCL.PJLは、エミュレーターでの使用のみを意図しています。"), T._("印刷をやめる"), T._("ようこそ"), StyledMessageBox.ButtonKind.CustomButtonClose, MessageBoxImage.Information);
+
+              xZkeRXE4ZM = sindex;
+
+              fileEntry.status = FileEntry.Status.Completed;
+              if (result != StyledMessageBox.Result.CustomButton) {
+                PcStatus = GlobalStatus.Cancelling;
+                return;
+              }
+              continue;
+            }
+
+            PcStatus = GlobalStatus.Processing;
+
+            Func.DoEvents();
+
+            if (printProcessor.PrintFolderCoverPage) {
+              if (fileEntryPrev == null || !fileEntry.Path.Equals(fileEntryPrev.Path, StringComparison.InvariantCultureIgnoreCase)) {
+                PrintFolderCoverPage(fileEntry, printedFiles);
+              }
+            }
+
+            PrintAndCount(fileEntry);
+
+            if (PcStatus == GlobalStatus.Terminating)
+              return;
+            if (PcStatus == GlobalStatus.Cancelling)
+              return;
+
+            fileEntryPrev = fileEntry;
           }
+          xZkeRXE4ZM++;
         }
       }
 
@@ -312,17 +357,17 @@ namespace PrintConductor
       // Collation by set of documents prints the whole list once per copy with copies forced to 1,
       // re-buffering between passes but not after the last; the original count is put back
       // afterwards.
-      if(ka5eCQJe5J.si.collMode == CollationMode.BySetOfDocuments && ka5eCQJe5J.si.copies > 1)
+      if(printProcessor.settings.collMode == CollationMode.BySetOfDocuments && printProcessor.settings.copies > 1)
       {
-        int copies_tmp = ka5eCQJe5J.si.copies;
-        ka5eCQJe5J.si.copies = 1;
+        int copies_tmp = printProcessor.settings.copies;
+        printProcessor.settings.copies = 1;
         for(int i1 = 0; i1 < copies_tmp; i1++)
         {
           PrintItems();
           if(i1 != (copies_tmp - 1))
             ItemsToBuffer();
         }
-        ka5eCQJe5J.si.copies = copies_tmp;
+        printProcessor.settings.copies = copies_tmp;
       }
       else
       {
@@ -338,7 +383,7 @@ namespace PrintConductor
         if(sp_job.Print(printedFiles, printErrors, ref tRVeJqDgff) != ERetcode.rc_Ok)
         {
           bprnCnt = 0;
-          cnt_failed = FVoeIwkJFy.Count;
+          cnt_failed = files.Count;
           ItemsToBuffer();
         }
         CleanupScanner(false);
@@ -349,20 +394,20 @@ namespace PrintConductor
       if(PcStatus == GlobalStatus.Processing && bprnCnt > 0)
       {
         xZkeRXE4ZM = -2;
-        SetFilesToStageSingleJob(printedFiles);
+        HandlePrintFinish(printedFiles);
       }
 
       // A cancel request during the run turns into Paused, which keeps the progress value and the
       // accumulated result lists so that a later launch resumes from them.
       PcStatus = (PcStatus == GlobalStatus.Cancelling) ? GlobalStatus.Paused : GlobalStatus.Idle;
       if(PcStatus != GlobalStatus.Paused)
-        EeNe5jmVTL.ProgressValue = 0;
+        TaskbarItemInfo.ProgressValue = 0;
       FileList.UnselectAll();
 
       if(PcStatus == GlobalStatus.Paused)
       {
-        YxkehT9OeJ = printedFiles;
-        jnIeBFygJn = printErrors;
+        this.printedFiles = printedFiles;
+        this.printResults = printErrors;
         return;
       }
 
@@ -378,7 +423,7 @@ namespace PrintConductor
         do_next = (!dlgr.HasValue) ? false : dlgr.Value;
       }
 
-      if(do_next && removePrintedItemsFromTheList) RemovePrintedItemsFromLst();
+      if(do_next && removePrintedItemsFromTheList) RemoveEmptyEntries();
 
       }
       finally
@@ -389,11 +434,51 @@ namespace PrintConductor
       }
     }
 
+    private bool IsSingleJobMode()
+    {
+      return printProcessor.settings.singleJob;
+    }
+
+    /// <summary>
+    /// Puts every item back in the queue (Waiting), so the next pass prints the whole list again.
+    /// </summary>
+    private void ItemsToBuffer()
+    {
+      foreach(FileEntry fe in files)
+        fe.status = FileEntry.Status.Waiting;
+      FileList.Items.Refresh();
+    }
+
+    private int BufferItemsCnt()
+    {
+      return CountCompletedEntries();
+    }
+
+    /// <summary>
+    /// True when the list holds a file, or with an extension given, a file of that extension.
+    /// </summary>
+    private bool ItemContainFile(string ext)
+    {
+      foreach(FileEntry fe in files)
+      {
+        if(fe.IsPause) continue;
+        if(ext == null || string.Equals(LongPath.GetExtension(fe.Fullpath).TrimStart('.'), ext, StringComparison.OrdinalIgnoreCase))
+          return true;
+      }
+      return false;
+    }
+
+    private void CleanupScanner(bool deleteTemporaryFiles)
+    {
+      if(deleteTemporaryFiles) DeleteTemporaryFiles();
+      FileList.Items.Refresh();
+    }
+
     private void BuildConfsLst()
     {
       KbIeaBHh2l.Clear();
       htyeErY3Sa = "";
-      List<string> sect_all = PU0ep4vub9.EnumSections("confs");
+      List<string> sect_all = settings.EnumSections("confs");
       
       if(!sect_all.IsNullOrEmpty())
       {
@@ -426,13 +511,13 @@ namespace PrintConductor
         // Lets the UI repaint and handle a cancel click between files, since the loop runs on the
         // UI thread.
         Func.DoEvents();
-        lDWeVwmq68.PrintStart(fecs);
+        log.PrintStart(fecs);
         bool repeat;
         do
         { // retry the printing if password-protected archive processed failed without password
           // Log positions before and after each attempt mark the log span that belongs to this
           // item.
-          lDWeVwmq68.GetPos(ref fecs.pos0, ref fecs.logFileTime);
+          log.GetPos(ref fecs.pos0, ref fecs.logFileTime);
           if(CheckForConsistency(fecs))
           {
             if(sp_job != null)
@@ -445,7 +530,7 @@ namespace PrintConductor
               if(fecs.HasSeparateSettings)
                 fecs.separateSettings.AddToIniFile("params", ini_sett);
               
-              if(ka5eCQJe5J.PrintCoverPage && !string.IsNullOrEmpty(coverPage))
+              if(printProcessor.PrintCoverPage && !string.IsNullOrEmpty(coverPage))
                 ini_sett.SetBlob("params", "prn_cover_page", coverPage.ToUtf16ByteArray());
 
               if(tRVeJqDgff)
@@ -454,7 +539,7 @@ namespace PrintConductor
                 tRVeJqDgff = false;
               }
               PrintFileParam pfp = new PrintFileParam() { additionalIni = ini_sett };
-              fecs.rc = ka5eCQJe5J.PrintFile(fecs.Fullpath, fecs.Archive, pfp);
+              fecs.rc = printProcessor.PrintFile(fecs.Fullpath, fecs.Archive, pfp);
               if(fecs.rc == ERetcode.rc_Ok)
               {
                 if(pfp.printedFiles != null && !pfp.printedFiles.IsNullOrEmpty())
@@ -466,7 +551,7 @@ namespace PrintConductor
               }
             }
           }
-          lDWeVwmq68.GetPos(ref fecs.pos1, ref fecs.logFileTime);
+          log.GetPos(ref fecs.pos1, ref fecs.logFileTime);
 
           // analyze is there any need to repeat the iteration
           RepeatThisIteration(fecs, out repeat);
@@ -508,7 +593,7 @@ namespace PrintConductor
     /// </summary>
     private bool CheckForConsistency(FileEntry fe)
     {
-      if(!j1ZeD6URwV && string.IsNullOrEmpty(fe.Archive) && !Func.FileExists(fe.Fullpath))
+      if(!SkipMissingFiles && string.IsNullOrEmpty(fe.Archive) && !Func.FileExists(fe.Fullpath))
       {
         FileNotFoundDialog dlg = new FileNotFoundDialog() { Owner = this, Filepath = fe.Fullpath };
         dlg.ShowDialog();
@@ -526,7 +611,7 @@ namespace PrintConductor
             return true;
           }
         }
-        lDWeVwmq68.Error("File not found: \"" + fe.Fullpath + "\"");
+        log.Error("File not found: \"" + fe.Fullpath + "\"");
         fe.rc = ERetcode.rc_FileNotFound;
         return false;
       }
@@ -540,7 +625,7 @@ namespace PrintConductor
     private void RepeatThisIteration(FileEntry fi, out bool repeat)
     {
       repeat = false;
-      if(!lmkeTFxWBh)
+      if(!SkipPasswordProtectedFiles)
       {
         if(fi.rc == ERetcode.rc_IncorrectPassword || fi.rc == ERetcode.rc_NeedsPassword)
         {
@@ -562,9 +647,9 @@ namespace PrintConductor
             {
               if(!string.IsNullOrEmpty(dlg.Password))
               {
-                if(ka5eCQJe5J.srcPwd == null) ka5eCQJe5J.srcPwd = new List<string>();
-                if(!ka5eCQJe5J.srcPwd.Contains(dlg.Password)) ka5eCQJe5J.srcPwd.Add(dlg.Password);
-                ka5eCQJe5J.srcPwd = ka5eCQJe5J.srcPwd.Where(item => !string.IsNullOrEmpty(item)).ToList();
+                if(printProcessor.srcPwd == null) printProcessor.srcPwd = new List<string>();
+                if(!printProcessor.srcPwd.Contains(dlg.Password)) printProcessor.srcPwd.Add(dlg.Password);
+                printProcessor.srcPwd = printProcessor.srcPwd.Where(item => !string.IsNullOrEmpty(item)).ToList();
                 repeat = true;
               }
               break;
