@@ -252,6 +252,56 @@ namespace PrintConductor
             System.Windows.Media.TextOptions.SetTextFormattingMode(window, System.Windows.Media.TextFormattingMode.Display);
         }
 
+        /// <summary>
+        /// Paper sizes and trays of the printer the engine prints to, for the settings dialog.
+        /// </summary>
+        internal class PrinterInfo
+        {
+            Dictionary<int, string> papers = new Dictionary<int, string>();
+            Dictionary<int, string> trays = new Dictionary<int, string>();
+
+            public void Refresh()
+            {
+                var p = new Dictionary<int, string>();
+                var t = new Dictionary<int, string>
+                {
+                    { (int)Utils.SourceTrayId.AsInPrinter, Utils.Localization.T._("As in printer settings") },
+                    { (int)Utils.SourceTrayId.PageSizeBased, Utils.Localization.T._("By page size") },
+                    { (int)Utils.SourceTrayId.AsInDocument, Utils.Localization.T._("As in document") },
+                };
+                var mw = Application.Current.MainWindow as MainWindow;
+                var ps = new System.Drawing.Printing.PrinterSettings();
+                if (mw != null && !string.IsNullOrEmpty(mw.printProcessor.settings.PrinterName))
+                    ps.PrinterName = mw.printProcessor.settings.PrinterName;
+                if (ps.IsValid)
+                {
+                    foreach (System.Drawing.Printing.PaperSize paper in ps.PaperSizes)
+                        p[paper.RawKind] = paper.PaperName;
+                    foreach (System.Drawing.Printing.PaperSource source in ps.PaperSources)
+                        t[source.RawKind] = source.SourceName;
+                }
+                papers = p;
+                trays = t;
+            }
+
+            public Dictionary<int, string> GetPaperListWithNames() { return papers; }
+
+            public Dictionary<int, string> GetTrayListWithNames() { return trays; }
+        }
+
+        internal PrinterInfo printerInfo = new PrinterInfo();
+
+        /// <summary>
+        /// Names of the cover page templates (HTML files in the templates folder beside the program).
+        /// </summary>
+        internal IEnumerable<string> GetCoverPageList()
+        {
+            var folder = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), RELATIVE_TEMPLATES_FOLDERS_PATH);
+            if (!System.IO.Directory.Exists(folder))
+                return Enumerable.Empty<string>();
+            return System.IO.Directory.GetFiles(folder, "*.html").Select(System.IO.Path.GetFileNameWithoutExtension).OrderBy(x => x);
+        }
+
         [MethodImpl(MethodImplOptions.NoInlining)]
         public App() {
             // Created here because the constructor runs before the Startup event adds to args.
