@@ -21,6 +21,7 @@ namespace PrintConductor
         internal InstallationHelper installHelper;
 		internal List<string> args;
         internal string language;
+        internal string defaultPDFPrinterX64;
         internal const string RELATIVE_TEMPLATES_FOLDERS_PATH = "PageTemplates";
         internal string crashMailTo = "crashreports@vendor.example";
 

@@ -121,7 +121,7 @@ namespace PrintConductor
 					log.Error("Данные не получены из внутреннего ресурса " + doc_name + Environment.NewLine);
 					return ERetcode.rc_BadData;
 				}
-				html_expander.GlobalText = string.Format(Localization.T._("Pr_all_documents_printed", "[all done]"), "Srv", 7, 0, GlobalCounterOk, "");
+				html_expander.GlobalText = string.Format(Utils.Localization.T._("Pr_all_documents_printed", "[all done]"), "Srv", 7, 0, GlobalCounterOk, "");
 				html_expander.PrintedDocumentsList = "";
 
 				var reportHtmlPath = LongPath.Combine(printProcessor.TempFolderPath, "print.html");
@@ -168,7 +168,7 @@ namespace PrintConductor
                 if (total_files > 1)
                 {
                     html_expander.PrintedDocumentsList += @"                                        <tr height=""4""><td></td><td></td><td></td></tr>";
-                    html_expander.PrintedDocumentsList += "                                        <tr><td>" + Localization.T._("Pr_total", "[total printed]") + $@"</td><td>{total_files}</td><td>{FormatPages(total_pgs)}</td></tr>{"\r\n"}";
+                    html_expander.PrintedDocumentsList += "                                        <tr><td>" + Utils.Localization.T._("Pr_total", "[total printed]") + $@"</td><td>{total_files}</td><td>{FormatPages(total_pgs)}</td></tr>{"\r\n"}";
                 }
 
                 doc_name = html_expander.Expand(tmpl);
@@ -202,7 +202,7 @@ namespace PrintConductor
 
 		string FormatPages(int pages)
 		{
-			return string.Format(Localization.T._("{0} page(s)"), pages);
+			return string.Format(Utils.Localization.T._("{0} page(s)"), pages);
 		}
 
 		/// <summary>
@@ -323,15 +323,15 @@ namespace PrintConductor
                         newErrors.Add(dir);
                 
 				if (newErrors.Count == 0)
-					readSettingsError += Localization.T._("Notification_DamnPeFoldersSucceed");
+					readSettingsError += Utils.Localization.T._("Notification_DamnPeFoldersSucceed");
 				else
 				{
-                    readSettingsError += Localization.T._("Notification_SomePeFoldersNotDeleted") + Environment.NewLine + Environment.NewLine;
+                    readSettingsError += Utils.Localization.T._("Notification_SomePeFoldersNotDeleted") + Environment.NewLine + Environment.NewLine;
 
 					foreach (var newErr in newErrors)
                         readSettingsError += Environment.NewLine + newErr;
 
-                    readSettingsError += Environment.NewLine + Environment.NewLine + Localization.T._("Notification_DamnPeFoldersFailed");
+                    readSettingsError += Environment.NewLine + Environment.NewLine + Utils.Localization.T._("Notification_DamnPeFoldersFailed");
 				}
                 return;
             }
@@ -340,7 +340,7 @@ namespace PrintConductor
             }
             finally
             {
-                StyledMessageBox.Show(readSettingsError, Localization.T._("Notification_AppFatalError"), StyledMessageBox.ButtonKind.OK, MessageBoxImage.Error);
+                StyledMessageBox.Show(readSettingsError, Utils.Localization.T._("Notification_AppFatalError"), StyledMessageBox.ButtonKind.OK, MessageBoxImage.Error);
                 System.Diagnostics.Process.GetCurrentProcess().Kill();
             }
 		}
