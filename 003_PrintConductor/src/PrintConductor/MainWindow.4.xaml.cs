@@ -413,7 +413,6 @@ namespace PrintConductor
 		void MainWindow_Loaded_Initial_Postponed()
 		{
 			LoadSettings();
-			LoadPrinterList(printProcessor.settings.PrinterName);
 			MainWindowLoaded_LoadFilesAndOptions();
 			LoadFeaturedProducts();
 			StartCheckForUpdates();
@@ -450,7 +449,7 @@ namespace PrintConductor
 
 		void MainWindowLoaded_LoadFilesAndOptions()
 		{
-			if (GetPrinterPortInfoCount(printProcessor.settings.PrinterName) != 0)
+			if (LoadPrinterList(printProcessor.settings.PrinterName) != 0)
 				Process.GetCurrentProcess().Kill();
 
 			// With no saved printer name, the printer shown in the selection box is used.
@@ -471,7 +470,7 @@ namespace PrintConductor
 			if (PcStatus != GlobalStatus.Idle)
 				PcStatus = GlobalStatus.Idle;
 
-			RemoveEmptyEntries();
+			NotifyAllPropertiesChanged();
 
 			UpdateCaptionResources();
 			LoadSettings2();

@@ -237,17 +237,17 @@ namespace PrintConductor
         {
           if(StyledMessageBox.Result.Yes == StyledMessageBox.Show(T._("Включен режим печати нескольких файлов за одно задание. Продолжить?", ""), T._("Подтверждение", ""), StyledMessageBox.ButtonKind.YesNo, MessageBoxImage.Question))
           {
-            ItemsToBuffer();
+            ResetFileStatuses();
           }
         }
         else if(PcStatus == GlobalStatus.Paused)
         {// resume
           // On resume in single-job mode the buffered item count seeds the success counter instead
           // of buffering the list again.
-          bprnCnt = BufferItemsCnt();
+          bprnCnt = CountCompletedEntries();
           xZkeRXE4ZM = bprnCnt;
         }
-        else ItemsToBuffer();
+        else ResetFileStatuses();
       }
 
       if(l6feFsWHA0)
@@ -365,7 +365,7 @@ namespace PrintConductor
         {
           PrintItems();
           if(i1 != (copies_tmp - 1))
-            ItemsToBuffer();
+            ResetFileStatuses();
         }
         printProcessor.settings.copies = copies_tmp;
       }
@@ -384,9 +384,9 @@ namespace PrintConductor
         {
           bprnCnt = 0;
           cnt_failed = files.Count;
-          ItemsToBuffer();
+          ResetFileStatuses();
         }
-        CleanupScanner(false);
+        SetItemProgressVisible(false);
       }
 
       // Staging happens only when the run was neither cancelled nor left without a successful
@@ -440,21 +440,6 @@ namespace PrintConductor
     }
 
     /// <summary>
-    /// Puts every item back in the queue (Waiting), so the next pass prints the whole list again.
-    /// </summary>
-    private void ItemsToBuffer()
-    {
-      foreach(FileEntry fe in files)
-        fe.status = FileEntry.Status.Waiting;
-      FileList.Items.Refresh();
-    }
-
-    private int BufferItemsCnt()
-    {
-      return CountCompletedEntries();
-    }
-
-    /// <summary>
     /// True when the list holds a file, or with an extension given, a file of that extension.
     /// </summary>
     private bool ItemContainFile(string ext)
@@ -466,12 +451,6 @@ namespace PrintConductor
           return true;
       }
       return false;
-    }
-
-    private void CleanupScanner(bool deleteTemporaryFiles)
-    {
-      if(deleteTemporaryFiles) DeleteTemporaryFiles();
-      FileList.Items.Refresh();
     }
 
     private void BuildConfsLst()
