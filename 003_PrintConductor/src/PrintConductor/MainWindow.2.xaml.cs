@@ -326,7 +326,7 @@ namespace PrintConductor
                 {
                     return;
                 }
-                log.FflRzeGX55("添加文件中");
+                log.Details("添加文件中");
                 int num2 = 0;
                 // The parent directory length of the first dropped path is passed along. If it
                 // cannot be computed, 0 is used.

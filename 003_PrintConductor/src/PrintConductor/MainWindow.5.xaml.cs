@@ -80,7 +80,7 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7104));
+            log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7104));
             // Remembers where the dialog ended up so the next Add Files call opens in the same
             // folder.
             AddDocuments_Folder = dialog.InitialDirectory;
@@ -104,7 +104,7 @@ namespace PrintConductor
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7286)),
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7310))))
             {
-                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7332));
+                log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7332));
                 AddFolders_Folder = folder;
                 CustomFileTypesFilter = filter;
                 // The filter from the folder dialog is a semicolon list, for example "*.pdf;
@@ -154,7 +154,7 @@ namespace PrintConductor
                     printProcessor.settings.PrinterName + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7844));
                 log.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7852));
             }
-            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7890));
+            log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7890));
             LaunchTasks(false);
         }
 
@@ -178,7 +178,7 @@ namespace PrintConductor
             }
             if (changed)
             {
-                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8038));
+                log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8038));
                 printProcessor.settings.rh2EULN1Ej(devMode);
                 // Saves the printer defaults only when the settings object has data to save; a
                 // failure is logged and the in-memory change is kept.
@@ -194,7 +194,7 @@ namespace PrintConductor
         {
             if (new SettingsDialog { Owner = this }.ShowDialog() == true)
             {
-                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8136));
+                log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8136));
                 FinalizeIni();
             }
         }
@@ -209,7 +209,7 @@ namespace PrintConductor
             settings.Save();
             if (dialog.ShowDialog() == true)
             {
-                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8236));
+                log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8236));
                 // After the editor is accepted the file is reloaded first, then saved and applied,
                 // in that order.
                 LoadSettings();
@@ -240,7 +240,7 @@ namespace PrintConductor
             dialog.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8448)] = new SolidColorBrush(Func.ToColor(0xFFCF2828u));
             if (dialog.ShowDialog() == true)
             {
-                log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8482));
+                log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8482));
                 LoadSettings(dialog.GetResultIni().ToString());
                 settings.Save();
                 FinalizeIni();
@@ -310,7 +310,7 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8746));
+            log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8746));
             // Remembers where the save dialog ended up so the next save opens in the same folder.
             SaveFileList_Folder = dialog.InitialDirectory;
             SerializeFilelist(dialog.FileName);
@@ -328,7 +328,7 @@ namespace PrintConductor
             if (dialog.ShowDialog() == false)
                 return;
 
-            log.FflRzeGX55(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9004));
+            log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9004));
             LoadFileList_Folder = dialog.InitialDirectory;
             // The follow-up step runs only when the load added at least one entry.
             if (AddListFiles(dialog.FileName) > 0)

@@ -38,7 +38,7 @@ namespace PrintConductor
         private AdornerLayer adornerLayer;
         private bool isDragging;
         private int queuedItemIndex;
-        internal Licensing.ActivationInfo activation;
+        internal Licensing.ActivationInfo activation = new Licensing.ActivationInfo("PrintConductor", 7, 0, true);
         private DateTime lastActivityTime;
         private bool isClosing;
         internal App app = System.Windows.Application.Current as App;
