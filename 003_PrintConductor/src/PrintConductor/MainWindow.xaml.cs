@@ -42,7 +42,7 @@ namespace PrintConductor
         private DateTime lastActivityTime;
         private bool isClosing;
         internal App app = System.Windows.Application.Current as App;
-        internal ObservableUniqueCollection<FileEntry> files = new ObservableUniqueCollection<FileEntry>(new FEcmprByPath()) { UniqueContent = true };
+        internal ObservableUniqueCollection<FileEntry> files = new ObservableUniqueCollection<FileEntry>(new FEcmprByPath());
         private System.Windows.Threading.DispatcherTimer refreshTimer;
         private int timerTicks;
         internal bool startPrinting;
