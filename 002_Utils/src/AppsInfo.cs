@@ -529,7 +529,7 @@ namespace Utils
 		/// </summary>
 		public static bool IsMsOffice(AppId AppId)
 		{
-			return (AppId >= AppId.Word && AppId <= AppId.Visio);
+			return AppId == AppId.Word || AppId == AppId.Excel || AppId == AppId.PowerPoint || AppId == AppId.Outlook || AppId == AppId.Publisher || AppId == AppId.Visio;
 		}
 
 		public List<string> CollectCADFontFolders()
