@@ -12,7 +12,6 @@ using System.Runtime;
 using System.Windows.Controls;
 using System.Windows.Markup;
 using System.Globalization;
-using ScoutUtil;
 
 namespace PrintConductor
 {
@@ -21,6 +20,9 @@ namespace PrintConductor
         internal const string Name = "Print Conductor";
         internal InstallationHelper installHelper;
 		internal List<string> args;
+        internal string language;
+        internal string defaultPDFPrinterX64;
+        internal const string RELATIVE_TEMPLATES_FOLDERS_PATH = "PageTemplates";
         internal string crashMailTo = "crashreports@vendor.example";
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -117,16 +119,16 @@ namespace PrintConductor
                 {
                     System.Exception ex = (System.Exception)e.ExceptionObject;
                     // Start tags are closed in reverse order so the markup stays nested.
-                    mw.consoleLog.SetFontSizeStartTag(2);
-                    mw.consoleLog.SetFontWeightStartTag("Bold");
-                    mw.consoleLog.Warning("Unexpected Error! Please email your log below to our support.");
-                    mw.consoleLog.SetFontWeightEndTag();
-                    mw.consoleLog.SetFontSizeEndTag();
+                    mw.log.SetFontSizeStartTag(2);
+                    mw.log.SetFontWeightStartTag("Bold");
+                    mw.log.Warning("Unexpected Error! Please email your log below to our support.");
+                    mw.log.SetFontWeightEndTag();
+                    mw.log.SetFontSizeEndTag();
 
-                    mw.consoleLog.Error(ex.ToString()+"\r\n<br/>");
+                    mw.log.Error(ex.ToString()+"\r\n<br/>");
 
-                    mw.currentDownload.Cleanup();
-                    mw.consoleLog.Cleanup();
+                    mw.printProcessor.Cleanup();
+                    mw.log.Cleanup();
                 }
             }
             catch
@@ -224,14 +226,14 @@ namespace PrintConductor
         public void SetWindowStyle(Window window, WindowChrome_Style.WindowKind windowKind)
 		{
             // The style is a shared instance, so values set here persist into the next call. Other
-            // window kinds keep the icon size left by the last MainForm call.
+            // window kinds keep the icon size left by the last MainWindow call.
             WindowChrome_Style style = WindowChrome_Style.Instance;
             window.BorderBrush = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF00417B));
             window.Background = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFFE8F3FF));
             style.BorderBrushActive = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF017ACB));
             style.BorderBrushInactive = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF003D65));
             style.CaptionBrush = new System.Windows.Media.SolidColorBrush(Utils.Func.ToColor(0xFF00417B));
-            if (windowKind == WindowChrome_Style.WindowKind.MainForm)
+            if (windowKind == WindowChrome_Style.WindowKind.MainWindow)
             {
                 style.CaptionHeight = 34;
                 style.BorderThickness = new Thickness(5, 5, 5, 5);
@@ -249,6 +251,56 @@ namespace PrintConductor
             // These text options are inherited, so they apply to the window's whole content.
             System.Windows.Media.TextOptions.SetTextRenderingMode(window, System.Windows.Media.TextRenderingMode.ClearType);
             System.Windows.Media.TextOptions.SetTextFormattingMode(window, System.Windows.Media.TextFormattingMode.Display);
+        }
+
+        /// <summary>
+        /// Paper sizes and trays of the printer the engine prints to, for the settings dialog.
+        /// </summary>
+        internal class PrinterInfo
+        {
+            Dictionary<int, string> papers = new Dictionary<int, string>();
+            Dictionary<int, string> trays = new Dictionary<int, string>();
+
+            public void Refresh()
+            {
+                var p = new Dictionary<int, string>();
+                var t = new Dictionary<int, string>
+                {
+                    { (int)Utils.SourceTrayId.AsInPrinter, Utils.Localization.T._("As in printer settings") },
+                    { (int)Utils.SourceTrayId.PageSizeBased, Utils.Localization.T._("By page size") },
+                    { (int)Utils.SourceTrayId.AsInDocument, Utils.Localization.T._("As in document") },
+                };
+                var mw = Application.Current.MainWindow as MainWindow;
+                var ps = new System.Drawing.Printing.PrinterSettings();
+                if (mw != null && !string.IsNullOrEmpty(mw.printProcessor.settings.PrinterName))
+                    ps.PrinterName = mw.printProcessor.settings.PrinterName;
+                if (ps.IsValid)
+                {
+                    foreach (System.Drawing.Printing.PaperSize paper in ps.PaperSizes)
+                        p[paper.RawKind] = paper.PaperName;
+                    foreach (System.Drawing.Printing.PaperSource source in ps.PaperSources)
+                        t[source.RawKind] = source.SourceName;
+                }
+                papers = p;
+                trays = t;
+            }
+
+            public Dictionary<int, string> GetPaperListWithNames() { return papers; }
+
+            public Dictionary<int, string> GetTrayListWithNames() { return trays; }
+        }
+
+        internal PrinterInfo printerInfo = new PrinterInfo();
+
+        /// <summary>
+        /// Names of the cover page templates (HTML files in the templates folder beside the program).
+        /// </summary>
+        internal IEnumerable<string> GetCoverPageList()
+        {
+            var folder = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), RELATIVE_TEMPLATES_FOLDERS_PATH);
+            if (!System.IO.Directory.Exists(folder))
+                return Enumerable.Empty<string>();
+            return System.IO.Directory.GetFiles(folder, "*.html").Select(System.IO.Path.GetFileNameWithoutExtension).OrderBy(x => x);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
