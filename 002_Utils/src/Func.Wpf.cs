@@ -77,31 +77,9 @@ namespace Utils
 			return result;
 		}
 
-		public static DependencyObject FindVisualAncestor(DependencyObject obj, Func<DependencyObject, bool> predicate)
-		{
-			while (obj != null)
-			{
-				obj = obj is Visual || obj is System.Windows.Media.Media3D.Visual3D ? VisualTreeHelper.GetParent(obj) : LogicalTreeHelper.GetParent(obj);
-				if (obj != null && predicate(obj))
-					return obj;
-			}
-			return null;
-		}
-
 		public static T FindVisualAncestor<T>(DependencyObject obj) where T : DependencyObject
 		{
 			return FindVisualAncestor(obj, x => x is T) as T;
-		}
-
-		public static DependencyObject FindLogicalAncestor(DependencyObject obj, Func<DependencyObject, bool> predicate)
-		{
-			while (obj != null)
-			{
-				obj = LogicalTreeHelper.GetParent(obj);
-				if (obj != null && predicate(obj))
-					return obj;
-			}
-			return null;
 		}
 
 		/// <summary>
@@ -137,24 +115,6 @@ namespace Utils
 			var ft = new FormattedText(text ?? "", System.Globalization.CultureInfo.CurrentCulture, FlowDirection.LeftToRight,
 				new Typeface(fontFamily, fontStyle, fontWeight, fontStretch), fontSize, Brushes.Black);
 			return new Size(ft.WidthIncludingTrailingWhitespace, ft.Height);
-		}
-
-		/// <summary>
-		/// Horizontal DPI of the screen.
-		/// </summary>
-		public static double GetDpiX()
-		{
-			using (var g = System.Drawing.Graphics.FromHwnd(IntPtr.Zero))
-				return g.DpiX;
-		}
-
-		/// <summary>
-		/// A point in screen pixels turned into device-independent units.
-		/// </summary>
-		public static Point HighDpiMonitorCorrection(Point point)
-		{
-			double scale = GetDpiX() / 96.0;
-			return scale > 0 ? new Point(point.X / scale, point.Y / scale) : point;
 		}
 
 		/// <summary>

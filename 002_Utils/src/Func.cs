@@ -429,16 +429,6 @@ namespace Utils
 			return bytes;
 		}
 
-		/// <summary>
-		/// Copies the struct into newly allocated unmanaged memory (freed with Marshal.FreeHGlobal).
-		/// </summary>
-		public static IntPtr StructToPtr<T>(this T value) where T : struct
-		{
-			var ptr = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(T)));
-			Marshal.StructureToPtr(value, ptr, false);
-			return ptr;
-		}
-
 		public static bool MemEquals(IntPtr a, IntPtr b, int length)
 		{
 			return MemEquals(a, b, 0, length);
@@ -453,13 +443,6 @@ namespace Utils
 				if (Marshal.ReadByte(a, offset + i) != Marshal.ReadByte(b, offset + i))
 					return false;
 			return true;
-		}
-
-		public static void Swap<T>(ref T a, ref T b)
-		{
-			T t = a;
-			a = b;
-			b = t;
 		}
 
 		public static void Swap<T>(IList<T> list, int i, int j)
@@ -541,15 +524,6 @@ namespace Utils
 		#endregion
 
 		#region Text
-
-		/// <summary>
-		/// The code's name and number, e.g. "rc_FileNotExists (0x464E4558)".
-		/// </summary>
-		public static string GetErrorCodeString(ERetcode rc)
-		{
-			var name = Enum.IsDefined(typeof(ERetcode), rc) ? rc.ToString() : "rc";
-			return string.Format("{0} (0x{1:X8})", name, (uint)rc);
-		}
 
 		/// <summary>
 		/// The step as a verb in -ing form, for progress texts.
@@ -650,49 +624,9 @@ namespace Utils
 
 		#region Colors
 
-		public static System.Windows.Media.Color ToColor(uint argb)
-		{
-			return System.Windows.Media.Color.FromArgb((byte)(argb >> 24), (byte)(argb >> 16), (byte)(argb >> 8), (byte)argb);
-		}
-
-		public static uint ToUint(System.Windows.Media.Color color)
-		{
-			return ((uint)color.A << 24) | ((uint)color.R << 16) | ((uint)color.G << 8) | color.B;
-		}
-
 		public static System.Windows.Media.SolidColorBrush ToSolidColorBrush(uint argb)
 		{
 			return new System.Windows.Media.SolidColorBrush(ToColor(argb));
-		}
-
-		public static System.Drawing.Color ToSystemDrawingColor(uint argb)
-		{
-			return System.Drawing.Color.FromArgb(unchecked((int)argb));
-		}
-
-		/// <summary>
-		/// The GP library's picture format for a raster or page file type; 0 when it has none.
-		/// </summary>
-		public static PictureFormat ToPictureFormat(this FileType type)
-		{
-			switch (type)
-			{
-				case FileType.Jpeg: return PictureFormat.pfJPEG;
-				case FileType.Tiff: return PictureFormat.pfTIFF;
-				case FileType.Png: return PictureFormat.pfPNG;
-				case FileType.Gif: return PictureFormat.pfGIF;
-				case FileType.Bmp: return PictureFormat.pfBMP;
-				case FileType.Dcx: return PictureFormat.pfDCX;
-				case FileType.Pcx: return PictureFormat.pfPCX;
-				case FileType.Tga: return PictureFormat.pfTGA;
-				case FileType.Psd: return PictureFormat.pfPSD;
-				case FileType.J2k: return PictureFormat.pfJ2K;
-				case FileType.Jbig: return PictureFormat.pfJBIG;
-				case FileType.Jbig2: return PictureFormat.pfJBG2;
-				case FileType.Pdf: return PictureFormat.pfPDF;
-				case FileType.Xps: return PictureFormat.pfXPS;
-				default: return 0;
-			}
 		}
 
 		#endregion
