@@ -192,7 +192,12 @@ namespace Utils
 			try
 			{
 				if (LongDirectory.Exists(path))
-					LongDirectory.Delete(path, true);
+				{
+					// The framework's delete first; the prefixed native one for trees it cannot
+					// reach (names past 260 characters).
+					try { Directory.Delete(path, true); }
+					catch { LongDirectory.Delete(path, true); }
+				}
 				return !LongDirectory.Exists(path);
 			}
 			catch

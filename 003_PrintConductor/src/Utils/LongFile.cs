@@ -503,6 +503,18 @@ namespace Utils
 		}
 
 
+		/// <summary>
+		/// The file's last write time; false (and DateTime.MinValue) when the file cannot be found.
+		/// </summary>
+		public static bool TryGetLastWriteTime(String path, out DateTime lastWriteTime)
+		{
+			lastWriteTime = DateTime.MinValue;
+			if (!Exists(path))
+				return false;
+			lastWriteTime = GetLastWriteTime(path);
+			return true;
+		}
+
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public static DateTime GetLastWriteTime(String path)
 		{

@@ -11,6 +11,8 @@ namespace Utils
 	/// </summary>
 	public static class LongPath
 	{
+		public static readonly char DirectorySeparatorCharAlt = Path.AltDirectorySeparatorChar;
+
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public static string GetDirectoryName(string path)
 		{
