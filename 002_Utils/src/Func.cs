@@ -595,12 +595,12 @@ namespace Utils
 		/// <summary>
 		/// The type whose extension (without the dot) the entry holds; Unknown when none fits.
 		/// </summary>
-		public static FileType GetFileType(IniFile ini, string section, string key, FilesInfo fileInfo)
+		public static FileType GetFileType(this IniFile ini, string section, string key, FilesInfo fileInfo)
 		{
 			return fileInfo.GetFileType(ini.GetString(section, key, ""), out FileType ft) == ERetcode.rc_Ok ? ft : FileType.Unknown;
 		}
 
-		public static void SetFileType(IniFile ini, string section, string key, FilesInfo fileInfo, FileType type)
+		public static void SetFileType(this IniFile ini, string section, string key, FilesInfo fileInfo, FileType type)
 		{
 			ini.SetString(section, key, fileInfo.GetFileExtensionByType(type));
 		}
@@ -608,7 +608,7 @@ namespace Utils
 		/// <summary>
 		/// The types of the extensions the entry lists; null when the entry is missing.
 		/// </summary>
-		public static List<FileType> GetFileTypesList(IniFile ini, string section, string key, FilesInfo fileInfo)
+		public static List<FileType> GetFileTypesList(this IniFile ini, string section, string key, FilesInfo fileInfo)
 		{
 			if (!ini.EntryExists(section, key))
 				return null;
@@ -619,7 +619,7 @@ namespace Utils
 			return result;
 		}
 
-		public static void SetFileTypesList(IniFile ini, string section, string key, FilesInfo fileInfo, List<FileType> types)
+		public static void SetFileTypesList(this IniFile ini, string section, string key, FilesInfo fileInfo, List<FileType> types)
 		{
 			ini.RemoveEntry(section, key);
 			ini.SetStringList(section, key, types?.Select(t => fileInfo.GetFileExtensionByType(t)).ToList());
