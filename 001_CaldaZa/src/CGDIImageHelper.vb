@@ -1,6 +1,3 @@
-Imports System.Drawing
-Imports System.Drawing.Imaging
-
 ''' <summary>
 ''' Raster and metafile images read by GDI+: counts their colour and gray pages (frames).
 ''' </summary>
@@ -26,11 +23,11 @@ Friend Class CGDIImageHelper
         Const nTolerance As Integer = 8
         Dim rc As New Rectangle(0, 0, bmp.Width, bmp.Height)
         If rc.Width = 0 OrElse rc.Height = 0 Then Return False
-        Using bmp32 As New Bitmap(rc.Width, rc.Height, PixelFormat.Format32bppArgb)
+        Using bmp32 As New Bitmap(rc.Width, rc.Height, Imaging.PixelFormat.Format32bppArgb)
             Using g As Graphics = Graphics.FromImage(bmp32)
                 g.DrawImage(bmp, rc)
             End Using
-            Dim bd As BitmapData = bmp32.LockBits(rc, ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
+            Dim bd As Imaging.BitmapData = bmp32.LockBits(rc, Imaging.ImageLockMode.ReadOnly, Imaging.PixelFormat.Format32bppArgb)
             Dim px(bd.Stride * bd.Height - 1) As Byte
             Runtime.InteropServices.Marshal.Copy(bd.Scan0, px, 0, px.Length)
             bmp32.UnlockBits(bd)
@@ -52,7 +49,7 @@ Friend Class CGDIImageHelper
         m_cbData.grains.Add(New ITaskProc.CDataCallback.CGrain With {.pid = ITaskProc.EProcID.GetColorPageCount, .duration = 1D})
         Try
             Using img As Image = Image.FromFile(dataExchange.sFile)
-                Dim dim0 As New FrameDimension(If(img.FrameDimensionsList.Any(), img.FrameDimensionsList(0), FrameDimension.Page.Guid))
+                Dim dim0 As New Imaging.FrameDimension(If(img.FrameDimensionsList.Any(), img.FrameDimensionsList(0), Imaging.FrameDimension.Page.Guid))
                 Dim nFrames As Integer = Math.Max(1, img.GetFrameCount(dim0))
                 If Not StartGrainCallback(m_Callback, m_cbData, nFrames) Then Return ERetCode.rc_UserAbort
                 For nPage As Integer = 1 To nFrames

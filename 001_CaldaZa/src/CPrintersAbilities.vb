@@ -1,5 +1,3 @@
-Imports System.Drawing.Printing
-
 ''' <summary>
 ''' What each printer can do (duplex, paper sizes, trays, resolutions), read once a print session
 ''' and kept by printer name until ReleaseSession. Ids below 0 keep the printer's own setting.
@@ -7,7 +5,7 @@ Imports System.Drawing.Printing
 Friend Class CPrintersAbilities
     Implements IDisposable
 
-    Private m_Sessions As New Dictionary(Of String, PrinterSettings)(StringComparer.OrdinalIgnoreCase)
+    Private m_Sessions As New Dictionary(Of String, Printing.PrinterSettings)(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New()
     End Sub
@@ -24,11 +22,11 @@ Friend Class CPrintersAbilities
         m_Sessions.Remove(sPrinterName)
     End Sub
 
-    Private Function GetPrinterSettings(ByVal sPrinterName As String) As PrinterSettings
-        Dim ps As PrinterSettings = Nothing
+    Private Function GetPrinterSettings(ByVal sPrinterName As String) As Printing.PrinterSettings
+        Dim ps As Printing.PrinterSettings = Nothing
         Dim sKey As String = If(sPrinterName, "")
         If Not m_Sessions.TryGetValue(sKey, ps) Then
-            ps = New PrinterSettings()
+            ps = New Printing.PrinterSettings()
             If Not String.IsNullOrEmpty(sPrinterName) Then ps.PrinterName = sPrinterName
             m_Sessions.Add(sKey, ps)
         End If
@@ -38,11 +36,11 @@ Friend Class CPrintersAbilities
     ''' <summary>
     ''' 0 is simplex, a negative mode the printer's own; a printer that can't duplex prints simplex.
     ''' </summary>
-    Public Function GetDuplex(ByVal sPrinterName As String, ByVal nDuplexMode As ITaskProc.EDuplexMode) As Duplex
+    Public Function GetDuplex(ByVal sPrinterName As String, ByVal nDuplexMode As ITaskProc.EDuplexMode) As Printing.Duplex
         Dim ps = GetPrinterSettings(sPrinterName)
-        If nDuplexMode < 0 Then Return If(ps.Duplex = Duplex.Default, Duplex.Simplex, ps.Duplex)
-        If nDuplexMode = 0 OrElse Not ps.CanDuplex Then Return Duplex.Simplex
-        Return CType(nDuplexMode, Duplex)
+        If nDuplexMode < 0 Then Return If(ps.Duplex = Printing.Duplex.Default, Printing.Duplex.Simplex, ps.Duplex)
+        If nDuplexMode = 0 OrElse Not ps.CanDuplex Then Return Printing.Duplex.Simplex
+        Return CType(nDuplexMode, Printing.Duplex)
     End Function
 
     Public Function GetLandscape(ByVal sPrinterName As String, ByVal nOrientation As ITaskProc.EPageOrientation) As Boolean
@@ -56,10 +54,10 @@ Friend Class CPrintersAbilities
     End Function
 
     ''' <summary>Paper by RawKind.</summary>
-    Public Function GetPageSize(ByVal sPrinterName As String, ByVal nPaperSizeID As Integer) As PaperSize
+    Public Function GetPageSize(ByVal sPrinterName As String, ByVal nPaperSizeID As Integer) As Printing.PaperSize
         Dim ps = GetPrinterSettings(sPrinterName)
         If nPaperSizeID >= 0 Then
-            For Each p As PaperSize In ps.PaperSizes
+            For Each p As Printing.PaperSize In ps.PaperSizes
                 If p.RawKind = nPaperSizeID Then Return p
             Next
         End If
@@ -67,10 +65,10 @@ Friend Class CPrintersAbilities
     End Function
 
     ''' <summary>Tray by RawKind.</summary>
-    Public Function GetPaperSource(ByVal sPrinterName As String, ByVal nSourceTrayID As Integer) As PaperSource
+    Public Function GetPaperSource(ByVal sPrinterName As String, ByVal nSourceTrayID As Integer) As Printing.PaperSource
         Dim ps = GetPrinterSettings(sPrinterName)
         If nSourceTrayID >= 0 Then
-            For Each s As PaperSource In ps.PaperSources
+            For Each s As Printing.PaperSource In ps.PaperSources
                 If s.RawKind = nSourceTrayID Then Return s
             Next
         End If
@@ -80,10 +78,10 @@ Friend Class CPrintersAbilities
     ''' <summary>
     ''' A resolution kind (Draft -1 to High -4) or dpi; another id keeps the printer's own.
     ''' </summary>
-    Public Function GetResolution(ByVal sPrinterName As String, ByVal nResolutionID As Integer) As PrinterResolution
+    Public Function GetResolution(ByVal sPrinterName As String, ByVal nResolutionID As Integer) As Printing.PrinterResolution
         Dim ps = GetPrinterSettings(sPrinterName)
-        For Each r As PrinterResolution In ps.PrinterResolutions
-            If (nResolutionID < 0 AndAlso r.Kind = nResolutionID) OrElse (nResolutionID > 0 AndAlso r.Kind = PrinterResolutionKind.Custom AndAlso r.X = nResolutionID) Then Return r
+        For Each r As Printing.PrinterResolution In ps.PrinterResolutions
+            If (nResolutionID < 0 AndAlso r.Kind = nResolutionID) OrElse (nResolutionID > 0 AndAlso r.Kind = Printing.PrinterResolutionKind.Custom AndAlso r.X = nResolutionID) Then Return r
         Next
         Return ps.DefaultPageSettings.PrinterResolution
     End Function
@@ -92,12 +90,12 @@ Friend Class CPrintersAbilities
     ''' Prints one document to the printer of the settings; the handlers draw its pages.
     ''' </summary>
     Public Sub Print(ByVal settings As ITaskProc.CPrintSettings, ByVal sDocName As String,
-                     ByVal qpsHandler As QueryPageSettingsEventHandler, ByVal ppHandler As PrintPageEventHandler,
+                     ByVal qpsHandler As Printing.QueryPageSettingsEventHandler, ByVal ppHandler As Printing.PrintPageEventHandler,
                      ByVal sLogFilePath As String)
         Dim sPrinter As String = settings.sPrinterName
-        Using doc As New PrintDocument()
+        Using doc As New Printing.PrintDocument()
             doc.DocumentName = sDocName
-            doc.PrintController = New StandardPrintController()
+            doc.PrintController = New Printing.StandardPrintController()
             With doc.PrinterSettings
                 If Not String.IsNullOrEmpty(sPrinter) Then .PrinterName = sPrinter
                 .Copies = CShort(Math.Max(1, settings.nCopies))

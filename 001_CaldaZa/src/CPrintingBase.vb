@@ -1,7 +1,3 @@
-Imports System.Drawing
-Imports System.Drawing.Drawing2D
-Imports System.Drawing.Printing
-
 ''' <summary>
 ''' Base of the helpers that print through CPrintersAbilities.Print: the state of the running
 ''' print job, the page setup of each page, and where a page, its watermark and marks go on the
@@ -62,9 +58,9 @@ Friend MustInherit Class CPrintingBase
     ''' landscape when the settings leave the orientation to the document. Reads back the sheet's
     ''' hard margins.
     ''' </summary>
-    Protected Sub InitPageSettings(ByVal ev As QueryPageSettingsEventArgs, ByVal nPage As Integer, ByVal sLogFilePath As String)
+    Protected Sub InitPageSettings(ByVal ev As Printing.QueryPageSettingsEventArgs, ByVal nPage As Integer, ByVal sLogFilePath As String)
         Dim sPrinter As String = m_PrintSettings.sPrinterName
-        Dim pgs As PageSettings = ev.PageSettings
+        Dim pgs As Printing.PageSettings = ev.PageSettings
         Try
             pgs.PaperSize = m_PrintersAbilities.GetPageSize(sPrinter, m_PrintSettings.nPaperSizeID)
             If m_PrintSettings.nPageOrientation = ITaskProc.EPageOrientation.Portrait OrElse m_PrintSettings.nPageOrientation = ITaskProc.EPageOrientation.Landscape Then
@@ -99,7 +95,7 @@ Friend MustInherit Class CPrintingBase
     ''' </summary>
     Protected Shared Sub GetPagePrintingGeometry(ByVal rot As Integer,
                                                  ByRef rcMargins As RectangleF,
-                                                 ByRef geom As Matrix,
+                                                 ByRef geom As Drawing2D.Matrix,
                                                  ByRef rectNominal As RectangleF,
                                                  ByRef pageRotate As Integer,
                                                  ByVal ps As ITaskProc.CPrintSettings,
@@ -140,11 +136,11 @@ Friend MustInherit Class CPrintingBase
         Else
             rcMargins = New RectangleF(center.X - fDstW / 2, center.Y - fDstH / 2, fDstW, fDstH)
         End If
-        geom = New Matrix()
+        geom = New Drawing2D.Matrix()
         geom.RotateAt(pageRotate, center)
         ' The sheet rectangle is taken back through the turn, so that drawing it under geom lands
         ' on the sheet.
-        Using inv As Matrix = geom.Clone()
+        Using inv As Drawing2D.Matrix = geom.Clone()
             inv.Invert()
             Dim pts() As PointF = {New PointF(rectNominal.Left, rectNominal.Top), New PointF(rectNominal.Right, rectNominal.Top),
                                    New PointF(rectNominal.Right, rectNominal.Bottom), New PointF(rectNominal.Left, rectNominal.Bottom)}
@@ -213,7 +209,7 @@ Friend MustInherit Class CPrintingBase
                                                      ByRef pageCellWidth As Decimal, ByRef pageCellHeight As Decimal,
                                                      ByRef framesBound As Decimal, ByRef lineSpacing As Decimal) As Boolean
         If Not IsPagesCollageConfigured(ps) Then Return False
-        Dim paper As PaperSize = m_PrintersAbilities.GetPageSize(ps.sPrinterName, ps.nPaperSizeID)
+        Dim paper As Printing.PaperSize = m_PrintersAbilities.GetPageSize(ps.sPrinterName, ps.nPaperSizeID)
         If IsNothing(paper) OrElse paper.Width <= 0 OrElse paper.Height <= 0 Then Return False
         Dim w As Decimal = CCommon.Points2PDF(paper.Width)
         Dim h As Decimal = CCommon.Points2PDF(paper.Height)

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' Windows API functions used for long paths (\\?\) and for hiding an application window. Off
 ''' Windows the file functions work through System.IO on the path the \\?\ form stands for, and
@@ -7,19 +5,19 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Friend Class CWINAPI
 
-    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Unicode)>
+    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Unicode)>
     Public Structure WIN32_FIND_DATAW
         Public dwFileAttributes As UInteger
-        Public ftCreationTime As ComTypes.FILETIME
-        Public ftLastAccessTime As ComTypes.FILETIME
-        Public ftLastWriteTime As ComTypes.FILETIME
+        Public ftCreationTime As Runtime.InteropServices.ComTypes.FILETIME
+        Public ftLastAccessTime As Runtime.InteropServices.ComTypes.FILETIME
+        Public ftLastWriteTime As Runtime.InteropServices.ComTypes.FILETIME
         Public nFileSizeHigh As UInteger
         Public nFileSizeLow As UInteger
         Public dwReserved0 As UInteger
         Public dwReserved1 As UInteger
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)>
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=260)>
         Public cFileName As String
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=14)>
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=14)>
         Public cAlternateFileName As String
     End Structure
 
@@ -51,7 +49,7 @@ Friend Class CWINAPI
             IO.File.Copy(LocalPath(lpExistingFileName), LocalPath(lpNewFileName), Not bFailIfExists)
             Return True
         Catch ex As Exception
-            m_nLastError = CUInt(Marshal.GetHRForException(ex) And &HFFFF)
+            m_nLastError = CUInt(Runtime.InteropServices.Marshal.GetHRForException(ex) And &HFFFF)
             Return False
         End Try
     End Function
@@ -62,13 +60,13 @@ Friend Class CWINAPI
             IO.File.Delete(LocalPath(lpFileName))
             Return True
         Catch ex As Exception
-            m_nLastError = CUInt(Marshal.GetHRForException(ex) And &HFFFF)
+            m_nLastError = CUInt(Runtime.InteropServices.Marshal.GetHRForException(ex) And &HFFFF)
             Return False
         End Try
     End Function
 
     Public Shared Function GetLastError() As UInteger
-        If m_bWindows Then Return CUInt(Marshal.GetLastWin32Error())
+        If m_bWindows Then Return CUInt(Runtime.InteropServices.Marshal.GetLastWin32Error())
         Return m_nLastError
     End Function
 
@@ -83,27 +81,27 @@ Friend Class CWINAPI
     End Function
 
     Private Class NativeMethods
-        <DllImport("kernel32.dll", CharSet:=CharSet.Unicode, SetLastError:=True)>
+        <Runtime.InteropServices.DllImport("kernel32.dll", CharSet:=Runtime.InteropServices.CharSet.Unicode, SetLastError:=True)>
         Public Shared Function FindFirstFileW(ByVal lpFileName As String, ByRef lpFindFileData As WIN32_FIND_DATAW) As IntPtr
         End Function
 
-        <DllImport("kernel32.dll", SetLastError:=True)>
+        <Runtime.InteropServices.DllImport("kernel32.dll", SetLastError:=True)>
         Public Shared Function FindClose(ByVal hFindFile As IntPtr) As Boolean
         End Function
 
-        <DllImport("kernel32.dll", CharSet:=CharSet.Unicode, SetLastError:=True)>
+        <Runtime.InteropServices.DllImport("kernel32.dll", CharSet:=Runtime.InteropServices.CharSet.Unicode, SetLastError:=True)>
         Public Shared Function CopyFileW(ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal bFailIfExists As Boolean) As Boolean
         End Function
 
-        <DllImport("kernel32.dll", CharSet:=CharSet.Unicode, SetLastError:=True)>
+        <Runtime.InteropServices.DllImport("kernel32.dll", CharSet:=Runtime.InteropServices.CharSet.Unicode, SetLastError:=True)>
         Public Shared Function DeleteFileW(ByVal lpFileName As String) As Boolean
         End Function
 
-        <DllImport("user32.dll", CharSet:=CharSet.Unicode)>
+        <Runtime.InteropServices.DllImport("user32.dll", CharSet:=Runtime.InteropServices.CharSet.Unicode)>
         Public Shared Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
         End Function
 
-        <DllImport("user32.dll")>
+        <Runtime.InteropServices.DllImport("user32.dll")>
         Public Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
         End Function
     End Class

@@ -1,5 +1,3 @@
-Imports System.IO.Compression
-
 ''' <summary>
 ''' XPS documents, read as the ZIP package they are: the page count is the number of fixed pages
 ''' the package's documents list.
@@ -19,9 +17,9 @@ Friend Class CXPSHelper
     Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
         Try
             Dim nPages As Integer = 0
-            Using zip As ZipArchive = ZipFile.OpenRead(dataExchange.sFile)
+            Using zip As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(dataExchange.sFile)
                 ' Each FixedDocument (*.fdoc) names its pages in PageContent elements.
-                For Each entry As ZipArchiveEntry In zip.Entries
+                For Each entry As IO.Compression.ZipArchiveEntry In zip.Entries
                     If Not entry.FullName.EndsWith(".fdoc", StringComparison.OrdinalIgnoreCase) Then Continue For
                     Using strm As IO.Stream = entry.Open()
                         nPages += XDocument.Load(strm).Descendants().Count(Function(e) e.Name.LocalName = "PageContent")
