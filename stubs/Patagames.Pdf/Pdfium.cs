@@ -7,6 +7,7 @@
 // Rendering to bitmaps is a renderer's work and is not offered.
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using UglyToad.PdfPig.Core;
@@ -74,6 +75,8 @@ namespace Patagames.Pdf.Net
         }
 
         public PdfPageCollection Pages { get; }
+        public IntPtr Handle => Handles.Of(this);
+        internal readonly BasicTypes.PdfIndirectList Objects = new BasicTypes.PdfIndirectList();
 
         public static PdfDocument CreateNew(object formCallbacks = null) => new PdfDocument();
 
@@ -111,6 +114,13 @@ namespace Patagames.Pdf.Net
                 var pb = page.SourcePageNumber > 0
                     ? builder.AddPage(m_Source, page.SourcePageNumber)
                     : builder.AddPage(page.MediaBox.Width, page.MediaBox.Height);
+                // Paths are written as the filled rectangles the project draws with them.
+                foreach (var path in page.PageObjects.OfType<PdfPathObject>().Where(o => o.Path.Count >= 4))
+                {
+                    var box = path.Box;
+                    pb.SetTextAndFillColor((byte)path.FillColor.R, (byte)path.FillColor.G, (byte)path.FillColor.B);
+                    pb.DrawRectangle(new PdfPoint(box.left, box.bottom), box.Width, box.Height, 0, true);
+                }
                 foreach (var tx in page.PageObjects.OfType<PdfTextObject>())
                 {
                     if (!fonts.TryGetValue(tx.Font.Standard14, out var f))
@@ -163,18 +173,63 @@ namespace Patagames.Pdf.Net
         public double Height => MediaBox.Height;
         public PdfPageObjectsCollection PageObjects { get; }
 
+        public BasicTypes.PdfTypeDictionary Dictionary { get; } = BasicTypes.PdfTypeDictionary.Create();
+
         // Content is written when the document is saved.
         public bool GenerateContent(bool bFormContent = false) => true;
+
+        // Rendering is a renderer's work.
+        public void Render(PdfBitmap bitmap, int x, int y, int width, int height, PageRotate rotate, RenderFlags flags)
+            => throw new NotSupportedException("Page rendering is not available in this Pdfium stand-in.");
+
+        public void Render(System.Drawing.Graphics graphics, System.Drawing.Point origin, System.Drawing.Size size, PageRotate rotate, RenderFlags flags)
+            => throw new NotSupportedException("Page rendering is not available in this Pdfium stand-in.");
 
         public void Dispose() { }
     }
 
     public class PdfPageObject
     {
+        public IntPtr Handle => Handles.Of(this);
+        public FS_COLOR FillColor { get; set; } = FS_COLOR.Black;
+        internal virtual FS_RECTF Box => new FS_RECTF(0, 0, 0, 0);
+        internal virtual string Content(Func<PdfFont, string> fontName) => "";
     }
 
     public class PdfPageObjectsCollection : List<PdfPageObject>
     {
+        public PdfPageObjectsCollection() { }
+
+        // Made by reflection for an appearance stream (document, resources, stream).
+        internal PdfPageObjectsCollection(PdfDocument doc, IntPtr resources, IntPtr stream) { Stream = stream; }
+
+        internal IntPtr Stream { get; }
+        public IntPtr Handle => Handles.Of(this);
+    }
+
+    public class PdfPathObject : PdfPageObject
+    {
+        public static PdfPathObject Create(FillModes fillMode, bool stroke) => new PdfPathObject { FillMode = fillMode, Stroke = stroke };
+        public FillModes FillMode { get; private set; }
+        public bool Stroke { get; private set; }
+        public List<FS_PATHPOINTF> Path { get; } = new List<FS_PATHPOINTF>();
+
+        internal override FS_RECTF Box => Path.Count == 0 ? new FS_RECTF(0, 0, 0, 0)
+            : new FS_RECTF(Path.Min(p => p.X), Path.Max(p => p.Y), Path.Max(p => p.X), Path.Min(p => p.Y));
+
+        internal override string Content(Func<PdfFont, string> fontName)
+        {
+            var sb = new System.Text.StringBuilder();
+            sb.AppendFormat(CultureInfo.InvariantCulture, "{0:0.###} {1:0.###} {2:0.###} rg\n", FillColor.R / 255.0, FillColor.G / 255.0, FillColor.B / 255.0);
+            foreach (var p in Path)
+            {
+                string op = (p.Flags & PathPointFlags.MoveTo) == PathPointFlags.MoveTo ? "m" : "l";
+                sb.AppendFormat(CultureInfo.InvariantCulture, "{0:0.###} {1:0.###} {2}\n", p.X, p.Y, op);
+                if ((p.Flags & PathPointFlags.CloseFigure) != 0) sb.Append("h\n");
+            }
+            sb.Append(FillMode == FillModes.None ? (Stroke ? "S\n" : "n\n") : (FillMode == FillModes.Alternate ? "f*\n" : "f\n"));
+            return sb.ToString();
+        }
     }
 
     public class PdfFont
@@ -207,8 +262,13 @@ namespace Patagames.Pdf.Net
         internal float Y { get; private set; }
         private FS_RECTF m_Box;
 
-        public FS_COLOR FillColor { get; set; } = FS_COLOR.Black;
         public FS_RECTF BoundingBox => m_Box;
+        internal override FS_RECTF Box => m_Box;
+
+        internal override string Content(Func<PdfFont, string> fontName) =>
+            string.Format(CultureInfo.InvariantCulture, "BT {0:0.###} {1:0.###} {2:0.###} rg /{3} {4:0.###} Tf {5:0.###} {6:0.###} Td ({7}) Tj ET\n",
+                FillColor.R / 255.0, FillColor.G / 255.0, FillColor.B / 255.0, fontName(Font), FontSize, X, Y,
+                Text.Replace("\\", "\\\\").Replace("(", "\\(").Replace(")", "\\)"));
 
         public static PdfTextObject Create(string text, float x, float y, PdfFont font, float fontSize)
         {
