@@ -123,6 +123,20 @@ namespace Patagames.Pdf.Net
         }
 
         public Bitmap Image { get; private set; }
+
+        // ARGB entries of an indexed bitmap's palette.
+        public int[] Palette
+        {
+            get => Image.Palette.Entries.Select(c => c.ToArgb()).ToArray();
+            set
+            {
+                var pal = Image.Palette;
+                for (int i = 0; i < Math.Min(value.Length, pal.Entries.Length); i++)
+                    pal.Entries[i] = Color.FromArgb(value[i]);
+                Image.Palette = pal;
+            }
+        }
+
         public int Width => Image.Width;
         public int Height => Image.Height;
 
