@@ -38,13 +38,12 @@ Friend Class CExcelHelper
     End Function
 
     Private Function ConvertFileInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        ' xlTypePDF = 0, xlTypeXPS = 1
         Dim nFormat As Integer
         Select Case dataExchange.SaveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = 0
+                nFormat = Constants.xlTypePDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = 1
+                nFormat = Constants.xlTypeXPS
             Case Else
                 Return ERetCode.rc_UnsupportedFileType
         End Select

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Mail files (MSG, EML) through the Outlook COM server: the message is saved as MHT in the work
-''' folder, and Word counts and converts that.
+''' Mail files (MSG, EML) through the Outlook COM server: the message is saved as a Word document
+''' in the work folder, and Word counts and converts that.
 ''' </summary>
 Friend Class COutlookHelper
     Inherits CCOMDocHelperBase
@@ -27,31 +27,29 @@ Friend Class COutlookHelper
     End Function
 
     Protected Overrides Sub CloseDoc(ByVal doc As Object)
-        ' olDiscard (1)
-        doc.Close(1)
+        doc.Close(Constants.olDiscard)
     End Sub
 
-    Private Function SaveAsMHT(ByVal mailDoc As Object, ByVal sFile As String) As String
-        Dim sMHTFile As String = CFileTools.CreateUnicueFileName(CFileTools.CombinePath(m_sHelperFolder, CFileTools.GetFileName(sFile) & ".mht"), False)
-        ' olMHTML (10)
-        mailDoc.SaveAs(sMHTFile, 10)
-        Return sMHTFile
+    Private Function SaveAsDOC(ByVal mailDoc As Object, ByVal sFile As String) As String
+        Dim sDocFile As String = CFileTools.CreateUnicueFileName(CFileTools.CombinePath(m_sHelperFolder, CFileTools.GetFileName(sFile) & ".doc"), False)
+        mailDoc.SaveAs(sDocFile, Constants.olDOC)
+        Return sDocFile
     End Function
 
     Private Function CalculateTotalPagesQuantityInternal(ByRef mailDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
-        Dim mhtInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = SaveAsMHT(mailDoc, dataExchange.sFile), .sPageRange = dataExchange.sPageRange,
+        Dim docInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = SaveAsDOC(mailDoc, dataExchange.sFile), .sPageRange = dataExchange.sPageRange,
                                                                               .nDuplexMode = dataExchange.nDuplexMode, .sPrinterName = dataExchange.sPrinterName}
-        Dim rc As ERetCode = m_WordHelper.CalculateTotalPagesQuantity(mhtInfo, m_LoadingSettings)
-        dataExchange.nPages = mhtInfo.nPages
-        dataExchange.nPaperSheets = mhtInfo.nPaperSheets
+        Dim rc As ERetCode = m_WordHelper.CalculateTotalPagesQuantity(docInfo, m_LoadingSettings)
+        dataExchange.nPages = docInfo.nPages
+        dataExchange.nPaperSheets = docInfo.nPaperSheets
         Return rc
     End Function
 
     Private Function ConvertFileInternal(ByRef mailDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Dim mhtConvert As New ITaskProc.Convert_DataExchange(dataExchange) With {.sFile = SaveAsMHT(mailDoc, dataExchange.sFile)}
-        Dim rc As ERetCode = m_WordHelper.ConvertFile(mhtConvert, m_LoadingSettings)
-        ' Word filled the list of the MHT copy; the caller gets its files.
-        For Each fd As ITaskProc.CFileData In mhtConvert.saOutFilesList
+        Dim docConvert As New ITaskProc.Convert_DataExchange(dataExchange) With {.sFile = SaveAsDOC(mailDoc, dataExchange.sFile)}
+        Dim rc As ERetCode = m_WordHelper.ConvertFile(docConvert, m_LoadingSettings)
+        ' Word filled the list of the document copy; the caller gets its files.
+        For Each fd As ITaskProc.CFileData In docConvert.saOutFilesList
             dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(fd))
         Next
         Return rc

@@ -27,14 +27,12 @@ Friend Class CProjectHelper
     End Function
 
     Protected Overrides Sub CloseDoc(ByVal doc As Object)
-        ' pjDoNotSave (0)
-        m_COMSrv.FileCloseEx(0)
+        m_COMSrv.FileCloseEx(Constants.projDoNotSave)
     End Sub
 
     Private Function CalculateTotalPagesQuantityInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Dim sPdfFile As String = CFileTools.CreateUnicueFileName(CFileTools.CombinePath(m_sHelperFolder, CFileTools.GetFileName(dataExchange.sFile) & ".pdf"), False)
-        ' pjPDF (0)
-        m_COMSrv.DocumentExport(sPdfFile, 0)
+        m_COMSrv.DocumentExport(sPdfFile, Constants.projPDF)
         Dim pdfInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = sPdfFile, .sPageRange = dataExchange.sPageRange,
                                                                               .nDuplexMode = dataExchange.nDuplexMode, .sPrinterName = dataExchange.sPrinterName}
         Dim rc As ERetCode = m_PDFHelper.CalculateTotalPagesQuantity(pdfInfo, m_LoadingSettings)
@@ -44,13 +42,12 @@ Friend Class CProjectHelper
     End Function
 
     Private Function ConvertFileInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        ' pjPDF = 0, pjXPS = 1
         Dim nFormat As Integer
         Select Case dataExchange.SaveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = 0
+                nFormat = Constants.projPDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = 1
+                nFormat = Constants.projXPS
             Case Else
                 Return ERetCode.rc_UnsupportedFileType
         End Select

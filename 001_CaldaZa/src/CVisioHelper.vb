@@ -20,8 +20,7 @@ Friend Class CVisioHelper
     End Sub
 
     Protected Overrides Function OpenDoc(ByVal sFile As String, ByVal sPassword As String) As Object
-        ' visOpenRO (2) + visOpenDontList (8)
-        Return m_COMSrv.Documents.OpenEx(sFile, 2 + 8)
+        Return m_COMSrv.Documents.OpenEx(sFile, Constants.visOpenRO + Constants.visOpenDontList)
     End Function
 
     Protected Overrides Sub CloseDoc(ByVal doc As Object)
@@ -44,20 +43,18 @@ Friend Class CVisioHelper
     End Function
 
     Private Function ConvertFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        ' visFixedFormatPDF = 1, visFixedFormatXPS = 2
         Dim nFormat As Integer
         Select Case dataExchange.SaveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = 1
+                nFormat = Constants.visFixedFormatPDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = 2
+                nFormat = Constants.visFixedFormatXPS
             Case Else
                 Return ERetCode.rc_UnsupportedFileType
         End Select
         Dim sOutFile As String = Nothing
         If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        ' visDocExIntentPrint (1), visPrintAll (0)
-        vsDoc.ExportAsFixedFormat(nFormat, sOutFile, 1, 0)
+        vsDoc.ExportAsFixedFormat(nFormat, sOutFile, Constants.visDocExIntentPrint, Constants.visPrintAll)
         dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
         Return ERetCode.rc_Ok
     End Function
