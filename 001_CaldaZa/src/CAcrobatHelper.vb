@@ -29,31 +29,23 @@ Friend Class CAcrobatHelper
         doc.Close()
     End Sub
 
-    Private Function ConvertFileInternal(ByRef pdDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Dim sConvID As String
-        Select Case dataExchange.SaveSettings.GetType()
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CDOCXSaveSettings)
-                sConvID = "com.adobe.acrobat.docx"
+                Return "com.adobe.acrobat.docx"
             Case GetType(ITaskProc.CRTFSaveSettings)
-                sConvID = "com.adobe.acrobat.rtf"
+                Return "com.adobe.acrobat.rtf"
             Case GetType(ITaskProc.CTEXTSaveSettings)
-                sConvID = "com.adobe.acrobat.plain-text"
+                Return "com.adobe.acrobat.plain-text"
             Case GetType(ITaskProc.CXLSXSaveSettings)
-                sConvID = "com.adobe.acrobat.xlsx"
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return "com.adobe.acrobat.xlsx"
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        pdDoc.GetJSObject().SaveAs(sOutFile, sConvID)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
 
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
-    End Function
+    Protected Overrides Sub ExportDoc(ByVal pdDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        pdDoc.GetJSObject().SaveAs(sOutFile, format)
+    End Sub
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
         Return FillConvertPrintInfo(appInfo, dataExchange, ITaskProc.EAppID.Acrobat,

@@ -9,6 +9,7 @@ Friend MustInherit Class CCOMDocHelperBase
     Protected m_COMSrv As Object = Nothing
     Protected m_sLogFilePath As String = Nothing
     Protected m_LoadingSettings As ITaskProc.CLoadingSettings = Nothing
+    Protected m_PrintersAbilities As CPrintersAbilities = Nothing
 
     Protected MustOverride ReadOnly Property COMServerID As String
 
@@ -21,6 +22,17 @@ Friend MustInherit Class CCOMDocHelperBase
 
     Protected Overridable Sub ConfigureServer(ByVal appServer As Object)
         appServer.Visible = False
+    End Sub
+
+    ''' <summary>
+    ''' The program's format for the type of the save settings, or Nothing when it can't write it.
+    ''' </summary>
+    Protected Overridable Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Return Nothing
+    End Function
+
+    ''' <summary>Writes the open document to sOutFile in the program's format.</summary>
+    Protected Overridable Sub ExportDoc(ByVal doc As Object, ByVal format As Object, ByVal sOutFile As String)
     End Sub
 
     Public Overrides Sub Dispose()
@@ -94,13 +106,37 @@ Friend MustInherit Class CCOMDocHelperBase
     End Function
 
     ''' <summary>
-    ''' Output path of a conversion by the save settings; False when an existing file is to be kept.
+    ''' A target the program can't write is refused before the program starts.
     ''' </summary>
-    Protected Function GetOutputFile(ByVal dataExchange As ITaskProc.Convert_DataExchange, ByRef sOutFile As String) As Boolean
+    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        m_LoadingSettings = ls
+        If IsNothing(GetExportFormat(dataExchange.SaveSettings)) Then Return ERetCode.rc_UnsupportedFileType
+        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
+    End Function
+
+    ''' <summary>
+    ''' The output path comes from the save settings; an existing file that is to be kept is listed
+    ''' with length 0 and not written again.
+    ''' </summary>
+    Private Function ConvertFileInternal(ByRef doc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
         Dim pgi As New CPathGeneratorInfo(dataExchange.SaveSettings.nOverwriteExistingFile, dataExchange.sFile, CCommon.GetFileExt(dataExchange.SaveSettings), 0, dataExchange.SaveSettings.sOutFolder, 0, "")
-        If CCommon.GenerateFilePath(pgi, m_sLogFilePath, dataExchange.mw, sOutFile) Then Return True
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, 0, Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return False
+        Dim sOutFile As String = Nothing
+        Dim nLength As Long = 0
+        If CCommon.GenerateFilePath(pgi, m_sLogFilePath, dataExchange.mw, sOutFile) Then
+            ExportDoc(doc, GetExportFormat(dataExchange.SaveSettings), sOutFile)
+            nLength = CFileTools.GetFileLength(sOutFile)
+        End If
+        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, nLength, Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
+        Return ERetCode.rc_Ok
+    End Function
+
+    ''' <summary>
+    ''' Page and sheet counts of a document of nDocPages pages, by the range and the printer.
+    ''' </summary>
+    Protected Function SetPagesQuantity(ByVal dataExchange As ITaskProc.GetInfo_DataExchange, ByVal nDocPages As Integer) As ERetCode
+        dataExchange.nPages = CCommon.CalculateTotalPagesQuantity(nDocPages, dataExchange.sPageRange, 1)
+        dataExchange.nPaperSheets = CCommon.GetPaperSheetsQuantity(dataExchange.nPages, dataExchange.nDuplexMode, dataExchange.sPrinterName, m_PrintersAbilities)
+        Return ERetCode.rc_Ok
     End Function
 
     ''' <summary>

@@ -5,8 +5,6 @@
 Friend Class CExcelHelper
     Inherits CCOMDocHelperBase
 
-    Dim m_PrintersAbilities As CPrintersAbilities = Nothing
-
     Public Sub New(ByVal sLogFilePath As String, ByVal gs As ITaskProc.CGlobalSettings, ByVal pdfHelper As CHelperBase, ByVal pa As CPrintersAbilities)
         m_sLogFilePath = sLogFilePath
         m_PrintersAbilities = pa
@@ -32,27 +30,22 @@ Friend Class CExcelHelper
     End Function
 
     Private Function CalculateTotalPagesQuantityInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
-        dataExchange.nPages = CCommon.CalculateTotalPagesQuantity(CountPages(xlsDoc), dataExchange.sPageRange, 1)
-        dataExchange.nPaperSheets = CCommon.GetPaperSheetsQuantity(dataExchange.nPages, dataExchange.nDuplexMode, dataExchange.sPrinterName, m_PrintersAbilities)
-        Return ERetCode.rc_Ok
+        Return SetPagesQuantity(dataExchange, CountPages(xlsDoc))
     End Function
 
-    Private Function ConvertFileInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Dim nFormat As Integer
-        Select Case dataExchange.SaveSettings.GetType()
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = Constants.xlTypePDF
+                Return Constants.xlTypePDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = Constants.xlTypeXPS
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return Constants.xlTypeXPS
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        xlsDoc.ExportAsFixedFormat(nFormat, sOutFile)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
+
+    Protected Overrides Sub ExportDoc(ByVal xlsDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        xlsDoc.ExportAsFixedFormat(format, sOutFile)
+    End Sub
 
     Private Function PrintFileInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
         Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
@@ -64,11 +57,6 @@ Friend Class CExcelHelper
     Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
         m_LoadingSettings = ls
         Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
     End Function
 
     Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode

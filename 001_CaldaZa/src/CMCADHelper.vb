@@ -15,23 +15,18 @@ Friend Class CMCADHelper
         Return m_COMSrv.Open(sFile)
     End Function
 
-    Private Function ConvertFileInternal(ByRef wsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Select Case dataExchange.SaveSettings.GetType()
+    ''' <summary>SaveAs takes the target type from the file extension.</summary>
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings), GetType(ITaskProc.CXPSSaveSettings), GetType(ITaskProc.CRTFSaveSettings)
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return CCommon.GetFileExt(saveSettings)
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        wsDoc.SaveAs(sOutFile)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
 
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
-    End Function
+    Protected Overrides Sub ExportDoc(ByVal wsDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        wsDoc.SaveAs(sOutFile)
+    End Sub
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
         Return FillConvertPrintInfo(appInfo, dataExchange, ITaskProc.EAppID.MathCADPrime,

@@ -41,31 +41,23 @@ Friend Class CProjectHelper
         Return rc
     End Function
 
-    Private Function ConvertFileInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Dim nFormat As Integer
-        Select Case dataExchange.SaveSettings.GetType()
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = Constants.projPDF
+                Return Constants.projPDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = Constants.projXPS
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return Constants.projXPS
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        m_COMSrv.DocumentExport(sOutFile, nFormat)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
+
+    Protected Overrides Sub ExportDoc(ByVal mppDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        m_COMSrv.DocumentExport(sOutFile, format)
+    End Sub
 
     Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
         m_LoadingSettings = ls
         Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
     End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode

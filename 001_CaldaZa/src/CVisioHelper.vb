@@ -5,8 +5,6 @@
 Friend Class CVisioHelper
     Inherits CCOMDocHelperBase
 
-    Dim m_PrintersAbilities As CPrintersAbilities = Nothing
-
     Public Sub New(ByVal sLogFilePath As String, ByVal pa As CPrintersAbilities)
         m_sLogFilePath = sLogFilePath
         m_PrintersAbilities = pa
@@ -37,27 +35,22 @@ Friend Class CVisioHelper
     End Function
 
     Private Function CalculateTotalPagesQuantityInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
-        dataExchange.nPages = CCommon.CalculateTotalPagesQuantity(CountPages(vsDoc), dataExchange.sPageRange, 1)
-        dataExchange.nPaperSheets = CCommon.GetPaperSheetsQuantity(dataExchange.nPages, dataExchange.nDuplexMode, dataExchange.sPrinterName, m_PrintersAbilities)
-        Return ERetCode.rc_Ok
+        Return SetPagesQuantity(dataExchange, CountPages(vsDoc))
     End Function
 
-    Private Function ConvertFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        Dim nFormat As Integer
-        Select Case dataExchange.SaveSettings.GetType()
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = Constants.visFixedFormatPDF
+                Return Constants.visFixedFormatPDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = Constants.visFixedFormatXPS
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return Constants.visFixedFormatXPS
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        vsDoc.ExportAsFixedFormat(nFormat, sOutFile, Constants.visDocExIntentPrint, Constants.visPrintAll)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
+
+    Protected Overrides Sub ExportDoc(ByVal vsDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        vsDoc.ExportAsFixedFormat(format, sOutFile, Constants.visDocExIntentPrint, Constants.visPrintAll)
+    End Sub
 
     Private Function PrintFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
         Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
@@ -72,11 +65,6 @@ Friend Class CVisioHelper
     Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
         m_LoadingSettings = ls
         Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
     End Function
 
     Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
