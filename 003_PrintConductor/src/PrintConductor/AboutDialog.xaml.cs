@@ -31,7 +31,7 @@ namespace PrintConductor
             MainWindow mainWin = System.Windows.Application.Current.MainWindow as MainWindow;
             // Refreshes the associations before the list below is built, so each app's status
             // reflects the state when the dialog opens.
-            mainWin.appAssociations.Refresh();
+            mainWin.printProcessor.Refresh();
 
             BuiltText_txt.Text = Utils.Localization.T._("Built") + ": " + Utils.Func.GetBuildTimeAsString();
             AppName_txt.Text = string.Format("{0} {1}.{2}", Utils.Global.thisAppName, Utils.Global.thisAppVersion.major, Utils.Global.thisAppVersion.minor) + Utils.Localization.T._(" - 64-bit application");
@@ -58,18 +58,18 @@ namespace PrintConductor
 
             // Two passes over the same list put usable apps first and unusable ones after, each
             // group in AllPossibleApps order. Entries with no info are skipped in both passes.
-            foreach (Utils.AppId i in mainWin.appAssociations.AllPossibleApps)
+            foreach (Utils.AppId i in mainWin.printProcessor.AllPossibleApps)
             {
-                Utils.AppsInfo.AppItemInfo ii = mainWin.appAssociations.appInfo.GetAppInfo(i);
+                Utils.AppsInfo.AppItemInfo ii = mainWin.printProcessor.appInfo.GetAppInfo(i);
                 if (ii != null && ii.status == Utils.AppStatus.CanUsed)
                 {
                     AppEntry ae = new AppEntry(ii);
                     collectedAppList.Add(ae);
                 }
             }
-            foreach (Utils.AppId i in mainWin.appAssociations.AllPossibleApps)
+            foreach (Utils.AppId i in mainWin.printProcessor.AllPossibleApps)
             {
-                Utils.AppsInfo.AppItemInfo ii = mainWin.appAssociations.appInfo.GetAppInfo(i);
+                Utils.AppsInfo.AppItemInfo ii = mainWin.printProcessor.appInfo.GetAppInfo(i);
                 if (ii != null && ii.status != Utils.AppStatus.CanUsed)
                 {
                     collectedAppList.Add(new AppEntry(ii));

@@ -90,14 +90,14 @@ namespace PrintConductor
             {
                 ActivatingByWebForm();
                 // An "ERR" reply carries its code in the one character after the prefix: "ERR3"
-                // gives 3. "ERR" alone or "ERRx" maps to idErrServerReturnUnknownValue. Digits
-                // that match no named case get the default message.
+                // gives 3. "ERR" alone or "ERRx" maps to idErrUnknownErr. Digits that match no
+                // named case get the default message.
                 if (newKey != null && newKey.StartsWith("ERR", StringComparison.Ordinal))
                 {
                     int iServerRC;
                     if (newKey.Length < 4 || int.TryParse(newKey.Substring(3,1), out iServerRC) == false)
                     {
-                        iServerRC = (int)Utils.Activation.ServerRC.idErrServerReturnUnknownValue;
+                        iServerRC = (int)Utils.Activation.ServerRC.idErrUnknownErr;
                     }
                     SetWarning((Utils.Activation.ServerRC)iServerRC);
                 }

@@ -16,8 +16,8 @@ namespace PrintConductor
 
             InitializeComponent();
 
-            Title = string.Format( T._( "{0}. Activation" ), ( Application.Current as App ).MainWindow_.Title );
-            Text_txt.Text = string.Format( T._( "#[RU]Для подтверждения лицензии {0} нужно указать способ активации:" ), ( Application.Current as App ).MainWindow_.Title );
+            Title = string.Format( T._( "{0}. Activation" ), Application.Current.MainWindow.Title );
+            Text_txt.Text = string.Format( T._( "#[RU]Для подтверждения лицензии {0} нужно указать способ активации:" ), Application.Current.MainWindow.Title );
         }
 
         #endregion

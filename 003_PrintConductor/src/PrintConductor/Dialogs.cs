@@ -36,33 +36,33 @@ namespace PrintConductor
 			{
 				Pg_pg.ShowSearchPanel = false;
 				// The -3 passed here and the -2 and -1 given to the list boxes are handed to
-				// ToStringList and AddListBox as they stand.
-				List<Tuple<string, int>> traysList = Tp_DataStructExtender.ToStringList(window.App_Settings.PrintSettings.SourceTrayIdList(), -3);
-				List<Tuple<string, int>> paperSizesList = Tp_DataStructExtender.ToStringList(window.App_Settings.PrintSettings.PaperSizeIdList());
+				// ToTupleList and AddListBox as they stand.
+				List<Tuple<string, int>> traysList = Tp_DataStructExtender.ToTupleList(window.app.printerInfo.GetTrayListWithNames(), -3);
+				List<Tuple<string, int>> paperSizesList = Tp_DataStructExtender.ToTupleList(window.app.printerInfo.GetPaperListWithNames(), null);
 				// def holds the application-wide print settings, while def2 holds this item's own
 				// values; the Reset button reloads def into the grid.
 				def = new PropertyItemList();
 				string cat = "Weźźź";
 				// Copies range from 1 to int.MaxValue, so the value read back always fits the int
 				// returned by GetInt.
-				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.App_Settings.PrintSettings.StartPrintCopies, step:1L, minimum:1L, maximum:2147483647L, bigStep:1);
-				def.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.App_Settings.PrintSettings.DuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
-				def.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.App_Settings.PrintSettings.PageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
-				def.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.App_Settings.pageRange);
-				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.App_Settings.PrintSettings.SourceTrayId, -2, data:traysList);
-				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.App_Settings.PrintSettings.PaperSizeId, -1, data:paperSizesList);
-				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.App_Settings.PrintSettings.ColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.printerSettings.copies, null, 1L, 2147483647L, 1L);
+				def.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.printProcessor.printerSettings.duplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+				def.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.printProcessor.printerSettings.pageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+				def.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.printProcessor.pageRange);
+				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.printProcessor.printerSettings.sourceTrayId, -2, traysList);
+				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.printProcessor.printerSettings.paperSizeId, -1, paperSizesList);
+				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.printProcessor.printerSettings.colorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
 				def.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), "");
 
 				// Both lists must use the same section and keys, since Ok_btn_Click reads the grid
 				// back by those keys.
 				PropertyItemList def2 = new PropertyItemList();
-				def2.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, step:1L, minimum:1L, maximum:2147483647L, bigStep:1);
+				def2.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, null, 1L, 2147483647L, 1L);
 				def2.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)item.ItemDuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
 				def2.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)item.ItemOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
 				def2.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), item.ItemPageRange);
-				def2.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)item.ItemSourceTrayId, -2, data:traysList);
-				def2.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)item.ItemPaperSizeId, -1, data:paperSizesList);
+				def2.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)item.ItemSourceTrayId, -2, traysList);
+				def2.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)item.ItemPaperSizeId, -1, paperSizesList);
 				def2.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)item.ItemColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
 				def2.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), item.ItemCustomText);
 				Pg_pg.FromList(def2);
@@ -83,13 +83,13 @@ namespace PrintConductor
 					// When a key is missing from the grid output, the application-wide setting is
 					// taken, except for paper size, which falls back to -2, and custom text, which
 					// falls back to empty.
-					item.ItemCopies = ini.GetInt("Weźźź4", "Weźźź2", window.App_Settings.PrintSettings.StartPrintCopies);
-					item.ItemDuplexMode = (DuplexMode)ini.GetInt("Weźźź4", "Weźźź5", (int)window.App_Settings.PrintSettings.DuplexMode);
-					item.ItemOrientation = (PageOrientation)ini.GetInt("Weźźź4", "Weźźź7", (int)window.App_Settings.PrintSettings.PageOrientation);
-					item.ItemPageRange = ini.GetString("Weźźź4", "Weźźź9", window.App_Settings.pageRange);
-					item.ItemSourceTrayId = (SourceTrayId)ini.GetInt("Weźźź4", "Weźźź3", (int)window.App_Settings.PrintSettings.SourceTrayId);
+					item.ItemCopies = ini.GetInt("Weźźź4", "Weźźź2", window.printProcessor.printerSettings.copies);
+					item.ItemDuplexMode = (DuplexMode)ini.GetInt("Weźźź4", "Weźźź5", (int)window.printProcessor.printerSettings.duplexMode);
+					item.ItemOrientation = (PageOrientation)ini.GetInt("Weźźź4", "Weźźź7", (int)window.printProcessor.printerSettings.pageOrientation);
+					item.ItemPageRange = ini.GetString("Weźźź4", "Weźźź9", window.printProcessor.pageRange);
+					item.ItemSourceTrayId = (SourceTrayId)ini.GetInt("Weźźź4", "Weźźź3", (int)window.printProcessor.printerSettings.sourceTrayId);
 					item.ItemPaperSizeId = (PaperSizeId)ini.GetInt("Weźźź4", "ljjjjj98", -2);
-					item.ItemColorMode = (PrinterColorMode)ini.GetInt("Weźźź4", "Weźźź1", (int)window.App_Settings.PrintSettings.ColorMode);
+					item.ItemColorMode = (PrinterColorMode)ini.GetInt("Weźźź4", "Weźźź1", (int)window.printProcessor.printerSettings.colorMode);
 					item.ItemCustomText = ini.GetString("Weźźź4", "Ñzz6", "");
 				}
 			}

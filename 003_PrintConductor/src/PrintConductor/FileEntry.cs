@@ -38,6 +38,11 @@ namespace PrintConductor
             get { return (this.ItemType == ListItemType.Pause); }
         }
         internal bool separateSettingsChanged;
+        /// <summary>
+        /// The file was made for this session only (a dropped mail attachment) and is deleted
+        /// with the session's temporary files.
+        /// </summary>
+        internal bool isTemporaryInCurrentSession;
         internal DateTime mailingDeliverytime;
         public string MailDeliveryTime_Display
         {
@@ -54,8 +59,8 @@ namespace PrintConductor
             if ((PagesCountBackgroundWorker?.IsBusy ?? false))
             {
                 MainWindow mw = Application.Current.MainWindow as MainWindow;
-                mw.printEngine.ForceCloseProcess();
-                mw.logger.Warning("Обновление списка файлов прервано");
+                mw.printProcessor.ForceCloseProcess();
+                mw.log.Warning("Обновление списка файлов прервано");
                 PagesCountBackgroundWorker.Abort();
                 PagesCountBackgroundWorker.Dispose();
                 PagesCountBackgroundWorker = null;
@@ -92,6 +97,9 @@ namespace PrintConductor
         {
             // The lock keeps counts from running side by side on the print engine, even if a
             // second worker was created after StopPagesActivity.
+            // The handler is attached once per count (Pages_Display), so it is taken off again here;
+            // otherwise every earlier row's count would run again with each new one.
+            ((AbortableBackgroundWorker)sender).DoWork -= PagesCountBackgroundWorker_DoWork;
             lock (PagesCountSyncObj)
             {
                 // If the window is no longer idle, no count is taken and no refresh is posted.
@@ -100,7 +108,7 @@ namespace PrintConductor
                     return;
                 }
                 int pagesCount;
-                ERetcode rc = mw.printEngine.GetPagesCount(Fullpath, Archive, out pagesCount, mw.processOptions, mw.printEngine.srcPwd);
+                ERetcode rc = mw.printProcessor.GetPagesCount(Fullpath, Archive, out pagesCount, mw.processOptions, mw.printProcessor.srcPwd);
                 switch (rc)
                 {
                     case ERetcode.rc_Ok:
@@ -116,7 +124,7 @@ namespace PrintConductor
                     default:
                         // -2 makes the row show "?" in red through Pages_Color.
                         pages = -2;
-                        mw.logger.Warning("Ошибка определения количества страниц в документе: \"" + Name + "\" - " + Func.GetErrorCodeString(rc) + ".");
+                        mw.log.Warning("Ошибка определения количества страниц в документе: \"" + Name + "\" - " + Func.GetErrorCodeString(rc) + ".");
                         break;
                 }
                 // This thread is the worker's, so the notification is sent to the UI dispatcher.
@@ -195,7 +203,7 @@ namespace PrintConductor
             fullpath = finfo.FullName;
             arch = "";
             ext = finfo.Extension.ToLowerInvariant();
-            var dscr = mw.printEngine.fileInfo.GetFileDescrByType(docType);
+            var dscr = mw.printProcessor.fileInfo.GetFileDescrByType(docType);
             type = dscr == null ? "" : dscr.name;
             _fsize = finfo.Length;
             size = Func.ByteSize2ShortString(_fsize);
@@ -224,7 +232,7 @@ namespace PrintConductor
             {
                 mailingDeliverytime = arcEntry.mailDeliveryTime.Value;
             }
-            var dscr = mw.printEngine.fileInfo.GetFileDescrByType(docType);
+            var dscr = mw.printProcessor.fileInfo.GetFileDescrByType(docType);
             type = dscr == null ? "" : dscr.name;
             _fsize = arcEntry.size;
             size = Func.ByteSize2ShortString(_fsize);
@@ -376,7 +384,7 @@ namespace PrintConductor
         /// </summary>
         public int ItemCopies
         {
-            get { return separateSettings?.copies ?? mw.printEngine.printerSettings.copies; }
+            get { return separateSettings?.copies ?? mw.printProcessor.printerSettings.copies; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.copies))
@@ -395,7 +403,7 @@ namespace PrintConductor
         public string ItemPageRange
         {
             // A page range of "0" means all pages, as ItemPageRange_Display shows.
-            get { return separateSettings?.pageRange ?? mw.printEngine.pageRange.ToString(); }
+            get { return separateSettings?.pageRange ?? mw.printProcessor.pageRange.ToString(); }
             set
             {
                 if (separateSettings == null || (value != separateSettings.pageRange))
@@ -421,7 +429,7 @@ namespace PrintConductor
 
         public SourceTrayId ItemSourceTrayId
         {
-            get { return separateSettings?.sourceTrayID ?? mw.printEngine.printerSettings.sourceTrayId; }
+            get { return separateSettings?.sourceTrayID ?? mw.printProcessor.printerSettings.sourceTrayId; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.sourceTrayID))
@@ -438,9 +446,9 @@ namespace PrintConductor
                 if (!this.IsPause) {
                     // A tray or size id that the current printer does not list is shown as an
                     // empty string rather than throwing.
-                    if (!mw.printEngine.printerSettings.GetPaperSources().ContainsKey((int)ItemSourceTrayId))
+                    if (!mw.printProcessor.printerSettings.GetPaperSources().ContainsKey((int)ItemSourceTrayId))
                         return "";
-                    return mw.printEngine.printerSettings.GetPaperSources()[(int)ItemSourceTrayId];
+                    return mw.printProcessor.printerSettings.GetPaperSources()[(int)ItemSourceTrayId];
                 } else
                     return null;
             }
@@ -448,7 +456,7 @@ namespace PrintConductor
 
         public PaperSizeId ItemPaperSizeId
         {
-            get { return separateSettings?.paperSizeID ?? mw.printEngine.printerSettings.paperSizeId; }
+            get { return separateSettings?.paperSizeID ?? mw.printProcessor.printerSettings.paperSizeId; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.paperSizeID))
@@ -463,9 +471,9 @@ namespace PrintConductor
         {
             get {
                 if (!this.IsPause) {
-                    if (!mw.printEngine.printerSettings.GetPaperSizes().ContainsKey((int)ItemPaperSizeId))
+                    if (!mw.printProcessor.printerSettings.GetPaperSizes().ContainsKey((int)ItemPaperSizeId))
                         return "";
-                    return mw.printEngine.printerSettings.GetPaperSizes()[(int)ItemPaperSizeId];
+                    return mw.printProcessor.printerSettings.GetPaperSizes()[(int)ItemPaperSizeId];
                 } else
                     return null;
             }
@@ -473,7 +481,7 @@ namespace PrintConductor
 
         public DuplexMode ItemDuplexMode
         {
-            get { return separateSettings?.duplexMode ?? mw.printEngine.printerSettings.duplexMode; }
+            get { return separateSettings?.duplexMode ?? mw.printProcessor.printerSettings.duplexMode; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.duplexMode))
@@ -491,7 +499,7 @@ namespace PrintConductor
 
         public PageOrientation ItemOrientation
         {
-            get { return separateSettings?.pageOrientation ?? mw.printEngine.printerSettings.pageOrientation; }
+            get { return separateSettings?.pageOrientation ?? mw.printProcessor.printerSettings.pageOrientation; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.pageOrientation))
@@ -509,7 +517,7 @@ namespace PrintConductor
 
         public PrinterColorMode ItemColorMode
         {
-            get { return separateSettings?.colorMode ?? mw.printEngine.printerSettings.colorMode; }
+            get { return separateSettings?.colorMode ?? mw.printProcessor.printerSettings.colorMode; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.colorMode))

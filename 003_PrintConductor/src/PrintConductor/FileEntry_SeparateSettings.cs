@@ -26,13 +26,13 @@ namespace PrintConductor
         public FileEntry_SeparateSettings()
         {
             MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
-            copies = mainWindow.printerOptions.printerSettings.copies;
-            pageRange = mainWindow.printerOptions.pageRange;
-            sourceTrayID = mainWindow.printerOptions.printerSettings.sourceTrayID;
-            paperSizeID = mainWindow.printerOptions.printerSettings.paperSizeID;
-            duplexMode = mainWindow.printerOptions.printerSettings.duplexMode;
-            pageOrientation = mainWindow.printerOptions.printerSettings.pageOrientation;
-            colorMode = mainWindow.printerOptions.printerSettings.colorMode;
+            copies = mainWindow.printProcessor.printerSettings.copies;
+            pageRange = mainWindow.printProcessor.pageRange;
+            sourceTrayID = mainWindow.printProcessor.printerSettings.sourceTrayId;
+            paperSizeID = mainWindow.printProcessor.printerSettings.paperSizeId;
+            duplexMode = mainWindow.printProcessor.printerSettings.duplexMode;
+            pageOrientation = mainWindow.printProcessor.printerSettings.pageOrientation;
+            colorMode = mainWindow.printProcessor.printerSettings.colorMode;
             // Null means no custom text; AddToIniFile then writes no CustomText key.
             customText = null;
         }

@@ -48,6 +48,17 @@ namespace PrintConductor
             return loaded;
         }
 
+        /// <summary>
+        /// Re-reads the file without pushing its values into the window, for the settings dialog,
+        /// which edits a copy and applies it only on OK.
+        /// </summary>
+        public bool Reload()
+        {
+            Clear();
+
+            return LoadFromFile(FilePath);
+        }
+
         public override bool Load()
         {
             Clear();
@@ -75,9 +86,9 @@ namespace PrintConductor
             if (_window == null)
                 _window                         = _app.MainWindow as MainWindow;
 
-            _window.communicatorSettings.LoadCommunicatorSetting(this, PrintCommon.Constants.Sections.Communicator, loaded);
-            _window.communicatorSettings.LoadConvertSetting(this, PrintCommon.Constants.Sections.Converter);
-            _window.communicatorSettings.LoadPrintSetting(this, PrintCommon.Constants.Sections.Printer);
+            _window.printProcessor.LoadCommunicatorSetting(this, PrintCommon.Constants.Sections.Communicator, loaded);
+            _window.printProcessor.LoadConvertSetting(this, PrintCommon.Constants.Sections.Converter);
+            _window.printProcessor.LoadPrintSetting(this, PrintCommon.Constants.Sections.Printer);
 
             _window.newestPrinter               = GetBool(PrintCommon.Constants.Sections.Printer, Constants.NewestPrinter, false);
 
@@ -98,11 +109,11 @@ namespace PrintConductor
 
             _window.forceWatchDirs              = GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ForceWatchDirs, true);
 
-            _window.logHelper.UniqueContent     = GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, true);
+            _window.log.UniqueContent     = GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, true);
 
             // Default 3 is cast straight to Logger.Verbosity; the editor below uses the same
             // default, so both must change together.
-            _window.logger.VerbosityLevel       = (Logger.Verbosity)GetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, 3);
+            _window.log.VerbosityLevel       = (Logger.Verbosity)GetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, 3);
 
             // With no stored language the current UI culture's two-letter code is used, for
             // example "en" on an English system.
@@ -126,7 +137,7 @@ namespace PrintConductor
             }
             }
 
-            _window.communicatorSettings.LoadAdditionalSettings(this);
+            _window.printProcessor.LoadAdditionalSettings(this);
         }
 
         /// <summary>
@@ -145,11 +156,11 @@ namespace PrintConductor
             // The defaults target all users unless the app runs from temp directories, in which
             // case they go to the per-user folder. Setting _window here is required because
             // LoadImpl on the new instance would otherwise take the app's main window.
-            var res                         = new IniSettings((Application.Current as App).installInfo.IsRunningFromTempDirs() == false) {_window = p_mw};
+            var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = p_mw};
 
-            res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.communicatorSettings.settings.PrinterName);
-            if (_window.communicatorSettings.settings.GetPrinterSettings() != null)
-                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.communicatorSettings.settings.GetPrinterSettings());
+            res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.printerSettings.PrinterName);
+            if (_window.printProcessor.printerSettings.GetPrinterSettings() != null)
+                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.printerSettings.GetPrinterSettings());
 
             res.SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, InstallationHelper.CurrentCultureName());
             // Passing false makes LoadImpl treat this as a fresh install, so an empty skip-mask
@@ -184,10 +195,10 @@ namespace PrintConductor
             // the clones after Clear() would lose both sections.
             Clear();
 
-            _window.communicatorSettings.SaveCommunicatorSetting(this, PrintCommon.Constants.Sections.Communicator);
+            _window.printProcessor.SaveCommunicatorSetting(this, PrintCommon.Constants.Sections.Communicator);
 
-            _window.communicatorSettings.SaveConvertSetting(this, PrintCommon.Constants.Sections.Converter);
-            _window.communicatorSettings.SavePrintSetting(this, PrintCommon.Constants.Sections.Printer);
+            _window.printProcessor.SaveConvertSetting(this, PrintCommon.Constants.Sections.Converter);
+            _window.printProcessor.SavePrintSetting(this, PrintCommon.Constants.Sections.Printer);
             SetBool(PrintCommon.Constants.Sections.Printer, Constants.NewestPrinter, _window.newestPrinter);
 
             SetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.SafePrintMode, _window.safePrintModeEnabled);
@@ -202,15 +213,15 @@ namespace PrintConductor
 
             SetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ForceWatchDirs, _window.forceWatchDirs);
 
-            SetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, _window.logHelper.UniqueContent);
+            SetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, _window.log.UniqueContent);
 
             SetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ToggleStartOnSystemBoot, (int)_window.toggleStartOnSystemBootState);
             SetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask, _window.skipFilesMask);
-            SetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, (int)_window.logger.VerbosityLevel);
+            SetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, (int)_window.log.VerbosityLevel);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, _app.language);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, _window.reportServer);
 
-            _window.communicatorSettings.SaveAdditionalSettings(this);
+            _window.printProcessor.SaveAdditionalSettings(this);
 
             Add(oldActions, true);
             Add(oldHttpHeaders, true);
@@ -249,12 +260,12 @@ namespace PrintConductor
         {
             var list                            = new PropertyItemList();
 
-            _window.communicatorSettings.CreateUIFromIni(list, in from);
+            _window.printProcessor.CreateUIFromIni(list, in from);
 
             // communication
             list.AddSeparator(PrintCommon.Constants.Sections.Communicator);
-            _window.communicatorSettings.CreateUIFromIniAdditional(list, in from);
-            _window.communicatorSettings.settings.CreateUIFromIni(list, in from);
+            _window.printProcessor.CreateUIFromIniAdditional(list, in from);
+            _window.printProcessor.printerSettings.CreateUIFromIni(list, in from);
 
             // system
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, _("Show system (Windows debugger outputs) in the log"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, false));
@@ -270,10 +281,10 @@ namespace PrintConductor
                 boolem.Text                 = "    " + boolem.Text;
             }
 
-            list.AddListBox(null, PrintCommon.Constants.Sections.General, Constants.Actions, _("[localization:Actions] that may be launched when... Optional. Value format is: password|arguments|file|hidden yes no|foldersToWatch,to,read|default yes no|workDir [, ...]"), from.GetString(PrintCommon.Constants.Sections.General, Constants.Actions, Constants.DefaultActions), _window.communicatorSettings.GetAppTaskNames()?.ToList());
-            list.AddListBox(null, PrintCommon.Constants.Sections.General, Constants.HttpHeaders, _("Optionally supply [localization:HTTP] headers to diagnose filters, or, for scripting. Value format is: HEADER|[,VALUE]. To clear header supply only HEADER|"), from.GetString(PrintCommon.Constants.Sections.General, Constants.HttpHeaders, Constants.DefaultHttpHeaders), _window.communicatorSettings.GetAppTaskNames()?.ToList());
+            list.AddListBox(null, PrintCommon.Constants.Sections.General, Constants.Actions, _("[localization:Actions] that may be launched when... Optional. Value format is: password|arguments|file|hidden yes no|foldersToWatch,to,read|default yes no|workDir [, ...]"), from.GetString(PrintCommon.Constants.Sections.General, Constants.Actions, Constants.DefaultActions), _window.printProcessor.GetAppTaskNames()?.ToList());
+            list.AddListBox(null, PrintCommon.Constants.Sections.General, Constants.HttpHeaders, _("Optionally supply [localization:HTTP] headers to diagnose filters, or, for scripting. Value format is: HEADER|[,VALUE]. To clear header supply only HEADER|"), from.GetString(PrintCommon.Constants.Sections.General, Constants.HttpHeaders, Constants.DefaultHttpHeaders), _window.printProcessor.GetAppTaskNames()?.ToList());
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, _("Tells to use this instance log, if it is already in use - redirects to a unique path"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.UniqueLog, true));
-            list.AddFolderPicker(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, _("[localization:HTTP] [localization:server] to use for error and event reporting."), from.GetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, Constants.DefaultHTTPServer), _window.ToReportServerUrl);
+            list.AddFolderPicker(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, _("[localization:HTTP] [localization:server] to use for error and event reporting."), from.GetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, Constants.DefaultHTTPServer), _window.Macro);
             list.AddTextEditorPicker(null, PrintCommon.Constants.Sections.General, Constants.SkipFilesMask, _("File masks to skip during printing - supports [localization:Wildcards]"), from.GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask));
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.CheckForNewVersions, _("Check for new versions of PrintConductor via TXT (remote plain text file) or HTTP (remote website or server HTTP POST; cron child example supplied)"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.CheckForNewVersions, false));
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.PrivacyMode, _("Increases your anonymity. After clearing the list of any content we can not longer identify who printed what"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.PrivacyMode, false));

@@ -162,7 +162,7 @@ namespace PrintConductor
                 // This must run before the registry writes below, because
                 // GetCurrentMicrosoftPDFPrinter reads the same CurrentUser value that is then
                 // overwritten with its result.
-                ap.defaultPDFPrinterX64 = GetCurrentMicrosoftPDFPrinter();
+                string defaultPDFPrinterX64 = GetCurrentMicrosoftPDFPrinter();
 
                 iniSettings.FirstSave();
 
@@ -180,7 +180,7 @@ namespace PrintConductor
                 }
                 // Registry.SetValue takes a full key name, so the hive's ToString() (its name) is
                 // joined with the subkey path, and the key is created if it is absent.
-                Registry.SetValue(Registry.CurrentUser + @"\" + regPath, "Product", ap.defaultPDFPrinterX64);
+                Registry.SetValue(Registry.CurrentUser + @"\" + regPath, "Product", defaultPDFPrinterX64);
 
                 using (RegistryKey rk = Registry.LocalMachine.OpenSubKey(regPath, true))
                 {
@@ -189,7 +189,7 @@ namespace PrintConductor
                 }
                 // Writing under LocalMachine normally needs elevated rights; a failure here is
                 // caught below.
-                Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "Product", ap.defaultPDFPrinterX64);
+                Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "Product", defaultPDFPrinterX64);
                 Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "SN", Serial);
 
 
@@ -231,7 +231,8 @@ namespace PrintConductor
             iinfo.appEdition |= (ulong)Ed1Selected;
             iinfo.appEdition |= (ulong)Ed2Selected << 2;
 
-            if (ap.keys.Any(x => x.Contains("aPDF")))
+            // App keeps its arguments lowercased, so the key is matched without regard to case.
+            if (ap.args.Any(x => x.IndexOf("aPDF", StringComparison.OrdinalIgnoreCase) >= 0))
                 ini.SetLong("Settings", "CfgFlags", 1);
         }
 
@@ -250,7 +251,7 @@ namespace PrintConductor
             }
 
             // When the key is absent, the default is 0; OnSave_InstallInfoData writes 1 only when
-            // some entry in ap.keys contains "aPDF".
+            // some entry in ap.args contains "aPDF".
             cfgFlags = (ulong)iniFile.GetLong("Settings", "CfgFlags", 0, 0);
 
             // appEdition packs two 2-bit fields: bits 0-1 hold Ed1Selected and bits 2-3 hold

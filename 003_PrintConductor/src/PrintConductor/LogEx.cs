@@ -23,6 +23,16 @@ namespace PrintConductor
         }
 
         /// <summary>
+        /// The "UniqueLog" setting: when the log file is already in use, a new file with a unique
+        /// name is made; otherwise the session appends to it.
+        /// </summary>
+        public bool UniqueContent
+        {
+            get { return DupFilenameMode == DuplicateFilenameMode.MakeNewLogUnique; }
+            set { DupFilenameMode = value ? DuplicateFilenameMode.MakeNewLogUnique : DuplicateFilenameMode.AppendToExistingLog; }
+        }
+
+        /// <summary>
         /// Opens the session log (a new file each session) and writes its header. A log that is
         /// already open stays as it is.
         /// </summary>

@@ -55,7 +55,7 @@ namespace PrintConductor
             {
                 return false;
             }
-            if (Utils.OSVersionInfo.VersionNumber >= 11)
+            if (Utils.OSVersionInfo.VersionNumber >= Utils.OSVersionInfo.WinVersion.WinVista)
             {
                 (Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
             }
@@ -76,13 +76,13 @@ namespace PrintConductor
             // A report kind not listed here leaves b false, so no dialog is shown.
             switch (_mwnd.sendPagesReport)
             {
-                case MainWindow.SendPagesReportKind.Summary:
+                case MainWindow.LogSummary.Summary:
                     b = GenerateEstimationReport_PrintFiles_Summary(out _html);
                     break;
-                case MainWindow.SendPagesReportKind.SummaryWithoutPages:
+                case MainWindow.LogSummary.SummaryWithoutPages:
                     b = GenerateEstimationReport_PrintFiles_SummaryWithoutPages(out _html);
                     break;
-                case MainWindow.SendPagesReportKind.PerFolder:
+                case MainWindow.LogSummary.PerFolder:
                     b = GenerateEstimationReport_PrintFiles_PerFolder(out _html);
                     break;
             }
@@ -90,7 +90,7 @@ namespace PrintConductor
             {
                 return;
             }
-            if (Utils.OSVersionInfo.VersionNumber >= 11)
+            if (Utils.OSVersionInfo.VersionNumber >= Utils.OSVersionInfo.WinVersion.WinVista)
             {
                 (Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.ResizeableDialog);
             }
@@ -132,15 +132,15 @@ namespace PrintConductor
             {
                 // A fresh unique folder under the temp path keeps the intermediate HTML apart from
                 // earlier reports. It also lets the HTML carry the base name chosen for the PDF.
-                fnHtml = Func.GetUniqueFolder(_mwnd._pc.TempFolderPath, "report", true) + @"\" + Path.GetFileNameWithoutExtension(sfd.FileName) + ".html";
+                fnHtml = Func.GetUniqueFolder(_mwnd.printProcessor.TempFolderPath, "report", true) + @"\" + Path.GetFileNameWithoutExtension(sfd.FileName) + ".html";
                 LongFile.WriteAllText(fnHtml, _html, System.Text.Encoding.UTF8);
                 // Forces overwrite so a file already at the chosen path is replaced. This changes
                 // the shared setting on _pc, which stays set after the dialog closes.
-                _mwnd._pc.existingFileActions = ExistingFileMode.Overwrite;
+                _mwnd.printProcessor.existingFileActions = ExistingFileMode.Overwrite;
                 // The output folder is the chosen file's directory. Only the directory is passed,
                 // and the message below builds the PDF path from the chosen base name.
-                ERetcode ret = _mwnd._pc.ConvertFile(fnHtml, null, Path.GetDirectoryName(sfd.FileName), FileType.Pdf, out IniFile _, null);
-                if (ret == ERetcode.OK)
+                ERetcode ret = _mwnd.printProcessor.ConvertFile(fnHtml, null, Path.GetDirectoryName(sfd.FileName), FileType.Pdf, out IniFile _, null);
+                if (ret == ERetcode.rc_Ok)
                 {
                     fnPdf = Path.GetDirectoryName(sfd.FileName) + @"\" + Path.GetFileNameWithoutExtension(sfd.FileName) + ".pdf";
                     StyledMessageBox.Show("Report sucessfully saved to file " + fnPdf + ".", "Report", StyledMessageBox.ButtonKind.OK, MessageBoxImage.Information);
@@ -223,16 +223,16 @@ namespace PrintConductor
                     int pbw = 0, pcolor = 0;
 
                     // A per-file separateSettings overrides the global copy count for this file.
-                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd._pc.printSettings.Copies;
+                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd.printProcessor.printerSettings.copies;
                     if (_allPagesForCopy)
                     {
                         // A printer counts as black-and-white only in AsInPrinter mode and only
                         // when the device's default page settings report no colour.
-                        bool printerIsBW = _mwnd._pc.printSettings.ColorMode == PrinterColorMode.AsInPrinter && !_mwnd._pc.printSettings.PrinterDevice.DefaultPageSettings.Color;
+                        bool printerIsBW = _mwnd.printProcessor.printerSettings.colorMode == PrinterColorMode.AsInPrinter && !_mwnd.printProcessor.printerSettings.PrinterDevice.DefaultPageSettings.Color;
                         bool printAsBW = false;
                         if (fe.separateSettings == null)
                         {
-                            if (_mwnd._pc.printSettings.ColorMode == PrinterColorMode.Grayscale || printerIsBW)
+                            if (_mwnd.printProcessor.printerSettings.colorMode == PrinterColorMode.Grayscale || printerIsBW)
                             {
                                 printAsBW = true;
                             }
@@ -257,9 +257,9 @@ namespace PrintConductor
                             }
                             else
                             {
-                                if (_mwnd._pc.GetPagesCount(fe.Fullpath, fe.Archive, out pages,
-                                                           _mwnd.mwndOpt.fileTypeSettingsDict,
-                                                           _mwnd._pc.srcPwd) == ERetcode.OK)
+                                if (_mwnd.printProcessor.GetPagesCount(fe.Fullpath, fe.Archive, out pages,
+                                                           _mwnd.processOptions,
+                                                           _mwnd.printProcessor.srcPwd) == ERetcode.rc_Ok)
                                 {
                                     fe.pages = pages;
                                 }
@@ -277,10 +277,10 @@ namespace PrintConductor
                         }
                         else
                         {
-                            if (_mwnd._pc.GetColorBWPagesCount(fe.Fullpath, fe.Archive,
+                            if (_mwnd.printProcessor.GetColorBWPagesCount(fe.Fullpath, fe.Archive,
                                                               out pages, out pbw, out pcolor,
-                                                              _mwnd.mwndOpt.fileTypeSettingsDict,
-                                                              _mwnd._pc.srcPwd) == ERetcode.OK)
+                                                              _mwnd.processOptions,
+                                                              _mwnd.printProcessor.srcPwd) == ERetcode.rc_Ok)
                             {
                                 fe.pages = pages;
                             }
@@ -311,9 +311,9 @@ namespace PrintConductor
                             }
                             else
                             {
-                                if (_mwnd._pc.GetPagesCount(fe.Fullpath, fe.Archive, out pages,
-                                                           _mwnd.mwndOpt.fileTypeSettingsDict,
-                                                           _mwnd._pc.srcPwd) == ERetcode.OK)
+                                if (_mwnd.printProcessor.GetPagesCount(fe.Fullpath, fe.Archive, out pages,
+                                                           _mwnd.processOptions,
+                                                           _mwnd.printProcessor.srcPwd) == ERetcode.rc_Ok)
                                 {
                                     fe.pages = pages;
                                 }
@@ -327,9 +327,9 @@ namespace PrintConductor
                     }
 
                     //add cover page counting if needed
-                    if (_mwnd._pc.PrintCoverPage)
+                    if (_mwnd.printProcessor.PrintCoverPage)
                     {
-                        if (_mwnd._pc.printSettings.CoverSheetCopies == 0)
+                        if (_mwnd.printProcessor.printerSettings.CoverSheetCopies == 0)
                         {
                             pages++; pbw++;
                         }
@@ -373,7 +373,7 @@ namespace PrintConductor
                 int totalFiles = 0;
                 foreach (var kvp in TotalPagesByType)
                 {
-                    retHtml = retHtml + @"<tr><td>" + _mwnd._pc.fileInfo.GetFileDescrByType(kvp.Key).name +
+                    retHtml = retHtml + @"<tr><td>" + _mwnd.printProcessor.fileInfo.GetFileDescrByType(kvp.Key).name +
                         @"</td> <td style=""background: white; border-left: none; border-top: 2px solid #000000; border-bottom: none; border-right: none; width: 80%;"">" +
                         string.Format("{0}", kvp.Value.Item1) + "</td></tr>";
                     totalFiles += kvp.Value.Item1;
@@ -424,7 +424,7 @@ namespace PrintConductor
                     string fn;
                     // Files under the temp folder are listed by file name only; any other path is
                     // shown in full.
-                    if (item.Item1.StartsWith(_mwnd._pc.TempFolderPath))
+                    if (item.Item1.StartsWith(_mwnd.printProcessor.TempFolderPath))
                     {
                         fn = LongPath.GetFileName(item.Item1);
                     }
@@ -450,7 +450,7 @@ namespace PrintConductor
                 int totalFiles = 0;
                 foreach (var kvp in TotalPagesByType)
                 {
-                    retHtml = retHtml + @"<tr><td>" + _mwnd._pc.fileInfo.GetFileDescrByType(kvp.Key).name +
+                    retHtml = retHtml + @"<tr><td>" + _mwnd.printProcessor.fileInfo.GetFileDescrByType(kvp.Key).name +
                         @"</td> <td style=""background: white; border-left: none; border-top: 2px solid #000000; border-bottom: none; border-right: none; width: 80%;"">" +
                         string.Format("{0}", kvp.Value.Item1) + "</td></tr>";
                     totalFiles += kvp.Value.Item1;
@@ -499,7 +499,7 @@ namespace PrintConductor
                 foreach (var item in _totalPages)
                 {
                     string fn;
-                    if (item.Item1.StartsWith(_mwnd._pc.TempFolderPath))
+                    if (item.Item1.StartsWith(_mwnd.printProcessor.TempFolderPath))
                     {
                         fn = LongPath.GetFileName(item.Item1);
                     }
@@ -519,7 +519,7 @@ namespace PrintConductor
                 int totalFiles = 0;
                 foreach (var kvp in TotalPagesByType)
                 {
-                    retHtml = retHtml + @"<tr><td>" + _mwnd._pc.fileInfo.GetFileDescrByType(kvp.Key).name +
+                    retHtml = retHtml + @"<tr><td>" + _mwnd.printProcessor.fileInfo.GetFileDescrByType(kvp.Key).name +
                         @"</td> <td style=""background: white; border-left: none; border-top: 2px solid #000000; border-bottom: none; border-right: none; width: 80%;"">" +
                         string.Format("{0}", kvp.Value.Item1) + "</td></tr>";
                     totalFiles += kvp.Value.Item1;

@@ -60,7 +60,7 @@ namespace PrintConductor
 				Utils.LocalizedEnums.NamesOf<Utils.ReversePrintOrderMode>(Utils.LocalizedEnums.GetNameOf_ReversePrintOrderMode));
 
 			category = T.@_("$ZATECORD$_PaperSettings", "");
-			var paperSizes = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.thisApp.printerInfo.GetPaperListWithNames(), null);
+			var paperSizes = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.app.printerInfo.GetPaperListWithNames(), null);
 			list.AddListBox(category, "$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSize",
 				T.@_("$ZATECORD$_PaperSizeText", ""),
 				from.GetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSize", -1, 0), -1,
@@ -138,10 +138,10 @@ namespace PrintConductor
 				from.GetStringList("$ZATECORD$_Settings", "$ZATECORD$_AttachmentsExclude", null));
 
 			category = T.@_("$ZATECORD$_PaperTrays", "");
-			var trays = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.thisApp.printerInfo.GetTrayListWithNames(), null);
+			var trays = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.app.printerInfo.GetTrayListWithNames(), null);
 			// Passing -3 leaves that key out of this tray list, matching the skipNonPS filter on
 			// the Common tab.
-			var traysWithoutPageSizeBased = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.thisApp.printerInfo.GetTrayListWithNames(), -3);
+			var traysWithoutPageSizeBased = Utils.Controls.Tp_DataStructExtender.ToTupleList(_mainWin.app.printerInfo.GetTrayListWithNames(), -3);
 			list.AddListBox(category, "$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSourceTrayId",
 				T.@_("$ZATECORD$_PaperSourceTrayIdText", ""),
 				from.GetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSourceTrayId", -2, 0), -2,
@@ -189,11 +189,11 @@ namespace PrintConductor
 			list.AddListBox(category, "$ZATECORD$_Common", "$ZATECORD$_CoverPageName",
 				T.@_("$ZATECORD$_CoverPageNameText", ""),
 				from.GetString("$ZATECORD$_Common", "$ZATECORD$_CoverPageName", "$ZATECORD$_Default", 0),
-				_mainWin.thisApp.GetCoverPageList()?.ToList());
+				_mainWin.app.GetCoverPageList()?.ToList());
 			list.AddListBox(category, "$ZATECORD$_Common", "$ZATECORD$_ReportPageName",
 				T.@_("$ZATECORD$_ReportPageNameText", ""),
 				from.GetString("$ZATECORD$_Common", "$ZATECORD$_ReportPageName", "$ZATECORD$_DefaultReportPage", 0),
-				_mainWin.thisApp.GetCoverPageList().ToList());
+				_mainWin.app.GetCoverPageList().ToList());
 
 			category = "$ZATECORD$_Layout";
 			list.AddBool(category, "$ZATECORD$_LayoutSettings", "$ZATECORD$_LayoutOption",
@@ -357,7 +357,7 @@ namespace PrintConductor
 			list.AddFolderPicker(category, "$ZATECORD$_Common", "$ZATECORD$_OutputFolder",
 				T.@_("$ZATECORD$_OutputFolderText", ""),
 				from.GetString("$ZATECORD$_Common", "$ZATECORD$_OutputFolder", "$ZATECORD$_DefaultOutputFolder", 0),
-				_mainWin.ExpandFolderPath);
+				_mainWin.Macro);
 			list.AddPasswordListPicker(category, "$ZATECORD$_Settings", "$ZATECORD$_Passwords",
 				T.@_("$ZATECORD$_PasswordsText", ""),
 				from.GetStringList("$ZATECORD$_Settings", "$ZATECORD$_Passwords", null));
@@ -455,7 +455,7 @@ namespace PrintConductor
 				if (name.Length >= 12)
 				{
 					var extension = name.Substring(10);
-					if (_mainWin.thisApp.fileInfo.GetFileType("." + extension, out Utils.FileType fileType, false) == 0)
+					if (_mainWin.app.fileInfo.GetFileType("." + extension, out Utils.FileType fileType, false) == 0)
 					{
 						var helperId = from.GetEnum<Utils.HelperId>("$ZATECORD$_GeneralSettings", name, Utils.HelperId.Unknown, 0);
 						if (helperId != Utils.HelperId.Unknown)
@@ -465,7 +465,7 @@ namespace PrintConductor
 					}
 				}
 			});
-			foreach (var presetKvp in _mainWin.thisApp.GetFilePresets())
+			foreach (var presetKvp in _mainWin.app.GetFilePresets())
 			{
 				var presets = presetKvp.Value;
 				if (primaryHelpers.ContainsKey(presetKvp.Key))
@@ -565,10 +565,10 @@ namespace PrintConductor
 		/// </summary>
 		private void OnWorker_DoWork(object sender, System.ComponentModel.DoWorkEventArgs e)
 		{
-			_mainWin.thisApp.printerInfo.Refresh();
-			_mainWin.iniFile.Reload();
-			_settings = _mainWin.iniFile.Clone(null);
-			_install = _mainWin.iniFile.GetInstallTimeDefaultIni(_mainWin);
+			_mainWin.app.printerInfo.Refresh();
+			_mainWin.settings.Reload();
+			_settings = _mainWin.settings.Clone(null);
+			_install = _mainWin.settings.GetInstallTimeDefaultIni(_mainWin);
 			// ContextIdle delays the control fill until the window has finished its pending layout
 			// and input work, so the busy indicator is drawn first.
 			Dispatcher.BeginInvoke(new Action(Dispatcher_Invoke), System.Windows.Threading.DispatcherPriority.ContextIdle, null);
@@ -673,7 +673,7 @@ namespace PrintConductor
 			Utils.Localization.T.Enabled = true;
 			save_from_controls(Tab_cnt.SelectedIndex);
 			_mainWin.SetNewConfig(_settings.ToString());
-			_mainWin.iniFile.Save();
+			_mainWin.settings.Save();
 			_mainWin.FinalizeIni();
 			DialogResult = true;
 			Close();
@@ -692,7 +692,7 @@ namespace PrintConductor
 			try
 			{
 				SettingsFormcomboBox.Items.Clear();
-				var dict = new Dictionary<int, string>(_mainWin.thisApp.printerInfo.GetTrayListWithNames());
+				var dict = new Dictionary<int, string>(_mainWin.app.printerInfo.GetTrayListWithNames());
 				// When skipNonPS is true, key -3 is left out of the Common tab tray list.
 				if (skipNonPS && dict.ContainsKey(-3))
 					dict.Remove(-3);
@@ -762,7 +762,7 @@ namespace PrintConductor
 			try
 			{
 				SettingsFormcomboBox.Items.Clear();
-				var list = _mainWin.thisApp.GetCoverPageList();
+				var list = _mainWin.app.GetCoverPageList();
 				if (list.IsNullOrEmpty()) return;
 				var index = 0;
 				foreach (var item in list)
@@ -857,8 +857,8 @@ namespace PrintConductor
 		}
 
 		/// <summary>
-		/// Maps a tab's x:Name to the index used by save_from_controls. Any name that is not listed
-		/// gives 0, so those controls are exported as the Common tab.
+		/// Maps a tab to the index used by save_from_controls. A tab whose name is not listed gives
+		/// its position in Tab_cnt, which is the same order.
 		/// </summary>
 		private int to_int(TabItem Tabitem)
 		{
@@ -869,7 +869,7 @@ namespace PrintConductor
 				case "$ZATECORD$_PrintEngine_tab": return 2;
 				case "$ZATECORD$_FileExtensionAliases_tab": return 3;
 			}
-			return 0;
+			return Math.Max(0, Tab_cnt.Items.IndexOf(Tabitem));
 		}
 	}
 }

@@ -20,8 +20,8 @@ namespace PrintConductor {
     MainWindow m;
     public int printedOk = 0;
     public TimeSpan timeSpent;
-    internal List<Tuple<string, FileType, int>> mStat_Ok_Types;
-    internal List<Tuple<string, ERetcode>> mStat_Err_Types;
+    internal List<Tuple<string, FileType, int>> printedFiles;
+    internal List<Tuple<string, ERetcode>> printErrors;
 
     public StatistisSuccess() {
       (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
@@ -58,8 +58,8 @@ namespace PrintConductor {
     private void ShowStat_Click(object sender, RoutedEventArgs e) {
       PrintEstimationDialog printEstimationDialog = new PrintEstimationDialog() {
         Owner = this,
-        statTypes = mStat_Ok_Types,
-        statErr = mStat_Err_Types
+        _totalPages = printedFiles,
+        _errorList = printErrors
       };
       printEstimationDialog.ShowDetailedReport();
     }
@@ -71,8 +71,8 @@ namespace PrintConductor {
     MainWindow m;
     public int printedOk = 0;
     public int printedErr = 0;
-    internal List<Tuple<string, FileType, int>> mStat_Ok_Types;
-    internal List<Tuple<string, ERetcode>> mStat_Err_Types;
+    internal List<Tuple<string, FileType, int>> printedFiles;
+    internal List<Tuple<string, ERetcode>> printErrors;
     
     public StatisticError() {
       (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
@@ -106,8 +106,8 @@ namespace PrintConductor {
     private void ShowStat_Click(object sender, RoutedEventArgs e) {
       PrintEstimationDialog printEstimationDialog = new PrintEstimationDialog() {
         Owner = this,
-        statTypes = mStat_Ok_Types,
-        statErr = mStat_Err_Types
+        _totalPages = printedFiles,
+        _errorList = printErrors
       };
       printEstimationDialog.ShowDetailedReport();
     }
@@ -117,7 +117,7 @@ namespace PrintConductor {
       ERetcode rv = SendReport(EMail_edt.Text, "");
       // On failure the dialog stays open so the user can fix the address and retry; the checkbox
       // setting is not saved.
-      if (rv != ERetcode.rc_OK) {
+      if (rv != ERetcode.rc_Ok) {
         _= StyledMessageBox.Show(string.Format(T._("Report sending failed with error {0} !"), Func.GetErrorCodeString(rv)), T._("ERROR!"), StyledMessageBox.ButtonKind.OK, MessageBoxImage.Asterisk);
         return;
       }
@@ -131,14 +131,14 @@ namespace PrintConductor {
     /// If the copy fails, nothing is sent and rc_CantCreateFile is returned.
     /// </summary>
     private ERetcode SendReport(string email, string descrLog) {
-      m.mLog.Log("Sending performance report to developer:");
-      if (!email.IsNullOrEmpty()) m.mLog.Log("Email:\t" + email + "\r\n");
-      if (!descrLog.IsNullOrEmpty()) m.mLog.Log("Description:\t" + descrLog + "\r\n\r\n");
-      string f = Func.GetUniqueFilepath(m.m_TempFolders.TempFolderPath, "PreportCopy_", ".log");
+      m.log.Log("Sending performance report to developer:");
+      if (!email.IsNullOrEmpty()) m.log.Log("Email:\t" + email + "\r\n");
+      if (!descrLog.IsNullOrEmpty()) m.log.Log("Description:\t" + descrLog + "\r\n\r\n");
+      string f = Func.GetUniqueFilepath(m.printProcessor.TempFolderPath, "PreportCopy_", ".log");
       ERetcode rv = ERetcode.rc_CantCreateFile;
-      if (m.mLog.CopyTo(f)) {
-        rv = ZenbeZoReport.PostToHTTP(f, "203.0.113.10", "/PerformanceReport", 7, 0);
-        m.mLog.Log("Report was sent with result: " + Func.GetErrorCodeString(rv) + "\r\n");
+      if (m.log.CopyTo(f)) {
+        rv = ZenbeZoReport.PostToHTTP(f, m.reportServer, "/PerformanceReport", 7, 0);
+        m.log.Log("Report was sent with result: " + Func.GetErrorCodeString(rv) + "\r\n");
       }
       return rv;
     }

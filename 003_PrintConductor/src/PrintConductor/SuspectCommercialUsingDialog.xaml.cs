@@ -39,7 +39,7 @@ namespace PrintConductor
             InitializeComponent();
 
             // The free-use limit shown in this message is a fixed number.
-            Text0_txt.Text = string.Format(Localization.T._("You have used the application for free up to {0} times.", ""), 300);
+            Text0_txt.Text = string.Format(Utils.Localization.T._("You have used the application for free up to {0} times.", ""), 300);
         }
 
         #endregion
@@ -56,7 +56,7 @@ namespace PrintConductor
                 closeButton.Visibility = Visibility.Collapsed;
             }
 
-            continueButtonContentText = Localization.T._("Continue free", "");
+            continueButtonContentText = Utils.Localization.T._("Continue free", "");
             // Counts under 100 round down to 0, and 0 is replaced by 100 so the message never
             // offers zero licences; for example, 350 gives 300 and 50 gives 100.
             globalCounterTemp = RoundDownToHundreds(globalCounter);
@@ -65,8 +65,8 @@ namespace PrintConductor
                 globalCounterTemp = 100;
             }
 
-            Text1_txt.Text = string.Format(Localization.T._("Please {0}order {1} more licenses{2} to continue trial usage and get {3} more print counts.", ""),
-                                            "<" + Tags.A + ">", globalCounterTemp, globalCounterTemp, "<" + Tags.A + ">");
+            Text1_txt.Text = string.Format(Utils.Localization.T._("Please {0}order {1} more licenses{2} to continue trial usage and get {3} more print counts.", ""),
+                                            "<" + Tags.A + ">", globalCounterTemp, globalCounterTemp, "</" + Tags.A + ">");
             // An empty property name tells bindings that every property has changed.
             OnPropertyChanged("");
 

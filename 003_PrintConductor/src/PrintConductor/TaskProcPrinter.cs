@@ -6,7 +6,7 @@ using Utils;
 using Utils.Localization;
 using static PrintConductor.MainWindow;
 using System.Windows.Controls;
-using static TaskProcessor.Communicator;
+using TaskProcessor.Communicator;
 using TaskProcessor;
 using System.Runtime.Remoting.Messaging;
 
@@ -29,12 +29,12 @@ namespace PrintConductor {
 
     override protected void OnAbnormalExit(string reason) {
       _= StyledMessageBox.Show( "Printer process exited with reason:\r\n" + reason, "Error", StyledMessageBox.ButtonKind.OK, MessageBoxImage.Error);
-      m.OnTLabnormalExit(reason);
+      m.FatalError(reason);
     }
     override public ERetcode PrintFile(string filepath, string archive, PrintFileParam pfp = null) {
       // Each engine call hides the progress area afterwards, whatever the result.
       ERetcode rv = base.PrintFile(filepath, archive, pfp);
-      m.ProgressVisibility(false);
+      m.SetItemProgressVisible(false);
       return rv;
     }
 
@@ -46,11 +46,11 @@ namespace PrintConductor {
       if (clb.LoadFromString(clbData)) {
         // On failure the progress area stays visible; on success it is hidden.
         if (clb.EntryExists(mPFS.HDRSectionCallback, mPFS.HDRKeyCLBVALUE_Failure, -1)) {
-          m.ProgressVisibility(true);
+          m.SetItemProgressVisible(true);
         } else if (clb.EntryExists(mPFS.HDRSectionCallback, mPFS.HDRKeyCLBVALUE_Success, -1)) {
-          m.ProgressVisibility(false);
+          m.SetItemProgressVisible(false);
         } else {
-          m.ProgressVisibility(true);
+          m.SetItemProgressVisible(true);
           decimal progress = clb.GetFloat( mPFS.HDRSectionCallback, mPFS.HDRKeyCLBVALUE_Progress, -1M, 0);
           // A negative value, including the -1 default when the key is missing, means unknown
           // progress: the bar turns indeterminate and the text is cleared.
@@ -70,7 +70,7 @@ namespace PrintConductor {
           // Fractional part of the percentage: 0.1234 gives 12.34, so decim is 0.34. At 0.1 or
           // more one decimal place is shown, otherwise none.
           decimal decim = (progress * 100.0M) % 1.0M;
-          string s = string.Format("Page {0}/{1} - ", ind, all) + ((decim >= 0.1M) ? string.Format("{0:0.0}%", progress) : string.Format( "{0:0}%", progress) );
+          string s = string.Format("Page {0}/{1} - ", ind, all) + ((decim >= 0.1M) ? string.Format("{0:0.0}%", progress * 100.0M) : string.Format( "{0:0}%", progress * 100.0M) );
           ProcId what = (ProcId)clb.GetInt(mPFS.HDRSectionCallback, mPFS.HDRKeyCLBVALUE_State, -1, 0);
           s += " - " +Func.GetDescription_Ing(what).CapitalizeFirstLetter() + "...";
           m.ItemProgress_txt.Text = s;
@@ -81,24 +81,24 @@ namespace PrintConductor {
 
     override public ERetcode GetFileMetadata(string filepath, in List<string> srcPwd, string metadataSectionName, out Dictionary<string, string> meta) {
       ERetcode rv = base.GetFileMetadata(filepath, srcPwd, metadataSectionName, out meta);
-      m.ProgressVisibility(false);
+      m.SetItemProgressVisible(false);
       return rv;
     }
     override public ERetcode GetAttachments(string filepath, out List<Archive.Entry> outFiles, in List<string> srcPwd) {
       ERetcode rv = base.GetAttachments(filepath, out outFiles, srcPwd);
-      m.ProgressVisibility(false);
+      m.SetItemProgressVisible(false);
       return rv;
     }
 
     override public ERetcode GetPagesCount(string filepath, string archive, out int pagesCount, bool exactButSlowly, List<string> srcPwd) {
       ERetcode rv = base.GetPagesCount(filepath, archive, out pagesCount, exactButSlowly, srcPwd);
       // Page counting may run off the UI thread; in that case the progress area is left untouched.
-      if (Application.Current.Dispatcher.CheckAccess()) m.ProgressVisibility(false);
+      if (Application.Current.Dispatcher.CheckAccess()) m.SetItemProgressVisible(false);
       return rv;
     }
     override public ERetcode GetColorBWPagesCount(string filepath, string archive, out int pagesCount, out int colorPagesCount, out int bwPagesCount, bool exactButSlowly, List<string> srcPwd) {
       ERetcode rv = base.GetColorBWPagesCount(filepath, archive, out pagesCount, out colorPagesCount, out bwPagesCount, exactButSlowly, srcPwd);
-      if (Application.Current.Dispatcher.CheckAccess()) m.ProgressVisibility(false);
+      if (Application.Current.Dispatcher.CheckAccess()) m.SetItemProgressVisible(false);
       return rv;
     }
   }

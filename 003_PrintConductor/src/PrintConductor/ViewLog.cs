@@ -15,9 +15,8 @@ namespace PrintConductor {
     static bool isOpen = false;
 
     public ViewLog(string title) {
-      // The custom chrome is applied only from the ver_11_OS version onward; older systems keep
-      // the default frame.
-      if (OSVersionInfo.VersionNumber >= VersionId.ver_11_OS) (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.ResizeableDialog);
+      // The custom chrome is applied only from Vista onward; older systems keep the default frame.
+      if (OSVersionInfo.VersionNumber >= OSVersionInfo.WinVersion.WinVista) (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.ResizeableDialog);
       InitializeComponent();
       Title = title;
     }
@@ -43,11 +42,11 @@ namespace PrintConductor {
 
     private void ClearLog_btn_Click(object sender, RoutedEventArgs e) {
       MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
-      mainWindow.mLog.Cleanup();
+      mainWindow.log.Cleanup();
       // The log is set up again right after cleanup, so its file exists before the viewer reloads
       // it.
-      mainWindow.mLog.Setup();
-      WebBrowser.Navigate(new Uri( string.Format("{0}#top", mainWindow.mLog.Path) ));
+      mainWindow.log.Setup();
+      WebBrowser.Navigate(new Uri( string.Format("{0}#top", mainWindow.log.Path) ));
     }
 
     private void Window_Closed(object sender, EventArgs e) {

@@ -236,6 +236,51 @@ namespace PrintConductor.Properties
             }
         }
 
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("")]
+        public string AddDocuments_Folder
+        {
+            get
+            {
+                return ((string)(this["AddDocuments_Folder"]));
+            }
+            set
+            {
+                this["AddDocuments_Folder"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("")]
+        public string AddFolders_Folder
+        {
+            get
+            {
+                return ((string)(this["AddFolders_Folder"]));
+            }
+            set
+            {
+                this["AddFolders_Folder"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("")]
+        public string ColumnsOrder
+        {
+            get
+            {
+                return ((string)(this["ColumnsOrder"]));
+            }
+            set
+            {
+                this["ColumnsOrder"] = value;
+            }
+        }
+
         static Settings()
         {
             PrintConductor.Licensing.StubCandidateLicense.ViewStrategy();
