@@ -272,13 +272,13 @@ namespace PrintConductor
                                 }
                             }
 
-                            pcolor = fe.pages;
-                            pbw = 0;
+                            pbw = fe.pages;
+                            pcolor = 0;
                         }
                         else
                         {
                             if (_mwnd.printProcessor.GetColorBWPagesCount(fe.Fullpath, fe.Archive,
-                                                              out pages, out pbw, out pcolor,
+                                                              out pages, out pcolor, out pbw,
                                                               _mwnd.processOptions,
                                                               _mwnd.printProcessor.srcPwd) == ERetcode.rc_Ok)
                             {
