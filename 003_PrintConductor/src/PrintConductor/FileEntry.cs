@@ -384,7 +384,7 @@ namespace PrintConductor
         /// </summary>
         public int ItemCopies
         {
-            get { return separateSettings?.copies ?? mw.printProcessor.printerSettings.copies; }
+            get { return separateSettings?.copies ?? mw.printProcessor.settings.copies; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.copies))
@@ -429,7 +429,7 @@ namespace PrintConductor
 
         public SourceTrayId ItemSourceTrayId
         {
-            get { return separateSettings?.sourceTrayID ?? mw.printProcessor.printerSettings.sourceTrayId; }
+            get { return separateSettings?.sourceTrayID ?? mw.printProcessor.settings.sourceTrayID; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.sourceTrayID))
@@ -446,9 +446,9 @@ namespace PrintConductor
                 if (!this.IsPause) {
                     // A tray or size id that the current printer does not list is shown as an
                     // empty string rather than throwing.
-                    if (!mw.printProcessor.printerSettings.GetPaperSources().ContainsKey((int)ItemSourceTrayId))
+                    if (!mw.printProcessor.settings.GetSourceTrays().ContainsKey((int)ItemSourceTrayId))
                         return "";
-                    return mw.printProcessor.printerSettings.GetPaperSources()[(int)ItemSourceTrayId];
+                    return mw.printProcessor.settings.GetSourceTrays()[(int)ItemSourceTrayId];
                 } else
                     return null;
             }
@@ -456,7 +456,7 @@ namespace PrintConductor
 
         public PaperSizeId ItemPaperSizeId
         {
-            get { return separateSettings?.paperSizeID ?? mw.printProcessor.printerSettings.paperSizeId; }
+            get { return separateSettings?.paperSizeID ?? mw.printProcessor.settings.paperSizeID; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.paperSizeID))
@@ -471,9 +471,9 @@ namespace PrintConductor
         {
             get {
                 if (!this.IsPause) {
-                    if (!mw.printProcessor.printerSettings.GetPaperSizes().ContainsKey((int)ItemPaperSizeId))
+                    if (!mw.printProcessor.settings.GetPaperSizes().ContainsKey((int)ItemPaperSizeId))
                         return "";
-                    return mw.printProcessor.printerSettings.GetPaperSizes()[(int)ItemPaperSizeId];
+                    return mw.printProcessor.settings.GetPaperSizes()[(int)ItemPaperSizeId];
                 } else
                     return null;
             }
@@ -481,7 +481,7 @@ namespace PrintConductor
 
         public DuplexMode ItemDuplexMode
         {
-            get { return separateSettings?.duplexMode ?? mw.printProcessor.printerSettings.duplexMode; }
+            get { return separateSettings?.duplexMode ?? mw.printProcessor.settings.duplexMode; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.duplexMode))
@@ -499,7 +499,7 @@ namespace PrintConductor
 
         public PageOrientation ItemOrientation
         {
-            get { return separateSettings?.pageOrientation ?? mw.printProcessor.printerSettings.pageOrientation; }
+            get { return separateSettings?.pageOrientation ?? mw.printProcessor.settings.pageOrientation; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.pageOrientation))
@@ -517,7 +517,7 @@ namespace PrintConductor
 
         public PrinterColorMode ItemColorMode
         {
-            get { return separateSettings?.colorMode ?? mw.printProcessor.printerSettings.colorMode; }
+            get { return separateSettings?.colorMode ?? mw.printProcessor.settings.printerColorMode; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.colorMode))

@@ -26,13 +26,13 @@ namespace PrintConductor
         public FileEntry_SeparateSettings()
         {
             MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
-            copies = mainWindow.printProcessor.printerSettings.copies;
+            copies = mainWindow.printProcessor.settings.copies;
             pageRange = mainWindow.printProcessor.pageRange;
-            sourceTrayID = mainWindow.printProcessor.printerSettings.sourceTrayId;
-            paperSizeID = mainWindow.printProcessor.printerSettings.paperSizeId;
-            duplexMode = mainWindow.printProcessor.printerSettings.duplexMode;
-            pageOrientation = mainWindow.printProcessor.printerSettings.pageOrientation;
-            colorMode = mainWindow.printProcessor.printerSettings.colorMode;
+            sourceTrayID = mainWindow.printProcessor.settings.sourceTrayID;
+            paperSizeID = mainWindow.printProcessor.settings.paperSizeID;
+            duplexMode = mainWindow.printProcessor.settings.duplexMode;
+            pageOrientation = mainWindow.printProcessor.settings.pageOrientation;
+            colorMode = mainWindow.printProcessor.settings.printerColorMode;
             // Null means no custom text; AddToIniFile then writes no CustomText key.
             customText = null;
         }

@@ -9,6 +9,7 @@ using Utils.Controls;
 using Utils.Localization;
 
 using PrintCommon;
+using Constants = PrintCommon.Constants;
 
 using static Utils.Localization.T;
 
@@ -158,9 +159,9 @@ namespace PrintConductor
             // LoadImpl on the new instance would otherwise take the app's main window.
             var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = p_mw};
 
-            res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.printerSettings.PrinterName);
-            if (_window.printProcessor.printerSettings.GetPrinterSettings() != null)
-                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.printerSettings.GetPrinterSettings());
+            res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.settings.PrinterName);
+            if (_window.printProcessor.settings.GetPrinterSettings() != null)
+                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.settings.GetPrinterSettings());
 
             res.SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, InstallationHelper.CurrentCultureName());
             // Passing false makes LoadImpl treat this as a fresh install, so an empty skip-mask
@@ -265,7 +266,7 @@ namespace PrintConductor
             // communication
             list.AddSeparator(PrintCommon.Constants.Sections.Communicator);
             _window.printProcessor.CreateUIFromIniAdditional(list, in from);
-            _window.printProcessor.printerSettings.CreateUIFromIni(list, in from);
+            _window.printProcessor.settings.CreateUIFromIni(list, in from);
 
             // system
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, _("Show system (Windows debugger outputs) in the log"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, false));

@@ -223,16 +223,16 @@ namespace PrintConductor
                     int pbw = 0, pcolor = 0;
 
                     // A per-file separateSettings overrides the global copy count for this file.
-                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd.printProcessor.printerSettings.copies;
+                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd.printProcessor.settings.copies;
                     if (_allPagesForCopy)
                     {
                         // A printer counts as black-and-white only in AsInPrinter mode and only
                         // when the device's default page settings report no colour.
-                        bool printerIsBW = _mwnd.printProcessor.printerSettings.colorMode == PrinterColorMode.AsInPrinter && !_mwnd.printProcessor.printerSettings.PrinterDevice.DefaultPageSettings.Color;
+                        bool printerIsBW = _mwnd.printProcessor.settings.printerColorMode == PrinterColorMode.AsInPrinter && !_mwnd.printProcessor.settings.PrinterDevice.DefaultPageSettings.Color;
                         bool printAsBW = false;
                         if (fe.separateSettings == null)
                         {
-                            if (_mwnd.printProcessor.printerSettings.colorMode == PrinterColorMode.Grayscale || printerIsBW)
+                            if (_mwnd.printProcessor.settings.printerColorMode == PrinterColorMode.Grayscale || printerIsBW)
                             {
                                 printAsBW = true;
                             }
@@ -329,7 +329,7 @@ namespace PrintConductor
                     //add cover page counting if needed
                     if (_mwnd.printProcessor.PrintCoverPage)
                     {
-                        if (_mwnd.printProcessor.printerSettings.CoverSheetCopies == 0)
+                        if (_mwnd.printProcessor.settings.CoverSheetCopies == 0)
                         {
                             pages++; pbw++;
                         }
