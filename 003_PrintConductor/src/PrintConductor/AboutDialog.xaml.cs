@@ -47,7 +47,7 @@ namespace PrintConductor
             {
                 // The format string uses only {0} to {3}. The company name passed as a fifth
                 // argument is not referenced, which string.Format allows.
-                GlobalCounterOk_txt.Text = string.Format(Utils.Localization.T._("Application has already printed {3} times during its {0} {1}.{2} usage."), Utils.Global.thisAppName, Utils.Global.thisAppVersion.major, Utils.Global.thisAppVersion.minor, mainWin.GlobalCounterOk, Global.companyName);
+                GlobalCounterOk_txt.Text = string.Format(Utils.Localization.T._("Application has already printed {3} times during its {0} {1}.{2} usage."), Utils.Global.thisAppName, Utils.Global.thisAppVersion.major, Utils.Global.thisAppVersion.minor, mainWin.GlobalCounterOk, Utils.Global.companyName);
             }
             else
             {

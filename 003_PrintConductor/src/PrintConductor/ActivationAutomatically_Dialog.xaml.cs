@@ -36,7 +36,7 @@ namespace PrintConductor
             Title = string.Format(Utils.Localization.T._("Program {0} Activation"), Utils.Global.thisAppName);
 
             
-            Text_txt.Text = string.Format(Utils.Localization.T._("In the process of the connecting to the {0} network server, the program {1} can be automatically activated."), Global.companyName, Utils.Global.thisAppName);
+            Text_txt.Text = string.Format(Utils.Localization.T._("In the process of the connecting to the {0} network server, the program {1} can be automatically activated."), Utils.Global.companyName, Utils.Global.thisAppName);
             
         }
 
