@@ -10,7 +10,10 @@ namespace PrintConductor
     {
         App ap;
 
-        public InstallationHelper() : base("PrintConductor", "", "install.inf")
+        /// <summary>
+        /// The registration file lies beside the program.
+        /// </summary>
+        public InstallationHelper() : base("PrintConductor", "", "PrintConductor.reg")
         {
             ap = Application.Current as App;
         }
