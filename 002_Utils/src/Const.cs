@@ -1,6 +1,6 @@
 using System.Diagnostics.CodeAnalysis;
 namespace Utils {
-  public static partial class Const {
+  public static class Const {
     /// <summary>
     /// The leak limit is in megabytes.
     /// </summary>

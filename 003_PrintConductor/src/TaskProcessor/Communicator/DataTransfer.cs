@@ -16,7 +16,7 @@ namespace TaskProcessor.Communicator
 {
 ///////////////////////////////////////////////////////////////////////////////
 
-using Utils = global::Utils;
+using Utils = TaskProcessor.Utils;
 
 ///////////////////////////////////////////////////////////////////////////////
 
@@ -102,10 +102,9 @@ public void Set(
 
     this.log = log;
 
-    // The task process stands beside this library.
     exePath = pathIsAbsolute ? exeFile : 
-      Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly()
-          .Location), exeFile);
+      Path.GetDirectoryName(Assembly.GetExecutingAssembly()
+          .Location) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(19476) + exeFile;
     
     this.timeout = timeout;
     this.tlVisible = tlVisible;
@@ -467,11 +466,9 @@ Utils.ERetcode StartProcess()
 
     try
     {
-      // The task process reads the host window handle and the visible flag (1 or 0) from its
-      // command line, in this order.
       process = Process.Start(
         exePath,
-        string.Format("{0} {1}", hostWindow, tlVisible ? 1 : 0));
+        string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(90816), hostWindow, tlVisible ? 1 : 0));
     }
     catch (Exception ex)
     {
