@@ -4,6 +4,10 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Text;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Security.AccessControl;
+using System.Security.Principal;
 using System.Text.RegularExpressions;
 
 namespace Utils
@@ -270,6 +274,97 @@ namespace Utils
 			}
 		}
 
+		public enum CopyFileMode
+		{
+			/// <summary>The target is replaced.</summary>
+			Overwrite,
+			/// <summary>An existing target is kept.</summary>
+			Existing,
+			/// <summary>An existing target is replaced only when its size differs.</summary>
+			FileSizeCheck,
+		}
+
+		/// <summary>
+		/// Copies a file, creating the target folder; true when the target is there afterwards.
+		/// </summary>
+		public static bool CopyFile(string from, string to, CopyFileMode mode)
+		{
+			try
+			{
+				if (LongFile.Exists(to))
+				{
+					if (mode == CopyFileMode.Existing)
+						return true;
+					if (mode == CopyFileMode.FileSizeCheck && new FileInfo(from).Length == new FileInfo(to).Length)
+						return true;
+				}
+				CreateFolder(LongPath.GetDirectoryName(to));
+				LongFile.Copy(from, to, true);
+				return LongFile.Exists(to);
+			}
+			catch
+			{
+				return false;
+			}
+		}
+
+		/// <summary>
+		/// A path "folder\prefixN.ext" that no file has yet (nothing is created).
+		/// </summary>
+		public static string GetUniqueFilepath(string folder, string prefix, string ext)
+		{
+			if (!string.IsNullOrEmpty(ext) && !ext.StartsWith("."))
+				ext = "." + ext;
+			var rnd = new Random();
+			string path;
+			do
+			{
+				path = AppendTrailingSlash(folder) + prefix + rnd.Next(0x100000, 0xFFFFFF).ToString("x") + ext;
+			} while (LongFile.Exists(path));
+			return path;
+		}
+
+		/// <summary>
+		/// Creates the folder and lets all users modify what is in it; false when either fails.
+		/// </summary>
+		public static bool Folder_GrantAccess(string path)
+		{
+			if (!CreateFolder(path))
+				return false;
+			try
+			{
+				var dir = new DirectoryInfo(path);
+				var security = dir.GetAccessControl();
+				security.AddAccessRule(new FileSystemAccessRule(new SecurityIdentifier(WellKnownSidType.BuiltinUsersSid, null),
+					FileSystemRights.Modify, InheritanceFlags.ContainerInherit | InheritanceFlags.ObjectInherit,
+					PropagationFlags.None, AccessControlType.Allow));
+				dir.SetAccessControl(security);
+				return true;
+			}
+			catch
+			{
+				return false;
+			}
+		}
+
+		/// <summary>
+		/// True when a file can be created in the folder (a probe file is made and deleted).
+		/// </summary>
+		public static bool IsFolderWritable(string path)
+		{
+			try
+			{
+				var probe = GetUniqueFilepath(path, "~wtest", ".tmp");
+				using (LongFile.Create(probe)) { }
+				DeleteFile(probe);
+				return true;
+			}
+			catch
+			{
+				return false;
+			}
+		}
+
 		/// <summary>
 		/// Keeps the numkeep newest files named namePrefix*extension in folder and deletes the
 		/// older ones.
@@ -290,6 +385,353 @@ namespace Utils
 					DeleteFile(f.FullName);
 			}
 			catch { }
+		}
+
+		#endregion
+
+		#region Structs and memory
+
+		public static T BytesToStruct<T>(byte[] bytes) where T : struct
+		{
+			var handle = GCHandle.Alloc(bytes, GCHandleType.Pinned);
+			try
+			{
+				return (T)Marshal.PtrToStructure(handle.AddrOfPinnedObject(), typeof(T));
+			}
+			finally
+			{
+				handle.Free();
+			}
+		}
+
+		/// <summary>
+		/// The struct read from the bytes, or null when they are missing or too short for it.
+		/// </summary>
+		public static T? BytesToStructPtr<T>(byte[] bytes) where T : struct
+		{
+			if (bytes == null || bytes.Length < Marshal.SizeOf(typeof(T)))
+				return null;
+			return BytesToStruct<T>(bytes);
+		}
+
+		public static byte[] StructToBytes<T>(T value) where T : struct
+		{
+			var bytes = new byte[Marshal.SizeOf(typeof(T))];
+			var handle = GCHandle.Alloc(bytes, GCHandleType.Pinned);
+			try
+			{
+				Marshal.StructureToPtr(value, handle.AddrOfPinnedObject(), false);
+			}
+			finally
+			{
+				handle.Free();
+			}
+			return bytes;
+		}
+
+		/// <summary>
+		/// Copies the struct into newly allocated unmanaged memory (freed with Marshal.FreeHGlobal).
+		/// </summary>
+		public static IntPtr StructToPtr<T>(this T value) where T : struct
+		{
+			var ptr = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(T)));
+			Marshal.StructureToPtr(value, ptr, false);
+			return ptr;
+		}
+
+		public static bool MemEquals(IntPtr a, IntPtr b, int length)
+		{
+			return MemEquals(a, b, 0, length);
+		}
+
+		/// <summary>
+		/// Compares length bytes of two unmanaged blocks, starting offset bytes into each.
+		/// </summary>
+		public static bool MemEquals(IntPtr a, IntPtr b, int offset, int length)
+		{
+			for (int i = 0; i < length; i++)
+				if (Marshal.ReadByte(a, offset + i) != Marshal.ReadByte(b, offset + i))
+					return false;
+			return true;
+		}
+
+		public static void Swap<T>(ref T a, ref T b)
+		{
+			T t = a;
+			a = b;
+			b = t;
+		}
+
+		public static void Swap<T>(IList<T> list, int i, int j)
+		{
+			T t = list[i];
+			list[i] = list[j];
+			list[j] = t;
+		}
+
+		#endregion
+
+		#region Time, build and resources
+
+		public static long ConvertToUnixTimestamp(DateTime date)
+		{
+			return (long)(date.ToUniversalTime() - new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds;
+		}
+
+		/// <summary>
+		/// When the assembly (the entry assembly by default) was built: its file's write time.
+		/// </summary>
+		private static DateTime GetBuildTime(Assembly assembly)
+		{
+			assembly = assembly ?? Assembly.GetEntryAssembly() ?? Assembly.GetExecutingAssembly();
+			try
+			{
+				return File.GetLastWriteTime(assembly.Location);
+			}
+			catch
+			{
+				return DateTime.MinValue;
+			}
+		}
+
+		public static string GetBuildTimeAsString(Assembly assembly = null)
+		{
+			return GetBuildTime(assembly).ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
+		}
+
+		/// <summary>
+		/// The build time as a 32-bit Unix time stamp.
+		/// </summary>
+		public static int GetBuildNumberAsShortTimestamp(Assembly assembly = null)
+		{
+			return (int)ConvertToUnixTimestamp(GetBuildTime(assembly));
+		}
+
+		/// <summary>
+		/// Text of a resource embedded in the entry assembly, found by its name or the end of it;
+		/// null when there is none.
+		/// </summary>
+		public static string GetResourceDataAsString(string name)
+		{
+			var assembly = Assembly.GetEntryAssembly() ?? Assembly.GetExecutingAssembly();
+			var resName = assembly.GetManifestResourceNames().FirstOrDefault(n => n == name || n.EndsWith("." + name, StringComparison.OrdinalIgnoreCase));
+			if (resName == null)
+				return null;
+			using (var stream = assembly.GetManifestResourceStream(resName))
+			using (var reader = new StreamReader(stream, true))
+				return reader.ReadToEnd();
+		}
+
+		/// <summary>
+		/// The encoding given by the file's byte order mark, else defaultEncoding.
+		/// </summary>
+		public static Encoding GetFileEncoding(string filepath, Encoding defaultEncoding)
+		{
+			var bom = new byte[4];
+			int n;
+			using (var fs = LongFile.Open(filepath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+				n = fs.Read(bom, 0, 4);
+			if (n >= 3 && bom[0] == 0xEF && bom[1] == 0xBB && bom[2] == 0xBF) return Encoding.UTF8;
+			if (n >= 4 && bom[0] == 0xFF && bom[1] == 0xFE && bom[2] == 0 && bom[3] == 0) return Encoding.UTF32;
+			if (n >= 2 && bom[0] == 0xFF && bom[1] == 0xFE) return Encoding.Unicode;
+			if (n >= 2 && bom[0] == 0xFE && bom[1] == 0xFF) return Encoding.BigEndianUnicode;
+			return defaultEncoding;
+		}
+
+		#endregion
+
+		#region Text
+
+		/// <summary>
+		/// The code's name and number, e.g. "rc_FileNotExists (0x464E4558)".
+		/// </summary>
+		public static string GetErrorCodeString(ERetcode rc)
+		{
+			var name = Enum.IsDefined(typeof(ERetcode), rc) ? rc.ToString() : "rc";
+			return string.Format("{0} (0x{1:X8})", name, (uint)rc);
+		}
+
+		/// <summary>
+		/// The step as a verb in -ing form, for progress texts.
+		/// </summary>
+		public static string GetDescription_Ing(ProcId procId)
+		{
+			switch (procId)
+			{
+				case ProcId.GetDocInfo: return "analyzing";
+				case ProcId.ConvertFile: return "converting";
+				case ProcId.ExtractEmbeddedFiles: return "extracting attachments";
+				case ProcId.OCR: return "recognizing text";
+				case ProcId.Print: return "printing";
+				case ProcId.CopyFile: return "copying";
+				case ProcId.CombineList: return "combining";
+				case ProcId.PageAutoRotate: return "auto-rotating pages";
+				case ProcId.PageSplit: return "splitting pages";
+				case ProcId.AddTextWatermark: return "adding text watermark";
+				case ProcId.AddImageWatermark: return "adding image watermark";
+				case ProcId.AddTextAnnotation: return "adding text annotation";
+				case ProcId.PageResize: return "resizing pages";
+				case ProcId.PageRotate: return "rotating pages";
+				default: return "processing";
+			}
+		}
+
+		/// <summary>
+		/// A byte count in the largest unit that keeps it at least 1, e.g. 1536 gives "1.5 KB".
+		/// </summary>
+		public static string ByteSize2ShortString(long size)
+		{
+			string[] units = { "bytes", "KB", "MB", "GB", "TB" };
+			double value = size;
+			int unit = 0;
+			while (Math.Abs(value) >= 1024 && unit < units.Length - 1)
+			{
+				value /= 1024;
+				unit++;
+			}
+			return unit == 0 ? size + " " + units[0] : value.ToString("0.#") + " " + units[unit];
+		}
+
+		public static string ByteSize2ShortString(ulong size)
+		{
+			return ByteSize2ShortString((long)size);
+		}
+
+		/// <summary>
+		/// The full path with one kind of separator and no trailing separator (a drive root keeps
+		/// its own).
+		/// </summary>
+		public static string NormalizePath(string path)
+		{
+			if (string.IsNullOrEmpty(path))
+				return path;
+			path = LongPath.GetFullPath(path.Replace('/', '\\'));
+			return path.Length > 3 ? path.TrimEnd('\\') : path;
+		}
+
+		#endregion
+
+		#region File types in INI files
+
+		/// <summary>
+		/// The type whose extension (without the dot) the entry holds; Unknown when none fits.
+		/// </summary>
+		public static FileType GetFileType(IniFile ini, string section, string key, FilesInfo fileInfo)
+		{
+			return fileInfo.GetFileType(ini.GetString(section, key, ""), out FileType ft) == ERetcode.rc_Ok ? ft : FileType.Unknown;
+		}
+
+		public static void SetFileType(IniFile ini, string section, string key, FilesInfo fileInfo, FileType type)
+		{
+			ini.SetString(section, key, fileInfo.GetFileExtensionByType(type));
+		}
+
+		/// <summary>
+		/// The types of the extensions the entry lists; null when the entry is missing.
+		/// </summary>
+		public static List<FileType> GetFileTypesList(IniFile ini, string section, string key, FilesInfo fileInfo)
+		{
+			if (!ini.EntryExists(section, key))
+				return null;
+			var result = new List<FileType>();
+			foreach (var ext in ini.GetStringList(section, key) ?? new List<string>())
+				if (fileInfo.GetFileType(ext, out FileType ft) == ERetcode.rc_Ok)
+					result.Add(ft);
+			return result;
+		}
+
+		public static void SetFileTypesList(IniFile ini, string section, string key, FilesInfo fileInfo, List<FileType> types)
+		{
+			ini.RemoveEntry(section, key);
+			ini.SetStringList(section, key, types?.Select(t => fileInfo.GetFileExtensionByType(t)).ToList());
+		}
+
+		#endregion
+
+		#region Colors
+
+		public static System.Windows.Media.Color ToColor(uint argb)
+		{
+			return System.Windows.Media.Color.FromArgb((byte)(argb >> 24), (byte)(argb >> 16), (byte)(argb >> 8), (byte)argb);
+		}
+
+		public static uint ToUint(System.Windows.Media.Color color)
+		{
+			return ((uint)color.A << 24) | ((uint)color.R << 16) | ((uint)color.G << 8) | color.B;
+		}
+
+		public static System.Windows.Media.SolidColorBrush ToSolidColorBrush(uint argb)
+		{
+			return new System.Windows.Media.SolidColorBrush(ToColor(argb));
+		}
+
+		public static System.Drawing.Color ToSystemDrawingColor(uint argb)
+		{
+			return System.Drawing.Color.FromArgb(unchecked((int)argb));
+		}
+
+		/// <summary>
+		/// The GP library's picture format for a raster or page file type; 0 when it has none.
+		/// </summary>
+		public static PictureFormat ToPictureFormat(this FileType type)
+		{
+			switch (type)
+			{
+				case FileType.Jpeg: return PictureFormat.pfJPEG;
+				case FileType.Tiff: return PictureFormat.pfTIFF;
+				case FileType.Png: return PictureFormat.pfPNG;
+				case FileType.Gif: return PictureFormat.pfGIF;
+				case FileType.Bmp: return PictureFormat.pfBMP;
+				case FileType.Dcx: return PictureFormat.pfDCX;
+				case FileType.Pcx: return PictureFormat.pfPCX;
+				case FileType.Tga: return PictureFormat.pfTGA;
+				case FileType.Psd: return PictureFormat.pfPSD;
+				case FileType.J2k: return PictureFormat.pfJ2K;
+				case FileType.Jbig: return PictureFormat.pfJBIG;
+				case FileType.Jbig2: return PictureFormat.pfJBG2;
+				case FileType.Pdf: return PictureFormat.pfPDF;
+				case FileType.Xps: return PictureFormat.pfXPS;
+				default: return 0;
+			}
+		}
+
+		#endregion
+
+		#region Processes
+
+		/// <summary>
+		/// Kills the process (and with killSubprocesses the processes it started); errors are
+		/// ignored.
+		/// </summary>
+		public static void KillProcess(System.Diagnostics.Process process, bool killSubprocesses)
+		{
+			if (process == null)
+				return;
+			try
+			{
+				if (killSubprocesses)
+					Win32.KillAllSubprocessesByPid((uint)process.Id);
+				if (!process.HasExited)
+					process.Kill();
+				process.WaitForExit(5000);
+			}
+			catch { }
+		}
+
+		/// <summary>
+		/// Runs the action and swallows what it throws; false when it threw.
+		/// </summary>
+		public static bool SafeRun(Action action)
+		{
+			try
+			{
+				action();
+				return true;
+			}
+			catch
+			{
+				return false;
+			}
 		}
 
 		#endregion

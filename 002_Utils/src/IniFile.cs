@@ -27,6 +27,15 @@ namespace Utils
         const Char esc_CR = '\xe00d';
         const Char esc_Quote = '\xe022'; // For internal use only
 
+        /// <summary>
+        /// Whether a null value is written (as an empty string) or left out.
+        /// </summary>
+        public enum NullInclusion
+        {
+            Include,
+            Exclude,
+        }
+
         public enum Valuetype
         {
             String = 0, // String Type;
@@ -772,6 +781,40 @@ namespace Utils
                 sv.type = Valuetype.String;
                 sv.value = value ?? "";
             }
+        }
+
+        // Forms that take the null handling before the position. A value type is never null, so
+        // for them it changes nothing; with Exclude a null string is not written.
+        public void SetString(string section, string name, string value, NullInclusion nullDefault, int index = 0)
+        {
+            if (value == null && nullDefault == NullInclusion.Exclude)
+                return;
+            SetString(section, name, value, index);
+        }
+
+        public void SetInt(string section, string name, int value, NullInclusion nullDefault, int index = 0)
+        {
+            SetInt(section, name, value, index);
+        }
+
+        public void SetLong(string section, string name, long value, NullInclusion nullDefault, int index = 0)
+        {
+            SetLong(section, name, value, index);
+        }
+
+        public void SetBool(string section, string name, bool value, NullInclusion nullDefault, int index = 0)
+        {
+            SetBool(section, name, value, index);
+        }
+
+        public int GetInt(string section, string name, int defValue, NullInclusion nullDefault, int index = 0)
+        {
+            return GetInt(section, name, defValue, index);
+        }
+
+        public string GetString(string section, string name, string defValue, NullInclusion nullDefault, int index = 0)
+        {
+            return GetString(section, name, defValue, index);
         }
 
         public void SetStringList(string section, string name, List<string> list)

@@ -435,6 +435,9 @@ namespace Utils
 		[DllImport("user32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
 		public static extern bool PostMessage(IntPtr hWnd, int msg, int wParam, int lParam);
 
+		[DllImport("user32.dll", EntryPoint = "RegisterWindowMessageW", CharSet = CharSet.Unicode, SetLastError = true)]
+		public static extern uint RegisterWindowMessage(string lpString);
+
 		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
 		public static extern bool PeekMessage(ref MSG lpMsg, IntPtr hWnd, uint wMsgFilterMin, uint wMsgFilterMax, uint wRemoveMsg);
 
@@ -532,6 +535,29 @@ namespace Utils
 
 		[DllImport("shell32.dll", CharSet = CharSet.Unicode)]
 		public static extern int SHILCreateFromPath(string pszPath, out IntPtr ppIdl, ref uint rgflnOut);
+
+		[StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+		public struct SHFILEINFO
+		{
+			public IntPtr hIcon;
+			public int iIcon;
+			public uint dwAttributes;
+			[MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
+			public string szDisplayName;
+			[MarshalAs(UnmanagedType.ByValTStr, SizeConst = 80)]
+			public string szTypeName;
+		}
+
+		public const uint SHGFI_ICON = 0x000000100;
+		public const uint SHGFI_LARGEICON = 0x000000000;
+		public const uint SHGFI_SMALLICON = 0x000000001;
+		public const uint SHGFI_USEFILEATTRIBUTES = 0x000000010;
+
+		[DllImport("shell32.dll", CharSet = CharSet.Unicode)]
+		public static extern IntPtr SHGetFileInfo(string pszPath, uint dwFileAttributes, ref SHFILEINFO psfi, uint cbFileInfo, uint uFlags);
+
+		[DllImport("user32.dll", SetLastError = true)]
+		public static extern bool DestroyIcon(IntPtr hIcon);
 
 		[DllImport("shlwapi.dll", CharSet = CharSet.Unicode)]
 		public static extern int StrCmpLogicalW(string psz1, string psz2);

@@ -28,3 +28,17 @@ namespace VEwPd4aV1D6Mq6t4sPW
 		}
 	}
 }
+
+namespace Utils
+{
+	/// <summary>
+	/// Holder of the hidden strings that AppSettings and FuzzyComparison read by number.
+	/// </summary>
+	public static class StringTable
+	{
+		public static string Get(int id)
+		{
+			return id.ToString(CultureInfo.InvariantCulture);
+		}
+	}
+}

@@ -100,7 +100,7 @@ namespace Utils
                             case Macro_SFType:
                                 var fInfo = new FilesInfo();
                                 FileType ftype;
-                                if (fInfo.GetFileType(srcFilepath, out ftype, false) == FileOperationError.None)
+                                if (fInfo.GetFileType(srcFilepath, out ftype, false) == ERetcode.rc_Ok)
                                 {
                                     var fDesc = fInfo.GetFileDescrByType(ftype);
                                     if (fDesc != null)
