@@ -1,6 +1,6 @@
 using System.Diagnostics.CodeAnalysis;
 namespace Utils {
-  public static class Const {
+  public static partial class Const {
     /// <summary>
     /// The leak limit is in megabytes.
     /// </summary>

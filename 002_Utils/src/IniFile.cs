@@ -14,7 +14,7 @@ namespace Utils
     //   Binary Stream - Data encoded with Flate(Deflate Compression) then Base64
     //   Multiple-instance values with the same name
 
-    public class IniFile
+    public partial class IniFile
     {
         public IniFile()
         {

@@ -5,4 +5,10 @@ internal sealed class RuntimeInitializer {
         static RuntimeInitializer() {
             Utils.Records.IssuerHelperRecord.RunProperty();
         }
+
+        /// <summary>
+        /// Touches the type, so that the static constructor has run before the caller goes on.
+        /// </summary>
+        internal static void Initialize() {
+        }
 }

@@ -1,5 +1,5 @@
 using Utils;
-using Utils.Archive;
+using static Utils.Archive;
 using Utils.Controls;
 using Utils.Localization;
 using static Utils.Func;
@@ -11,7 +11,7 @@ using System.Linq;
 
 namespace TaskProcessor.Communicator
 {
-    public class Communicator : DataTransfer
+    public partial class Communicator : DataTransfer
     {
         // private
         private string tempFolderPath = null; // will be terminated due to Cleanup
@@ -129,9 +129,9 @@ namespace TaskProcessor.Communicator
                     {
                         // A list is kept only when it has a first entry that is not empty; other
                         // names are skipped without removing an older entry.
-                        if (name.Length > 2 && apps_data.GetStringList("extractor_Data", name) is List<string> value && !(value.IsNullOrEmpty() || value[0].IsNullOrEmpty()))
+                        if (name.Length > 10 && apps_data.GetStringList("extractor_Data", name) is List<string> value && !(value.IsNullOrEmpty() || value[0].IsNullOrEmpty()))
                         {
-                            string fileExt = name.Substring(2).ToLowerInvariant();
+                            string fileExt = name.Substring(10).ToLowerInvariant();
                             extractorApps[fileExt] = value;
                         }
                     });
@@ -144,11 +144,11 @@ namespace TaskProcessor.Communicator
             {
                 foreach (string name in al)
                 {
-                    // The name must be longer than the "extractor_" prefix's first seven
-                    // characters; the rest, in lower case, becomes the key.
-                    if (ini.GetStringList(section, name) is List<string> value && value.IsNullOrEmpty() == false && value[0].IsNullOrEmpty() == false && name.Length > 7)
+                    // The name must be longer than the "extractor_" prefix; the rest, in lower
+                    // case, becomes the key.
+                    if (ini.GetStringList(section, name) is List<string> value && value.IsNullOrEmpty() == false && value[0].IsNullOrEmpty() == false && name.Length > 10)
                     {
-                        string fileExt = name.Substring(7).ToLowerInvariant();
+                        string fileExt = name.Substring(10).ToLowerInvariant();
                         extractorApps[fileExt] = value;
                     }
                 }
@@ -223,9 +223,9 @@ namespace TaskProcessor.Communicator
             }
             a.AddSubGrid(null, "adv", "extractor_Data",
                 Localization.T._("List of conversation programs", ""), extAppSubGrid,
-                iniData:
+                result:
                 new IniFile(),
-                cb: (iniData) =>
+                makeTitle: (iniData) =>
                 {
                     string textInfo = "";
                     var extList = iniData.EnumNames("extractor_Data", "extractor_");

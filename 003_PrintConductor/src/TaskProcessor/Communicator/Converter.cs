@@ -23,8 +23,8 @@ namespace TaskProcessor.Communicator
             base.LoadCommunicatorSetting(ini, section, iniFileReadenOk);
 
             // required setting defaults (if not in ini)
-            if (usersHelpers.IsEmpty() && !iniFileReadenOk)
-                usersHelpers.Add(HelperId.Acrobat);
+            if (enabledHelpers.IsEmpty() && !iniFileReadenOk)
+                enabledHelpers.Add(HelperId.Acrobat);
         }
 
         public override void LoadAdditionalSettings(IniFile ini)
@@ -58,7 +58,7 @@ namespace TaskProcessor.Communicator
 
         public void SaveOutFormatSettings(IniFile ini, string sectionNamePrefix)
         {
-            foreach (var it in ofms.Values) { it.Save(ini, sectionNamePrefix + it.Name); }
+            foreach (var it in ofms.Values) { it.Save(ini, sectionNamePrefix + it.Name, false); }
 
             string section = sectionNamePrefix + "PNG";
             ini.SetInt(section, "colorspace", (int)pngColorspace);
@@ -95,7 +95,7 @@ namespace TaskProcessor.Communicator
             cmd.SetString("GENERAL", "cmdName", "formats");
 
             int id = 0;
-            foreach (FileType inputFormat in usersFormats)
+            foreach (FileType inputFormat in shownOutFormats)
                 cmd.SetInt("GENERAL", $"format_{id++}", (int)inputFormat);
 
             ERetcode rc = SendCommand(cmd);
@@ -107,10 +107,10 @@ namespace TaskProcessor.Communicator
             }
 
             // The reply reuses the request keys: format_N lists the input types that can produce
-            // the Nth entry of usersFormats, so usersFormats must keep the order it had when the
+            // the Nth entry of shownOutFormats, so shownOutFormats must keep the order it had when the
             // command was built.
             id = 0;
-            foreach (FileType inputFormat in usersFormats)
+            foreach (FileType inputFormat in shownOutFormats)
             {
                 int index = 0;
                 while (true)
@@ -170,7 +170,7 @@ namespace TaskProcessor.Communicator
             LoadFormatSettings();
             if (GetFileType(filepath, fileInfo, out fileType) == ERetcode.rc_Ok)
             {
-                foreach (FileType outputFileType in usersFormats)
+                foreach (FileType outputFileType in shownOutFormats)
                 {
                     if (_formatSettingsList.Contains(new Tuple<FileType, FileType>(fileType, outputFileType)))
                     {
@@ -224,8 +224,8 @@ namespace TaskProcessor.Communicator
                 dstFileExt = fileInfo.GetFileExtensionByType(ft)
             };
             // The mask is expanded with the source path and the extension for ft, then joined to
-            // outDir, so the result depends on outMask.
-            dstFilePath = LongPath.Combine(outDir, mw.Expand(outMask));
+            // outDir, so the result depends on outFileNameTemplate.
+            dstFilePath = LongPath.Combine(outDir, mw.Expand(outFileNameTemplate));
             return true;
         }
     }

@@ -16,7 +16,7 @@ namespace TaskProcessor.Communicator
 {
 ///////////////////////////////////////////////////////////////////////////////
 
-using Utils = TaskProcessor.Utils;
+using Utils = global::Utils;
 
 ///////////////////////////////////////////////////////////////////////////////
 
@@ -102,9 +102,10 @@ public void Set(
 
     this.log = log;
 
+    // The task process stands beside this library.
     exePath = pathIsAbsolute ? exeFile : 
-      Path.GetDirectoryName(Assembly.GetExecutingAssembly()
-          .Location) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(19476) + exeFile;
+      Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly()
+          .Location), exeFile);
     
     this.timeout = timeout;
     this.tlVisible = tlVisible;
@@ -466,9 +467,11 @@ Utils.ERetcode StartProcess()
 
     try
     {
+      // The task process reads the host window handle and the visible flag (1 or 0) from its
+      // command line, in this order.
       process = Process.Start(
         exePath,
-        string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(90816), hostWindow, tlVisible ? 1 : 0));
+        string.Format("{0} {1}", hostWindow, tlVisible ? 1 : 0));
     }
     catch (Exception ex)
     {

@@ -69,7 +69,7 @@ namespace TaskProcessor.Communicator
 
 			// This check runs after the merge, so a nameForOutput flag from additionalIni also
 			// turns off the cover page in the output settings.
-			if (printCommand.GetBool(Tags.Command, Tags.nameForOutput))
+			if (printCommand.GetBool(Tags.Command, Tags.nameForOutput, false))
 			{
 				printCommand.SetBool(Tags.OutputSettings, Tags.addCoverPage, false);
 			}

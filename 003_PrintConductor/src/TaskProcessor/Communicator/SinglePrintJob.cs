@@ -10,7 +10,7 @@ namespace TaskProcessor.Communicator
     /// Collects the files of one print job into an INI, one FILE_n section per printed item in
     /// print order, and prints them as one set.
     /// </summary>
-    public class SinglePrintJob
+    public partial class SinglePrintJob
     {
         IniFile jobIni;
         readonly string tempFolderPath;

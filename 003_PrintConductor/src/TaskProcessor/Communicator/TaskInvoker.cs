@@ -202,7 +202,7 @@ namespace TaskProcessor.Communicator
 			// saves for non-Pdf output; for Pdf itself its full settings were already written
 			// above.
 			if (outFileType != Utils.FileType.Pdf)
-				GetPdfSaveSettings()?.SaveForNonPdfOutput(ini, __Res.GetString("TaskIni_rqst_Section"), true);
+				GetPdfSaveSettings()?.extSave(ini, __Res.GetString("TaskIni_rqst_Section"), true);
 			// Edit operation sections are copied only when at least one matching section exists; a
 			// null settings file or an empty match list adds nothing.
 			List<string> sections = EditOperSettings?.EnumSections(__Res.GetString("SettingIni_RecSplToEmbFieldOpers"));
@@ -432,7 +432,7 @@ namespace TaskProcessor.Communicator
 			items.AddBool(null, docSection, __Res.GetString("AdditionalSett_ResetSeparatedFiles"), __Res.GetString("PropItems_ResetSeparatedFiles_Label"), from.GetBool(docSection, __Res.GetString("AdditionalSett_ResetSeparatedFiles"), false, 0));
 			items.AddBool(null, docSection, __Res.GetString("AdditionalSett_ConversionSourceText"), __Res.GetString("PropItems_ConversionSourceText_Label"), from.GetBool(docSection, __Res.GetString("AdditionalSett_ConversionSourceText"), false, 0));
 			items.AddListBox((string)null, docSection, __Res.GetString("AdditionalSett_PrintMarkupsMode"), __Res.GetString("PropItems_PrintMarkupsMode_Label"), from.GetInt(docSection, __Res.GetString("AdditionalSett_PrintMarkupsMode"), -1, 0), -1, Utils.LocalizedEnums.NamesOf<Utils.DOCMarkupMode>(Utils.LocalizedEnums.GetNameOf_NL_DOCMarkupMode));
-			items.AddListBox((string)null, txtSection, __Res.GetString("AdditionalSett_CodePage"), T._(__Res.GetString("PropItems_CodePage_Label"), ""), from.GetInt(txtSection, __Res.GetString("AdditionalSett_CodePage"), -1, 0), -1, Utils.Controls.Tp_DataStructExtender.GetCodePageNames());
+			items.AddListBox((string)null, txtSection, __Res.GetString("AdditionalSett_CodePage"), T._(__Res.GetString("PropItems_CodePage_Label"), ""), from.GetInt(txtSection, __Res.GetString("AdditionalSett_CodePage"), -1, 0), -1, Utils.Controls.Tp_DataStructExtender.GetEncodingItems());
 			Utils.Controls.Tp_DataStructExtender.Set(Tp_Font.FromIni(from, txtSection, __Res.GetString("AdditionalSett_Font")), items, (string)null, txtSection, "");
 			items.AddFloat(null, txtSection, __Res.GetString("AdditionalSett_LineSpacing"), T._(__Res.GetString("PropItems_LineSpacing_Label"), ""), from.GetFloat(txtSection, __Res.GetString("AdditionalSett_LineSpacing"), 0.15m, 0));
 			items.AddPaperSizePicker(null, txtSection, __Res.GetString("AdditionalSett_PaperSize"), T._(__Res.GetString("PropItems_PaperSize_Label"), ""), Utils.Paper.PD.FromIni(from, txtSection, __Res.GetString("AdditionalSett_PaperSize"), __Res.GetString("AdditionalSett_TxtPaperSize_Default")), Utils.Measurement.Unit.MM, false);

@@ -122,9 +122,9 @@ namespace TaskProcessor.Communicator
             string prefix = (prefixed) ? this.Name + "_" : "";
             // Mode is written as its raw integer value, so reordering or renumbering the JpegMode
             // members changes what existing INI files mean.
-            ini.SetInt (section, prefix + "Mode", (int)this.Mode, 0, "JPEG compression mode");
+            ini.SetInt (section, prefix + "Mode", (int)this.Mode, 0); // JPEG compression mode
             ini.SetInt (section, prefix + "Quality", this.Quality, 0);
-            ini.SetInt (section, prefix + "Sampling", (int)this.Sampling, 0, "some integer number - DCT sampling (dont change it)");
+            ini.SetInt (section, prefix + "Sampling", (int)this.Sampling, 0); // some integer number - DCT sampling (dont change it)
             ini.SetBool(section, prefix + "Opthuff", this.Opthuff, 0);
             ini.SetBool(section, prefix + "Interleaved", this.Interleaved, 0);
         }//

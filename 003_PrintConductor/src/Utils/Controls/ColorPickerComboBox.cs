@@ -11,7 +11,7 @@ namespace Utils.Controls {
     using System.ComponentModel;
     
     
-    public class ColorPickerComboBox : System.Windows.Controls.UserControl, System.ComponentModel.INotifyPropertyChanged, System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector {
+    public partial class ColorPickerComboBox : System.Windows.Controls.UserControl, System.ComponentModel.INotifyPropertyChanged {
 
         /// <summary>
         /// Creates new instance of ColorPickerComboBox
@@ -310,89 +310,6 @@ namespace Utils.Controls {
             this.Alpha = colorInt.GetAlpha();
         }
 
-        #region componentConnector
-
-        /// <summary>
-        /// InitializeComponent
-        /// </summary>
-        [System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")]
-        public void InitializeComponent() {
-            if (_contentLoaded) {
-                return;
-            }
-            _contentLoaded = true;
-            System.Uri resourceLocater = new System.Uri("/PrintConductor;component/documentother/viewtypeofrendering.xaml", System.UriKind.Relative);
-            
-            #line 1 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            System.Windows.Application.LoadComponent(this, resourceLocater);
-            
-            #line default
-            #line hidden
-        }
-        
-        [System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")]
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
-        void System.Windows.Markup.IComponentConnector.Connect(int connectionId, object target) {
-            switch (connectionId)
-            {
-            case 1:
-            
-            #line 4 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            ((Utils.Controls.ColorPickerComboBox)(target)).Loaded += new System.Windows.RoutedEventHandler(this.Combo_OnLoaded);
-            
-            #line default
-            #line hidden
-            return;
-            case 2:
-            this.ColorPickerCombo = ((System.Windows.Controls.ComboBox)(target));
-            return;
-            }
-            this._contentLoaded = true;
-        }
-        
-        [System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")]
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
-        void System.Windows.Markup.IStyleConnector.Connect(int connectionId, object target) {
-            switch (connectionId)
-            {
-            case 3:
-            
-            #line 34 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            ((System.Windows.Controls.Primitives.Popup)(target)).Opened += new System.EventHandler(this.ControlOpened);
-            
-            #line default
-            #line hidden
-            
-            #line 34 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            ((System.Windows.Controls.Primitives.Popup)(target)).Closed += new System.EventHandler(this.ControlClosed);
-            
-            #line default
-            #line hidden
-            break;
-            case 4:
-            
-            #line 38 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            ((System.Windows.Controls.Button)(target)).Click += new System.Windows.RoutedEventHandler(this.btnCancel_Click);
-            
-            #line default
-            #line hidden
-            break;
-            case 5:
-            
-            #line 44 "..\..\DocumentOther\ViewTypeOfRendering.xaml"
-            ((System.Windows.Controls.Button)(target)).Click += new System.Windows.RoutedEventHandler(this.btnOk_Click);
-            
-            #line default
-            #line hidden
-            break;
-            }
-        }
-
-        #endregion
-
         #region registerComvertor
 
         /// <summary>
@@ -520,8 +437,6 @@ namespace Utils.Controls {
         private ComboBoxPickerHelper helper = null;
         private bool doSomething = false;
         private Color initialColor;
-        internal System.Windows.Controls.ComboBox ColorPickerCombo;
-        private bool _contentLoaded;
     }
 }
 

@@ -13,6 +13,15 @@ namespace Utils.Controls
 
 	public class PageRangeComboBox : UserControl, IComponentConnector, IStyleConnector
 	{
+		/// <summary>
+		/// Which page-range syntax an entry accepts: plain ranges, or ranges without subsets.
+		/// </summary>
+		public enum ValidationRuleType
+		{
+			Simple,
+			NoSubsets
+		}
+
 		private RadioButton AllPages_rbt;
 
 		private RadioButton PageRange_rbt;

@@ -7,6 +7,11 @@ namespace Utils.Controls
     /// </summary>
     public string Text { get; set; }
 
+    /// <summary>
+    /// The syntax the range is edited with.
+    /// </summary>
+    public PageRangeComboBox.ValidationRuleType ValidationRule { get; set; }
+
     public PageRangeListItem()
     {
       // Starts empty so that a new item saves an empty string rather than null.
@@ -33,6 +38,7 @@ namespace Utils.Controls
       if (item != null)
       {
         Text = item.Text;
+        ValidationRule = item.ValidationRule;
       }
     }
   }

@@ -1,6 +1,6 @@
 namespace Utils.Controls
 {
-	using Paper;
+	using static Paper;
 	using System;
 	using System.Globalization;
 	using System.Runtime.CompilerServices;
@@ -46,8 +46,8 @@ namespace Utils.Controls
 							// The unit is matched case-insensitively but shown as typed.
 							if (text3 != null && Enum.TryParse<Measurement.Unit>(source, true, out result))
 							{
-								decimal num = PaperSizePickerComboBox.REV34aPq64(text);
-								decimal num2 = PaperSizePickerComboBox.REV34aPq64(text2);
+								decimal num = PaperSizePickerComboBox.TextToDecimal(text);
+								decimal num2 = PaperSizePickerComboBox.TextToDecimal(text2);
 								return num.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59972) + num2.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(13992) + source;
 							}
 						}

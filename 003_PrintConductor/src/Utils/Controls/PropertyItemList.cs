@@ -395,8 +395,8 @@ namespace Utils.Controls
 				DisplayName = displayName
 			};
 			// The watermark settings are copied in after the item is created, so
-			// SetWatermarkSettings runs before the item joins the list.
-			item.SetWatermarkSettings(ptw);
+			// InitByCommunicator runs before the item joins the list.
+			item.InitByCommunicator(ptw);
 
 			Add(item);
 		}

@@ -11,7 +11,7 @@ namespace Utils.Controls
 	using System.Windows.Media;
 	using System.Windows.Media.Animation;
 
-	public class RecurseSubfoldersComboBox : UserControl, INotifyPropertyChanged, System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector
+	public partial class RecurseSubfoldersComboBox : UserControl, INotifyPropertyChanged
 	{
 		public event PropertyChangedEventHandler PropertyChanged;
 
@@ -149,10 +149,6 @@ namespace Utils.Controls
 
 		private string savedExcludeMasks;
 
-		internal ComboBox RecurseSubfoldersCombo;
-
-		private bool contentLoaded;
-
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private void OkButton_Click(object sender, RoutedEventArgs e)
 		{
@@ -164,56 +160,6 @@ namespace Utils.Controls
 		private void CancelButton_Click(object sender, RoutedEventArgs e)
 		{
 			this.RecurseSubfoldersCombo.IsDropDownOpen = false;
-			return;
-		}
-
-		[MethodImpl(MethodImplOptions.NoInlining)]
-		[GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-		[DebuggerNonUserCode]
-		public void InitializeComponent()
-		{
-			if (this.contentLoaded)
-				return;
-			this.contentLoaded = true;
-			Uri resourceLocator = new Uri("/Utils;component/controls/RecurseSubfoldersComboBox.xaml", UriKind.Relative);
-			Application.LoadComponent((object)this, resourceLocator);
-			return;
-		}
-
-		[MethodImpl(MethodImplOptions.NoInlining)]
-		[EditorBrowsable(EditorBrowsableState.Never)]
-		[GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-		[DebuggerNonUserCode]
-		void System.Windows.Markup.IComponentConnector.Connect(int connectionId, object target)
-		{
-			if (connectionId == 1)
-			{
-				this.RecurseSubfoldersCombo = (global::System.Windows.Controls.ComboBox)target;
-				this.RecurseSubfoldersCombo.Loaded += new RoutedEventHandler(this.RecurseSubfoldersCombo_Loaded);
-				return;
-			}
-			this.contentLoaded = true;
-		}
-
-		[MethodImpl(MethodImplOptions.NoInlining)]
-		[EditorBrowsable(EditorBrowsableState.Never)]
-		[GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
-		[DebuggerNonUserCode]
-		void System.Windows.Markup.IStyleConnector.Connect(int connectionId, object target)
-		{
-			switch (connectionId)
-			{
-				case 2:
-					((global::System.Windows.Controls.Primitives.Popup)target).Opened += new System.EventHandler(this.Popup_Opened);
-					((global::System.Windows.Controls.Primitives.Popup)target).Closed += new System.EventHandler(this.Popup_Closed);
-					break;
-				case 3:
-					((global::System.Windows.Controls.Button)target).Click += new RoutedEventHandler(this.CancelButton_Click);
-					break;
-				case 4:
-					((global::System.Windows.Controls.Button)target).Click += new RoutedEventHandler(this.OkButton_Click);
-					break;
-			}
 			return;
 		}
 

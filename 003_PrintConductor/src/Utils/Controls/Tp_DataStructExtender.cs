@@ -11,7 +11,7 @@ namespace Utils.Controls
 	public static class Tp_DataStructExtender
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		internal static List<Tuple<string, int>> ToSortedItemList(Dictionary<int, string> a, int? b)
+		public static List<Tuple<string, int>> ToTupleList(Dictionary<int, string> a, int? b)
 		{
 			List<Tuple<string, int>> v = new List<Tuple<string, int>>();
 

@@ -74,12 +74,11 @@ namespace Utils.Controls
 		DecimalUpDown RotationAngle_edt;
 		/// <summary>
 		/// The template parts exist only once the template is applied, so they are looked up in
-		/// Loaded and not in the constructor. SetupComboBox is given the Family and Size current at
-		/// load time.
+		/// Loaded and not in the constructor.
 		/// </summary>
 		void WatermarkPicker_Loaded(object sender, RoutedEventArgs e)
 		{
-			this.PickerHelper.SetupComboBox(this.WatermarkPickerCombo, this.Family, this.Size);
+			this.PickerHelper.Attach(this.WatermarkPickerCombo, "PART_Popup", "");
 
 			this.AlignX_cbx = this.WatermarkPickerCombo.Template.FindName("PART_AlignX", this.WatermarkPickerCombo) as ComboBox;
 			this.AlignY_cbx = this.WatermarkPickerCombo.Template.FindName("PART_AlignY", this.WatermarkPickerCombo) as ComboBox;

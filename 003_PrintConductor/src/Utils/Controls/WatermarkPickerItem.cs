@@ -177,9 +177,10 @@ namespace Utils.Controls
 			this.watermark.font.italic = this.Italic;
 			this.watermark.font.underline = this.Underline;
 			this.watermark.font.color = Func.ToUint(this.TextColor.Color);
-			// The enabled flag is not held by this item. It is read from the INI key "<Name>_"
-			// plus the enabled id, and is false when the key is absent.
-			this.watermark.enabled = ini.GetBool(Section, Name + "_" + Const.id_enabled, false, 0);
+			// The enabled flag is not held by this item. It is read from the INI key <Name> plus
+			// the enabled id, which the enabled item before it writes, and is false when the key
+			// is absent.
+			this.watermark.enabled = ini.GetBool(Section, Name + Const.id_enabled, false, 0);
 			this.watermark.Set(ini, Section, Name);
 		}
 		private Tp_PrintTextWatermark watermark;

@@ -161,11 +161,11 @@ namespace Utils.Styles
             string key;
             if (windowKind == WindowKind.MainWindow)
             {
-                key = ((VersionNumber >= OSVersionInfo.WinVersion.WIN10) ? "WindowChromeStyleKeyWin10" : "WindowChromeStyleKeyWin7");
+                key = ((VersionNumber >= OSVersionInfo.WinVersion.Win10) ? "WindowChromeStyleKeyWin10" : "WindowChromeStyleKeyWin7");
             }
             else
             {
-                key = ((VersionNumber >= OSVersionInfo.WinVersion.WIN10) ? "DialogWindowChromeStyleKeyWin10" : "DialogWindowChromeStyleKeyWin7");
+                key = ((VersionNumber >= OSVersionInfo.WinVersion.Win10) ? "DialogWindowChromeStyleKeyWin10" : "DialogWindowChromeStyleKeyWin7");
                 if (windowKind == WindowKind.Dialog)
                 {
                     window.ResizeMode = ResizeMode.NoResize;
@@ -176,7 +176,7 @@ namespace Utils.Styles
             {
                 return;
             }
-            if (VersionNumber >= OSVersionInfo.WinVersion.WIN10)
+            if (VersionNumber >= OSVersionInfo.WinVersion.Win10)
             {
                 var _with1 = new Microsoft.Windows.Shell.WindowChrome()
                 {

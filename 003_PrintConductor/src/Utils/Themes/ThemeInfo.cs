@@ -1,5 +1,5 @@
 using System.Windows;
 
 // The default templates of the custom controls (DecimalUpDown, SearchTextEdit, PasswordEdit,
-// IconButton, ButtonedEdit) are in Themes/Generic.xaml of this assembly.
+// IconButton) are in Themes/Generic.xaml of this assembly.
 [assembly: ThemeInfo(ResourceDictionaryLocation.None, ResourceDictionaryLocation.SourceAssembly)]

@@ -226,28 +226,6 @@ namespace TaskProcessor.Communicator
             ini.SetBool(section, entryNamePrefix + "IgnoreHardMarginsOnPage", ignoreHardMarginsOnPage, 0);
             ini.SetString(section, entryNamePrefix + "Template", template, 0);
         }
-
-        /// <summary>
-        /// Copies the settings into the print engine's watermark object. The engine receives only
-        /// the font family, size and color: weight, italic, underline and the enabled flag are not
-        /// passed.
-        /// </summary>
-        public void To_CPrintTextWatermark(CaldaZa.ITaskProc.CPrintTextWatermark to)
-        {
-            // Size is rounded half up to a whole number, e.g. 10.5 -> 11 and 10.4 -> 10.
-            to.nFontSize = (int)(this.font.size + 0.5M);
-            to.sFontName = this.font.family;
-            to.SetFontBrush(Func.ToSystemDrawingColor(this.font.color));
-
-            to.nRotAngle = this.rotationAngle;
-            to.nHorPosition = this.horPos;
-            to.nVertPosition = this.verPos;
-            to.nHorOffset = this.horOffset;
-            to.nVerOffset = this.verOffset;
-
-            to.sTemplate = this.template;
-            to.bIgnoreHardMarginsOnPage = this.ignoreHardMarginsOnPage;
-        }
     }
 
     /// <summary>

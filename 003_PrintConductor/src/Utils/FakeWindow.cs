@@ -1,0 +1,51 @@
+using System;
+using System.Windows.Interop;
+
+namespace Utils
+{
+	/// <summary>
+	/// A hidden message-only window (an HwndSource under HWND_MESSAGE). Its handle is the host
+	/// window of the task-process exchange; every message it gets is handed to Hook.
+	/// </summary>
+	public class FakeWindow : IDisposable
+	{
+		HwndSource source;
+
+		public HwndSourceHook Hook { get; set; }
+
+		/// <summary>Makes a new window, dropping the one made before, and returns its handle.</summary>
+		public IntPtr Create()
+		{
+			Clear();
+			var parameters = new HwndSourceParameters("FakeWindow")
+			{
+				ParentWindow = new IntPtr(-3), // HWND_MESSAGE
+				WindowStyle = 0,
+			};
+			source = new HwndSource(parameters);
+			source.AddHook(OnMessage);
+			return source.Handle;
+		}
+
+		IntPtr OnMessage(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
+		{
+			var hook = Hook;
+			return hook == null ? IntPtr.Zero : hook(hwnd, msg, wParam, lParam, ref handled);
+		}
+
+		public void Clear()
+		{
+			if (source != null)
+			{
+				source.RemoveHook(OnMessage);
+				source.Dispose();
+				source = null;
+			}
+		}
+
+		public void Dispose()
+		{
+			Clear();
+		}
+	}
+}
