@@ -64,7 +64,7 @@ namespace TaskProcessor.Communicator
         {
             // The temporary folder is unique per run and is removed by Cleanup, together with the
             // helper log folder inside it.
-            TempFolderPath = GetUniqueFolder(Path.GetTempPath(), AppName, true);
+            TempFolderPath = Func.GetUniqueFolder(Path.GetTempPath(), AppName, true);
 
             // setup plugin
             string logTmpFilepath = TempFolderPath + "\\log";
@@ -198,13 +198,13 @@ namespace TaskProcessor.Communicator
             // Time is shown in minutes with a step of 1 and a lower bound of 1; the other two
             // sizes are shown in KB with steps of 64 and 1024.
             a.AddLongUpDown(null, "adv", "pluginDeadTimeMs",
-                Localization.T._("pluginDeadTimeMs", ""), from.GetInt("adv", "pluginDeadTimeMs", 5, 0),
+                T._("pluginDeadTimeMs", ""), from.GetInt("adv", "pluginDeadTimeMs", 5, 0),
                 5L, 1L, 2147483647L, 1L, PropertyManagerID.FORMAT_DURATION_MIN);
             a.AddLongUpDown(null, "adv", "pluginMaxMessageSize",
-                Localization.T._("Adv. Chunk", ""), from.GetInt("adv", "pluginMaxMessageSize", 512, 0),
+                T._("Adv. Chunk", ""), from.GetInt("adv", "pluginMaxMessageSize", 512, 0),
                 512L, 1L, 8192L, 64L, PropertyManagerID.FORMAT_DATA_KB);
             a.AddLongUpDown(null, "adv", "pluginMaxTransactionSize",
-                Localization.T._("Adv. Transaction", ""), from.GetInt("adv", "pluginMaxTransactionSize", 4096, 0),
+                T._("Adv. Transaction", ""), from.GetInt("adv", "pluginMaxTransactionSize", 4096, 0),
                 4096L, 1L, long.MaxValue, 1024L, PropertyManagerID.FORMAT_DATA_KB);
             var extAppSubGrid = new PropertyItemList();
             // Every known extension gets a row; extensions without a converter list show an empty
@@ -222,7 +222,7 @@ namespace TaskProcessor.Communicator
                 }
             }
             a.AddSubGrid(null, "adv", "extractor_Data",
-                Localization.T._("List of conversation programs", ""), extAppSubGrid,
+                T._("List of conversation programs", ""), extAppSubGrid,
                 result:
                 new IniFile(),
                 makeTitle: (iniData) =>

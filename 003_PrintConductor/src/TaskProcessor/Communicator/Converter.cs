@@ -42,13 +42,13 @@ namespace TaskProcessor.Communicator
             foreach (var it in ofms.Values) { it.Load(ini, sectionNamePrefix + it.Name); }
 
             string section = sectionNamePrefix + "PNG";
-            pngColorspace = (PixelType)((uint)ini.GetInt(section, "colorspace", (int)PixelType.RGB));
+            pngColorspace = (PixelType)((uint)ini.GetInt(section, "colorspace", (int)PixelType.PT_RGB_24));
 
             section = sectionNamePrefix + "TXT";
             textOcr = ini.GetBool(section, "ocr", false);
 
             section = sectionNamePrefix + "TIFF";
-            tiffColorspace = (PixelType)((uint)ini.GetInt(section, "colorspace", (int)PixelType.RGB));
+            tiffColorspace = (PixelType)((uint)ini.GetInt(section, "colorspace", (int)PixelType.PT_RGB_24));
             tiffCompression = (TiffCompression)ini.GetInt(section, "compression", -1);
             tiffMultipage = (MultipageType)ini.GetInt(section, "multipage", (int)MultipageType.Append);
             tiffInsertTo = ini.GetInt(section, "insertTo", -1);
@@ -186,7 +186,7 @@ namespace TaskProcessor.Communicator
                     foreach (var item in _noneAcrobatFormats[fileType])
                     {
                         needApp = item.Item1;
-                        rc = item.Item2 == AppStatus.WrongVersion ? ERetcode.rc_WrongAppVersion : ERetcode.rc_NotInstalledApp;
+                        rc = item.Item2 == AppStatus.WrongVersion ? ERetcode.rc_IncompatibleAppVersion : ERetcode.rc_ApplicationIsNotInstalled;
                         break;
                     }
                 }

@@ -318,7 +318,7 @@ namespace TaskProcessor.Communicator
 					foreach (var pair in FileApps[fileType])
 					{
 						needApp = pair.Item1;
-						rc = pair.Item2 == AppStatus.WrongVersion ? Utils.ERetcode.rc_ApplicationWrongVersion : Utils.ERetcode.rc_ApplicationNotFound;
+						rc = pair.Item2 == AppStatus.WrongVersion ? Utils.ERetcode.rc_IncompatibleAppVersion : Utils.ERetcode.rc_ApplicationIsNotInstalled;
 						break;
 					}
 			}

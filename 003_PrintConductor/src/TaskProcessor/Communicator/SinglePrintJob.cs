@@ -36,7 +36,7 @@ namespace TaskProcessor.Communicator
             // The attachment mode is changed only for this conversion and restored right after it,
             // whatever the result.
             TreatAttachments saveTreatMode = tp.convertAttachments;
-            if (tp.tpData.printAttachments == PrintAttachments.AsInSource)
+            if (tp.tpData.printAttachments == PrintAttachments.Ignore)
             {
                 tp.convertAttachments = TreatAttachments.Ignore;
             }

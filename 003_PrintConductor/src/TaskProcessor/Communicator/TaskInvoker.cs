@@ -221,7 +221,7 @@ namespace TaskProcessor.Communicator
 			Utils.Func.DeleteFile(logTPFilepath);
 			// Success and failure both end with the delimiter line, so each job's log entries are
 			// closed off the same way.
-			if (execREtcode == Utils.ERetcode.rcOK)
+			if (execREtcode == Utils.ERetcode.rc_Ok)
 				log?.Ok(__Res.GetString("CommunicatorSrposr_TaskProcessed"));
 			else
 				log?.Error(__Res.GetString("CommunicatorSrvr_TaskChilePrsErr") + Utils.Func.GetErrorCodeString(execREtcode) + __Res.GetString("ERR_Message_Value_Delim"));
@@ -280,7 +280,7 @@ namespace TaskProcessor.Communicator
 						// Both parts must name a known type once the converter prefix is added;
 						// the first part becomes the tuple's first item and the second part its
 						// second item, and a key failing either lookup is skipped.
-						if ((pair.Length >= 2) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[0], out var outType, false) == Utils.ERetcode.rcOK) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[1], out var outFrmt, false) == Utils.ERetcode.rcOK))
+						if ((pair.Length >= 2) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[0], out var outType, false) == Utils.ERetcode.rc_Ok) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[1], out var outFrmt, false) == Utils.ERetcode.rc_Ok))
 						{
 							List<Utils.HelperId> helpers = new List<Utils.HelperId>();
 							// Helper names are read by index until the first empty value, so a gap
