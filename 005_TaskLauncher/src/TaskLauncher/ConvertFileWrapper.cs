@@ -36,31 +36,31 @@ namespace TaskLauncher
 
             CHelperInfo helperInfo = new CHelperInfo();
 
-            helperInfo.procedureID = EProcID.eTPID_ConvertFile;
+            helperInfo.procedureID = EProcID.ConvertFile;
             // Get codecs from helpers.
             // The metadata of a codec provides a list of supported source formats and destination formats.
             foreach(EHelperID helper in Enum.GetValues(typeof(EHelperID))) {
-                if (helper == EHelperID.eHID_Invalid || mw.disabledHelpers.Contains(helper))
+                if (helper == (EHelperID)HelperId.Unknown || mw.disabledHelpers.Contains(helper))
                     continue;
 
-                ERetcode rc = ERetcode.eRC_UnknownError;
+                ERetcode rc = ERetcode.rc_UndefinedError;
                 try {
                     // The procedure id is reset on every pass, because the OCR fallback below
                     // changes it on the shared helperInfo object.
-                    helperInfo.procedureID = EProcID.eTPID_ConvertFile;
-                    rc = mw.tpImpl.GetHelperInfo(helper, ref helperInfo);
+                    helperInfo.procedureID = EProcID.ConvertFile;
+                    rc = (ERetcode)mw.tpImpl.GetHelperInfo(helper, ref helperInfo);
                     // A helper that does not offer file conversion is asked again as an OCR
                     // provider. This way OCR-only helpers still register their format lists.
-                    if (rc == ERetcode.eRC_NotSupportedOpt) {
-                        helperInfo.procedureID = EProcID.eTPID_OCRFile;
-                        rc = mw.tpImpl.GetHelperInfo(helper, ref helperInfo);
+                    if (rc == ERetcode.rc_UnsupportedFeature) {
+                        helperInfo.procedureID = (EProcID)ProcId.OCR;
+                        rc = (ERetcode)mw.tpImpl.GetHelperInfo(helper, ref helperInfo);
                     }
                 }
                 catch (Exception ex) {
                     con.Error(string.Format("Helper {0} failed; {1}\n", helper, ex.Message));
                     continue;
                 }
-                if (rc == ERetcode.eRC_OK) {
+                if (rc == ERetcode.rc_Ok) {
                     // A helper needs a non-empty source list and a non-null destination list to be
                     // usable. Anything else is only reported.
                     if (!helperInfo.srcFilesList.IsNullOrEmpty() && helperInfo.dstFilesList != null)
@@ -105,7 +105,7 @@ namespace TaskLauncher
 
             // Create temp folder for attachments
             string tmpAttFolder = Func.GetUniqueFolder(mw.tempFolderPath, "att", true);
-            ERetcode rc = ERetcode.eRC_OK;
+            ERetcode rc = ERetcode.rc_Ok;
             try {
 
                 IniFile attIni = new IniFile();
@@ -122,13 +122,13 @@ namespace TaskLauncher
                 rc = mw.ExtractContent(attIni, out alist);
                 // Source types that cannot be extracted count as having no attachments, not as an
                 // error.
-                if (rc == ERetcode.eRC_NotSupportedFileType)
-                    return ERetcode.eRC_OK;
-                else if (rc != ERetcode.eRC_OK)
+                if (rc == ERetcode.rc_UnsupportedFileType)
+                    return ERetcode.rc_Ok;
+                else if (rc != ERetcode.rc_Ok)
                     return rc;
 
                 if (alist.IsNullOrEmpty())
-                    return ERetcode.eRC_OK;
+                    return ERetcode.rc_Ok;
 
                 foreach (Archive.Entry atch in alist) {
                     // Each attachment gets its own clone, because converting consumes and removes
@@ -139,7 +139,7 @@ namespace TaskLauncher
                     // PrepareIniForConvert must run after the multipage mode is set, so that the
                     // mode moves into FileReducingSettings.
                     if (ta == TreatAttachments.Combine) {
-                        att_ini.SetInt("Query", "MultipageType", (int)EMultipageMode.Combine);
+                        att_ini.SetInt("Query", "MultipageType", (int)(EMultipageMode)MultipageType.Append);
                         att_ini.SetString("Query", "CombineFile", LongPath.GetFileName(combineFile));
                         PrepareIniForConvert(att_ini);
                     }
@@ -147,7 +147,7 @@ namespace TaskLauncher
                     rc = Convert1(att_ini, atch.path, ref errorDetails, att_outFilesList);
                     // The first attachment that fails ends the loop. Outputs of attachments
                     // converted before it stay in commonOutFilesList.
-                    if (rc != ERetcode.eRC_OK)
+                    if (rc != ERetcode.rc_Ok)
                         return rc;
 
                     commonOutFilesList.AddRange(att_outFilesList);
@@ -223,23 +223,23 @@ namespace TaskLauncher
             PrepareIniForConvert(ini);
             
             ERetcode rc = Convert1(ini, filepath, ref errorDetails, commonOutFilesList);
-            if (rc != ERetcode.eRC_OK)
+            if (rc != ERetcode.rc_Ok)
                 return rc;
 
-            TreatAttachments ta = (TreatAttachments)ini.GetInt("Query", "ConvertAttachments", (int)TreatAttachments.Process);
+            TreatAttachments ta = (TreatAttachments)ini.GetInt("Query", "ConvertAttachments", (int)TreatAttachments.Separate);
             if (ta == TreatAttachments.Ignore)
-                return ERetcode.eRC_OK;
+                return ERetcode.rc_Ok;
 
             // Attachments can be combined only into a single multi-page output file
             var outFormat = Func.GetFileType(ini, "Query", "OutFormat", mw.fileInfo);
             // Combining needs exactly one multipage target. If the main file produced more than
             // one file, or the format is neither PDF nor TIFF, each attachment is converted
             // separately instead.
-            if (ta == TreatAttachments.Combine && !(commonOutFilesList.Count <= 1 && (outFormat == FileType.PDF || outFormat == FileType.TIFF)))
-                ta = TreatAttachments.Process;
+            if (ta == TreatAttachments.Combine && !(commonOutFilesList.Count <= 1 && (outFormat == FileType.Pdf || outFormat == FileType.Tiff)))
+                ta = TreatAttachments.Separate;
 
             FileType srcf;
-            mw.fileInfo.GetFileType(filepath, out srcf);
+            mw.fileInfo.GetFileType(filepath, out srcf, false);
             int attCount = mw.GetAttachmentsCount(filepath, ini);
             if (FilesInfo.CanHasAttachments(srcf) && attCount > 0) {
                 // Overwrite is set so that appending into the existing combined file is not
@@ -260,13 +260,13 @@ namespace TaskLauncher
         {
             ERetcode rc;
             FileType srcf;
-            rc = mw.fileInfo.GetFileType(filepath, out srcf);
-            if (rc != ERetcode.eRC_OK)
+            rc = mw.fileInfo.GetFileType(filepath, out srcf, false);
+            if (rc != ERetcode.rc_Ok)
                 return rc;
             FileType dstf = Func.GetFileType(ini, "Query", "OutFormat", mw.fileInfo);
             // An unknown OutFormat fails before any helper runs.
-            if (dstf == FileType.Invalid)
-                return ERetcode.eRC_NotSupportedFileOptions;
+            if (dstf == FileType.Unknown)
+                return ERetcode.rc_InvalidParameter;
 
             // Load metadata
             metadataList = null;    // for already loaded metadata
@@ -275,10 +275,10 @@ namespace TaskLauncher
             if (ini.GetBool("Query", "SaveMetadata", false) && FilesInfo.CanHasMetadata(srcf) && FilesInfo.CanHasMetadata(dstf)) {
                 List<FileMetadataBase> ml2;
                 rc = mw.GetFileMetadata(ini, out ml2, ref errorDetails);
-                if (rc == ERetcode.eRC_OK && !ml2.IsNullOrEmpty()) {
+                if (rc == ERetcode.rc_Ok && !ml2.IsNullOrEmpty()) {
                     metadataList = ml2;
                     rc = mw.OnLoadMetadata_Handler(metadataList, ref errorDetails);
-                    if (rc != ERetcode.eRC_OK)
+                    if (rc != ERetcode.rc_Ok)
                         return rc;
                 }
             }
@@ -286,7 +286,7 @@ namespace TaskLauncher
             // Build codec chains
             List<List<List<Codec>>> chainList = new List<List<List<Codec>>>();
             rc = BuildCodecChain(ini, chainList, srcf, dstf);
-            if (rc != ERetcode.eRC_OK)
+            if (rc != ERetcode.rc_Ok)
                 return rc;
 
 
@@ -299,7 +299,7 @@ namespace TaskLauncher
 
             // The start value is a failure. If no codec runs at all, the result is then
             // eRC_ConversionFailed and not OK.
-            rc = ERetcode.eRC_ConversionFailed;
+            rc = ERetcode.rc_FileConvertingFailed;
             try {
                 MacrosWrapper mw1 = new MacrosWrapper() {
                     srcFilepath = filepath,
@@ -323,7 +323,7 @@ namespace TaskLauncher
                         // Only the first group reads the original file. Every later group takes
                         // the outputs of the previous group, so one group that splits its input
                         // into pages makes the next group run once per page.
-                        var inFilesList = (group != chain.First()) ? outFilesList : new List<CFileData> { new CFileData(null) { m_sFileName = filepath } };
+                        var inFilesList = (group != chain.First()) ? outFilesList : new List<CFileData> { new CFileData(filepath, 0, default(DateTime), null) };
 
                         outFilesList = new List<CFileData>();
                         int idx = -1;
@@ -353,7 +353,7 @@ namespace TaskLauncher
                             for (int i = 0; i < group.Count; ++i) {
                                 var codec = group[i];
                                 rc = codec.Fill_DE(inf, ini, lastGroup);
-                                if (rc != ERetcode.eRC_OK) {
+                                if (rc != ERetcode.rc_Ok) {
                                     con.Error("FillDE error: " + Func.GetErrorCodeString(rc) + "\n");
                                     // A failure to fill or to set the output does not stop the
                                     // group. It moves on to the next alternative codec, and rc
@@ -361,7 +361,7 @@ namespace TaskLauncher
                                     continue;
                                 }
                                 rc = codec.SetOutput(mw.tempFolderPath, ini.GetString("Query", "OutFolder", ""), lastGroup);
-                                if (rc != ERetcode.eRC_OK) {
+                                if (rc != ERetcode.rc_Ok) {
                                     con.Error("SetOutput error: " + Func.GetErrorCodeString(rc));
                                     continue;
                                 }
@@ -376,7 +376,7 @@ namespace TaskLauncher
                                 // not.
                                 used_codecs.Add(codec);
                                 con.ClearTextFromPos(nPos - 1);     // remove current working status text
-                                if (rc == ERetcode.eRC_OK) {
+                                if (rc == ERetcode.rc_Ok) {
                                     log.AppendTPLog_IfVerbose(rc);
                                     log.Log(string.Format("{0}: Helper={1} Ok\n", codec.procId, codec.helperId));
                                     // A codec that multiplied its inputs, for example by splitting
@@ -409,7 +409,7 @@ namespace TaskLauncher
                                 }
                             } // codec list
 
-                            if (rc != ERetcode.eRC_OK) {
+                            if (rc != ERetcode.rc_Ok) {
                                 failed = true;
                                 break;
                             }
@@ -419,13 +419,13 @@ namespace TaskLauncher
                     }
                     // rc is OK here only when every group of the chain succeeded. The next chain
                     // is reached only when neither of these conditions holds.
-                    if (failed || rc == ERetcode.eRC_OK)
+                    if (failed || rc == ERetcode.rc_Ok)
                         break;
                 }
             }
             catch (Exception ex) {
                 errorDetails += "\n" + ex.Message;
-                rc = ERetcode.eRC_Exception;
+                rc = ERetcode.rc_InternalError;
             }
             finally {
                 // Intermediate temp folders are removed even when an exception was thrown. The
@@ -434,7 +434,7 @@ namespace TaskLauncher
             }
 
             // outFilesList now holds the outputs of the last group of the chain that succeeded.
-            if(rc == ERetcode.eRC_OK)
+            if(rc == ERetcode.rc_Ok)
                 outFilesList.ForEach(x => { commonOutFilesList.Add(x.m_sFileName); });
 
             return rc;
@@ -462,7 +462,7 @@ namespace TaskLauncher
             public Codec(EProcID procId)
             {
                 this.procId = procId;
-                this.helperId = EHelperID.eHID_Invalid;
+                this.helperId = (EHelperID)HelperId.Unknown;
                 mw = Application.Current.MainWindow as MainWindow;
             }
 
@@ -498,15 +498,15 @@ namespace TaskLauncher
             public ERetcode Fill_DE(CFileData fd, IniFile ini, bool lastStepInChain)
             {
                 cini = ini;
-                ERetcode rc = ERetcode.eRC_NotSupportedOpt;
+                ERetcode rc = ERetcode.rc_UnsupportedFeature;
                 switch (procId) {
-                    case EProcID.eTPID_ConvertFile:
+                    case EProcID.ConvertFile:
                         rc = Fill_Convert(fd, lastStepInChain);
                         break;
-                    case EProcID.eTPID_CopyFile:
+                    case (EProcID)ProcId.CopyFile:
                         rc = Fill_Copy(fd);
                         break;
-                    case EProcID.eTPID_OCRFile:
+                    case (EProcID)ProcId.OCR:
                         rc = Fill_OCR(fd);
                         break;
                 }
@@ -520,8 +520,8 @@ namespace TaskLauncher
                 FileType filetype;
                 // Fails early when the input type cannot be detected, for example an intermediate
                 // file a previous helper did not produce.
-                rc = mw.fileInfo.GetFileType(fd.m_sFileName, out filetype);
-                if (rc != ERetcode.eRC_OK)
+                rc = mw.fileInfo.GetFileType(fd.m_sFileName, out filetype, false);
+                if (rc != ERetcode.rc_Ok)
                     return rc;
                 cde = new Convert_DataExchange() {
                     sFile = fd.m_sFileName,
@@ -530,16 +530,16 @@ namespace TaskLauncher
                 };
                 cde.saPassword.UnionWithCheckNull(cini.GetStringList("Query", "SrcPwd"));
                 rc = Fill_FormatSaveSettings(cde, lastStepInChain);
-                if (rc != ERetcode.eRC_OK)
+                if (rc != ERetcode.rc_Ok)
                     return rc;
-                (cde.SaveSettings as CSaveSettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions");
+                (cde.SaveSettings as CSaveSettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions", (int)ExistingFileActions.CreateNewFile);
 
                 // The edit operations are attached only to the codec appended as the final edit
                 // step.
                 if (applyEditOpers)
                     AddEditOpers();
 
-                return ERetcode.eRC_OK;
+                return ERetcode.rc_Ok;
             }
 
             private ERetcode Fill_Copy(CFileData fd)
@@ -550,8 +550,8 @@ namespace TaskLauncher
                     jobIniFile = cini,
                     mw = fd.m_MacrosWrapper
                 };
-                (cde.SaveSettings as CCopySettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions");
-                return ERetcode.eRC_OK;
+                (cde.SaveSettings as CCopySettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions", (int)ExistingFileActions.CreateNewFile);
+                return ERetcode.rc_Ok;
             }
 
             private ERetcode Fill_OCR(CFileData fd)
@@ -559,24 +559,15 @@ namespace TaskLauncher
                 ocr = null;
                 ERetcode rc;
                 FileType filetype;
-                rc = mw.fileInfo.GetFileType(fd.m_sFileName, out filetype);
-                if (rc != ERetcode.eRC_OK)
+                rc = mw.fileInfo.GetFileType(fd.m_sFileName, out filetype, false);
+                if (rc != ERetcode.rc_Ok)
                     return rc;
                 ocr = new OCR_DataExchange(null) {
                     sFile = fd.m_sFileName,
-                    nOCRResolution = cini.GetInt("Query", "RasterizationResolution", 300),
                     jobIniFile = cini,
                     mw = fd.m_MacrosWrapper
                 };
                 ocr.saPassword.UnionWithCheckNull(cini.GetStringList("Query", "SrcPwd"));
-
-                ocr.OCRLanguages = new HashSet<OCRLanguage>();
-
-                // The languages are stored as integers and cast to OCRLanguage. If the list is
-                // missing, the set stays empty.
-                var langs = cini.GetIntList("Query", "OCRLanguages");
-                if (langs != null)
-                    langs.ForEach((lang) => { ocr.OCRLanguages.Add((OCRLanguage)lang); });
 
                 // OCR always writes PDF with every page. The page range is applied later by the
                 // edit step.
@@ -584,8 +575,8 @@ namespace TaskLauncher
                     sPageRange = "all",
                     sOutFolder = cini.GetString("Query", "OutFolder")
                 };
-                (ocr.SaveSettings as CSaveSettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions");
-                return ERetcode.eRC_OK;
+                (ocr.SaveSettings as CSaveSettings).nOverwriteExistingFile = (ExistingFileActions)cini.GetInt("Query", "ExistingFileActions", (int)ExistingFileActions.CreateNewFile);
+                return ERetcode.rc_Ok;
             }
 
             /// <summary>
@@ -596,67 +587,51 @@ namespace TaskLauncher
             {
                 CSaveSettings ss = null;
                 switch (dstf) {
-                    case FileType.DOCX:
+                    case FileType.DocX:
                         ss = new CDOCXSaveSettings();
                         break;
-                    case FileType.GIF:
-                        ss = new CGIFSaveSettings() {
-                            nColors = cini.GetInt("Query", "Gif.Colors", 256),
-                            bInterlace = cini.GetBool("Query", "Gif.Interlace", false),
-                            bCreateGlobalPalette = cini.GetBool("Query", "Gif.CreateGlobalPalette", true),
-                            bNearbyFramesInterpolation = cini.GetBool("Query", "Gif.NearbyFramesInterpolation", false)
-                        };
+                    case FileType.Gif:
+                        ss = new CGIFSaveSettings();
                         break;
-                    case FileType.JPEG:
+                    case FileType.Jpeg:
                         ss = new CJPEGSaveSettings() {
                             nResolution = cini.GetInt("Query", "RasterizationResolution", 300),
-                            nPixelType = (EPixelType)cini.GetInt("Query", "Jpeg.PixelType", (int)EPixelType.ePT_48bppRGB),
-                            nJPGQuality = cini.GetInt("Query", "Jpeg.Quality", 85),
-                            nHorResolution = cini.GetInt("Query", "Jpeg.HorResolution", -1),
-                            nVerResolution = cini.GetInt("Query", "Jpeg.VerResolution", -1),
                         };
                         break;
-                    case FileType.PDF:
+                    case FileType.Pdf:
                         ss = new CPDFSaveSettings() {
                             bGrayScale = cini.GetBool("Query", "Grayscale", false),
-                            nPDFType = cini.GetBool("Query", "Pdf.PdfA", false) ? PDFType.ePDF_PDFA_1B : PDFType.ePDF_Regular,
+                            nPDFType = cini.GetBool("Query", "Pdf.PdfA", false) ? PDFType.pdfa : PDFType.regular,
                             bMinSize = cini.GetBool("Query", "MinSize", false),
                             bText2Curves = cini.GetBool("Query", "Pdf.Text2Curves", false),
                             pageCreationWidth = cini.GetFloat("Query", "Pdf.PageCreationWidth", -1),
                             pageCreationHeight = cini.GetFloat("Query", "Pdf.PageCreationHeight", -1)
                         };
                         break;
-                    case FileType.PNG:
+                    case FileType.Png:
                         ss = new CPNGSaveSettings() {
-                            nPixelType = (EPixelType)cini.GetInt("Query", "PixelType", (int)EPixelType.ePT_24bppRGB),
                             nResolution = cini.GetInt("Query", "RasterizationResolution", 300)
                         };
                         break;
-                    case FileType.RTF:
+                    case FileType.Rtf:
                         ss = new CRTFSaveSettings();
                         break;
-                    case FileType.TEXT:
+                    case FileType.Text:
                         ss = new CTEXTSaveSettings();
                         break;
-                    case FileType.TIFF:
+                    case FileType.Tiff:
                         ss = new CTIFFSaveSettings() {
-                            nPixelType = (EPixelType)cini.GetInt("Query", "PixelType", (int)EPixelType.ePT_24bppRGB),
-                            nTIFFCompression = (TiffCompression)cini.GetInt("Query", "Compression", (int)TiffCompression.eTC_RLE),
-                            nResolution = cini.GetInt("Query", "RasterizationResolution", 300),
-                            bDithering = cini.GetBool("Query", "Dithering", true)
+                            nResolution = cini.GetInt("Query", "RasterizationResolution", 300)
                         };
                         break;
-                    case FileType.XPS:
+                    case FileType.Xps:
                         ss = new CXPSSaveSettings() {
                             bMinSize = cini.GetBool("Query", "MinSize", false)
                         };
                         break;
                     default:
-                        return ERetcode.eRC_UnsupportedFormat;
+                        return ERetcode.rc_FileFormatNotSupported;
                 }
-                // Metadata is shared by every step through the wrapper, so intermediate files
-                // carry it as well.
-                ss.metadataList = mw.Cfw.metadataList;
 
                 EMultipageMode mptype;
                 // When the section exists, only the codec flagged for edit operations applies the
@@ -687,38 +662,37 @@ namespace TaskLauncher
                 if (ss is CMultipageSaveSettings) {
                     // Combining is forced back to Split on non-final steps. Every page then stays
                     // a separate file until the last step, which does the combining.
-                    if (!lastStepInChain && mptype == EMultipageMode.Combine)
+                    if (!lastStepInChain && mptype == (EMultipageMode)MultipageType.Append)
                         mptype = EMultipageMode.Split;  // NOTE: assume FCH don't support sequental combining yet
                     (ss as CMultipageSaveSettings).nMultipageMode = mptype;
-                    if(mptype == EMultipageMode.Combine) {
+                    if(mptype == (EMultipageMode)MultipageType.Append) {
                         // When combining, the output name comes from CombineFile. If none is set,
                         // it defaults to "Combine." plus the destination extension, for example
                         // "Combine.pdf".
                         cde.mw.outFileNameTemplate = cini.GetString("Query", "CombineFile", "Combine." + mw.fileInfo.GetFileExtensionByType(dstf));
-                        (ss as CMultipageSaveSettings).insertTo = cini.GetInt("Query", "InsertTo", -1);
                     }
                 }
                 cde.SaveSettings = ss;
-                return ERetcode.eRC_OK;
+                return ERetcode.rc_Ok;
             }
 
             public ERetcode ProcessFile(List<CFileData> outFilesList)
             {
-                ERetcode rc = ERetcode.eRC_NotSupportedOpt;
+                ERetcode rc = ERetcode.rc_UnsupportedFeature;
                 switch (procId) {
-                    case EProcID.eTPID_ConvertFile:
+                    case EProcID.ConvertFile:
                         rc = Convert();
-                        if (rc == ERetcode.eRC_OK)
+                        if (rc == ERetcode.rc_Ok)
                             outFilesList.AddRange(cde.saOutFilesList);
                         break;
-                    case EProcID.eTPID_CopyFile:
+                    case (EProcID)ProcId.CopyFile:
                         rc = Copy();
-                        if (rc == ERetcode.eRC_OK)
+                        if (rc == ERetcode.rc_Ok)
                             outFilesList.AddRange(cde.saOutFilesList);
                         break;
-                    case EProcID.eTPID_OCRFile:
+                    case (EProcID)ProcId.OCR:
                         rc = OCR();
-                        if (rc == ERetcode.eRC_OK)
+                        if (rc == ERetcode.rc_Ok)
                             outFilesList.AddRange(ocr.saOutFilesList);
                         break;
                 }
@@ -732,15 +706,15 @@ namespace TaskLauncher
             public ERetcode Convert()
             {
                 cde.helperID = helperId;
-                ERetcode rc = mw.tpImpl.ConvertFile(ref cde);
-                if (rc == ERetcode.eRC_OK && cde.saOutFilesList.IsEmpty())
-                    rc = ERetcode.eRC_UnableToCreateOutputFile;
+                ERetcode rc = (ERetcode)mw.tpImpl.ConvertFile(ref cde);
+                if (rc == ERetcode.rc_Ok && cde.saOutFilesList.IsEmpty())
+                    rc = ERetcode.rc_CantCreateFile;
                 return rc;
             }
 
             public ERetcode Copy()
             {
-                ERetcode rc = ERetcode.eRC_FileIOError;
+                ERetcode rc = ERetcode.rc_FileIOError;
                 try {
                     // The copy keeps the source file name and places it in the output folder.
                     string outFilepath = LongPath.Combine(LongPath.GetFullPath((cde.SaveSettings as CCopySettings).sOutFolder), LongPath.GetFileName(cde.sFile));
@@ -751,7 +725,7 @@ namespace TaskLauncher
                         case ExistingFileActions.Overwrite:
                             mode = Func.CopyFileMode.Overwrite;
                             break;
-                        case ExistingFileActions.DontOverwrite:
+                        case ExistingFileActions.CreateNewFile:
                             mode = Func.CopyFileMode.Existing;
                             break;
                         case ExistingFileActions.Skip:
@@ -759,8 +733,8 @@ namespace TaskLauncher
                             break;
                     }
                     Func.CopyFile(cde.sFile, outFilepath, mode);
-                    cde.saOutFilesList.Add(new CFileData(null) { m_sFileName = outFilepath });
-                    rc = ERetcode.eRC_OK;
+                    cde.saOutFilesList.Add(new CFileData(outFilepath, 0, default(DateTime), cde.mw));
+                    rc = ERetcode.rc_Ok;
                 }
                 catch { }
                 return rc;
@@ -769,9 +743,9 @@ namespace TaskLauncher
             public ERetcode OCR()
             {
                 ocr.helperID = helperId;
-                ERetcode rc = mw.tpImpl.OCRFile(ref ocr);
-                if (rc == ERetcode.eRC_OK && ocr.saOutFilesList.IsEmpty())
-                    rc = ERetcode.eRC_UnableToCreateOutputFile;
+                ERetcode rc = (ERetcode)mw.tpImpl.OCRFile(ref ocr);
+                if (rc == ERetcode.rc_Ok && ocr.saOutFilesList.IsEmpty())
+                    rc = ERetcode.rc_CantCreateFile;
                 return rc;
             }
 
@@ -783,23 +757,23 @@ namespace TaskLauncher
             {
                 CSaveSettings ss = null;
                 switch (procId) {
-                    case EProcID.eTPID_ConvertFile:
-                    case EProcID.eTPID_CopyFile:
+                    case EProcID.ConvertFile:
+                    case (EProcID)ProcId.CopyFile:
                         ss = cde.SaveSettings as CSaveSettings;
                         break;
-                    case EProcID.eTPID_OCRFile:
+                    case (EProcID)ProcId.OCR:
                         ss = ocr.SaveSettings as CSaveSettings;
                         break;
                 }
                 if (ss == null)
-                    return ERetcode.eRC_NotSupportedFileOptions;
+                    return ERetcode.rc_InvalidParameter;
                 if (lastStep)
                     ss.sOutFolder = outFolder;
                 else {
                     _tempFolder = Func.GetUniqueFolder(tempFolder, "cvc", true);
                     ss.sOutFolder = _tempFolder;
                 }
-                return ERetcode.eRC_OK;
+                return ERetcode.rc_Ok;
             }
 
             /// <summary>
@@ -815,7 +789,7 @@ namespace TaskLauncher
             private List<FileType> src, dst;    // can be cast to List<EFileType>
             public FileType srcf, dstf;         // single pair (src-dst): srcf => dstf
             public EHelperID helperId;
-            public EProcID procId = EProcID.eTPID_ConvertFile;
+            public EProcID procId = EProcID.ConvertFile;
             public bool applyEditOpers = false;
             private string _tempFolder = "";
             private IniFile cini;
@@ -831,11 +805,11 @@ namespace TaskLauncher
         private ERetcode AddOCRStep(List<List<Codec>> chain)
         {
             var list = new List<Codec>();
-            if (AddCodec(list, EHelperID.eHID_DalvenorOCR, FileType.PDF, FileType.PDF)) {
-                list.ForEach((x) => { x.procId = EProcID.eTPID_OCRFile; });
+            if (AddCodec(list, EHelperID.PatagamesOCR, FileType.Pdf, FileType.Pdf)) {
+                list.ForEach((x) => { x.procId = (EProcID)ProcId.OCR; });
                 chain.Add(list);
             }
-            return list.Count > 0 ? ERetcode.eRC_OK : ERetcode.eRC_Fail;
+            return list.Count > 0 ? ERetcode.rc_Ok : ERetcode.rc_Error;
         }
 
         /// <summary>
@@ -846,10 +820,10 @@ namespace TaskLauncher
         private ERetcode BuildCodecChain(IniFile ini, List<List<List<Codec>>> chainList, FileType src, FileType dst)
         {
             ERetcode rc = BuildCodecChain1(ini, chainList, src, dst);
-            if (rc != ERetcode.eRC_OK)
+            if (rc != ERetcode.rc_Ok)
                 return rc;
 
-            if (dst == FileType.PDF && ini.GetBool("Query", "Ocr", false)) {
+            if (dst == FileType.Pdf && ini.GetBool("Query", "Ocr", false)) {
                 // When OCR is enabled, every alternative chain gets its own OCR step. Any failure
                 // to add it is ignored, so the conversion still runs without OCR.
                 chainList.ForEach((lst) => { AddOCRStep(lst); });
@@ -860,18 +834,18 @@ namespace TaskLauncher
             if(ini.EnumSections("EditOper_") != null || ini.SectionExists("FileReducingSettings")) {
                 var clist = new List<Codec>();
                 switch (dst) {
-                    case FileType.XPS:
-                    case FileType.DOCX:
-                    case FileType.TEXT:
-                    case FileType.RTF:
+                    case FileType.Xps:
+                    case FileType.DocX:
+                    case FileType.Text:
+                    case FileType.Rtf:
                         break;
-                    case FileType.PDF:
-                        AddCodec(clist, EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, FileType.PDF);
+                    case FileType.Pdf:
+                        AddCodec(clist, EHelperID.PatagamesPdfium, FileType.Pdf, FileType.Pdf);
                         break;
-                    case FileType.JPEG:
-                    case FileType.PNG:
-                    case FileType.TIFF:
-                        AddCodec(clist, EHelperID.eHID_DalvenorConvert, dst, dst);
+                    case FileType.Jpeg:
+                    case FileType.Png:
+                    case FileType.Tiff:
+                        AddCodec(clist, EHelperID.GPHelper, dst, dst);
                         break;
                 }
                 if (!clist.IsNullOrEmpty()) {
@@ -882,15 +856,15 @@ namespace TaskLauncher
                 }
             }
             
-            if (ini.GetInt("Query", "MultipageType", (int)EMultipageMode.Split) == (int)EMultipageMode.Combine) {
-                if (dst == FileType.PDF || dst == FileType.TIFF) {
+            if (ini.GetInt("Query", "MultipageType", (int)EMultipageMode.Split) == (int)(EMultipageMode)MultipageType.Append) {
+                if (dst == FileType.Pdf || dst == FileType.Tiff) {
                     var clist = new List<Codec>();
                     switch (dst) {
-                        case FileType.PDF:
-                            AddCodec(clist, EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, FileType.PDF);
+                        case FileType.Pdf:
+                            AddCodec(clist, EHelperID.PatagamesPdfium, FileType.Pdf, FileType.Pdf);
                             break;
-                        case FileType.TIFF:
-                            AddCodec(clist, EHelperID.eHID_DalvenorConvert, FileType.TIFF, FileType.TIFF);
+                        case FileType.Tiff:
+                            AddCodec(clist, EHelperID.GPHelper, FileType.Tiff, FileType.Tiff);
                             break;
                     }
                     if(!clist.IsNullOrEmpty())
@@ -898,7 +872,7 @@ namespace TaskLauncher
                 }
             }
 
-            return ERetcode.eRC_OK;
+            return ERetcode.rc_Ok;
         }
 
         /// <summary>
@@ -911,503 +885,446 @@ namespace TaskLauncher
         {
             var lst = new List<List<Codec>>();
             List<Codec> clist = new List<Codec>();  // Current set of codecs
-            ERetcode rc = ERetcode.eRC_FormatCombinationNotSupported;
+            ERetcode rc = ERetcode.rc_InvalidConversion;
 
             switch (dst) {
-                case FileType.DOCX:
+                case FileType.DocX:
                     switch (src) {
-                        case FileType.MSG:
+                        case FileType.Msg:
                             // There is no direct MSG to DOCX helper, so MSG goes to RTF through
                             // Outlook first, and Word then converts the RTF.
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.RTF);
-                            if (rc != ERetcode.eRC_OK)
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Rtf);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_MSWord, FileType.RTF, dst),
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.Word, FileType.Rtf, dst),
                             });
                             break;
-                        case FileType.DOC:
-                        case FileType.DOCX:
-                        case FileType.ODT:
-                        case FileType.HTML:
-                        case FileType.XML:
-                        case FileType.MHTML:
-                        case FileType.WPD:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
+                        case FileType.Doc:
+                        case FileType.DocX:
+                        case FileType.Odt:
+                        case FileType.Html:
+                        case FileType.Xml:
+                        case FileType.Mht:
+                        case FileType.Wpd:
+                            AddHelper(EHelperID.Word, src, dst);
                             break;
-                        case FileType.PDF:
-                        case FileType.JPEG:
-                        case FileType.TIFF:
-                        case FileType.PNG:
-                        case FileType.GIF:
-                        case FileType.BMP:
-                            AddHelper(EHelperID.eHID_DalvenorImPDFioOut, src, dst);
+                        case FileType.Pdf:
+                        case FileType.Jpeg:
+                        case FileType.Tiff:
+                        case FileType.Png:
+                        case FileType.Gif:
+                        case FileType.Bmp:
+                            AddHelper(EHelperID.ABCImageHelper, src, dst);
                             break;
-                        case FileType.RTF:
-                        case FileType.TEXT:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorImPDFioOut, src, dst);
+                        case FileType.Rtf:
+                        case FileType.Text:
+                            AddHelper(EHelperID.Word, src, dst);
+                            AddHelper(EHelperID.ABCImageHelper, src, dst);
                             break;
-                        case FileType.MPP:
-                        case FileType.MPT:
-                            AddHelper(EHelperID.eHID_MPPReader, src, dst);
-                            AddHelper(EHelperID.eHID_MSProject, src, dst);
+                        case FileType.Mpp:
+                            AddHelper(EHelperID.Project, src, dst);
                             break;
                     }
                     break;
-                case FileType.RTF:
-                    if (src == FileType.MSG)
-                        AddHelper(EHelperID.eHID_MSOutlook, src, dst);
+                case FileType.Rtf:
+                    if (src == FileType.Msg)
+                        AddHelper(EHelperID.Outlook, src, dst);
                     break;
-                case FileType.PDF:
+                case FileType.Pdf:
                     switch (src) {
-                        case FileType.EPS:
-                        case FileType.PS:
-                        case FileType.AI:
-                            AddHelper(EHelperID.eHID_Ghostscript, src, dst);
+                        case FileType.Ps:
+                            AddHelper(EHelperID.GhostScript, src, dst);
                             break;
-                        case FileType.DWG:
-                            AddHelper(EHelperID.eHID_CADConverter, src, dst);
+                        case FileType.Dwg:
+                            AddHelper(EHelperID.CCadLibHelper, src, dst);
                             break;
-                        case FileType.DOC:
-                        case FileType.DOCX:
-                        case FileType.ODT:
-                        case FileType.RTF:
-                        case FileType.WPD:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Doc:
+                        case FileType.DocX:
+                        case FileType.Odt:
+                        case FileType.Rtf:
+                        case FileType.Wpd:
+                            AddHelper(EHelperID.Word, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.TEXT:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_TextConverter, src, dst);
+                        case FileType.Text:
+                            AddHelper(EHelperID.Word, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.TEXT, src, dst);
                             break;
-                        case FileType.CSV:
-                            AddHelper(EHelperID.eHID_MSExcel, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Csv:
+                            AddHelper(EHelperID.Excel, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.XLS:
-                        case FileType.XLSX:
-                        case FileType.ODS:
-                            AddHelper(EHelperID.eHID_MSExcel, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Xls:
+                        case FileType.XlsX:
+                        case FileType.Ods:
+                            AddHelper(EHelperID.Excel, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.PPT:
-                        case FileType.PPTX:
-                            AddHelper(EHelperID.eHID_MSPowerPoint, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Ppt:
+                        case FileType.PptX:
+                            AddHelper(EHelperID.PowerPoint, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.PDF:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorImPDFioOut, src, dst);
+                        case FileType.Pdf:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.PatagamesPdfium, src, dst);
+                            AddHelper(EHelperID.ABCImageHelper, src, dst);
                             break;
-                        case FileType.CDR:
-                            AddHelper(EHelperID.eHID_CDRConverter, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Cdr:
+                            AddHelper(EHelperID.CorelDraw, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.JPEG:
-                        case FileType.TIFF:
-                        case FileType.PNG:
-                        case FileType.GIF:
-                        case FileType.BMP:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorImPDFioOut, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
+                        case FileType.Jpeg:
+                        case FileType.Tiff:
+                        case FileType.Png:
+                        case FileType.Gif:
+                        case FileType.Bmp:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.PatagamesPdfium, src, dst);
+                            AddHelper(EHelperID.ABCImageHelper, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
                             break;
-                        case FileType.EML:
-                        case FileType.EMLX:
-                            AddHelper(EHelperID.eHID_EMLConverter, src, dst);
-                            AddHelper(EHelperID.eHID_MailConverter, src, dst);
+                        case FileType.Eml:
+                            AddHelper(EHelperID.Rebex, src, dst);
+                            AddHelper(EHelperID.Outlook, src, dst);
                             break;
-                        case FileType.HTML:
-                            AddHelper(EHelperID.eHID_ChromeConverter, src, dst);
-                            AddHelper(EHelperID.eHID_HTMLConverter, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
+                        case FileType.Html:
+                            AddHelper(EHelperID.ChromeHelper, src, dst);
+                            AddHelper(EHelperID.EOPdf, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.Word, src, dst);
                             break;
-                        case FileType.ODP:
-                        case FileType.ODG:
-                        case FileType.ODF:
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Odp:
+                        case FileType.Odg:
+                        case FileType.Odf:
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.CHM:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Xps:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.XPSHelper, src, dst);
                             break;
-                        case FileType.XPS:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_XPSConverter, src, dst);
-                            break;
-                        case FileType.JP2:
+                        case FileType.J2k:
                             // The printer driver path is added as a separate one-step chain before
                             // the two-step route through TIFF, so it is tried first.
-                            AddCodec2(new EHelperID[] { EHelperID.eHID_PrinterDriver }, src, dst);
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.TIFF);
-                            if (rc != ERetcode.eRC_OK)
+                            AddCodec2(new EHelperID[] { EHelperID.ABCPDF }, src, dst);
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Tiff);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.TIFF, dst),
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorImPDFioOut, FileType.TIFF, dst),
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_OpenOffice, FileType.TIFF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Tiff, dst),
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.ABCImageHelper, FileType.Tiff, dst),
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.OpenOffice, FileType.Tiff, dst)
                             });
                             break;
-                        case FileType.EPUB:
-                        case FileType.MOBI:
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.XPS);
-                            if (rc != ERetcode.eRC_OK)
+                        case FileType.Mpp:
+                            AddHelper(EHelperID.Project, src, dst);
+                            break;
+                        case FileType.Mht:
+                            AddHelper(EHelperID.Word, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            break;
+                        case FileType.Svg:
+                            AddHelper(EHelperID.OpenOffice, src, dst);
+                            AddHelper(EHelperID.GhostScript, src, dst);
+                            break;
+                        case FileType.Wmf:
+                            AddCodec2(new EHelperID[] { EHelperID.OpenOffice }, src, dst);
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Tiff);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_PrinterDriver, FileType.XPS, dst),
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_XPSConverter, FileType.XPS, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Tiff, dst)
                             });
                             break;
-                        case FileType.MPP:
-                        case FileType.MPT:
-                            AddHelper(EHelperID.eHID_MPPReader, src, dst);
-                            AddHelper(EHelperID.eHID_MSProject, src, dst);
-                            break;
-                        case FileType.MHTML:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            break;
-                        case FileType.VCF:
-                        case FileType.ICS:
-                        case FileType.MBOX:
-                            AddHelper(EHelperID.eHID_MailConverter, src, dst);
-                            break;
-                        case FileType.SVG:
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            AddHelper(EHelperID.eHID_Ghostscript, src, dst);
-                            break;
-                        case FileType.EMF:
-                        case FileType.WMF:
-                            AddCodec2(new EHelperID[] { EHelperID.eHID_OpenOffice }, src, dst);
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.TIFF);
-                            if (rc != ERetcode.eRC_OK)
+                        case FileType.Pcx:
+                        case FileType.Tga:
+                        case FileType.WebP:
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Tiff);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.TIFF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Tiff, dst)
                             });
                             break;
-                        case FileType.PCX:
-                        case FileType.TGA:
-                        case FileType.ICO:
-                        case FileType.WEBP:
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.TIFF);
-                            if (rc != ERetcode.eRC_OK)
-                                return rc;
-                            AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.TIFF, dst)
-                            });
+                        case FileType.Msg:
+                            AddHelper(EHelperID.Outlook, src, dst);
                             break;
-                        case FileType.MDB:
-                            AddHelper(EHelperID.eHID_MSAccess, src, dst);
+                        case FileType.Vsd:
+                        case FileType.VsdX:
+                            AddHelper(EHelperID.Visio, src, dst);
                             break;
-                        case FileType.MSG:
-                            AddHelper(EHelperID.eHID_MSOutlook, src, dst);
+                        case FileType.Psd:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.PatagamesPdfium, src, dst);
+                            AddHelper(EHelperID.OpenOffice, src, dst);
                             break;
-                        case FileType.VSD:
-                        case FileType.VSDX:
-                            AddHelper(EHelperID.eHID_MSVisio, src, dst);
+                        case FileType.Xml:
+                            AddHelper(EHelperID.Word, src, dst);
                             break;
-                        case FileType.PSD:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
-                            AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                            break;
-                        case FileType.XML:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            break;
-                        case FileType.DJVU:
-                            AddHelper(EHelperID.eHID_DjVuConverter, src, dst);
-                            break;
-                        case FileType.DXF:
-                            AddHelper(EHelperID.eHID_DXFConverter, src, dst);
+                        case FileType.Dxf:
+                            AddHelper(EHelperID.CCadLibHelper, src, dst);
                             break;
                     }
                     break;
-                case FileType.TEXT:
+                case FileType.Text:
                     // ini is null when called from CanConvert. OCR is then off, and only raster
                     // sources take the OCR route.
                     if (ini?.GetBool("Query", "Ocr", false) == true || FilesInfo.IsRaster(src)) {
                         // The OCR route goes from the source to PDF, then adds OCR, then extracts
                         // the text with the PDF editor.
-                        rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                        if (rc != ERetcode.eRC_OK)
+                        rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                        if (rc != ERetcode.rc_Ok)
                             return rc;
                         rc = AddOCRStep(chainList.Last());
-                        if (rc != ERetcode.eRC_OK)
+                        if (rc != ERetcode.rc_Ok)
                             return rc;
                         AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                            new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                            new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                         });
                     }
                     else {
                         switch (src) {
-                            case FileType.DOC:
-                            case FileType.DOCX:
-                            case FileType.ODT:
-                            case FileType.RTF:
-                            case FileType.WPD:
-                                AddHelper(EHelperID.eHID_MSWord, src, dst);
-                                AddHelper(EHelperID.eHID_OpenOffice, src, dst);
-                                AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                            case FileType.Doc:
+                            case FileType.DocX:
+                            case FileType.Odt:
+                            case FileType.Rtf:
+                            case FileType.Wpd:
+                                AddHelper(EHelperID.Word, src, dst);
+                                AddHelper(EHelperID.OpenOffice, src, dst);
+                                AddHelper(EHelperID.ABCPDF, src, dst);
                                 break;
-                            case FileType.PDF:
-                                AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                                AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
+                            case FileType.Pdf:
+                                AddHelper(EHelperID.ABCPDF, src, dst);
+                                AddHelper(EHelperID.PatagamesPdfium, src, dst);
                                 break;
-                            case FileType.XML:
-                                AddHelper(EHelperID.eHID_XMLConverter, src, dst);
-                                AddHelper(EHelperID.eHID_MSWord, src, dst);
+                            case FileType.Xml:
+                                AddHelper(EHelperID.XML, src, dst);
+                                AddHelper(EHelperID.Word, src, dst);
                                 break;
-                            case FileType.XPS:
-                                AddCodec2(new EHelperID[] { EHelperID.eHID_PrinterDriver }, src, dst);
-                                rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                                if (rc != ERetcode.eRC_OK)
+                            case FileType.Xps:
+                                AddCodec2(new EHelperID[] { EHelperID.ABCPDF }, src, dst);
+                                rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                                if (rc != ERetcode.rc_Ok)
                                     return rc;
                                 AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_PrinterDriver, FileType.PDF, dst),
-                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.ABCPDF, FileType.Pdf, dst),
+                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                                 });
                                 break;
-                            case FileType.MSG:
-                                AddHelper(EHelperID.eHID_MSOutlook, src, dst);
+                            case FileType.Msg:
+                                AddHelper(EHelperID.Outlook, src, dst);
                                 break;
-                            case FileType.HTML:
-                            case FileType.MHTML:
-                                AddHelper(EHelperID.eHID_MSWord, src, dst);
-                                AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                            case FileType.Html:
+                            case FileType.Mht:
+                                AddHelper(EHelperID.Word, src, dst);
+                                AddHelper(EHelperID.ABCPDF, src, dst);
                                 break;
-                            case FileType.TEXT:
+                            case FileType.Text:
                                 // Text to text needs no conversion, only a copy to the output
                                 // folder.
                                 CopyHelper();
                                 break;
-                            case FileType.XLS:
-                            case FileType.PPT:
-                            case FileType.MPP:
-                            case FileType.MPT:
-                            case FileType.XLSX:
-                            case FileType.PPTX:
-                            case FileType.ODS:
-                            case FileType.ODP:
-                            case FileType.ODG:
-                            case FileType.ODF:
-                            case FileType.EML:
-                            case FileType.EMLX:
-                            case FileType.VCF:
-                            case FileType.ICS:
-                            case FileType.MBOX:
-                            case FileType.SVG:
-                            case FileType.CDR:
-                            case FileType.EPUB:
-                            case FileType.MOBI:
-                                rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                                if (rc != ERetcode.eRC_OK)
+                            case FileType.Xls:
+                            case FileType.Ppt:
+                            case FileType.Mpp:
+                            case FileType.XlsX:
+                            case FileType.PptX:
+                            case FileType.Ods:
+                            case FileType.Odp:
+                            case FileType.Odg:
+                            case FileType.Odf:
+                            case FileType.Eml:
+                            case FileType.Svg:
+                            case FileType.Cdr:
+                                rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                                if (rc != ERetcode.rc_Ok)
                                     return rc;
                                 AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_PrinterDriver, FileType.PDF, dst),
-                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.ABCPDF, FileType.Pdf, dst),
+                                    new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                                 });
                                 break;
                         }
                     }
                     break;
-                case FileType.XPS:
+                case FileType.Xps:
                     switch (src) {
-                        case FileType.PSD:
-                        case FileType.JPEG:
-                        case FileType.TIFF:
-                        case FileType.PNG:
-                        case FileType.GIF:
-                        case FileType.BMP:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Psd:
+                        case FileType.Jpeg:
+                        case FileType.Tiff:
+                        case FileType.Png:
+                        case FileType.Gif:
+                        case FileType.Bmp:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.XML:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
+                        case FileType.Xml:
+                            AddHelper(EHelperID.Word, src, dst);
                             break;
-                        case FileType.EPUB:
-                        case FileType.MOBI:
-                            AddHelper(EHelperID.eHID_EBookConverter, src, dst);
+                        case FileType.Doc:
+                        case FileType.DocX:
+                        case FileType.Odt:
+                        case FileType.Html:
+                        case FileType.Mht:
+                        case FileType.Rtf:
+                        case FileType.Wpd:
+                        case FileType.Text:
+                            AddHelper(EHelperID.Word, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.DOC:
-                        case FileType.DOCX:
-                        case FileType.ODT:
-                        case FileType.HTML:
-                        case FileType.MHTML:
-                        case FileType.RTF:
-                        case FileType.WPD:
-                        case FileType.TEXT:
-                            AddHelper(EHelperID.eHID_MSWord, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Xls:
+                        case FileType.XlsX:
+                        case FileType.Ods:
+                        case FileType.Csv:
+                            AddHelper(EHelperID.Excel, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.XLS:
-                        case FileType.XLSX:
-                        case FileType.ODS:
-                        case FileType.CSV:
-                            AddHelper(EHelperID.eHID_MSExcel, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Ppt:
+                        case FileType.PptX:
+                            AddHelper(EHelperID.PowerPoint, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.PPT:
-                        case FileType.PPTX:
-                            AddHelper(EHelperID.eHID_MSPowerPoint, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Msg:
+                            AddHelper(EHelperID.Outlook, src, dst);
                             break;
-                        case FileType.MSG:
-                            AddHelper(EHelperID.eHID_MSOutlook, src, dst);
+                        case FileType.Mpp:
+                            AddHelper(EHelperID.Project, src, dst);
                             break;
-                        case FileType.MPP:
-                        case FileType.MPT:
-                            AddHelper(EHelperID.eHID_MPPReader, src, dst);
-                            AddHelper(EHelperID.eHID_MSProject, src, dst);
-                            break;
-                        case FileType.XPS:
+                        case FileType.Xps:
                             CopyHelper();
                             break;
-                        case FileType.ODP:
-                        case FileType.ODG:
-                        case FileType.ODF:
-                        case FileType.PDF:
-                        case FileType.CDR:
-                        case FileType.JP2:
-                        case FileType.CHM:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Odp:
+                        case FileType.Odg:
+                        case FileType.Odf:
+                        case FileType.Pdf:
+                        case FileType.Cdr:
+                        case FileType.J2k:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
                     }
                     break;
-                case FileType.GIF:
+                case FileType.Gif:
                     switch (src) {
-                        case FileType.PSD:
-                        case FileType.JPEG:
-                        case FileType.TIFF:
-                        case FileType.PNG:
-                        case FileType.GIF:
-                        case FileType.BMP:
-                            AddHelper(EHelperID.eHID_DalvenorConvert, src, dst);
+                        case FileType.Psd:
+                        case FileType.Jpeg:
+                        case FileType.Tiff:
+                        case FileType.Png:
+                        case FileType.Gif:
+                        case FileType.Bmp:
+                            AddHelper(EHelperID.GPHelper, src, dst);
                             break;
                         default:
                             // Any source not handled directly is first converted to TIFF, and the
                             // TIFF is then converted to GIF.
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.TIFF);
-                            if (rc != ERetcode.eRC_OK)
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Tiff);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorConvert, FileType.TIFF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.GPHelper, FileType.Tiff, dst)
                             });
                             break;
                     }
                     break;
-                case FileType.JPEG:
-                case FileType.TIFF:
-                case FileType.PNG:
+                case FileType.Jpeg:
+                case FileType.Tiff:
+                case FileType.Png:
                     switch (src) {
-                        case FileType.DOC:
-                        case FileType.XLS:
-                        case FileType.PPT:
-                        case FileType.DOCX:
-                        case FileType.XLSX:
-                        case FileType.PPTX:
-                        case FileType.ODT:
-                        case FileType.ODS:
-                        case FileType.ODP:
-                        case FileType.ODG:
-                        case FileType.ODF:
-                        case FileType.HTML:
-                        case FileType.MHTML:
-                        case FileType.RTF:
-                        case FileType.WPD:
-                        case FileType.TEXT:
-                        case FileType.CSV:
-                        case FileType.CDR:
-                        case FileType.CHM:
-                            AddCodec2(new EHelperID[] { EHelperID.eHID_PrinterDriver }, src, dst);
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                            if (rc != ERetcode.eRC_OK)
+                        case FileType.Doc:
+                        case FileType.Xls:
+                        case FileType.Ppt:
+                        case FileType.DocX:
+                        case FileType.XlsX:
+                        case FileType.PptX:
+                        case FileType.Odt:
+                        case FileType.Ods:
+                        case FileType.Odp:
+                        case FileType.Odg:
+                        case FileType.Odf:
+                        case FileType.Html:
+                        case FileType.Mht:
+                        case FileType.Rtf:
+                        case FileType.Wpd:
+                        case FileType.Text:
+                        case FileType.Csv:
+                        case FileType.Cdr:
+                            AddCodec2(new EHelperID[] { EHelperID.ABCPDF }, src, dst);
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_PrinterDriver, FileType.PDF, dst),
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.ABCPDF, FileType.Pdf, dst),
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                             });
                             break;
-                        case FileType.XPS:
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
-                            AddHelper(EHelperID.eHID_XPSConverter, src, dst);
+                        case FileType.Xps:
+                            AddHelper(EHelperID.ABCPDF, src, dst);
+                            AddHelper(EHelperID.XPSHelper, src, dst);
                             break;
-                        case FileType.PDF:
-                            AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Pdf:
+                            AddHelper(EHelperID.PatagamesPdfium, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.PSD:
-                        case FileType.JPEG:
-                        case FileType.TIFF:
-                        case FileType.PNG:
-                        case FileType.GIF:
-                        case FileType.BMP:
-                            AddHelper(EHelperID.eHID_DalvenorConvert, src, dst);
-                            AddHelper(EHelperID.eHID_GDIPlus, src, dst);
-                            AddHelper(EHelperID.eHID_DalvenorPDFEditor, src, dst);
-                            AddHelper(EHelperID.eHID_PrinterDriver, src, dst);
+                        case FileType.Psd:
+                        case FileType.Jpeg:
+                        case FileType.Tiff:
+                        case FileType.Png:
+                        case FileType.Gif:
+                        case FileType.Bmp:
+                            AddHelper(EHelperID.GPHelper, src, dst);
+                            AddHelper(EHelperID.GDIImage, src, dst);
+                            AddHelper(EHelperID.PatagamesPdfium, src, dst);
+                            AddHelper(EHelperID.ABCPDF, src, dst);
                             break;
-                        case FileType.PCX:
-                        case FileType.EMF:
-                        case FileType.WMF:
-                        case FileType.TGA:
-                        case FileType.ICO:
-                        case FileType.WEBP:
-                            AddHelper(EHelperID.eHID_DalvenorConvert, src, dst);
+                        case FileType.Pcx:
+                        case FileType.Wmf:
+                        case FileType.Tga:
+                        case FileType.WebP:
+                            AddHelper(EHelperID.GPHelper, src, dst);
                             break;
-                        case FileType.JP2:
-                            AddHelper(EHelperID.eHID_DalvenorConvert, src, dst);
-                            AddCodec2(new EHelperID[] { EHelperID.eHID_PrinterDriver }, src, dst);
+                        case FileType.J2k:
+                            AddHelper(EHelperID.GPHelper, src, dst);
+                            AddCodec2(new EHelperID[] { EHelperID.ABCPDF }, src, dst);
                             break;
-                        case FileType.MSG:
-                        case FileType.MPP:
-                        case FileType.MPT:
-                        case FileType.XML:
-                        case FileType.EML:
-                        case FileType.EMLX:
-                        case FileType.VCF:
-                        case FileType.ICS:
-                        case FileType.MBOX:
-                        case FileType.SVG:
-                        case FileType.EPUB:
-                        case FileType.MOBI:
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                            if (rc != ERetcode.eRC_OK)
+                        case FileType.Msg:
+                        case FileType.Mpp:
+                        case FileType.Xml:
+                        case FileType.Eml:
+                        case FileType.Svg:
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_PrinterDriver, FileType.PDF, dst),
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.ABCPDF, FileType.Pdf, dst),
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                             });
                             break;
-                        case FileType.DXF:
-                            rc = BuildCodecChain1(ini, chainList, src, FileType.PDF);
-                            if (rc != ERetcode.eRC_OK)
+                        case FileType.Dxf:
+                            rc = BuildCodecChain1(ini, chainList, src, FileType.Pdf);
+                            if (rc != ERetcode.rc_Ok)
                                 return rc;
                             AddCodec1(new Tuple<EHelperID, FileType, FileType>[] {
-                                new Tuple<EHelperID, FileType, FileType>(EHelperID.eHID_DalvenorPDFEditor, FileType.PDF, dst)
+                                new Tuple<EHelperID, FileType, FileType>(EHelperID.PatagamesPdfium, FileType.Pdf, dst)
                             });
                             break;
                     }
                     break;
                 default:
-                    return ERetcode.eRC_UnsupportedFormat;
+                    return ERetcode.rc_FileFormatNotSupported;
             }
 
             // Debug only: lists registered helpers that could convert this pair but are not in the
-            // routing table. The OCR and ImageMagic helpers are excluded from this report.
+            // routing table. The OCR helper is excluded from this report.
             foreach (Codec c in codecs) {
                 if (!c.HasConversion(src, dst))
                     continue;
                 EHelperID hid = c.helperId;
-                if (hid == EHelperID.eHID_DalvenorOCR || hid == EHelperID.eHID_ImageMagic)
+                if (hid == EHelperID.PatagamesOCR)
                     continue;
                 if (!clist.Exists((x) => { return x.helperId == c.helperId; }))
                     con.Debug(string.Format("{0}->{1}: Missing helper {2}\n", src, dst, c.helperId));
@@ -1436,7 +1353,7 @@ namespace TaskLauncher
                 }
                 lst.Add(clist);
                 chainList.Add(lst);
-                return ERetcode.eRC_OK;
+                return ERetcode.rc_Ok;
             }
 
             return rc;
@@ -1449,7 +1366,7 @@ namespace TaskLauncher
 
             void CopyHelper()
             {
-                clist.Add(new Codec(EProcID.eTPID_CopyFile));
+                clist.Add(new Codec((EProcID)ProcId.CopyFile));
             }
 
             // Adds a group of alternative codecs to the most recent chain. If none of the helpers
@@ -1527,7 +1444,7 @@ namespace TaskLauncher
                     if (name.Length > 13) {
                         var strs = name.Substring(10).Split('_');
                         FileType srcf, dstf;
-                        if (strs.Length >= 2 && mw.fileInfo.GetFileType("A." + strs[0], out srcf) == ERetcode.eRC_OK && mw.fileInfo.GetFileType("A." + strs[1], out dstf) == ERetcode.eRC_OK) {
+                        if (strs.Length >= 2 && mw.fileInfo.GetFileType("A." + strs[0], out srcf, false) == ERetcode.rc_Ok && mw.fileInfo.GetFileType("A." + strs[1], out dstf, false) == ERetcode.rc_Ok) {
                             var helpers = new List<EHelperID>();
                             int idx = 0;
                             // Values are read by index until the first empty one. Names that
@@ -1536,8 +1453,8 @@ namespace TaskLauncher
                                 var sid = ini.GetString("ConvertSettings", name, "", idx);
                                 if (sid.IsNullOrEmpty())
                                     break;
-                                var hid = StringExtensions.TryEnumParse<EHelperID>(sid, EHelperID.eHID_Invalid, true);
-                                if (hid != EHelperID.eHID_Invalid)
+                                var hid = StringExtensions.TryEnumParse<EHelperID>(sid, (EHelperID)HelperId.Unknown, true);
+                                if (hid != (EHelperID)HelperId.Unknown)
                                     helpers.Add(hid);
                                 ++idx;
                             }
@@ -1583,7 +1500,7 @@ namespace TaskLauncher
         public bool CanConvert(FileType src, FileType dst, out List<List<List<Codec>>> chainList /*for information only*/)
         {
             chainList = new List<List<List<Codec>>>();
-            if (BuildCodecChain1(null, chainList, src, dst) == ERetcode.eRC_OK)
+            if (BuildCodecChain1(null, chainList, src, dst) == ERetcode.rc_Ok)
                 return true;
             return false;
         }
@@ -1601,7 +1518,7 @@ namespace TaskLauncher
                         slist.Add(src);
                 }
             }
-            return srcFormats.IsEmpty() ? ERetcode.eRC_UnsupportedConversion : ERetcode.eRC_OK;
+            return srcFormats.IsEmpty() ? ERetcode.rc_InvalidConversion : ERetcode.rc_Ok;
         }
 
 
@@ -1624,7 +1541,7 @@ namespace TaskLauncher
                     srcFormats.Add(new Tuple<FileType, List<EHelperID>>(src, hids));
                 }
             }
-            return srcFormats == null ? ERetcode.eRC_UnsupportedConversion : ERetcode.eRC_OK;
+            return srcFormats == null ? ERetcode.rc_InvalidConversion : ERetcode.rc_Ok;
         }
 
 
@@ -1640,7 +1557,7 @@ namespace TaskLauncher
                     cnv.Add(new Tuple<FileType, List<List<List<Codec>>>>(src, chainList));
                 }
             }
-            return cnv == null ? ERetcode.eRC_UnsupportedConversion : ERetcode.eRC_OK;
+            return cnv == null ? ERetcode.rc_InvalidConversion : ERetcode.rc_Ok;
         }
     }
 }

@@ -8,6 +8,7 @@ using System.Text;
 using System.Windows;
 
 using CaldaZa;
+using ITaskProc = CaldaZa.ITaskProc;
 using Utils;
 using Archive = Utils.Archive;
 using static Utils.Paper;
@@ -36,15 +37,15 @@ namespace TaskLauncher {
             }
             printCoverPage = ini.GetBool("Query", "PrintCoverPage", false);
             coverPageTemplate = printCoverPage? ini.GetBlob("Query", "CoverPageTemplate")?.ToUnicodeString(""): null;
-            Utils.PrintAttachments printAttachs = (Utils.PrintAttachments)ini.GetInt("Query", "PrintAttachments", (int)Utils.PrintAttachments.AfterMainFile);
+            Utils.PrintAttachments printAttachs = (Utils.PrintAttachments)ini.GetInt("Query", "PrintAttachments", (int)Utils.PrintAttachments.AfterMainDocument);
             copies = ini.GetInt("Query", "Copies", 1);
-            cpm = (Utils.CoverPageMode)ini.GetInt("Query", "CoverPageMode", (int)Utils.CoverPageMode.SingleBatch);
+            cpm = (Utils.CoverPageMode)ini.GetInt("Query", "CoverPageMode", (int)Utils.CoverPageMode.OneCoverForAllCopies);
             // Double batch prints cover and file copy by copy. It only makes sense with several
             // copies and a non-empty template, so in any other case it falls back to single batch.
-            if(cpm == Utils.CoverPageMode.DoubleBatch) {
+            if(cpm == Utils.CoverPageMode.CoverForEachCopy) {
                 //  single copy || without cover page || a template is not specified => no need in double batch
                 if(copies == 1 || !printCoverPage || coverPageTemplate.IsNullOrEmpty()) {
-                    cpm = Utils.CoverPageMode.SingleBatch;
+                    cpm = Utils.CoverPageMode.OneCoverForAllCopies;
                 }
             }
             string filepath = ini.GetString("Query", "Filepath", ""); //...to the printed file
@@ -56,7 +57,7 @@ namespace TaskLauncher {
             // This initial value is returned only if neither branch below assigns rc. That cannot
             // happen in the modes handled here.
             ERetcode rc = (ERetcode)0x55457272;
-            if((printAttachs == PrintAttachments.BeforeExtractOnly) || (printAttachs == PrintAttachments.BeforeExtractAndRetryAttBeforeMainFile)) {
+            if((printAttachs == PrintAttachments.BeforeMainDocument) || (printAttachs == PrintAttachments.PrintOnlyAttachments)) {
                 rc = TryPrintAttachments(ini, stat, ref errorDetails, out attCount);
                 if(rc != 0) {
                     return rc;
@@ -68,7 +69,7 @@ namespace TaskLauncher {
             // In this mode only the attachments are printed and the main file is never printed. A
             // file with no attachments gets its own return code, even if extraction itself
             // returned zero.
-            if(printAttachs == PrintAttachments.BeforeExtractAndRetryAttBeforeMainFile) {
+            if(printAttachs == PrintAttachments.PrintOnlyAttachments) {
                 if(attCount == 0) {
                     return (ERetcode)0x1001; //"No attachments..."
                 } else {
@@ -76,7 +77,7 @@ namespace TaskLauncher {
                 }
             }
             //2a) print cover page before if needed, double batch
-            if(printCoverPage && cpm == CoverPageMode.DoubleBatch) {
+            if(printCoverPage && cpm == CoverPageMode.CoverForEachCopy) {
                 // Each pass prints exactly one copy, so the covers interleave with the copies. For
                 // example, Copies=3 gives cover, file, cover, file, cover, file. The original
                 // count is restored afterwards because the attachment step reads the same ini.
@@ -108,7 +109,7 @@ namespace TaskLauncher {
                 }
             }
             //4) try print attachments at end of the job...
-            if(printAttachs == PrintAttachments.AfterMainFile) {
+            if(printAttachs == PrintAttachments.AfterMainDocument) {
                 int eatc;
                 rc = TryPrintAttachments(ini, stat, ref errorDetails, out eatc);
                 if(rc != 0) {
@@ -167,9 +168,9 @@ namespace TaskLauncher {
                 jobIni.CopyEntryFrom(originalIni, "Query", "PrinterName");
                 jobIni.CopyEntryFrom(originalIni, "Query", "PrinterRawDevmode");
                 //  cover page contruction:
-                Utils.SourceTrayId coversTray = (Utils.SourceTrayId)originalIni.GetInt("Query", "CoversTrayID", (int)Utils.SourceTrayId.Unknown);
-                if(coversTray == Utils.SourceTrayId.Unknown) {
-                    jobIni.SetInt("Query", "SourceTrayID", originalIni.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.SelectSrcTrayByPaperSize));
+                Utils.SourceTrayId coversTray = (Utils.SourceTrayId)originalIni.GetInt("Query", "CoversTrayID", (int)Utils.SourceTrayId.AsInPrinter);
+                if(coversTray == Utils.SourceTrayId.AsInPrinter) {
+                    jobIni.SetInt("Query", "SourceTrayID", originalIni.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.PageSizeBased));
                 } else {
                     jobIni.SetInt("Query", "SourceTrayID", (int)coversTray);
                 }
@@ -190,9 +191,9 @@ namespace TaskLauncher {
         ERetcode TryPrintAttachments(Utils.IniFile ini, List<Tuple<string, Utils.FileType, int>> stat, ref string errorDetails, out int attCount) {
             attCount = 0;
             //1) Try extract attachments...
-            SortAttachments sortAttachs = (SortAttachments)ini.GetInt("Query", "SortAttachments", (int)SortAttachments.Ascending);
-            Utils.PrintAttachments printAttachs = (Utils.PrintAttachments)ini.GetInt("Query", "PrintAttachments", (int)Utils.PrintAttachments.AfterMainFile);
-            if(printAttachs == Utils.PrintAttachments.DontPrintAttachments) {
+            SortAttachments sortAttachs = (SortAttachments)ini.GetInt("Query", "SortAttachments", (int)SortAttachments.Name);
+            Utils.PrintAttachments printAttachs = (Utils.PrintAttachments)ini.GetInt("Query", "PrintAttachments", (int)Utils.PrintAttachments.AfterMainDocument);
+            if(printAttachs == Utils.PrintAttachments.Ignore) {
                 return (ERetcode)0;
             }
             string tempFolderForAnyPurpose = null;
@@ -211,7 +212,7 @@ namespace TaskLauncher {
                                             ini.GetStringList("Query", "ExtractIncludeMask"),
                                             ini.GetStringList("Query", "ExtractExcludeMask"),
                                             sortAttachs,
-                                            expandSingleFolder: printAttachs != Utils.PrintAttachments.BeforeExtractOnly
+                                            expandSingleFolder: printAttachs != Utils.PrintAttachments.BeforeMainDocument
                                             );
                         // Extraction succeeding with an empty list returns zero, so the job counts
                         // as done with nothing printed.
@@ -222,7 +223,7 @@ namespace TaskLauncher {
                         foreach(Archive.Entry attczp in fileList) {
                             // This mirrors the double and single batch logic of PrintFile, but
                             // runs per attachment, with Filepath switched to the extracted entry.
-                            if(printCoverPage && cpm == CoverPageMode.DoubleBatch) {
+                            if(printCoverPage && cpm == CoverPageMode.CoverForEachCopy) {
                                 ini.SetInt("Query", "Copies", 1);
                                 for(int copyId = 0; copyId < copies; ++copyId) {
                                     rc = PrintCoverPage(attczp.path, stat, ref errorDetails);
@@ -276,7 +277,7 @@ namespace TaskLauncher {
                     return (ERetcode)0x49457272;
                 }
                 FileType srcf;
-                mw.fileInfo.GetFileType(filepath, out srcf);
+                mw.fileInfo.GetFileType(filepath, out srcf, false);
                 List<HelperID> hlpList;
                 rc = GetHelpersForPrint(ini, srcf, out hlpList);
                 if(rc != 0) {
@@ -312,7 +313,7 @@ namespace TaskLauncher {
                 // helper on any failure.
                 foreach(Utils.HelperId hid in hlpList) {
                     n++;
-                    if(hid == HelperId.Convert2Pdf) {//For Convert2Pdf special algorithm
+                    if(hid == HelperId.Cnv2Pdf) {//For Convert2Pdf special algorithm
                         log.Info(String.Format("({0})Try print using Cnv2PDF\n", n));
                         rc = PrintWithConvert2Pdf(filepath, pde, srcf, ini, ref stat, ref tempFolders);
                         if(rc != (ERetcode)0) {
@@ -326,15 +327,15 @@ namespace TaskLauncher {
                     // Excel takes its scale mode from the EXCEL section and defaults to
                     // fit-to-page. Every other helper uses the query value, which defaults to no
                     // scaling.
-                    if(pde.helperID == ITaskProc.EHelperID.MicrosoftExcel) {
+                    if(pde.helperID == ITaskProc.EHelperID.Excel) {
                         //NB: may be update procedures Priority & order in a future
-                        pde.PrintSettings.nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("EXCEL", "ScaleMode", (int)ITaskProc.EScaleMode.eScaleFitToPage);
+                        pde.PrintSettings.nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("EXCEL", "ScaleMode", (int)ITaskProc.EScaleMode.Fit);
                     } else {
-                        pde.PrintSettings.nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("Query", "ScaleMode", (int)ITaskProc.EScaleMode.eScaleNone);
+                        pde.PrintSettings.nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("Query", "ScaleMode", (int)ITaskProc.EScaleMode.AsIs);
                     }
                     log.Info(String.Format("({0})Try print with {1}\n", n, hid));
                     log.ClearTPLog();
-                    rc = mw.tpImpl.PrintFile(ref pde);
+                    rc = (ERetcode)mw.tpImpl.PrintFile(ref pde);
                     log.AppendTPLog(rc);
                     if(rc == (ERetcode)0) {
                         // The source path and type are recorded, not any converted file, so the
@@ -379,7 +380,7 @@ namespace TaskLauncher {
             List<HelperID> helpers;
             // Suffix "2" marks the PDF chain in the log. A PDF never gets the watermark redirect,
             // so this cannot select Convert2Pdf again.
-            rc = GetHelpersForPrint(ini, FileType.PDF, out helpers, "2");
+            rc = GetHelpersForPrint(ini, FileType.Pdf, out helpers, "2");
             if(rc != (ERetcode)0) {
                 log.Warning("TL.\"" + LongPath.GetFileName(filepath) + "\" can't detect print engine-PDF\n");
                 return rc;
@@ -387,7 +388,7 @@ namespace TaskLauncher {
             foreach(Utils.HelperId hid in helpers) {
                 pde.helperID = (ITaskProc.EHelperID)hid;
                 log.ClearTPLog();
-                rc = mw.tpImpl.PrintFile(ref pde);
+                rc = (ERetcode)mw.tpImpl.PrintFile(ref pde);
                 log.AppendTPLog(rc);
                 if(rc == (ERetcode)0) {
                     stat.Add(new Tuple<string, FileType, int>(filepath, srcf, pde.nPrintedPages));
@@ -414,7 +415,7 @@ namespace TaskLauncher {
             cnvOpts.SetString("Query", "Verb", "ConvertFile");
             cnvOpts.SetString("Query", "OutFolder", resultFolderPath);
 
-            cnvOpts.SetFileType("Query", "OutFormat", mw.fileInfo, FileType.PDF);
+            Func.SetFileType(cnvOpts, "Query", "OutFormat", mw.fileInfo, FileType.Pdf);
             cnvOpts.SetInt("Query", "ExistingFileActions", 0);
             //
             cnvOpts.CopyEntryFrom(ini, "Query", "RasterizationResolution");
@@ -425,13 +426,13 @@ namespace TaskLauncher {
             //
             cnvOpts.SetString("Query", "Filepath", filepath);
             // Grayscale conversion is requested only for the black-and-white colour mode.
-            cnvOpts.SetBool("Query", "Grayscale", ini.GetInt("Query", "ColorMode", (int)CaldaZa.ITaskProc.EPrinterColorMode.eDefault) == (int)CaldaZa.ITaskProc.EPrinterColorMode.ePrint_BW);
+            cnvOpts.SetBool("Query", "Grayscale", ini.GetInt("Query", "ColorMode", (int)CaldaZa.ITaskProc.EPrinterColorMode.AsInPrinter) == (int)CaldaZa.ITaskProc.EPrinterColorMode.Grayscale);
             // Cover pages are HTML with no page size. A format that is default or page-size based
             // becomes the region's default paper, cloned so the shared instance is not changed.
             if(ini.GetBool("Query", "ThisIsAdditionalPage", false)) {
                 //we needs recreate page &cover paper when creating intermediate PDF
                 var paperSize = PD.FromIni(ini, "Query", "AdditionalPaperSize", "Default");
-                if(paperSize.format == PF.Default_UseCurrent || paperSize.format == PF.PageSize) {
+                if(paperSize.format == Format.Default || paperSize.format == Format.Unknown) {
                     paperSize = Paper.GetDefaultPaperForRegion().Clone();
                 }
                 // set paper size of new PDF
@@ -459,18 +460,18 @@ namespace TaskLauncher {
             result = null;
             // With a text watermark enabled, every non-PDF file is printed through Convert2Pdf
             // alone, so the watermark is applied to the PDF.
-            if(fileType != FileType.PDF && ini.GetBool("PrintTextWatermark", "Enabled", false)) {
-                result = new List<HelperID> { HelperID.Convert2Pdf };
+            if(fileType != FileType.Pdf && ini.GetBool("PrintTextWatermark", "Enabled", false)) {
+                result = new List<HelperID> { HelperID.Cnv2Pdf };
                 return (ERetcode)0;
             }
-            HelperID preferred = HelperID.UseFile;
+            HelperID preferred = HelperID.Unknown;
             List<string> helperKeys = ini.EnumNames("Query", "SetHelper_");
             if(helperKeys != null) {
                 foreach(string key in helperKeys) {
                     // Keys look like SetHelper_<FileType> and are compared without regard to case.
                     // The first matching key wins.
                     if(fileType.ToString().Equals(key.Substring("SetHelper_".Length), StringComparison.InvariantCultureIgnoreCase)) {
-                        preferred = ini.GetEnum<HelperID>("Query", key, HelperID.UseFile);
+                        preferred = ini.GetEnum<HelperID>("Query", key, HelperID.Unknown);
                         break;
                     }
                 }
@@ -495,62 +496,47 @@ namespace TaskLauncher {
             foreach(var hid in FormatsAndHelpers[fileType]) {
                 // Convert2Pdf is accepted without feature checks, since the printing itself is
                 // done later by the PDF chain.
-                if(hid == HelperID.Convert2Pdf) {
+                if(hid == HelperID.Cnv2Pdf) {
                     log.Info(String.Format("PrintHelper{1} \"{0}\" accepted\n", hid, suffix));
                     result.Add(hid);
                     continue;
                 }
-                CaldaZa.ITaskProc.EDuplexMode duplex = (CaldaZa.ITaskProc.EDuplexMode)ini.GetInt("Query", "DuplexMode", (int)CaldaZa.ITaskProc.EDuplexMode.eDefault);
+                CaldaZa.ITaskProc.EDuplexMode duplex = (CaldaZa.ITaskProc.EDuplexMode)ini.GetInt("Query", "DuplexMode", (int)CaldaZa.ITaskProc.EDuplexMode.AsInPrinter);
                 // Duplex matters only when it is non-default and differs from the printer's
                 // current setting. The enum value is cast directly to
                 // System.Drawing.Printing.Duplex.
-                if(duplex != ITaskProc.EDuplexMode.eDefault && printerSettings.Duplex != (Duplex)duplex) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnSetDuplex, fileType)) {
+                if(duplex != ITaskProc.EDuplexMode.AsInPrinter && printerSettings.Duplex != (Duplex)duplex) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintDuplex, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: Duplex\n", hid, suffix));
                         continue;
                     }
                 }
-                if(ini.GetBool("Query", "PrintAsImage", false)) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnPrintAsImage, fileType)) {
-                        postponned.Add(hid);
-                        log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintAsImage\n", hid, suffix));
-                        continue;
-                    }
-                }
-                if(ini.GetInt("Query", "PaperSizeID", (int)CaldaZa.ITaskProc.EPaperSizeId.Default) != (int)CaldaZa.ITaskProc.EPaperSizeId.Default) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnSelectPaperSize, fileType)) {
+                if(ini.GetInt("Query", "PaperSizeID", -1) != -1) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintPaperSizeID, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PaperSizeID\n", hid, suffix));
                         continue;
                     }
                 }
-                int tray = ini.GetInt("Query", "SourceTrayID", (int)CaldaZa.ITaskProc.ESourceTray.eSelectByPaperSize);
-                if(tray == (int)CaldaZa.ITaskProc.ESourceTray.eSelectByPaperSize) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnSelectSourceTray_ByPaperSize, fileType)) {
+                int tray = ini.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.PageSizeBased);
+                if(tray == (int)Utils.SourceTrayId.PageSizeBased) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintSelectSrcTrayByPaperSize, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: SelectSrcTrayByPaperSize\n", hid, suffix));
                         continue;
                     }
-                } else if(tray != (int)CaldaZa.ITaskProc.ESourceTray.eDefault && tray != printerSettings.DefaultPageSettings.PaperSource.RawKind) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnSelectSourceTray, fileType)) {
+                } else if(tray != (int)Utils.SourceTrayId.AsInPrinter && tray != printerSettings.DefaultPageSettings.PaperSource.RawKind) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintSelectSrcTray, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: SelectSrcTray\n", hid, suffix));
                         continue;
                     }
                 }
-                if(ini.GetInt("Query", "ColorMode", (int)CaldaZa.ITaskProc.EPrinterColorMode.eDefault) == (int)CaldaZa.ITaskProc.EPrinterColorMode.ePrint_BW) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnPrintInGrayscale, fileType)) {
+                if(ini.GetInt("Query", "ColorMode", (int)CaldaZa.ITaskProc.EPrinterColorMode.AsInPrinter) == (int)CaldaZa.ITaskProc.EPrinterColorMode.Grayscale) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintInGrayscale, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintInGrayscale\n", hid, suffix));
-                        continue;
-                    }
-                }
-                TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage");
-                if(pc.enabled) {
-                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrnPagesCollage, fileType)) {
-                        postponned.Add(hid);
-                        log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PagesCollage\n", hid, suffix));
                         continue;
                     }
                 }
@@ -576,7 +562,7 @@ namespace TaskLauncher {
             };
             // checkInstalledApps limits the answer to helpers whose application is installed. The
             // format must also be in the procedure's source list.
-            return mw.tpImpl.GetHelperInfo((ITaskProc.EHelperID)hid, ref hi) == ERetCode.eOK && hi.srcFilesList.Contains(ft);
+            return mw.tpImpl.GetHelperInfo((ITaskProc.EHelperID)hid, ref hi) == ERetCode.rc_Ok && hi.srcFilesList.Contains((ITaskProc.EFileType)ft);
         }
         /// <summary>
         /// The listed helpers that are present move to the front, in the order given. Missing ones
@@ -618,11 +604,11 @@ namespace TaskLauncher {
                         }
                         // Convert2Pdf is added after the native helpers and never for PDF itself,
                         // which would loop back into the PDF chain.
-                        if(ft != Utils.FileType.PDF && mw.CanConvert(ft, Utils.FileType.PDF)) {
+                        if(ft != Utils.FileType.Pdf && mw.CanConvert(ft, Utils.FileType.Pdf)) {
                             if(!formatsAndHelpers.ContainsKey(ft)) {
                                 formatsAndHelpers[ft] = new List<HelperID>();
                             }
-                            formatsAndHelpers[ft].Add(HelperID.Convert2Pdf);
+                            formatsAndHelpers[ft].Add(HelperID.Cnv2Pdf);
                         }
                     }
                     //arbitrary chains
@@ -631,67 +617,66 @@ namespace TaskLauncher {
                         // Single-helper lists need no ordering.
                         if(kvp.Value.Count > 1) {
                             switch(kvp.Key) {
-                            case Utils.FileType.Word: case Utils.FileType.Html:
+                            case Utils.FileType.Doc: case Utils.FileType.DocX: case Utils.FileType.Html:
                                 // Here Convert2Pdf must stay last, so every native helper is tried
                                 // before conversion.
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] { 
-                                    Utils.HelperId.Word, Utils.HelperId.ShellExecute, Utils.HelperId.LibreOffice, Utils.HelperId.Apache, Utils.HelperId.Convert2Pdf/*Must be last*/
+                                    Utils.HelperId.Word, Utils.HelperId.OpenOffice, Utils.HelperId.Cnv2Pdf/*Must be last*/
                                 });
                                 break;
-                            case Utils.FileType.Excel: case Utils.FileType.Csv:
+                            case Utils.FileType.Xls: case Utils.FileType.XlsX: case Utils.FileType.Csv:
                                 // For spreadsheets, PDF conversion is tried right after Excel and
                                 // ahead of the other helpers.
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] { 
-                                    Utils.HelperId.Excel, Utils.HelperId.Convert2Pdf, Utils.HelperId.LibreOffice, Utils.HelperId.ShellExecute
+                                    Utils.HelperId.Excel, Utils.HelperId.Cnv2Pdf, Utils.HelperId.OpenOffice
                                 });
                                 break;
-                            case Utils.FileType.Jpeg2000:
+                            case Utils.FileType.J2k:
                             case Utils.FileType.Svg:
                             case Utils.FileType.Pcl:
-                            case Utils.FileType.PDFX:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.Convert2Pdf
+                                    Utils.HelperId.Cnv2Pdf
                                 });
                                 break;
-                            case Utils.FileType.PDF:
+                            case Utils.FileType.Pdf:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.Acrobat, Utils.HelperId.ShellExecute, Utils.HelperId.PDFXChange
+                                    Utils.HelperId.Acrobat, Utils.HelperId.PatagamesPdfium
                                 });
                                 break;
                             case Utils.FileType.Xps:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.Word, Utils.HelperId.LibreOffice, Utils.HelperId.PDFXChange, Utils.HelperId.Convert2Pdf, Utils.HelperId.XpsViewer
+                                    Utils.HelperId.Word, Utils.HelperId.OpenOffice, Utils.HelperId.PatagamesPdfium, Utils.HelperId.Cnv2Pdf, Utils.HelperId.XPSHelper
                                 });
                                 break;
-                            case Utils.FileType.OpenOfficeWriter:
-                            case Utils.FileType.OpenOfficeCalc:
-                            case Utils.FileType.OpenOfficeImpress:
-                            case Utils.FileType.OpenOfficeDraw:
+                            case Utils.FileType.Odt:
+                            case Utils.FileType.Ods:
+                            case Utils.FileType.Odp:
+                            case Utils.FileType.Odg:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.LibreOffice
+                                    Utils.HelperId.OpenOffice
                                 });
                                 break;
-                            case Utils.FileType.RtfText:
+                            case Utils.FileType.Rtf:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.LibreOffice, Utils.HelperId.Word
+                                    Utils.HelperId.OpenOffice, Utils.HelperId.Word
                                 });
                                 break;
                             case Utils.FileType.Eml:
                             case Utils.FileType.Pst:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.Convert2Pdf, Utils.HelperId.MicrosoftOutlook
+                                    Utils.HelperId.Cnv2Pdf, Utils.HelperId.Outlook
                                 });
                                 break;
-                            case Utils.FileType.MSOutlook:
+                            case Utils.FileType.Msg:
                                 OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                    Utils.HelperId.Convert2Pdf, Utils.HelperId.ShellExecute, Utils.HelperId.MicrosoftOutlook
+                                    Utils.HelperId.Cnv2Pdf, Utils.HelperId.Outlook
                                 });
                                 break;
                             default:
                                 //Default algorithm for rasters
                                 if(FilesInfo.IsRaster(kvp.Key)) {
                                     OrderByPriority(kvp.Value, new Utils.HelperId[] {
-                                        Utils.HelperId.Gdi, Utils.HelperId.ShellExecute, Utils.HelperId.Acrobat, Utils.HelperId.LibreOffice,
+                                        Utils.HelperId.GDIImage, Utils.HelperId.Acrobat, Utils.HelperId.OpenOffice,
                                     });
                                 }
                                 break;
@@ -707,12 +692,12 @@ namespace TaskLauncher {
             HashSet<Utils.AppId> allApps = new HashSet<AppId>();
             ITaskProc.CHelperInfo eai = new ITaskProc.CHelperInfo { procedureID = ITaskProc.EProcID.Print, checkInstalledApps = false };
             foreach(ITaskProc.EHelperID eh in Enum.GetValues(typeof(ITaskProc.EHelperID))) {
-                // UseFile is a placeholder helper id and has no helper info.
-                if(eh == ITaskProc.EHelperID.UseFile) {//fake value - skip!!
+                // Unknown is a placeholder helper id and has no helper info.
+                if(eh == (ITaskProc.EHelperID)HelperID.Unknown) {//fake value - skip!!
                     continue;
                 }
                 try {
-                    rc = mw.tpImpl.GetHelperInfo(eh, ref eai);
+                    rc = (ERetcode)mw.tpImpl.GetHelperInfo(eh, ref eai);
                     if(rc == (ERetcode)0) {
                         foreach(AppId ai in eai.externalAppsIDs) {
                             allApps.Add(ai);
@@ -751,35 +736,27 @@ namespace TaskLauncher {
         internal static ITaskProc.CPrintSettings GetPrintSettingsFromIni(Utils.IniFile ini) {
             var ps = new ITaskProc.CPrintSettings {
                 sPrinterName = ini.GetString("Query", "PrinterName", ""),
-                nColorMode = (ITaskProc.EPrinterColorMode)ini.GetInt("Query", "ColorMode", (int)ITaskProc.EPrinterColorMode.eDefault),
+                nColorMode = (ITaskProc.EPrinterColorMode)ini.GetInt("Query", "ColorMode", (int)ITaskProc.EPrinterColorMode.AsInPrinter),
                 bPrintAsImage = ini.GetBool("Query", "PrintAsImage", false),
                 bVectorizeText = ini.GetBool("Query", "VectorizeText", false),
                 sPageRange = ini.GetString("Query", "PageRange", "all"),
-                nPageRangeSelection = (ITaskProc.EPageRangeSelection)ini.GetInt("Query", "PageRangeSelection", (int)ITaskProc.EPageRangeSelection.eAll),
-                nReverseOrder = (ITaskProc.EPrintOrder)ini.GetInt("Query", "ReverseOrder", (int)ITaskProc.EPrintOrder.eIncludeFirst),
-                nCollate = (ITaskProc.ECollationMode)ini.GetInt("Query", "Collate", (int)ITaskProc.ECollationMode.eCollate),
+                nPageRangeSelection = (ITaskProc.EPageRangeSelection)ini.GetInt("Query", "PageRangeSelection", (int)ITaskProc.EPageRangeSelection.All),
+                nReverseOrder = ini.GetInt("Query", "ReverseOrder", 0),
+                nCollate = ini.GetInt("Query", "Collate", 1),
                 nCopies = ini.GetInt("Query", "Copies", 1),
-                nPageOrientation = (ITaskProc.EPageOrientation)ini.GetInt("Query", "PageOrientation", (int)ITaskProc.EPageOrientation.eAuto),
-                nDuplexMode = (ITaskProc.EDuplexMode)ini.GetInt("Query", "DuplexMode", (int)ITaskProc.EDuplexMode.eDefault),
-                nPaperSizeID = ini.GetInt("Query", "PaperSizeID", (int)ITaskProc.EPaperSizeId.Default),
-                nSourceTrayID = ini.GetInt("Query", "SourceTrayID", (int)ITaskProc.ESourceTray.eSelectByPaperSize),
-                nResolutionID = ini.GetInt("Query", "ResolutionID", (int)ITaskProc.EResolutionId.Default), 
-                nAutoRotate = (ITaskProc.EAutoRotation)ini.GetInt("Query", "AutoRotate", (int)ITaskProc.EAutoRotation.FitPageDimensions),
-                nHorAlign = (ITaskProc.EHAlign)ini.GetInt("Query", "HorAlign", (int)ITaskProc.EHAlign.Center),
-                nVerAlign = (ITaskProc.EVAlign)ini.GetInt("Query", "VerAlign", (int)ITaskProc.EVAlign.Middle),
-                nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("Query", "ScaleMode", (int)ITaskProc.EScaleMode.eScaleNone),
-                nHorOffset = ini.GetInt("Query", "HorOffset", 0),
-                nVerOffset = ini.GetInt("Query", "VerOffset", 0),
+                nPageOrientation = (ITaskProc.EPageOrientation)ini.GetInt("Query", "PageOrientation", (int)ITaskProc.EPageOrientation.AsInPrinter),
+                nDuplexMode = (ITaskProc.EDuplexMode)ini.GetInt("Query", "DuplexMode", (int)ITaskProc.EDuplexMode.AsInPrinter),
+                nPaperSizeID = ini.GetInt("Query", "PaperSizeID", -1),
+                nSourceTrayID = ini.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.PageSizeBased),
+                nResolutionID = ini.GetInt("Query", "ResolutionID", -1), 
+                nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("Query", "ScaleMode", (int)ITaskProc.EScaleMode.AsIs),
                 bPrintCutMarks = ini.GetBool("Query", "PrintCutMarks", false),
-                bOverprint = ini.GetBool("Query", "Overprint", false),
             };
             {
-                TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage");
+                TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage", "");
                 if(pc.enabled) {
                     ps.PagesCollage.nHorPagesOnTheSheet = pc.horPagesOnTheSheet;
                     ps.PagesCollage.nVerPagesOnTheSheet = pc.verPagesOnTheSheet;
-                    ps.PagesCollage.horSpace = pc.horSpace;
-                    ps.PagesCollage.verSpace = pc.verSpace;
                     ps.PagesCollage.bDrawFrameRect = pc.drawFrameRect;
                     ps.PagesCollage.sbFrameRectBrush = new System.Drawing.SolidBrush(Func.ToSystemDrawingColor(pc.frameRectColor));
                     // The collage has its own watermark, copied only when it is enabled.
@@ -791,7 +768,7 @@ namespace TaskLauncher {
             {
                 // The page-level watermark is read separately from the collage watermark and
                 // copied only when enabled.
-                TaskProcessor.Communicator.Tp_PrintTextWatermark ptw = TaskProcessor.Communicator.Tp_PrintTextWatermark.FromIni(ini, "PrintTextWatermark");
+                TaskProcessor.Communicator.Tp_PrintTextWatermark ptw = TaskProcessor.Communicator.Tp_PrintTextWatermark.FromIni(ini, "PrintTextWatermark", "");
                 if(ptw.enabled) {
                     ptw.To_CPrintTextWatermark(ps.printTextWatermark);
                 }

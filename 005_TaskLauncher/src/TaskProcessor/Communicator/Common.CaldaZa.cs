@@ -11,24 +11,23 @@ namespace TaskLauncher
     {
         /// <summary>
         /// Copies the settings into the print engine's watermark object. The engine receives only
-        /// the font family, size and color: weight, italic, underline and the enabled flag are not
-        /// passed.
+        /// the font family, size and color, the position and the template: weight, italic,
+        /// underline, the enabled flag, rotation, offsets and the hard-margins flag have no place
+        /// in it.
         /// </summary>
         public static void To_CPrintTextWatermark(this Tp_PrintTextWatermark self, CaldaZa.ITaskProc.CPrintTextWatermark to)
         {
             // Size is rounded half up to a whole number, e.g. 10.5 -> 11 and 10.4 -> 10.
             to.nFontSize = (int)(self.font.size + 0.5M);
             to.sFontName = self.font.family;
-            to.SetFontBrush(Func.ToSystemDrawingColor(self.font.color));
+            to.sbFontBrush = new System.Drawing.SolidBrush(Func.ToSystemDrawingColor(self.font.color));
 
-            to.nRotAngle = self.rotationAngle;
-            to.nHorPosition = self.horPos;
-            to.nVertPosition = self.verPos;
-            to.nHorOffset = self.horOffset;
-            to.nVerOffset = self.verOffset;
+            // Position runs sub (-1), center, super (+1); the engine's alignments Left/Top, Center,
+            // Right/Bottom.
+            to.nHorPosition = (CaldaZa.ITaskProc.EHAlign)((int)self.horPos + 1);
+            to.nVertPosition = (CaldaZa.ITaskProc.EVAlign)((int)self.verPos + 1);
 
             to.sTemplate = self.template;
-            to.bIgnoreHardMarginsOnPage = self.ignoreHardMarginsOnPage;
         }
     }
 }
