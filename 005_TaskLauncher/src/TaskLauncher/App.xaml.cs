@@ -15,7 +15,8 @@ namespace TaskLauncher
             long host = 0;
             if (e.Args.Length > 0)
                 long.TryParse(e.Args[0], out host);
-            bool visible = e.Args.Length > 1 && e.Args[1] == "1";
+            // Started without a host, the window shows: nothing else could end the process.
+            bool visible = host == 0 || (e.Args.Length > 1 && e.Args[1] == "1");
 
             var w = new MainWindow(new IntPtr(host));
             MainWindow = w;

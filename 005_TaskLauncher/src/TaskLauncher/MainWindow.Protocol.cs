@@ -107,13 +107,22 @@ namespace TaskLauncher
             return reply.ToString();
         }
 
-        /// <summary>Takes the query to the call its [Query] Verb names; without a verb it holds settings.</summary>
+        static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
+
+        /// <summary>
+        /// Takes the query to the call its [Query] Verb names. A message without a verb is taken
+        /// as settings when it holds a settings section; anything else is an unknown command.
+        /// </summary>
         ERetcode Dispatch(IniFile ini, ref string result, ref string errorDetails)
         {
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
                 case "":
+                    if (!settingsSections.Any(ini.SectionExists)) {
+                        errorDetails += "No [Query] Verb in a query of sections " + string.Join(", ", ini.EnumSections() ?? new List<string>());
+                        return ERetcode.rc_UndefinedAction;
+                    }
                     return ApplySettings(ini, ref result, ref errorDetails);
                 case "PrintFile":
                     return Pw.PrintFile(ini, ref result, ref errorDetails);

@@ -89,6 +89,8 @@ namespace TaskLauncher
             InitializeComponent();
             this.hostWindow = hostWindow;
             con = new Utils.Console(Console_txt);
+            // Closing the window ends the process as WM_RELEASE_ALL does.
+            Closed += (s, e) => { if (tpImpl != null) ReleaseAll(); };
         }
 
         internal IEnumerable<EHelperID> GetEnabledHelperIdList()
