@@ -78,7 +78,7 @@ namespace TaskLauncher
             log.OpenJobLog();
             try {
                 var ini = new IniFile();
-                rc = ini.LoadFromString(query) ? Dispatch(ini, ref result, ref errorDetails) : ERetcode.rc_BadData;
+                rc = ini.LoadFromString(query) ? Dispatch(ini, query, ref result, ref errorDetails) : ERetcode.rc_BadData;
             }
             catch (Exception ex) {
                 errorDetails += ex.ToString();
@@ -110,11 +110,17 @@ namespace TaskLauncher
         static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
 
         /// <summary>
-        /// Takes the query to the call its [Query] Verb names. A message without a verb is taken
-        /// as settings when it holds a settings section; anything else is an unknown command.
+        /// Takes the query to the call its [Query] Verb names, or the app's info command
+        /// (MainWindow.Commands.cs). A message without either is taken as settings when it holds
+        /// a settings section; anything else is an unknown command.
         /// </summary>
-        ERetcode Dispatch(IniFile ini, ref string result, ref string errorDetails)
+        ERetcode Dispatch(IniFile ini, string query, ref string result, ref string errorDetails)
         {
+            string cmd = GetCommand(query);
+            if (!cmd.IsNullOrEmpty()) {
+                con.Print(cmd + ": " + ini.GetString("", "filepath", "") + "\n");
+                return RunCommand(cmd, ini, ref result, ref errorDetails);
+            }
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
@@ -195,17 +201,13 @@ namespace TaskLauncher
             return ERetcode.rc_Ok;
         }
 
-        /// <summary>The metadata read by CaldaZa goes to [Metadata] as key = value.</summary>
+        /// <summary>The metadata read by CaldaZa goes to the section of its kind, as key = value.</summary>
         ERetcode GetFileMetadataQuery(IniFile ini, ref string result, ref string errorDetails)
         {
             ERetcode rc = GetFileMetadata(ini, out List<FileMetadataBase> metadata, ref errorDetails);
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
-            if (metadata != null)
-                foreach (var m in metadata.OfType<FileMetadataMSG>())
-                    if (m.info != null)
-                        foreach (var kv in m.info)
-                            res.SetString("Metadata", kv.Key, kv.Value);
+            WriteMetadata(metadata, res);
             result = res.ToString();
             return rc;
         }

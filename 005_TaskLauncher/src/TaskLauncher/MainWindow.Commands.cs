@@ -1,0 +1,154 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+using Utils;
+using CaldaZa.ITaskProc;
+using TaskProcessor;
+
+namespace TaskLauncher
+{
+    /// <summary>
+    /// The app's info commands (TaskProcessor.Communicator.Communicator): the command in the
+    /// "__hid_cmd__" entry of the unnamed section, with filepath, srcPwd and, for a file inside an
+    /// archive, archive beside it. Counts are answered in [Extractor] under the command's name,
+    /// attachments in [file_&lt;n&gt;] sections, metadata in a section named by its kind ("MSG").
+    /// </summary>
+    public partial class MainWindow
+    {
+        const string NCMD_GET_FILE_METADATA = "NCMD_GET_FILE_METADATA";
+        const string NCMD_GET_ATTACHMENTS = "NCMD_GET_ATTACHMENTS";
+        const string NCMD_GET_PAGE_COUNT = "NCMD_GET_PAGE_COUNT";
+        const string NCMD_GET_PAGE_COUNT2 = "NCMD_GET_PAGE_COUNT2";
+
+        /// <summary>
+        /// The command of an info query, or "" when the query is not one. It is read from the
+        /// text, since IniFile takes only entry names that start with a letter.
+        /// </summary>
+        static string GetCommand(string query)
+        {
+            const string key = "__hid_cmd__=";
+            foreach (string line in query.Split('\n')) {
+                string l = line.Trim();
+                if (l.StartsWith(key))
+                    return l.Substring(key.Length).Trim().Trim('"');
+            }
+            return "";
+        }
+
+        ERetcode RunCommand(string cmd, IniFile ini, ref string result, ref string errorDetails)
+        {
+            string filepath = ini.GetString("", "filepath", "");
+            var srcPwd = ini.GetStringList("", "srcPwd");
+            var res = new IniFile();
+            ERetcode rc;
+            switch (cmd) {
+                case NCMD_GET_ATTACHMENTS:
+                    rc = ListAttachments(filepath, srcPwd, res);
+                    break;
+                case NCMD_GET_FILE_METADATA: {
+                    var q = new IniFile();
+                    q.SetString(Common.sn_Query, Common.en_Filepath, filepath);
+                    q.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
+                    rc = GetFileMetadata(q, out List<FileMetadataBase> metadata, ref errorDetails);
+                    WriteMetadata(metadata, res);
+                    break;
+                }
+                case NCMD_GET_PAGE_COUNT:
+                case NCMD_GET_PAGE_COUNT2:
+                    rc = CountPages(filepath, ini.GetString("", "archive", ""), srcPwd, cmd == NCMD_GET_PAGE_COUNT2, res);
+                    break;
+                default:
+                    errorDetails += "Unknown command \"" + cmd + "\"";
+                    return ERetcode.rc_UndefinedAction;
+            }
+            res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+            result = res.ToString();
+            return rc;
+        }
+
+        /// <summary>
+        /// The files inside an archive, or the attachments CaldaZa lists in a mail, PDF or mail
+        /// store: relpath, bytes, time and mail (delivery) time as DateTime.ToBinary.
+        /// </summary>
+        ERetcode ListAttachments(string filepath, List<string> srcPwd, IniFile res)
+        {
+            var files = new List<Archive.Entry>();
+            ERetcode rc;
+            FileType ft = GetType(filepath);
+            if (FilesInfo.IsArchive(ft)) {
+                rc = Archive.GetFiles(filepath, out List<Archive.Entry> entries);
+                if (entries != null)
+                    files = entries;
+            }
+            else if (FilesInfo.CanHasAttachments(ft)) {
+                var de = new GetInfo_DataExchange { sFile = filepath, nMode = EGetInfoMode.GetEmbeddedFilesList };
+                de.saPassword.UnionWithCheckNull(srcPwd);
+                log.ClearTPLog();
+                rc = (ERetcode)tpImpl.GetDocInfo(ref de);
+                log.AppendTPLog(rc);
+                foreach (CFileData fd in de.saEmbeddedFilesList)
+                    files.Add(new Archive.Entry {
+                        path = fd.m_sFileName, size = fd.m_nFileSize, lastModifiedTime = fd.m_dtModified,
+                        mailDeliveryTime = fd.m_dtDelivered == default(DateTime) ? (DateTime?)null : fd.m_dtDelivered
+                    });
+            }
+            else
+                rc = ERetcode.rc_UnsupportedFileType;
+            res.SetInt("Extractor", NCMD_GET_ATTACHMENTS, files.Count);
+            for (int i = 0; i < files.Count; i++) {
+                string section = string.Format("file_{0}", i);
+                res.SetString(section, "relpath", files[i].path);
+                res.SetString(section, "bytes", files[i].size.ToString());
+                if (files[i].lastModifiedTime.HasValue)
+                    res.SetString(section, "time", files[i].lastModifiedTime.Value.ToBinary().ToString());
+                if (files[i].mailDeliveryTime.HasValue)
+                    res.SetString(section, "mail", files[i].mailDeliveryTime.Value.ToBinary().ToString());
+            }
+            return rc;
+        }
+
+        /// <summary>The entries of each metadata kind go to the section of its name (FileMetadataMSG: [MSG]).</summary>
+        static void WriteMetadata(List<FileMetadataBase> metadata, IniFile res)
+        {
+            if (metadata == null)
+                return;
+            foreach (var m in metadata.OfType<FileMetadataMSG>())
+                if (m.info != null)
+                    foreach (var kv in m.info)
+                        res.SetString("MSG", kv.Key, kv.Value);
+        }
+
+        /// <summary>
+        /// CaldaZa counts the pages of filepath (first taken out of archive when one is given);
+        /// with colour, the colour and grey pages too.
+        /// </summary>
+        ERetcode CountPages(string filepath, string archive, List<string> srcPwd, bool colour, IniFile res)
+        {
+            string tempFolder = null;
+            try {
+                if (!archive.IsNullOrEmpty()) {
+                    tempFolder = Func.GetUniqueFolder(tempFolderPath, "cnt", true);
+                    ERetcode xrc = Archive.ExtractFileTo(archive, filepath, tempFolder, out string extracted, srcPwd);
+                    if (xrc != ERetcode.rc_Ok)
+                        return xrc;
+                    filepath = extracted;
+                }
+                var de = new GetInfo_DataExchange { sFile = filepath, nMode = colour ? EGetInfoMode.GetPages | EGetInfoMode.GetColorPages : EGetInfoMode.GetPages };
+                de.saPassword.UnionWithCheckNull(srcPwd);
+                log.ClearTPLog();
+                ERetcode rc = (ERetcode)tpImpl.GetDocInfo(ref de);
+                log.AppendTPLog(rc);
+                res.SetInt("Extractor", NCMD_GET_PAGE_COUNT, de.nPages);
+                if (colour) {
+                    res.SetInt("Extractor", "__colorpagecount__", de.nColorPages);
+                    res.SetInt("Extractor", "__bwpagecount__", de.nGrayPages);
+                }
+                return rc;
+            }
+            finally {
+                Func.DeleteFolder(tempFolder);
+            }
+        }
+    }
+}
