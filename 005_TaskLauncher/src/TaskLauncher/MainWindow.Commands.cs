@@ -36,6 +36,24 @@ namespace TaskLauncher
             return "";
         }
 
+        /// <summary>
+        /// The app's format query ([GENERAL] cmdName=formats, format_0, format_1 ... the output
+        /// types it shows): each format_N comes back listing the input types that convert to it.
+        /// </summary>
+        ERetcode RunFormatsCommand(IniFile ini, ref string result)
+        {
+            var dstFormats = new List<FileType>();
+            for (int id = 0; ini.EntryExists("GENERAL", "format_" + id, 0); id++)
+                dstFormats.Add((FileType)ini.GetInt("GENERAL", "format_" + id, (int)FileType.Unknown));
+            ERetcode rc = Cfw.GetConversionsForFormatList(dstFormats, out List<List<FileType>> srcFormats);
+            var res = new IniFile();
+            res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+            for (int id = 0; id < srcFormats.Count; id++)
+                res.SetIntList("GENERAL", "format_" + id, srcFormats[id].Cast<int>().ToList());
+            result = res.ToString();
+            return rc;
+        }
+
         ERetcode RunCommand(string cmd, IniFile ini, ref string result, ref string errorDetails)
         {
             string filepath = ini.GetString("", "filepath", "");

@@ -110,8 +110,8 @@ namespace TaskLauncher
         static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
 
         /// <summary>
-        /// Takes the query to the call its [Query] Verb names, or the app's info command
-        /// (MainWindow.Commands.cs). A message without either is taken as settings when it holds
+        /// Takes the query to the call its [Query] Verb names, or the app's info or format
+        /// command (MainWindow.Commands.cs). A message without either is taken as settings when it holds
         /// a settings section; anything else is an unknown command.
         /// </summary>
         ERetcode Dispatch(IniFile ini, string query, ref string result, ref string errorDetails)
@@ -121,6 +121,8 @@ namespace TaskLauncher
                 con.Print(cmd + ": " + ini.GetString("", "filepath", "") + "\n");
                 return RunCommand(cmd, ini, ref result, ref errorDetails);
             }
+            if (ini.GetString("GENERAL", "cmdName", "") == "formats")
+                return RunFormatsCommand(ini, ref result);
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
