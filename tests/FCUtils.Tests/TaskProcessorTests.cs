@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+using System.Text;
 using TaskProcessor.Communicator;
 using Utils;
 using Xunit;
@@ -115,6 +117,30 @@ namespace FCUtils.Tests
       back.Load(Reload(ini), "JPEG");
 
       Assert.Equal((JpegMode.mrSOF2, 70, 0x22111111u, true, false), (back.Mode, back.Quality, back.Sampling, back.Opthuff, back.Interleaved));
+    }
+  }
+
+  /// <summary>
+  /// The app's side of the task process, as far as it works without the process.
+  /// </summary>
+  public class TaskProcessorCommunicatorTests
+  {
+    // The lists' keys were cut from "extractor_..." at the wrong place, so no list named a type.
+    [Fact]
+    public void FileTypeComesFromTheExtractorListThatHoldsTheExtension()
+    {
+      var grid = new IniFile();
+      grid.SetStringList("extractor_Data", "extractor_rar", new List<string> { "unrar.exe", "cbr" });
+      var ini = new IniFile();
+      ini.SetStringList("adv", "extractor_7z", new List<string> { "7z.exe", "cb7" });
+      ini.SetBlob("adv", "extractor_Data", Encoding.Unicode.GetBytes(grid.ToString()));
+      var communicator = new Communicator();
+      communicator.LoadCommunicatorSetting(ini, "adv", true);
+
+      var fi = new FilesInfo();
+      Assert.Equal(ERetcode.rc_Ok, communicator.GetFileType(@"C:ooks.cb7", fi, out FileType fromFile));
+      Assert.Equal(ERetcode.rc_Ok, communicator.GetFileType(@"C:ooks.cbr", fi, out FileType fromGrid));
+      Assert.Equal((FileType.SevenZip, FileType.Rar), (fromFile, fromGrid));
     }
   }
 }

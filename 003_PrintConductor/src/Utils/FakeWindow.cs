@@ -9,9 +9,13 @@ namespace Utils
 	/// </summary>
 	public class FakeWindow : IDisposable
 	{
-		HwndSource source;
+		/// <summary>The shape of HwndSourceHook.</summary>
+		public delegate IntPtr MessageHook(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled);
 
-		public HwndSourceHook Hook { get; set; }
+		// Held as IDisposable, so that only Create needs the WPF assemblies.
+		IDisposable source;
+
+		public MessageHook Hook { get; set; }
 
 		/// <summary>Makes a new window, dropping the one made before, and returns its handle.</summary>
 		public IntPtr Create()
@@ -22,9 +26,10 @@ namespace Utils
 				ParentWindow = new IntPtr(-3), // HWND_MESSAGE
 				WindowStyle = 0,
 			};
-			source = new HwndSource(parameters);
-			source.AddHook(OnMessage);
-			return source.Handle;
+			var window = new HwndSource(parameters);
+			window.AddHook(OnMessage);
+			source = window;
+			return window.Handle;
 		}
 
 		IntPtr OnMessage(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
@@ -33,14 +38,11 @@ namespace Utils
 			return hook == null ? IntPtr.Zero : hook(hwnd, msg, wParam, lParam, ref handled);
 		}
 
+		/// <summary>Destroys the window; its hooks go with it.</summary>
 		public void Clear()
 		{
-			if (source != null)
-			{
-				source.RemoveHook(OnMessage);
-				source.Dispose();
-				source = null;
-			}
+			source?.Dispose();
+			source = null;
 		}
 
 		public void Dispose()
