@@ -27,14 +27,12 @@ Friend Class CProjectHelper
     End Function
 
     Protected Overrides Sub CloseDoc(ByVal doc As Object)
-        ' pjDoNotSave (0)
-        m_COMSrv.FileCloseEx(0)
+        m_COMSrv.FileCloseEx(Constants.projDoNotSave)
     End Sub
 
     Private Function CalculateTotalPagesQuantityInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Dim sPdfFile As String = CFileTools.CreateUnicueFileName(CFileTools.CombinePath(m_sHelperFolder, CFileTools.GetFileName(dataExchange.sFile) & ".pdf"), False)
-        ' pjPDF (0)
-        m_COMSrv.DocumentExport(sPdfFile, 0)
+        m_COMSrv.DocumentExport(sPdfFile, Constants.projPDF)
         Dim pdfInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = sPdfFile, .sPageRange = dataExchange.sPageRange,
                                                                               .nDuplexMode = dataExchange.nDuplexMode, .sPrinterName = dataExchange.sPrinterName}
         Dim rc As ERetCode = m_PDFHelper.CalculateTotalPagesQuantity(pdfInfo, m_LoadingSettings)
@@ -43,32 +41,23 @@ Friend Class CProjectHelper
         Return rc
     End Function
 
-    Private Function ConvertFileInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.Convert_DataExchange) As ERetCode
-        ' pjPDF = 0, pjXPS = 1
-        Dim nFormat As Integer
-        Select Case dataExchange.SaveSettings.GetType()
+    Protected Overrides Function GetExportFormat(ByVal saveSettings As Object) As Object
+        Select Case saveSettings.GetType()
             Case GetType(ITaskProc.CPDFSaveSettings)
-                nFormat = 0
+                Return Constants.projPDF
             Case GetType(ITaskProc.CXPSSaveSettings)
-                nFormat = 1
-            Case Else
-                Return ERetCode.rc_UnsupportedFileType
+                Return Constants.projXPS
         End Select
-        Dim sOutFile As String = Nothing
-        If Not GetOutputFile(dataExchange, sOutFile) Then Return ERetCode.rc_Ok
-        m_COMSrv.DocumentExport(sOutFile, nFormat)
-        dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOutFile, CFileTools.GetFileLength(sOutFile), Date.MinValue, dataExchange.mw.Clone(), 0, Date.MinValue))
-        Return ERetCode.rc_Ok
+        Return Nothing
     End Function
+
+    Protected Overrides Sub ExportDoc(ByVal mppDoc As Object, ByVal format As Object, ByVal sOutFile As String)
+        m_COMSrv.DocumentExport(sOutFile, format)
+    End Sub
 
     Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
         m_LoadingSettings = ls
         Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf ConvertFileInternal)
     End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
