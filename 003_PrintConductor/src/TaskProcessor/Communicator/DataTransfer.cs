@@ -104,8 +104,8 @@ public void Set(
 
     // The task process stands beside this library.
     exePath = pathIsAbsolute ? exeFile : 
-      Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly()
-          .Location), exeFile);
+      Path.GetDirectoryName(Assembly.GetExecutingAssembly()
+          .Location) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(19476) + exeFile;
     
     this.timeout = timeout;
     this.tlVisible = tlVisible;
@@ -471,7 +471,7 @@ Utils.ERetcode StartProcess()
       // command line, in this order.
       process = Process.Start(
         exePath,
-        string.Format("{0} {1}", hostWindow, tlVisible ? 1 : 0));
+        string.Format(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(90816), hostWindow, tlVisible ? 1 : 0));
     }
     catch (Exception ex)
     {
