@@ -292,6 +292,15 @@ namespace PrintConductor
 
         internal PrinterInfo printerInfo = new PrinterInfo();
 
+        /// <summary>File types and descriptions: the print engine's.</summary>
+        internal Utils.FilesInfo fileInfo { get { return (Current.MainWindow as PrintConductor.MainWindow).printProcessor.fileInfo; } }
+
+        /// <summary>The helpers offered per file type, first the default: the print engine's.</summary>
+        internal Dictionary<Utils.FileType, List<Utils.HelperId>> GetFilePresets()
+        {
+            return (Current.MainWindow as PrintConductor.MainWindow).printProcessor.FileHelpers;
+        }
+
         /// <summary>
         /// Names of the cover page templates (HTML files in the templates folder beside the program).
         /// </summary>

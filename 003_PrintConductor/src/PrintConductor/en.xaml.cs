@@ -31,7 +31,7 @@ namespace PrintConductor
         List<string> fext = new List<string>();
         foreach(FileType ft in Enum.GetValues(typeof(FileType)))
         {
-          if(ft != FileType.Unknown && !FilesInfo.IsArchive(ft) && printProcessor.prntFilLst().ContainsKey(ft))
+          if(ft != FileType.Unknown && !FilesInfo.IsArchive(ft) && printProcessor.FileHelpers.ContainsKey(ft))
           {
             FilesInfo.FileFormatDescripion ffd = printProcessor.fileInfo.GetFileDescrByType(ft);
             if(ffd !=  null)
