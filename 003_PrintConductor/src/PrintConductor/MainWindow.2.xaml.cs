@@ -714,7 +714,7 @@ namespace PrintConductor
             }
             // "en" is passed along with the configured language.
             Utils.Localization.WPFLocalization.SetLanguage(app.language, "en");
-            printProcessor.refreshExecutorSettings = true;
+            printProcessor.takeLogFromPlugin = true;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -725,7 +725,7 @@ namespace PrintConductor
                 this.settings.Save();
             }
             Utils.Localization.WPFLocalization.SetLanguage(this.app.language, "en");
-            this.printProcessor.refreshExecutorSettings = true;
+            this.printProcessor.takeLogFromPlugin = true;
         }
 
         private DateTime CheckNewVerDate

@@ -269,7 +269,7 @@ namespace PrintConductor
             command.SetBool(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8554), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8576), true, 0);
             printProcessor.SendCommand(command);
             // The flag is set only after the command has been sent.
-            printProcessor.refreshExecutorSettings = true;
+            printProcessor.takeLogFromPlugin = true;
         }
 
         private void InvokeCommand_Executed(object sender, ExecutedRoutedEventArgs e)

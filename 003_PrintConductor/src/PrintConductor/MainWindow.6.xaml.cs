@@ -179,14 +179,14 @@ namespace PrintConductor
 				LongFile.WriteAllText(reportHtmlPath, doc_name, Encoding.UTF8);
 				// Printer settings are saved before printing the report and restored afterwards,
 				// so the report does not change the user's printer setup.
-				var fi0 = printProcessor.SavePrinterSettings();
+				var fi0 = printProcessor.PreparePrintRangeSetting_auto();
 				var pfp = new PrintFileParam()
 				{
 					additionalIni = new IniFile(),
 				};
 				pfp.additionalIni.SetBool("report", "first_lauch", true);
 				ret = printProcessor.PrintFile(reportHtmlPath, null, pfp); // note: used printer not from the fileInfo but from last used one
-				printProcessor.RestorePrinterSettings(fi0);
+				printProcessor.RestorePrintRangeSetting(fi0);
             }
             catch(Exception e)
 			{

@@ -437,7 +437,7 @@ namespace PrintConductor
                 // Print the page
                 var htmlPath = LongPath.Combine(printProcessor.TempFolderPath, fe.Name + ".html");
                 LongFile.WriteAllText(htmlPath, template, Encoding.UTF8);
-                var pp = printProcessor.GetOriginalPrintParams();
+                var pp = printProcessor.PreparePrintRangeSetting_current();
                 var printParams = new PrintFileParam()
                 {
                     additionalIni = new IniFile(),
@@ -447,7 +447,7 @@ namespace PrintConductor
                     TaskProcessorConfiguration.NAME__HTM_COMPLETE_LOAD,
                     true);
                 rv = printProcessor.PrintFile(htmlPath, null, printParams);
-                printProcessor.SetOriginalPrintParams(pp);
+                printProcessor.RestorePrintRangeSetting(pp);
 
                 // Put a page to the temp
                 if (rv == Utils.ERetcode.rc_Ok)
