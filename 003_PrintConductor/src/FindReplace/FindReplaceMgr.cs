@@ -25,6 +25,12 @@ namespace FindReplace {
         public Window OwnerWindow { get; set; }
 
         /// <summary>
+        /// Called with the find/replace window when it is created, before its content is built
+        /// (the app gives it its window style here).
+        /// </summary>
+        public Action<Window> BeforeInitializeComponent { get; set; }
+
+        /// <summary>
         /// Whether the dialog offers a choice of where to search. With the single CurrentEditor
         /// there is nothing to choose, so the dialog shows no such choice either way.
         /// </summary>
@@ -162,6 +168,7 @@ namespace FindReplace {
 
         public FindReplaceDialog(FindReplaceMgr mgr) {
             this.mgr = mgr;
+            mgr.BeforeInitializeComponent?.Invoke(this);
             Width = 360;
             SizeToContent = SizeToContent.Height;
             ResizeMode = ResizeMode.NoResize;

@@ -255,6 +255,35 @@ namespace Utils
 			return TrialDaysLeft_ >= TrialDaysCount_;
 		}
 
+		/// <summary>
+		/// The registration file as last loaded by LoadFromFile (its [Settings] entries are read by
+		/// subclasses, e.g. the CfgFlags that OnSave_InstallInfoData wrote).
+		/// </summary>
+		protected IniFile iniFile
+		{
+			get
+			{
+				return ini_;
+			}
+		}
+
+		/// <summary>
+		/// True when the program runs from a temp folder (the user's or the system's), e.g. started
+		/// from inside an archive rather than from its install folder.
+		/// </summary>
+		public bool IsRunningFromTempDirs()
+		{
+			var windows				 = Environment.GetFolderPath(Environment.SpecialFolder.Windows);
+			var tempDirs			 = new[] { Path.GetTempPath(), windows.IsNullOrEmpty() ? null : Path.Combine(windows, "Temp") };
+			var exeFolder			 = folderWithSlash(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location));
+			return tempDirs.Any(t => !t.IsNullOrEmpty() && exeFolder.StartsWith(folderWithSlash(t), StringComparison.OrdinalIgnoreCase));
+		}
+
+		static string folderWithSlash(string path)
+		{
+			return Path.GetFullPath(path).TrimEnd('\\', '/') + Path.DirectorySeparatorChar;
+		}
+
 		string FilePath
 		{
 			get

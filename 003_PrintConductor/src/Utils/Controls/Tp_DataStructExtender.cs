@@ -101,6 +101,25 @@ namespace Utils.Controls
 			return v;
 		}
 
+		/// <summary>
+		/// The installed font families by name; the key -1 keeps the default font, the others are
+		/// the families' places in the name-sorted list.
+		/// </summary>
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		public static List<Tuple<string, int>> GetFontList()
+		{
+			List<Tuple<string, int>> v = new List<Tuple<string, int>>()
+			{
+				new Tuple<string, int>(T.@_("By default", ""), -1)
+			};
+
+			System.Drawing.FontFamily[] families = System.Drawing.FontFamily.Families;
+			for (int i = 0; i < families.Length; i++)
+				v.Add(new Tuple<string, int>(families[i].Name, i));
+
+			return v;
+		}
+
 		sealed class SpecialFirstComparer : IComparer<Tuple<string, int>>
 		{
 			[MethodImpl(MethodImplOptions.NoInlining)]
