@@ -16,10 +16,10 @@ namespace TaskLauncher
     /// </summary>
     public partial class MainWindow
     {
-        const string NCMD_GET_FILE_METADATA = "NCMD_GET_FILE_METADATA";
-        const string NCMD_GET_ATTACHMENTS = "NCMD_GET_ATTACHMENTS";
-        const string NCMD_GET_PAGE_COUNT = "NCMD_GET_PAGE_COUNT";
-        const string NCMD_GET_PAGE_COUNT2 = "NCMD_GET_PAGE_COUNT2";
+        const string NCMD_GET_FILE_METADATA = TaskProcessor.Communicator.Communicator.NCMD_GET_FILE_METADATA;
+        const string NCMD_GET_ATTACHMENTS = TaskProcessor.Communicator.Communicator.NCMD_GET_ATTACHMENTS;
+        const string NCMD_GET_PAGE_COUNT = TaskProcessor.Communicator.Communicator.NCMD_GET_PAGE_COUNT;
+        const string NCMD_GET_PAGE_COUNT2 = TaskProcessor.Communicator.Communicator.NCMD_GET_PAGE_COUNT2;
 
         /// <summary>
         /// The command of an info query, or "" when the query is not one. It is read from the
