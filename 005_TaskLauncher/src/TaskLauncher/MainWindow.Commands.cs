@@ -5,6 +5,7 @@ using System.Linq;
 using Utils;
 using CaldaZa.ITaskProc;
 using TaskProcessor;
+using TaskProcessor.Communicator;
 
 namespace TaskLauncher
 {
@@ -16,10 +17,10 @@ namespace TaskLauncher
     /// </summary>
     public partial class MainWindow
     {
-        const string NCMD_GET_FILE_METADATA = TaskProcessor.Communicator.Communicator.NCMD_GET_FILE_METADATA;
-        const string NCMD_GET_ATTACHMENTS = TaskProcessor.Communicator.Communicator.NCMD_GET_ATTACHMENTS;
-        const string NCMD_GET_PAGE_COUNT = TaskProcessor.Communicator.Communicator.NCMD_GET_PAGE_COUNT;
-        const string NCMD_GET_PAGE_COUNT2 = TaskProcessor.Communicator.Communicator.NCMD_GET_PAGE_COUNT2;
+        const string NCMD_GET_FILE_METADATA = Communicator.NCMD_GET_FILE_METADATA;
+        const string NCMD_GET_ATTACHMENTS = Communicator.NCMD_GET_ATTACHMENTS;
+        const string NCMD_GET_PAGE_COUNT = Communicator.NCMD_GET_PAGE_COUNT;
+        const string NCMD_GET_PAGE_COUNT2 = Communicator.NCMD_GET_PAGE_COUNT2;
 
         /// <summary>
         /// The command of an info query, or "" when the query is not one. It is read from the
@@ -52,6 +53,57 @@ namespace TaskLauncher
                 res.SetIntList("GENERAL", "format_" + id, srcFormats[id].Cast<int>().ToList());
             result = res.ToString();
             return rc;
+        }
+
+        /// <summary>
+        /// The app's print command (TaskProcessor.Communicator.Printer.PrintFile, its section and
+        /// key names from the Tags holder): the file (taken out of archpath first when given), page
+        /// range, resolution, cover page flag, passwords and tray go to [Query] for PrintWrapper,
+        /// whose printed files come back as Tags.files and one Tags.File_Array section each.
+        /// </summary>
+        ERetcode RunPrintCommand(IniFile ini, ref string result, ref string errorDetails)
+        {
+            string filepath = ini.GetString(Tags.Command, Tags.filepath, "");
+            string archive = ini.GetString(Tags.Command, Tags.archpath, "");
+            var srcPwd = ini.GetStringList(Tags.Command, Tags.filePwd);
+            string tempFolder = null;
+            try {
+                string printed = filepath;
+                if (!archive.IsNullOrEmpty()) {
+                    tempFolder = Func.GetUniqueFolder(tempFolderPath, "prc", true);
+                    ERetcode xrc = Archive.ExtractFileTo(archive, filepath, tempFolder, out printed, srcPwd);
+                    if (xrc != ERetcode.rc_Ok)
+                        return xrc;
+                }
+                ini.SetString(Common.sn_Query, Common.en_Filepath, printed);
+                string pageRange = ini.GetString(Tags.Command, Tags.pageRange, "");
+                ini.SetString(Common.sn_Query, Common.en_PageRange, pageRange.IsNullOrEmpty() ? "all" : pageRange);
+                ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
+                ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, ini.GetBool(Tags.Command, Tags.printCoverPage, false));
+                ini.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
+                if (ini.EntryExists(Tags.Command, Tags.sourceTray))
+                    ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter));
+
+                string printResult = "";
+                ERetcode rc = Pw.PrintFile(ini, ref printResult, ref errorDetails);
+                var pr = new IniFile();
+                pr.LoadFromString(printResult);
+                var res = new IniFile();
+                res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+                int count = pr.GetInt(Common.sn_Result, "PrintedFiles", 0);
+                res.SetInt(Tags.Result, Tags.files, count);
+                for (int i = 0; i < count; i++) {
+                    string path = pr.GetString("F_" + i, "Path", "");
+                    // The file taken out of the archive is reported under the name the app sent.
+                    res.SetString(Tags.File_Array + i, Tags.printedFilepath, path == printed ? filepath : path);
+                    res.SetInt(Tags.File_Array + i, Tags.filetype, pr.GetInt("F_" + i, "Type", (int)FileType.Unknown));
+                }
+                result = res.ToString();
+                return rc;
+            }
+            finally {
+                Func.DeleteFolder(tempFolder);
+            }
         }
 
         ERetcode RunCommand(string cmd, IniFile ini, ref string result, ref string errorDetails)

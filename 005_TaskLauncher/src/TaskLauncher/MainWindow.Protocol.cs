@@ -110,7 +110,7 @@ namespace TaskLauncher
         static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
 
         /// <summary>
-        /// Takes the query to the call its [Query] Verb names, or the app's info or format
+        /// Takes the query to the call its [Query] Verb names, or the app's info, format or print
         /// command (MainWindow.Commands.cs). A message without either is taken as settings when it holds
         /// a settings section; anything else is an unknown command.
         /// </summary>
@@ -123,6 +123,8 @@ namespace TaskLauncher
             }
             if (ini.GetString("GENERAL", "cmdName", "") == "formats")
                 return RunFormatsCommand(ini, ref result);
+            if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_CMD)
+                return RunPrintCommand(ini, ref result, ref errorDetails);
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
