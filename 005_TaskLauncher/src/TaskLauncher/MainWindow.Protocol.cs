@@ -163,11 +163,18 @@ namespace TaskLauncher
             ERetcode rc = ConvertFile(ini, outFiles, ref errorDetails, out List<Archive.Entry> extracted);
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
-            res.SetStringList(Common.sn_Result, "OutFiles", outFiles);
+            SetFileList(res, outFiles);
             if (extracted != null)
                 res.SetStringList(Common.sn_Result, "Attachments", extracted.Select(x => x.path).ToList());
             result = res.ToString();
             return rc;
+        }
+
+        /// <summary>Output files go to [Result] as F_0, F_1 ..., where the app reads a conversion's output.</summary>
+        static void SetFileList(IniFile res, List<string> files)
+        {
+            for (int i = 0; i < files.Count; i++)
+                res.SetString(Common.sn_Result, "F_" + i, files[i]);
         }
 
         /// <summary>[Result] F_&lt;source type&gt; lists the helpers that convert it to [Query] OutFormat.</summary>
@@ -190,7 +197,7 @@ namespace TaskLauncher
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
             if (files != null)
-                res.SetStringList(Common.sn_Result, "Files", files.Select(x => x.path).ToList());
+                SetFileList(res, files.Select(x => x.path).ToList());
             result = res.ToString();
             return rc;
         }
