@@ -1,0 +1,183 @@
+''' <summary>
+''' CTaskProc's jobs as a host sends them (the loading settings the task process gives, ABCpdf on),
+''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer; then the
+''' error paths CTaskProc and CDIHelper check.
+''' </summary>
+Public Class TaskProcJobsTests
+    Implements IDisposable
+
+    Private ReadOnly m_sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "czj-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly m_TaskProc As CTaskProc = NewTaskProc(True)
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(m_sFolder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_TaskProc.Release()
+        IO.Directory.Delete(m_sFolder, True)
+    End Sub
+
+    Private Function NewTaskProc(ByVal bUseABC As Boolean) As CTaskProc
+        Dim tp As New CTaskProc()
+        tp.Init(New CGlobalSettings With {.m_bUseABC = bUseABC, .m_sTempFolderPath = m_sFolder})
+        With tp.LoadingSettings
+            .SetValue("TEXT.PaperSize", New Drawing.Printing.PaperSize("A4", 827, 1169))
+            .SetValue("TEXT.PageMargins", New CPageMargins(40, 30, 40, 30))
+            .SetValue("TEXT.FontSize", 10D)
+            .SetValue("TEXT.Color", Drawing.Color.Black)
+            .SetValue("TEXT.LineSpacing", 0.15D)
+            .SetValue("TEXT.LogFont", New CLogFont With {.sFaceName = "Courier New"})
+            .SetValue("TEXT.CodePage", -1)
+            .SetValue("PDF.DrawAnnotations", True)
+        End With
+        Return tp
+    End Function
+
+    Private Function InFolder(ByVal sName As String) As String
+        Return IO.Path.Combine(m_sFolder, sName)
+    End Function
+
+    Private Function MakePdf(ByVal sName As String, ByVal nPages As Integer) As String
+        Dim sPdf = InFolder(sName)
+        Using b As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+            Dim font = b.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+            For i = 1 To nPages
+                b.AddPage(UglyToad.PdfPig.Content.PageSize.A4).AddText(sName & " page " & i, 12, New UglyToad.PdfPig.Core.PdfPoint(50, 700), font)
+            Next
+            IO.File.WriteAllBytes(sPdf, b.Build())
+        End Using
+        Return sPdf
+    End Function
+
+    Private Function CountPages(ByVal sFile As String, ParamArray saPassword As String()) As Integer
+        Dim de As New GetInfo_DataExchange With {.sFile = sFile, .nMode = EGetInfoMode.GetPages}
+        de.saPassword.UnionWith(saPassword)
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.GetDocInfo(de))
+        Return de.nPages
+    End Function
+
+    Private Shared Function PageTexts(ByVal sPdf As String) As String()
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(sPdf)
+            Return doc.GetPages().Select(Function(p) p.Text).ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub TextIsConvertedToPdfPages()
+        Dim sText = InFolder("long.txt")
+        IO.File.WriteAllLines(sText, Enumerable.Range(1, 150).Select(Function(i) "Line " & i & " of the text."))
+
+        Dim de As New Convert_DataExchange With {.sFile = sText, .helperID = EHelperID.TEXT,
+                                                 .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out")}}
+        de.mw.srcFilepath = sText
+        de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+
+        Dim sPdf As String = Assert.Single(de.saOutFilesList).m_sFileName
+        Assert.Equal("long.pdf", IO.Path.GetFileName(sPdf.Replace("\"c, "/"c)))
+        ' 10-point lines 11.5 points apart: 69 lines fill an A4 page between the margins.
+        Assert.Equal(3, CountPages(sPdf))
+        Dim saPages = PageTexts(sPdf)
+        Assert.StartsWith("Line 1 of the text.", saPages(0))
+        Assert.StartsWith("Line 70 of the text.", saPages(1))
+        Assert.EndsWith("Line 150 of the text.", saPages(2))
+    End Sub
+
+    <Fact>
+    Public Sub PdfAttachmentIsExtracted()
+        Dim sPdf = InFolder("with-attachment.pdf")
+        Using doc As New PdfSharp.Pdf.PdfDocument()
+            doc.AddPage()
+            doc.AddEmbeddedFile("notes.txt", New IO.MemoryStream(Text.Encoding.ASCII.GetBytes("attached notes")))
+            doc.Save(sPdf)
+        End Using
+
+        Dim de As New Extract_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF, .sOutFolder = InFolder("out")}
+        de.saAttachmentFilesIncludeMasks.Add("*")
+        de.mw.srcFilepath = sPdf
+        de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ExtractEmbeddedFiles(de))
+        Dim f As CFileData = Assert.Single(de.saExtractedFilesList)
+        Assert.Equal("notes.txt", IO.Path.GetFileName(f.m_sFileName.Replace("\"c, "/"c)))
+        Assert.Equal("attached notes", IO.File.ReadAllText(f.m_sFileName))
+    End Sub
+
+    ''' <summary>
+    ''' The folder cups-pdf writes its PDFs to: Out of /etc/cups/cups-pdf.conf (set up by .ci/run).
+    ''' </summary>
+    Private Shared Function CupsPdfOutFolder() As String
+        Dim sOut As String = IO.File.ReadAllLines("/etc/cups/cups-pdf.conf").Select(Function(s) s.Trim()).
+            Where(Function(s) s.StartsWith("Out ")).Select(Function(s) s.Substring(4).Trim()).DefaultIfEmpty("/var/spool/cups-pdf/${USER}").Last()
+        Return sOut.Replace("${HOME}", Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)).Replace("${USER}", Environment.UserName)
+    End Function
+
+    <Fact>
+    Public Sub PdfIsPrintedToTheCupsPdfPrinter()
+        Dim sOutFolder As String = CupsPdfOutFolder()
+        Dim saBefore As New HashSet(Of String)(If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}))
+        Dim sPdf = MakePdf("two.pdf", 2)
+
+        Dim de As New Print_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF, .bStartNewPrintSession = True}
+        de.PrintSettings.sPrinterName = "PDF"
+        de.mw.srcFilepath = sPdf
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.PrintFile(de))
+        Assert.Equal(2, de.nPrintedPages)
+
+        ' CUPS runs the job after PrintFile returns: wait for cups-pdf's PDF, complete, of two pages.
+        Dim nPages As Integer = 0
+        Dim sw = Diagnostics.Stopwatch.StartNew()
+        While nPages <> 2 AndAlso sw.Elapsed.TotalSeconds < 60
+            Threading.Thread.Sleep(500)
+            For Each sNew In If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}).Where(Function(s) Not saBefore.Contains(s))
+                Try
+                    Using doc = UglyToad.PdfPig.PdfDocument.Open(sNew)
+                        nPages = doc.NumberOfPages
+                    End Using
+                    If nPages = 2 Then IO.File.Delete(sNew)
+                Catch ex As Exception
+                End Try
+            Next
+        End While
+        Assert.Equal(2, nPages)
+    End Sub
+
+    <Fact>
+    Public Sub HelperThatIsNotThereAnswersUnsupportedFeature()
+        Dim sPdf = MakePdf("one.pdf", 1)
+        Dim conv As New Convert_DataExchange With {.sFile = sPdf, .helperID = CType(9999, EHelperID),
+                                                   .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out")}}
+        Assert.Equal(ERetCode.rc_UnsupportedFeature, m_TaskProc.ConvertFile(conv))
+        ' With the ABCpdf plug-in off its slot is empty.
+        Dim tp As CTaskProc = NewTaskProc(False)
+        Try
+            Assert.Equal(ERetCode.rc_UnsupportedFeature, tp.PrintFile(New Print_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF}))
+        Finally
+            tp.Release()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MissingFileIsNotPrinted()
+        Dim de As New Print_DataExchange With {.sFile = InFolder("none.pdf"), .helperID = EHelperID.ABCPDF}
+        Assert.Equal(ERetCode.rc_FileNotFound, m_TaskProc.PrintFile(de))
+        Assert.False(de.bCanTryAnotherHelper)
+    End Sub
+
+    <Fact>
+    Public Sub ProtectedPdfOpensOnlyWithItsPassword()
+        Dim sPdf = InFolder("locked.pdf")
+        Using doc As New PdfSharp.Pdf.PdfDocument()
+            doc.AddPage()
+            doc.AddPage()
+            doc.SecuritySettings.UserPassword = "right"
+            doc.Save(sPdf)
+        End Using
+
+        Dim de As New GetInfo_DataExchange With {.sFile = sPdf, .nMode = EGetInfoMode.GetPages}
+        de.saPassword.Add("wrong")
+        Assert.Equal(ERetCode.rc_IncorrectPassword, m_TaskProc.GetDocInfo(de))
+        Assert.True(de.bCanTryAnotherHelper)
+        Assert.Equal(2, CountPages(sPdf, "wrong", "right"))
+    End Sub
+End Class
