@@ -70,9 +70,14 @@ namespace Utils
 			return true;
 		}
 
+		/// <summary>
+		/// Whether the two arrays agree over the length of the shorter: a signature kept in a
+		/// fixed-size field (InstallInfoData.sign holds 16 bytes of its 17-character text) matches
+		/// the full text.
+		/// </summary>
 		public static bool ByteArrayCompare(byte[] a, byte[] b)
 		{
-			return a != null && b != null && a.Length == b.Length && ByteArrayCompare(a, 0, b, 0, a.Length);
+			return a != null && b != null && ByteArrayCompare(a, 0, b, 0, Math.Min(a.Length, b.Length));
 		}
 
 		/// <summary>
