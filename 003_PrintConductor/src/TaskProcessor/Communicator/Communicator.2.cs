@@ -1,5 +1,5 @@
 using Utils;
-using Utils.Archive;
+using static Utils.Archive;
 using Utils.Controls;
 using Utils.Localization;
 using static Utils.Func;
@@ -11,7 +11,7 @@ using System.Linq;
 
 namespace TaskProcessor.Communicator
 {
-    public class Communicator : DataTransfer
+    public partial class Communicator : DataTransfer
     {
         // private
         private string tempFolderPath = null; // will be terminated due to Cleanup
@@ -64,7 +64,7 @@ namespace TaskProcessor.Communicator
         {
             // The temporary folder is unique per run and is removed by Cleanup, together with the
             // helper log folder inside it.
-            TempFolderPath = GetUniqueFolder(Path.GetTempPath(), AppName, true);
+            TempFolderPath = Func.GetUniqueFolder(Path.GetTempPath(), AppName, true);
 
             // setup plugin
             string logTmpFilepath = TempFolderPath + "\\log";
@@ -129,9 +129,9 @@ namespace TaskProcessor.Communicator
                     {
                         // A list is kept only when it has a first entry that is not empty; other
                         // names are skipped without removing an older entry.
-                        if (name.Length > 2 && apps_data.GetStringList("extractor_Data", name) is List<string> value && !(value.IsNullOrEmpty() || value[0].IsNullOrEmpty()))
+                        if (name.Length > 10 && apps_data.GetStringList("extractor_Data", name) is List<string> value && !(value.IsNullOrEmpty() || value[0].IsNullOrEmpty()))
                         {
-                            string fileExt = name.Substring(2).ToLowerInvariant();
+                            string fileExt = name.Substring(10).ToLowerInvariant();
                             extractorApps[fileExt] = value;
                         }
                     });
@@ -144,11 +144,11 @@ namespace TaskProcessor.Communicator
             {
                 foreach (string name in al)
                 {
-                    // The name must be longer than the "extractor_" prefix's first seven
-                    // characters; the rest, in lower case, becomes the key.
-                    if (ini.GetStringList(section, name) is List<string> value && value.IsNullOrEmpty() == false && value[0].IsNullOrEmpty() == false && name.Length > 7)
+                    // The name must be longer than the "extractor_" prefix; the rest, in lower
+                    // case, becomes the key.
+                    if (ini.GetStringList(section, name) is List<string> value && value.IsNullOrEmpty() == false && value[0].IsNullOrEmpty() == false && name.Length > 10)
                     {
-                        string fileExt = name.Substring(7).ToLowerInvariant();
+                        string fileExt = name.Substring(10).ToLowerInvariant();
                         extractorApps[fileExt] = value;
                     }
                 }
@@ -198,13 +198,13 @@ namespace TaskProcessor.Communicator
             // Time is shown in minutes with a step of 1 and a lower bound of 1; the other two
             // sizes are shown in KB with steps of 64 and 1024.
             a.AddLongUpDown(null, "adv", "pluginDeadTimeMs",
-                Localization.T._("pluginDeadTimeMs", ""), from.GetInt("adv", "pluginDeadTimeMs", 5, 0),
+                T._("pluginDeadTimeMs", ""), from.GetInt("adv", "pluginDeadTimeMs", 5, 0),
                 5L, 1L, 2147483647L, 1L, PropertyManagerID.FORMAT_DURATION_MIN);
             a.AddLongUpDown(null, "adv", "pluginMaxMessageSize",
-                Localization.T._("Adv. Chunk", ""), from.GetInt("adv", "pluginMaxMessageSize", 512, 0),
+                T._("Adv. Chunk", ""), from.GetInt("adv", "pluginMaxMessageSize", 512, 0),
                 512L, 1L, 8192L, 64L, PropertyManagerID.FORMAT_DATA_KB);
             a.AddLongUpDown(null, "adv", "pluginMaxTransactionSize",
-                Localization.T._("Adv. Transaction", ""), from.GetInt("adv", "pluginMaxTransactionSize", 4096, 0),
+                T._("Adv. Transaction", ""), from.GetInt("adv", "pluginMaxTransactionSize", 4096, 0),
                 4096L, 1L, long.MaxValue, 1024L, PropertyManagerID.FORMAT_DATA_KB);
             var extAppSubGrid = new PropertyItemList();
             // Every known extension gets a row; extensions without a converter list show an empty
@@ -222,10 +222,10 @@ namespace TaskProcessor.Communicator
                 }
             }
             a.AddSubGrid(null, "adv", "extractor_Data",
-                Localization.T._("List of conversation programs", ""), extAppSubGrid,
-                iniData:
+                T._("List of conversation programs", ""), extAppSubGrid,
+                result:
                 new IniFile(),
-                cb: (iniData) =>
+                makeTitle: (iniData) =>
                 {
                     string textInfo = "";
                     var extList = iniData.EnumNames("extractor_Data", "extractor_");

@@ -69,7 +69,7 @@ namespace TaskProcessor.Communicator
 
 			// This check runs after the merge, so a nameForOutput flag from additionalIni also
 			// turns off the cover page in the output settings.
-			if (printCommand.GetBool(Tags.Command, Tags.nameForOutput))
+			if (printCommand.GetBool(Tags.Command, Tags.nameForOutput, false))
 			{
 				printCommand.SetBool(Tags.OutputSettings, Tags.addCoverPage, false);
 			}
@@ -318,7 +318,7 @@ namespace TaskProcessor.Communicator
 					foreach (var pair in FileApps[fileType])
 					{
 						needApp = pair.Item1;
-						rc = pair.Item2 == AppStatus.WrongVersion ? Utils.ERetcode.rc_ApplicationWrongVersion : Utils.ERetcode.rc_ApplicationNotFound;
+						rc = pair.Item2 == AppStatus.WrongVersion ? Utils.ERetcode.rc_IncompatibleAppVersion : Utils.ERetcode.rc_ApplicationIsNotInstalled;
 						break;
 					}
 			}

@@ -202,7 +202,7 @@ namespace TaskProcessor.Communicator
 			// saves for non-Pdf output; for Pdf itself its full settings were already written
 			// above.
 			if (outFileType != Utils.FileType.Pdf)
-				GetPdfSaveSettings()?.SaveForNonPdfOutput(ini, __Res.GetString("TaskIni_rqst_Section"), true);
+				GetPdfSaveSettings()?.extSave(ini, __Res.GetString("TaskIni_rqst_Section"), true);
 			// Edit operation sections are copied only when at least one matching section exists; a
 			// null settings file or an empty match list adds nothing.
 			List<string> sections = EditOperSettings?.EnumSections(__Res.GetString("SettingIni_RecSplToEmbFieldOpers"));
@@ -221,7 +221,7 @@ namespace TaskProcessor.Communicator
 			Utils.Func.DeleteFile(logTPFilepath);
 			// Success and failure both end with the delimiter line, so each job's log entries are
 			// closed off the same way.
-			if (execREtcode == Utils.ERetcode.rcOK)
+			if (execREtcode == Utils.ERetcode.rc_Ok)
 				log?.Ok(__Res.GetString("CommunicatorSrposr_TaskProcessed"));
 			else
 				log?.Error(__Res.GetString("CommunicatorSrvr_TaskChilePrsErr") + Utils.Func.GetErrorCodeString(execREtcode) + __Res.GetString("ERR_Message_Value_Delim"));
@@ -280,7 +280,7 @@ namespace TaskProcessor.Communicator
 						// Both parts must name a known type once the converter prefix is added;
 						// the first part becomes the tuple's first item and the second part its
 						// second item, and a key failing either lookup is skipped.
-						if ((pair.Length >= 2) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[0], out var outType, false) == Utils.ERetcode.rcOK) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[1], out var outFrmt, false) == Utils.ERetcode.rcOK))
+						if ((pair.Length >= 2) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[0], out var outType, false) == Utils.ERetcode.rc_Ok) && (fileInfo.GetFileType(__Res.GetString("TaskInvoker_ConverterPrfx") + pair[1], out var outFrmt, false) == Utils.ERetcode.rc_Ok))
 						{
 							List<Utils.HelperId> helpers = new List<Utils.HelperId>();
 							// Helper names are read by index until the first empty value, so a gap
@@ -432,7 +432,7 @@ namespace TaskProcessor.Communicator
 			items.AddBool(null, docSection, __Res.GetString("AdditionalSett_ResetSeparatedFiles"), __Res.GetString("PropItems_ResetSeparatedFiles_Label"), from.GetBool(docSection, __Res.GetString("AdditionalSett_ResetSeparatedFiles"), false, 0));
 			items.AddBool(null, docSection, __Res.GetString("AdditionalSett_ConversionSourceText"), __Res.GetString("PropItems_ConversionSourceText_Label"), from.GetBool(docSection, __Res.GetString("AdditionalSett_ConversionSourceText"), false, 0));
 			items.AddListBox((string)null, docSection, __Res.GetString("AdditionalSett_PrintMarkupsMode"), __Res.GetString("PropItems_PrintMarkupsMode_Label"), from.GetInt(docSection, __Res.GetString("AdditionalSett_PrintMarkupsMode"), -1, 0), -1, Utils.LocalizedEnums.NamesOf<Utils.DOCMarkupMode>(Utils.LocalizedEnums.GetNameOf_NL_DOCMarkupMode));
-			items.AddListBox((string)null, txtSection, __Res.GetString("AdditionalSett_CodePage"), T._(__Res.GetString("PropItems_CodePage_Label"), ""), from.GetInt(txtSection, __Res.GetString("AdditionalSett_CodePage"), -1, 0), -1, Utils.Controls.Tp_DataStructExtender.GetCodePageNames());
+			items.AddListBox((string)null, txtSection, __Res.GetString("AdditionalSett_CodePage"), T._(__Res.GetString("PropItems_CodePage_Label"), ""), from.GetInt(txtSection, __Res.GetString("AdditionalSett_CodePage"), -1, 0), -1, Utils.Controls.Tp_DataStructExtender.GetEncodingItems());
 			Utils.Controls.Tp_DataStructExtender.Set(Tp_Font.FromIni(from, txtSection, __Res.GetString("AdditionalSett_Font")), items, (string)null, txtSection, "");
 			items.AddFloat(null, txtSection, __Res.GetString("AdditionalSett_LineSpacing"), T._(__Res.GetString("PropItems_LineSpacing_Label"), ""), from.GetFloat(txtSection, __Res.GetString("AdditionalSett_LineSpacing"), 0.15m, 0));
 			items.AddPaperSizePicker(null, txtSection, __Res.GetString("AdditionalSett_PaperSize"), T._(__Res.GetString("PropItems_PaperSize_Label"), ""), Utils.Paper.PD.FromIni(from, txtSection, __Res.GetString("AdditionalSett_PaperSize"), __Res.GetString("AdditionalSett_TxtPaperSize_Default")), Utils.Measurement.Unit.MM, false);
