@@ -160,8 +160,8 @@ namespace PrintConductor
             var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = p_mw};
 
             res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.settings.PrinterName);
-            if (_window.printProcessor.settings.GetPrinterSettings() != null)
-                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.settings.GetPrinterSettings());
+            if (_window.printProcessor.settings.GetDevMode() != null)
+                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.settings.GetDevMode());
 
             res.SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, InstallationHelper.CurrentCultureName());
             // Passing false makes LoadImpl treat this as a fresh install, so an empty skip-mask
