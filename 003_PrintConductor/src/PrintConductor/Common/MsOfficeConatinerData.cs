@@ -15,7 +15,7 @@ namespace PrintConductor.Common
 		/// </summary>
 		internal string GetFileDescriptionByFileType(FilesInfo finfo)
 		{
-			if (this.filentypeiteminFileFilter != FileType.FT_UNKNOWN)
+			if (this.filentypeiteminFileFilter != FileType.Unknown)
 				return (finfo.GetFileDescrByType(
 						this.filentypeiteminFileFilter)?.name ?? "?");
 			else
