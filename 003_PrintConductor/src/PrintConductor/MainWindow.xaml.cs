@@ -423,7 +423,7 @@ namespace PrintConductor
                         else if (val == "%%@FILEDATETIME%%")
                             val = File.Exists(filePath) ? DateTime.FromFileTime((new FileInfo(filePath)).LastWriteTime.ToFileTime()).ToString() : "";
                         else if (val == "%%@FILESIZE%%")
-                            val = File.Exists(filePath) ? FileFormatHelper.FormatFileSizeStringBytesSuffix((double)(new FileInfo(filePath)).Length) : "";
+                            val = File.Exists(filePath) ? Func.ByteSize2ShortString((new FileInfo(filePath)).Length) : "";
                         else if (val == "%%@PRINTDATETIME%%")
                             val = DateTime.Now.ToString();
                         else
