@@ -1,11 +1,10 @@
-using PrintConductor.Visitors;
 using System;
 using System.Windows;
 using System.Windows.Input;
 using Utils;
 using Utils.Controls;
 using Utils.Localization;
-using Utils.Styles.WindowChrome_Style;
+using Utils.Styles;
 
 namespace PrintConductor.Messages {
     /// <summary>
@@ -29,21 +28,21 @@ namespace PrintConductor.Messages {
         /// </summary>
         public bool CaseSensitive {
             get {
-                return _mainWindow._Dispatcher.m_RoleComparator._DefinitionComparator;
+                return _mainWindow.findCaseSensitive;
             }
             set {
-                _mainWindow._Dispatcher.m_RoleComparator._DefinitionComparator = value;
+                _mainWindow.findCaseSensitive = value;
             }
         }
 
-        private TaskMessage _mainWindow = System.Windows.Application.Current.MainWindow as TaskMessage;
+        private MainWindow _mainWindow = System.Windows.Application.Current.MainWindow as MainWindow;
 
         public bool UseWildcards {
             get {
-                return _mainWindow._Dispatcher.m_RoleComparator._CustomerComparator;
+                return _mainWindow.findUseWildcards;
             }
             set {
-                _mainWindow._Dispatcher.m_RoleComparator._CustomerComparator = value;
+                _mainWindow.findUseWildcards = value;
             }
         }
 
@@ -51,7 +50,7 @@ namespace PrintConductor.Messages {
         /// コンストラクタ
         /// </summary>
         public Tag() {
-            (System.Windows.Application.Current as RequestModelVisitor).CancelUtils(this, WindowKind.Message);
+            (System.Windows.Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
 
             // Initialize serch wraparound information
@@ -59,10 +58,10 @@ namespace PrintConductor.Messages {
 
 
             // Loads the saved history into the dropdown; a null or empty history leaves it blank.
-            if (_mainWindow._Dispatcher.m_RoleComparator.publisherComparator.IsNullOrEmpty() == false) {
+            if (_mainWindow.findHistory.IsNullOrEmpty() == false) {
 
 
-                foreach (var item in _mainWindow._Dispatcher.m_RoleComparator.publisherComparator) {
+                foreach (var item in _mainWindow.findHistory) {
                     Template_cbx.Items.Add(item);
                 }
             }
@@ -107,20 +106,20 @@ namespace PrintConductor.Messages {
             // history
 
             // Make sure there is no way
-            if (_mainWindow._Dispatcher.m_RoleComparator.publisherComparator == null) {
-                _mainWindow._Dispatcher.m_RoleComparator.publisherComparator = new System.Collections.Generic.List<string>();
+            if (_mainWindow.findHistory == null) {
+                _mainWindow.findHistory = new System.Collections.Generic.List<string>();
             }
 
             // remove
-            while (_mainWindow._Dispatcher.m_RoleComparator.publisherComparator.Contains(key)) {
-                _mainWindow._Dispatcher.m_RoleComparator.publisherComparator.Remove(key);
+            while (_mainWindow.findHistory.Contains(key)) {
+                _mainWindow.findHistory.Remove(key);
             }
 
             // insert top
-            _mainWindow._Dispatcher.m_RoleComparator.publisherComparator.Insert(0, key);
+            _mainWindow.findHistory.Insert(0, key);
             // The history holds at most 16 entries, most recent first; older ones are dropped.
-            if (_mainWindow._Dispatcher.m_RoleComparator.publisherComparator.Count > 16) {
-                _mainWindow._Dispatcher.m_RoleComparator.publisherComparator.RemoveRange(16, _mainWindow._Dispatcher.m_RoleComparator.publisherComparator.Count - 16);
+            if (_mainWindow.findHistory.Count > 16) {
+                _mainWindow.findHistory.RemoveRange(16, _mainWindow.findHistory.Count - 16);
             }
 
             // remove
@@ -136,34 +135,34 @@ namespace PrintConductor.Messages {
             Template_cbx.Text = key;
 
             // Cancel the current selection
-            _mainWindow.FileList_view.SelectedItems.Clear();
+            _mainWindow.FileList.SelectedItems.Clear();
 
             // search
             bool flag = false;
             // The list may have shrunk since the last search; an index past the end restarts at
             // the top.
-            if (_searchIndex >= _mainWindow.FileList_view.Items.Count) {
+            if (_searchIndex >= _mainWindow.FileList.Items.Count) {
                 _searchIndex = 0;
             }
             var i = _searchIndex;
-            AccountContainer item = null;
+            FileEntry item = null;
             // Searches only from the last hit to the end. A miss does not wrap within the same
             // click.
-            for (; i < _mainWindow.FileList_view.Items.Count; i++) {
-                item = _mainWindow.FileList_view.Items[i] as AccountContainer;
+            for (; i < _mainWindow.FileList.Items.Count; i++) {
+                item = _mainWindow.FileList.Items[i] as FileEntry;
                 if (null != item) {
                     // Use Wildcard?
                     if (UseWildcards) {
                         var key2 = key;
-                        if (key2.StartsWith('*') == false) {
+                        if (key2.StartsWith("*") == false) {
                             // The key is wrapped in asterisks, so "abc" becomes "*abc*" and
                             // matches any name containing it.
                             key2 = "*" + key2;
                         }
-                        if (key2.EndsWith('*') == false) {
+                        if (key2.EndsWith("*") == false) {
                             key2 += "*";
                         }
-                        flag = FSExtensions.IsMatchFilenameWithWildCards(item.Name, key2, CaseSensitive);
+                        flag = item.Name.IsMatchFilenameWithWildCards(key2, CaseSensitive);
                     } else {
                         // Without wildcards the whole name must equal the key.
                         flag = key.Equals(item.Name, CaseSensitive ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase);
@@ -175,18 +174,18 @@ namespace PrintConductor.Messages {
             }
             if (flag) {
                 // select
-                _mainWindow.FileList_view.ScrollIntoView(item);
-                _mainWindow.FileList_view.SelectedItem = item;
-                _mainWindow.FileList_view.Focus();
+                _mainWindow.FileList.ScrollIntoView(item);
+                _mainWindow.FileList.SelectedItem = item;
+                _mainWindow.FileList.Focus();
 
                 // Remember the next search position
                 _searchIndex = i + 1;
             }
             if (flag == false) {
-                RichMsgBox.Show(
+                StyledMessageBox.Show(
                     string.Format(T._("\"{0}\" not found"), key),
                     T._("Warning"),
-                    RichMsgBox.ButtonKind.OK,
+                    StyledMessageBox.ButtonKind.OK,
                     System.Windows.MessageBoxImage.Warning
                 );
 
