@@ -78,7 +78,7 @@ namespace TaskLauncher
             log.OpenJobLog();
             try {
                 var ini = new IniFile();
-                rc = ini.LoadFromString(query) ? Dispatch(ini, ref result, ref errorDetails) : ERetcode.rc_BadData;
+                rc = ini.LoadFromString(query) ? Dispatch(ini, query, ref result, ref errorDetails) : ERetcode.rc_BadData;
             }
             catch (Exception ex) {
                 errorDetails += ex.ToString();
@@ -110,11 +110,21 @@ namespace TaskLauncher
         static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
 
         /// <summary>
-        /// Takes the query to the call its [Query] Verb names. A message without a verb is taken
-        /// as settings when it holds a settings section; anything else is an unknown command.
+        /// Takes the query to the call its [Query] Verb names, or the app's info, format or print
+        /// command (MainWindow.Commands.cs). A message without either is taken as settings when it holds
+        /// a settings section; anything else is an unknown command.
         /// </summary>
-        ERetcode Dispatch(IniFile ini, ref string result, ref string errorDetails)
+        ERetcode Dispatch(IniFile ini, string query, ref string result, ref string errorDetails)
         {
+            string cmd = GetCommand(query);
+            if (!cmd.IsNullOrEmpty()) {
+                con.Print(cmd + ": " + ini.GetString("", "filepath", "") + "\n");
+                return RunCommand(cmd, ini, ref result, ref errorDetails);
+            }
+            if (ini.GetString("GENERAL", "cmdName", "") == "formats")
+                return RunFormatsCommand(ini, ref result);
+            if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_CMD)
+                return RunPrintCommand(ini, ref result, ref errorDetails);
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
@@ -153,11 +163,18 @@ namespace TaskLauncher
             ERetcode rc = ConvertFile(ini, outFiles, ref errorDetails, out List<Archive.Entry> extracted);
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
-            res.SetStringList(Common.sn_Result, "OutFiles", outFiles);
+            SetFileList(res, outFiles);
             if (extracted != null)
                 res.SetStringList(Common.sn_Result, "Attachments", extracted.Select(x => x.path).ToList());
             result = res.ToString();
             return rc;
+        }
+
+        /// <summary>Output files go to [Result] as F_0, F_1 ..., where the app reads a conversion's output.</summary>
+        static void SetFileList(IniFile res, List<string> files)
+        {
+            for (int i = 0; i < files.Count; i++)
+                res.SetString(Common.sn_Result, "F_" + i, files[i]);
         }
 
         /// <summary>[Result] F_&lt;source type&gt; lists the helpers that convert it to [Query] OutFormat.</summary>
@@ -180,7 +197,7 @@ namespace TaskLauncher
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
             if (files != null)
-                res.SetStringList(Common.sn_Result, "Files", files.Select(x => x.path).ToList());
+                SetFileList(res, files.Select(x => x.path).ToList());
             result = res.ToString();
             return rc;
         }
@@ -195,17 +212,13 @@ namespace TaskLauncher
             return ERetcode.rc_Ok;
         }
 
-        /// <summary>The metadata read by CaldaZa goes to [Metadata] as key = value.</summary>
+        /// <summary>The metadata read by CaldaZa goes to the section of its kind, as key = value.</summary>
         ERetcode GetFileMetadataQuery(IniFile ini, ref string result, ref string errorDetails)
         {
             ERetcode rc = GetFileMetadata(ini, out List<FileMetadataBase> metadata, ref errorDetails);
             var res = new IniFile();
             res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
-            if (metadata != null)
-                foreach (var m in metadata.OfType<FileMetadataMSG>())
-                    if (m.info != null)
-                        foreach (var kv in m.info)
-                            res.SetString("Metadata", kv.Key, kv.Value);
+            WriteMetadata(metadata, res);
             result = res.ToString();
             return rc;
         }
