@@ -95,11 +95,11 @@ namespace PrintConductor
         private static readonly object PagesCountSyncObj = new object();
         private void PagesCountBackgroundWorker_DoWork(object sender, System.ComponentModel.DoWorkEventArgs e)
         {
-            // The lock keeps counts from running side by side on the print engine, even if a
-            // second worker was created after StopPagesActivity.
             // The handler is attached once per count (Pages_Display), so it is taken off again here;
             // otherwise every earlier row's count would run again with each new one.
             ((AbortableBackgroundWorker)sender).DoWork -= PagesCountBackgroundWorker_DoWork;
+            // The lock keeps counts from running side by side on the print engine, even if a
+            // second worker was created after StopPagesActivity.
             lock (PagesCountSyncObj)
             {
                 // If the window is no longer idle, no count is taken and no refresh is posted.
