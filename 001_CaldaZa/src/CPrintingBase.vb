@@ -75,8 +75,11 @@ Friend MustInherit Class CPrintingBase
             CLogging.ErrorMsgToLog(sLogFilePath, "CPrintingBase::InitPageSettings(" & nPage & ") throws an exception: '" & ex.Message & "'")
         End Try
 
-        Dim rcBounds As Rectangle = pgs.Bounds
+        ' The sheet is the paper turned as the page is; Mono's Bounds leaves out the margins.
+        Dim rcBounds As New Rectangle(0, 0, If(pgs.Landscape, pgs.PaperSize.Height, pgs.PaperSize.Width), If(pgs.Landscape, pgs.PaperSize.Width, pgs.PaperSize.Height))
         Dim rcPrintable As RectangleF = pgs.PrintableArea
+        ' A printer that reports no printable area (as under Mono) prints on the whole sheet.
+        If rcPrintable.Width <= 0 OrElse rcPrintable.Height <= 0 Then rcPrintable = New RectangleF(0, 0, pgs.PaperSize.Width, pgs.PaperSize.Height)
         Dim fPrintableW As Single = If(pgs.Landscape, rcPrintable.Height, rcPrintable.Width)
         Dim fPrintableH As Single = If(pgs.Landscape, rcPrintable.Width, rcPrintable.Height)
         m_fPaperWidth = rcBounds.Width
@@ -158,7 +161,8 @@ Friend MustInherit Class CPrintingBase
                                     ByVal mw As Utils.MacrosWrapper, ByVal hardMargins As ITaskProc.CPageMargins)
         Using font As Font = GetPNFont(wm)
             If IsNothing(font) Then Return
-            Dim genInfo As New CPathGeneratorInfo(ITaskProc.ExistingFileActions.CreateNewFile, sSrcFilePath, m_sOutFileExt, nPage, "", nPageCount, "")
+            ' The output format is known only from a job file.
+            Dim genInfo As New CPathGeneratorInfo(ITaskProc.ExistingFileActions.CreateNewFile, sSrcFilePath, If(m_sOutFileExt, ""), nPage, "", nPageCount, "")
             Dim sText As String = CCommon.RenderWatermarkString(wm.sTemplate, genInfo, Nothing, If(IsNothing(mw), New Utils.MacrosWrapper, mw.Clone()))
             If String.IsNullOrEmpty(sText) Then Return
 

@@ -120,26 +120,26 @@ Public Class TaskProcJobsTests
 
         Dim de As New Print_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF, .bStartNewPrintSession = True}
         de.PrintSettings.sPrinterName = "PDF"
+        ' The pages carry a watermark, so the printed PDF shows what the helper drew.
+        de.PrintSettings.printTextWatermark = New CPrintTextWatermark With {.nFontSize = 14, .sTemplate = "printed page {*SrcFilePageNo}", .nVertPosition = EVAlign.Center}
         de.mw.srcFilepath = sPdf
         Assert.Equal(ERetCode.rc_Ok, m_TaskProc.PrintFile(de))
         Assert.Equal(2, de.nPrintedPages)
 
         ' CUPS runs the job after PrintFile returns: wait for cups-pdf's PDF, complete, of two pages.
-        Dim nPages As Integer = 0
+        Dim saPages As String() = {}
         Dim sw = Diagnostics.Stopwatch.StartNew()
-        While nPages <> 2 AndAlso sw.Elapsed.TotalSeconds < 60
+        While saPages.Length <> 2 AndAlso sw.Elapsed.TotalSeconds < 60
             Threading.Thread.Sleep(500)
             For Each sNew In If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}).Where(Function(s) Not saBefore.Contains(s))
                 Try
-                    Using doc = UglyToad.PdfPig.PdfDocument.Open(sNew)
-                        nPages = doc.NumberOfPages
-                    End Using
-                    If nPages = 2 Then IO.File.Delete(sNew)
+                    saPages = PageTexts(sNew)
+                    If saPages.Length = 2 Then IO.File.Delete(sNew)
                 Catch ex As Exception
                 End Try
             Next
         End While
-        Assert.Equal(2, nPages)
+        Assert.Equal({"printed page 0001", "printed page 0002"}, saPages.Select(Function(s) s.Trim()))
     End Sub
 
     <Fact>
