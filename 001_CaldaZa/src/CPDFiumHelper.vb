@@ -1,5 +1,5 @@
 ''' <summary>
-''' PDF files through Pdfium.Net: page count. The other helpers hand it the PDFs they export to
+''' PDF files through Pdfium.Net: page count and attached files. The other helpers hand it the PDFs they export to
 ''' count their pages.
 ''' </summary>
 Friend Class CPDFiumHelper
@@ -66,6 +66,29 @@ Friend Class CPDFiumHelper
     End Function
 
     ''' <summary>
+    ''' The files attached to the document (its embedded files), with their sizes.
+    ''' </summary>
+    Public Overrides Function GetEmbeddedFilesList(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        m_LoadingSettings = ls
+        dataExchange.saEmbeddedFilesList.Clear()
+        Dim pdfDoc As Patagames.Pdf.Net.PdfDocument = Nothing
+        Dim rc As ERetCode = OpenFile(dataExchange.sFile, dataExchange.saPassword, pdfDoc)
+        If rc <> ERetCode.rc_Ok Then
+            dataExchange.bCanTryAnotherHelper = True
+            Return rc
+        End If
+        Using pdfDoc
+            For Each att As Patagames.Pdf.Net.PdfAttachment In pdfDoc.Attachments
+                Dim ef As Patagames.Pdf.Net.PdfFile = att.FileSpecification.EmbeddedFile
+                If Not IsNothing(ef) Then
+                    dataExchange.saEmbeddedFilesList.Add(New ITaskProc.CFileData(att.Name, ef.Stream.DecodedData.Length, Nothing, dataExchange.mw.Clone, 0, Nothing))
+                End If
+            Next
+        End Using
+        Return ERetCode.rc_Ok
+    End Function
+
+    ''' <summary>
     ''' PDF metadata has no FileMetadataBase kind yet, so none is read.
     ''' </summary>
     Public Function GetFileMetadata(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
@@ -74,7 +97,7 @@ Friend Class CPDFiumHelper
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
         Select Case dataExchange.procedureID
-            Case ITaskProc.EProcID.GetTotalPageCount
+            Case ITaskProc.EProcID.GetTotalPageCount, ITaskProc.EProcID.GetEmbeddedFilesList
                 dataExchange.srcFilesList = New List(Of ITaskProc.EFileType) From {ITaskProc.EFileType.Pdf}
                 Return ERetCode.rc_Ok
         End Select

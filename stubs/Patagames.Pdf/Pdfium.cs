@@ -1,6 +1,7 @@
 // Stand-in for the PDF side of Pdfium.Net SDK (Patagames.Pdf; the package feed does not serve it).
-// Only what CaldaZa calls: open a document (with password) and count its pages, create a document,
-// insert pages, put text objects on them with a font and a fill colour, measure them, and save.
+// Only what CaldaZa calls: open a document (with password) and count its pages, list its attached
+// files, create a document, insert pages or import them from other documents, put text objects on
+// them with a font and a fill colour, measure them, and save.
 // The work is done by PdfPig (reading, and writing through PdfDocumentBuilder with the standard 14
 // fonts). The licence key handed to PdfCommon.Initialize is kept but never accepted: this
 // stand-in knows no valid key, so IsLicensed stays False, as for the real library without a key.
@@ -75,6 +76,8 @@ namespace Patagames.Pdf.Net
         }
 
         public PdfPageCollection Pages { get; }
+        public PdfAttachmentCollection Attachments { get; } = new PdfAttachmentCollection();
+        internal UglyToad.PdfPig.PdfDocument Source => m_Source;
         public IntPtr Handle => Handles.Of(this);
         internal readonly BasicTypes.PdfIndirectList Objects = new BasicTypes.PdfIndirectList();
 
@@ -91,6 +94,9 @@ namespace Patagames.Pdf.Net
                 var p = doc.m_Source.GetPage(i);
                 doc.Pages.Add(new PdfPage(doc, (float)p.Width, (float)p.Height, i));
             }
+            if (doc.m_Source.Advanced.TryGetEmbeddedFiles(out var files))
+                foreach (var f in files)
+                    doc.Attachments.Add(new PdfAttachment(f.Name, f.Memory.ToArray()));
             return doc;
         }
 
@@ -112,7 +118,7 @@ namespace Patagames.Pdf.Net
             foreach (var page in Pages)
             {
                 var pb = page.SourcePageNumber > 0
-                    ? builder.AddPage(m_Source, page.SourcePageNumber)
+                    ? builder.AddPage(page.Source.Source, page.SourcePageNumber)
                     : builder.AddPage(page.MediaBox.Width, page.MediaBox.Height);
                 // Paths are written as the filled rectangles the project draws with them.
                 foreach (var path in page.PageObjects.OfType<PdfPathObject>().Where(o => o.Path.Count >= 4))
@@ -152,13 +158,65 @@ namespace Patagames.Pdf.Net
         }
 
         public void DeleteAt(int index) => RemoveAt(index);
+
+        // Pages of pagerange ("1-3,5"; all when empty) of sourceDoc, inserted at index. They are
+        // copied from sourceDoc when this document is saved, so sourceDoc stays open until then.
+        public bool ImportPages(PdfDocument sourceDoc, string pagerange, int index)
+        {
+            var numbers = new List<int>();
+            if (string.IsNullOrWhiteSpace(pagerange))
+                numbers.AddRange(Enumerable.Range(1, sourceDoc.Pages.Count));
+            else
+                foreach (var part in pagerange.Split(','))
+                {
+                    var ends = part.Split('-').Select(x => int.Parse(x.Trim(), CultureInfo.InvariantCulture)).ToArray();
+                    for (int n = ends[0]; n <= ends[ends.Length - 1]; n++)
+                        numbers.Add(n);
+                }
+            foreach (int n in numbers)
+            {
+                var src = sourceDoc.Pages[n - 1];
+                Insert(index++, new PdfPage(m_Doc, (float)src.Width, (float)src.Height, src.SourcePageNumber, src.Source));
+            }
+            return true;
+        }
+    }
+
+    // The document's attached files (the EmbeddedFiles name tree), as read when it was loaded.
+    public class PdfAttachmentCollection : List<PdfAttachment> { }
+
+    public class PdfAttachment
+    {
+        internal PdfAttachment(string name, byte[] data)
+        {
+            Name = name;
+            var stream = BasicTypes.PdfTypeStream.Create();
+            stream.SetContent(data);
+            FileSpecification = new PdfFileSpecification(new PdfFile(stream));
+        }
+
+        public string Name { get; }
+        public PdfFileSpecification FileSpecification { get; }
+    }
+
+    public class PdfFileSpecification
+    {
+        internal PdfFileSpecification(PdfFile embeddedFile) { EmbeddedFile = embeddedFile; }
+        public PdfFile EmbeddedFile { get; }
+    }
+
+    public class PdfFile
+    {
+        internal PdfFile(BasicTypes.PdfTypeStream stream) { Stream = stream; }
+        public BasicTypes.PdfTypeStream Stream { get; }
     }
 
     public class PdfPage : IDisposable
     {
-        internal PdfPage(PdfDocument doc, float width, float height, int sourcePageNumber)
+        internal PdfPage(PdfDocument doc, float width, float height, int sourcePageNumber, PdfDocument source = null)
         {
             Document = doc;
+            Source = source ?? doc;
             MediaBox = new FS_RECTF(0, height, width, 0);
             CropBox = MediaBox;
             SourcePageNumber = sourcePageNumber;
@@ -166,6 +224,8 @@ namespace Patagames.Pdf.Net
         }
 
         internal int SourcePageNumber { get; }
+        // The document the page's content comes from: its own, or the one it was imported from.
+        internal PdfDocument Source { get; }
         public PdfDocument Document { get; }
         public FS_RECTF MediaBox { get; set; }
         public FS_RECTF CropBox { get; set; }

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' CTaskProc's jobs as a host sends them (the loading settings the task process gives, ABCpdf on),
-''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer; then the
-''' error paths CTaskProc and CDIHelper check.
+''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer, combining
+''' PDFs; then the error paths CTaskProc and CDIHelper check.
 ''' </summary>
 Public Class TaskProcJobsTests
     Implements IDisposable
@@ -85,13 +85,17 @@ Public Class TaskProcJobsTests
     End Sub
 
     <Fact>
-    Public Sub PdfAttachmentIsExtracted()
+    Public Sub PdfAttachmentIsListedAndExtracted()
         Dim sPdf = InFolder("with-attachment.pdf")
         Using doc As New PdfSharp.Pdf.PdfDocument()
             doc.AddPage()
             doc.AddEmbeddedFile("notes.txt", New IO.MemoryStream(Text.Encoding.ASCII.GetBytes("attached notes")))
             doc.Save(sPdf)
         End Using
+
+        Dim info As New GetInfo_DataExchange With {.sFile = sPdf, .nMode = EGetInfoMode.GetEmbeddedFilesList}
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.GetDocInfo(info))
+        Assert.Equal({"notes.txt:14"}, info.saEmbeddedFilesList.Select(Function(e) e.m_sFileName & ":" & e.m_nFileSize))
 
         Dim de As New Extract_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF, .sOutFolder = InFolder("out")}
         de.saAttachmentFilesIncludeMasks.Add("*")
@@ -109,7 +113,9 @@ Public Class TaskProcJobsTests
     Private Shared Function CupsPdfOutFolder() As String
         Dim sOut As String = IO.File.ReadAllLines("/etc/cups/cups-pdf.conf").Select(Function(s) s.Trim()).
             Where(Function(s) s.StartsWith("Out ")).Select(Function(s) s.Substring(4).Trim()).DefaultIfEmpty("/var/spool/cups-pdf/${USER}").Last()
-        Return sOut.Replace("${HOME}", Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)).Replace("${USER}", Environment.UserName)
+        ' cups-pdf takes the home folder of the job's user from the user database.
+        Dim sHome As String = IO.File.ReadAllLines("/etc/passwd").Select(Function(s) s.Split(":"c)).First(Function(a) a(0) = Environment.UserName)(5)
+        Return sOut.Replace("${HOME}", sHome).Replace("${USER}", Environment.UserName)
     End Function
 
     <Fact>
@@ -140,6 +146,16 @@ Public Class TaskProcJobsTests
             Next
         End While
         Assert.Equal({"printed page 0001", "printed page 0002"}, saPages.Select(Function(s) s.Trim()))
+    End Sub
+
+    <Fact>
+    Public Sub PdfsAreCombinedIntoOne()
+        Dim de As New Combine_DataExchange With {.sFile = InFolder("combined.pdf"), .helperID = EHelperID.PatagamesPdfiumList}
+        For Each sPdf In {MakePdf("a.pdf", 2), MakePdf("b.pdf", 1)}
+            de.saFilesList.Add(New CFileData(sPdf, New IO.FileInfo(sPdf).Length, Date.Now, de.mw.Clone()))
+        Next
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.CombineFilesList(de))
+        Assert.Equal({"a.pdf page 1", "a.pdf page 2", "b.pdf page 1"}, PageTexts(de.sFile))
     End Sub
 
     <Fact>
