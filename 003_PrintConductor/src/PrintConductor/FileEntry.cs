@@ -179,6 +179,16 @@ namespace PrintConductor
             }
         }
 
+        /// <summary>
+        /// Pages still to print: none once the entry has been printed (or, for a pause, passed),
+        /// otherwise its page count, at least one while the count is unknown. The main window's
+        /// "remove printed items" drops the entries at 0.
+        /// </summary>
+        public int PageNum_count
+        {
+            get { return status == Status.Completed ? 0 : Math.Max(pages, 1); }
+        }
+
         public SolidColorBrush Pages_Color
         {
             get { return pages == -2 ? Brushes.Red : Brushes.Black; }

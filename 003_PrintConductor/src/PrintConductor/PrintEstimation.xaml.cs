@@ -20,6 +20,14 @@ namespace PrintConductor
         internal bool _allPagesForCopy;
 
         /// <summary>
+        /// The main window's print run sets the bracketed B/W and colour counts on or off here.
+        /// </summary>
+        internal bool si_sep
+        {
+            set { _allPagesForCopy = value; }
+        }
+
+        /// <summary>
         /// One entry per printed file: path, file type and sheet count. The after-print reports
         /// require it to be non-null.
         /// </summary>
