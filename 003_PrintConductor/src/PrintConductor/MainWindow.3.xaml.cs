@@ -217,13 +217,13 @@ namespace PrintConductor
 						// Each missing per-file key falls back to the current global print
 						// setting, so only the stored values differ from the defaults.
 						fi.separateSettings=new FileEntry_SeparateSettings(){
-							copies=printFilelist.GetInt(section,"ItemCopies",this.printProcessor.settings.copies,0),
+							copies=printFilelist.GetInt(section,"ItemCopies",this.printProcessor.settings.copyCount,0),
 							duplexMode=(DuplexMode)printFilelist.GetInt(section,"ItemDuplexMode",(int)this.printProcessor.settings.duplexMode,0),
 							pageOrientation=(PageOrientation)printFilelist.GetInt(section,"ItemOrientation",(int)this.printProcessor.settings.pageOrientation,0),
 							pageRange=printFilelist.GetString(section,"ItemPageRange",this.printProcessor.pageRange,0),
-							sourceTrayID=(SourceTrayId)printFilelist.GetInt(section,"ItemSourceTrayId",(int)this.printProcessor.settings.sourceTrayID,0),
-							paperSizeID=(PaperSizeId)printFilelist.GetInt(section,"ItemPaperSizeId",(int)this.printProcessor.settings.paperSizeID,0),
-							colorMode=(PrinterColorMode)printFilelist.GetInt(section,"ItemColorMode",(int)this.printProcessor.settings.printerColorMode,0),
+							sourceTrayID=(SourceTrayId)printFilelist.GetInt(section,"ItemSourceTrayId",(int)this.printProcessor.settings.firstPageSourceTrayId,0),
+							paperSizeID=(PaperSizeId)printFilelist.GetInt(section,"ItemPaperSizeId",(int)this.printProcessor.settings.paperSizeId,0),
+							colorMode=(PrinterColorMode)printFilelist.GetInt(section,"ItemColorMode",(int)this.printProcessor.settings.colorMode,0),
 							customText=printFilelist.GetString(section,"ItemCustomText",null,0),
 						};
 					}//if
@@ -481,7 +481,7 @@ namespace PrintConductor
 				if(!Utils.StringExtensions.IsNullOrEmpty(value)){
 					// Tray and paper names are matched case-insensitively against the names the
 					// current printer settings list; a name with no match is dropped.
-					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.GetSourceTrays()){
+					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.NameOf_SourceTrayIdOrPaperSourceRawKind()){
 						if(a.Value.Equals(value,StringComparison.InvariantCultureIgnoreCase)){
 							iniPrintFilelist.SetInt(section,"ItemSourceTrayId",a.Key,0);
 							hasSeparateSettings=true;
@@ -492,7 +492,7 @@ namespace PrintConductor
 
 				value=printFilelist.GetString(section,"Size","",0).Trim();
 				if(!Utils.StringExtensions.IsNullOrEmpty(value)){
-					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.GetPaperSizes()){
+					foreach(KeyValuePair<int,string> a in this.printProcessor.settings.NameOf_PaperSizeIdOrPaperKind()){
 						if(a.Value.Equals(value,StringComparison.InvariantCultureIgnoreCase)){
 							iniPrintFilelist.SetInt(section,"ItemPaperSizeId",a.Key,0);
 							hasSeparateSettings=true;

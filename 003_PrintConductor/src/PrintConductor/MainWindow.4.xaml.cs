@@ -456,14 +456,14 @@ namespace PrintConductor
 			if (printProcessor.settings.PrinterName.IsNullOrEmpty())
 				printProcessor.settings.PrinterName = SelectPrinter_cbx.Text;
 
-			if (printProcessor.RememberPrinterNameAndSettings && !printProcessor.settings.GetDevMode().IsNullOrEmpty())
+			if (printProcessor.RememberPrinterNameAndSettings && !printProcessor.settings.PrinterDevmode.IsNullOrEmpty())
 			{
 				// remember user's print settings at the time when application closed
 
 				savedDevMode = PrinterWrapper.GetDevmode(printProcessor.settings.PrinterName);
 
 				string errorDetails;
-				if (!PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.GetDevMode(), out errorDetails))
+				if (!PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.PrinterDevmode, out errorDetails))
 					log.Error("Could not set default printer's settings:\n" + errorDetails + ExplainFailure);
 			}
 

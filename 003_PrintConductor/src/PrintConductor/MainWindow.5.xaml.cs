@@ -179,11 +179,11 @@ namespace PrintConductor
             if (changed)
             {
                 log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8038));
-                printProcessor.settings.rh2EULN1Ej(devMode);
+                printProcessor.settings.PrinterDevmode = devMode;
                 // Saves the printer defaults only when the settings object has data to save; a
                 // failure is logged and the in-memory change is kept.
-                if (!printProcessor.settings.GetDevMode().IsNullOrEmpty() &&
-                    !PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.GetDevMode(), out error))
+                if (!printProcessor.settings.PrinterDevmode.IsNullOrEmpty() &&
+                    !PrinterWrapper.SetSettingsAsDefault(printProcessor.settings.PrinterName, printProcessor.settings.PrinterDevmode, out error))
                 {
                     log.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(6018) + error + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(1852));
                 }

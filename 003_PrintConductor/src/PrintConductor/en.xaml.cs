@@ -124,7 +124,7 @@ namespace PrintConductor
           if(fi.HasSeparateSettings)
           {
             fi.ItemDuplexMode = printProcessor.settings.duplexMode;
-            fi.ItemSourceTrayId = printProcessor.settings.sourceTrayID;
+            fi.ItemSourceTrayId = printProcessor.settings.firstPageSourceTrayId;
             atLstOneSet = true;
           }
         }
@@ -357,17 +357,17 @@ namespace PrintConductor
       // Collation by set of documents prints the whole list once per copy with copies forced to 1,
       // re-buffering between passes but not after the last; the original count is put back
       // afterwards.
-      if(printProcessor.settings.collMode == CollationMode.BySetOfDocuments && printProcessor.settings.copies > 1)
+      if(printProcessor.settings.collationMode == CollationMode.BySetOfDocuments && printProcessor.settings.copyCount > 1)
       {
-        int copies_tmp = printProcessor.settings.copies;
-        printProcessor.settings.copies = 1;
+        int copies_tmp = printProcessor.settings.copyCount;
+        printProcessor.settings.copyCount = 1;
         for(int i1 = 0; i1 < copies_tmp; i1++)
         {
           PrintItems();
           if(i1 != (copies_tmp - 1))
             ResetFileStatuses();
         }
-        printProcessor.settings.copies = copies_tmp;
+        printProcessor.settings.copyCount = copies_tmp;
       }
       else
       {
