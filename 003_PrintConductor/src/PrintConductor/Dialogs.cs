@@ -45,13 +45,13 @@ namespace PrintConductor
 				string cat = "Weźźź";
 				// Copies range from 1 to int.MaxValue, so the value read back always fits the int
 				// returned by GetInt.
-				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copies, null, 1L, 2147483647L, 1L);
+				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copyCount, null, 1L, 2147483647L, 1L);
 				def.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.printProcessor.settings.duplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
 				def.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.printProcessor.settings.pageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
 				def.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.printProcessor.pageRange);
-				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.printProcessor.settings.sourceTrayID, -2, traysList);
-				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.printProcessor.settings.paperSizeID, -1, paperSizesList);
-				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.printProcessor.settings.printerColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.printProcessor.settings.firstPageSourceTrayId, -2, traysList);
+				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.printProcessor.settings.paperSizeId, -1, paperSizesList);
+				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.printProcessor.settings.colorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
 				def.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), "");
 
 				// Both lists must use the same section and keys, since Ok_btn_Click reads the grid
@@ -83,13 +83,13 @@ namespace PrintConductor
 					// When a key is missing from the grid output, the application-wide setting is
 					// taken, except for paper size, which falls back to -2, and custom text, which
 					// falls back to empty.
-					item.ItemCopies = ini.GetInt("Weźźź4", "Weźźź2", window.printProcessor.settings.copies);
+					item.ItemCopies = ini.GetInt("Weźźź4", "Weźźź2", window.printProcessor.settings.copyCount);
 					item.ItemDuplexMode = (DuplexMode)ini.GetInt("Weźźź4", "Weźźź5", (int)window.printProcessor.settings.duplexMode);
 					item.ItemOrientation = (PageOrientation)ini.GetInt("Weźźź4", "Weźźź7", (int)window.printProcessor.settings.pageOrientation);
 					item.ItemPageRange = ini.GetString("Weźźź4", "Weźźź9", window.printProcessor.pageRange);
-					item.ItemSourceTrayId = (SourceTrayId)ini.GetInt("Weźźź4", "Weźźź3", (int)window.printProcessor.settings.sourceTrayID);
+					item.ItemSourceTrayId = (SourceTrayId)ini.GetInt("Weźźź4", "Weźźź3", (int)window.printProcessor.settings.firstPageSourceTrayId);
 					item.ItemPaperSizeId = (PaperSizeId)ini.GetInt("Weźźź4", "ljjjjj98", -2);
-					item.ItemColorMode = (PrinterColorMode)ini.GetInt("Weźźź4", "Weźźź1", (int)window.printProcessor.settings.printerColorMode);
+					item.ItemColorMode = (PrinterColorMode)ini.GetInt("Weźźź4", "Weźźź1", (int)window.printProcessor.settings.colorMode);
 					item.ItemCustomText = ini.GetString("Weźźź4", "Ñzz6", "");
 				}
 			}

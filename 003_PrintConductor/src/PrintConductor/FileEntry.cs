@@ -394,7 +394,7 @@ namespace PrintConductor
         /// </summary>
         public int ItemCopies
         {
-            get { return separateSettings?.copies ?? mw.printProcessor.settings.copies; }
+            get { return separateSettings?.copies ?? mw.printProcessor.settings.copyCount; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.copies))
@@ -439,7 +439,7 @@ namespace PrintConductor
 
         public SourceTrayId ItemSourceTrayId
         {
-            get { return separateSettings?.sourceTrayID ?? mw.printProcessor.settings.sourceTrayID; }
+            get { return separateSettings?.sourceTrayID ?? mw.printProcessor.settings.firstPageSourceTrayId; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.sourceTrayID))
@@ -456,9 +456,9 @@ namespace PrintConductor
                 if (!this.IsPause) {
                     // A tray or size id that the current printer does not list is shown as an
                     // empty string rather than throwing.
-                    if (!mw.printProcessor.settings.GetSourceTrays().ContainsKey((int)ItemSourceTrayId))
+                    if (!mw.printProcessor.settings.NameOf_SourceTrayIdOrPaperSourceRawKind().ContainsKey((int)ItemSourceTrayId))
                         return "";
-                    return mw.printProcessor.settings.GetSourceTrays()[(int)ItemSourceTrayId];
+                    return mw.printProcessor.settings.NameOf_SourceTrayIdOrPaperSourceRawKind()[(int)ItemSourceTrayId];
                 } else
                     return null;
             }
@@ -466,7 +466,7 @@ namespace PrintConductor
 
         public PaperSizeId ItemPaperSizeId
         {
-            get { return separateSettings?.paperSizeID ?? mw.printProcessor.settings.paperSizeID; }
+            get { return separateSettings?.paperSizeID ?? mw.printProcessor.settings.paperSizeId; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.paperSizeID))
@@ -481,9 +481,9 @@ namespace PrintConductor
         {
             get {
                 if (!this.IsPause) {
-                    if (!mw.printProcessor.settings.GetPaperSizes().ContainsKey((int)ItemPaperSizeId))
+                    if (!mw.printProcessor.settings.NameOf_PaperSizeIdOrPaperKind().ContainsKey((int)ItemPaperSizeId))
                         return "";
-                    return mw.printProcessor.settings.GetPaperSizes()[(int)ItemPaperSizeId];
+                    return mw.printProcessor.settings.NameOf_PaperSizeIdOrPaperKind()[(int)ItemPaperSizeId];
                 } else
                     return null;
             }
@@ -527,7 +527,7 @@ namespace PrintConductor
 
         public PrinterColorMode ItemColorMode
         {
-            get { return separateSettings?.colorMode ?? mw.printProcessor.settings.printerColorMode; }
+            get { return separateSettings?.colorMode ?? mw.printProcessor.settings.colorMode; }
             set
             {
                 if (separateSettings == null || (value != separateSettings.colorMode))

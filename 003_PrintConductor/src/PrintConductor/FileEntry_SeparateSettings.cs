@@ -26,13 +26,13 @@ namespace PrintConductor
         public FileEntry_SeparateSettings()
         {
             MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
-            copies = mainWindow.printProcessor.settings.copies;
+            copies = mainWindow.printProcessor.settings.copyCount;
             pageRange = mainWindow.printProcessor.pageRange;
-            sourceTrayID = mainWindow.printProcessor.settings.sourceTrayID;
-            paperSizeID = mainWindow.printProcessor.settings.paperSizeID;
+            sourceTrayID = mainWindow.printProcessor.settings.firstPageSourceTrayId;
+            paperSizeID = mainWindow.printProcessor.settings.paperSizeId;
             duplexMode = mainWindow.printProcessor.settings.duplexMode;
             pageOrientation = mainWindow.printProcessor.settings.pageOrientation;
-            colorMode = mainWindow.printProcessor.settings.printerColorMode;
+            colorMode = mainWindow.printProcessor.settings.colorMode;
             // Null means no custom text; AddToIniFile then writes no CustomText key.
             customText = null;
         }

@@ -160,8 +160,8 @@ namespace PrintConductor
             var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = p_mw};
 
             res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.settings.PrinterName);
-            if (_window.printProcessor.settings.GetDevMode() != null)
-                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.settings.GetDevMode());
+            if (_window.printProcessor.settings.PrinterDevmode != null)
+                res.SetBlob(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinterConfigOverride, _window.printProcessor.settings.PrinterDevmode);
 
             res.SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, InstallationHelper.CurrentCultureName());
             // Passing false makes LoadImpl treat this as a fresh install, so an empty skip-mask
@@ -266,7 +266,7 @@ namespace PrintConductor
             // communication
             list.AddSeparator(PrintCommon.Constants.Sections.Communicator);
             _window.printProcessor.CreateUIFromIniAdditional(list, in from);
-            _window.printProcessor.settings.CreateUIFromIni(list, in from);
+            _window.printProcessor.settings.FillPropertyList(list, in from);
 
             // system
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, _("Show system (Windows debugger outputs) in the log"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, false));

@@ -350,7 +350,7 @@ namespace PrintConductor
                         if (xZkeRXE4ZM >= 0 && xZkeRXE4ZM < FileList.Items.Count)
                         {
                             int count = CountDocuments();
-                            if (printProcessor.settings.zipxZZWkTy)
+                            if (printProcessor.settings.singleJob)
                                 return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9174)), (xZkeRXE4ZM + 1), count);
                             else
                                 return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9236)), (xZkeRXE4ZM + 1), count);

@@ -231,16 +231,16 @@ namespace PrintConductor
                     int pbw = 0, pcolor = 0;
 
                     // A per-file separateSettings overrides the global copy count for this file.
-                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd.printProcessor.settings.copies;
+                    CopyCount = fe.separateSettings != null ? fe.separateSettings.copies : _mwnd.printProcessor.settings.copyCount;
                     if (_allPagesForCopy)
                     {
                         // A printer counts as black-and-white only in AsInPrinter mode and only
                         // when the device's default page settings report no colour.
-                        bool printerIsBW = _mwnd.printProcessor.settings.printerColorMode == PrinterColorMode.AsInPrinter && !_mwnd.printProcessor.settings.PrinterDevice.DefaultPageSettings.Color;
+                        bool printerIsBW = _mwnd.printProcessor.settings.colorMode == PrinterColorMode.AsInPrinter && !_mwnd.printProcessor.settings.printerSettings.DefaultPageSettings.Color;
                         bool printAsBW = false;
                         if (fe.separateSettings == null)
                         {
-                            if (_mwnd.printProcessor.settings.printerColorMode == PrinterColorMode.Grayscale || printerIsBW)
+                            if (_mwnd.printProcessor.settings.colorMode == PrinterColorMode.Grayscale || printerIsBW)
                             {
                                 printAsBW = true;
                             }

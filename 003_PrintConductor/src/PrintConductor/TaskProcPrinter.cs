@@ -13,6 +13,22 @@ using System.Runtime.Remoting.Messaging;
 namespace PrintConductor {
   public class TaskProcPrinter : TaskProcessor.Communicator.Printer {
     MainWindow m;
+    /// <summary>The print settings (printer, DEVMODE, copies, duplex, trays ...), kept with the printer's section of the INI.</summary>
+    internal new WorkerCfg settings;
+
+    public TaskProcPrinter() {
+      settings = new WorkerCfg(this);
+    }
+
+    new public void LoadPrintSetting(IniFile ini, string section) {
+      base.LoadPrintSetting(ini, section);
+      settings.Load(ini, section);
+    }
+
+    new public void SavePrintSetting(IniFile ini, string section) {
+      base.SavePrintSetting(ini, section);
+      settings.Save(ini, section, RememberPrinterNameAndSettings);
+    }
 
     override public void Setup(string AppName, Logger log, bool tlVisible) {
       m = Application.Current.MainWindow as MainWindow;

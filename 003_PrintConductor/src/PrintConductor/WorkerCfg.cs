@@ -9,6 +9,7 @@ using Utils.Controls;
 using Utils.Localization;
 using TaskProcessor;
 using TaskProcessor.Communicator;
+using PrinterResolution = Utils.PrinterResolution;
 
 namespace PrintConductor
 {
@@ -39,6 +40,13 @@ namespace PrintConductor
 		internal int marginLeft;
 		internal int marginTop;
 		internal Paper.PD customPaper = new Paper.PD();
+		// The INI entry of the user-defined paper size, and the paper it falls back to.
+		const string mainSfx = "CustomPaper";
+		const string paramHvSfx = "Default";
+		/// <summary>All files of a run go to the printer as one job (SinglePrintJob).</summary>
+		internal bool singleJob;
+		/// <summary>0: one cover sheet for all copies of a file; otherwise one for each copy.</summary>
+		internal int CoverSheetCopies;
 		internal bool jobLogInclusion;
 		internal bool jobLogDetailedInclusion = true;
 		internal CoverPageMode coverPageMode;
@@ -195,6 +203,8 @@ namespace PrintConductor
 				jobLogDetailedInclusion = jobLogDetailedInclusion,
 				wm = wm.Clone(),
 				webPageScaleMode = webPageScaleMode,
+				singleJob = singleJob,
+				CoverSheetCopies = CoverSheetCopies,
 
 				trays = new Dictionary<string, int>(trays),
 				preferredHelper = new Dictionary<FileType, HelperId>(preferredHelper),
@@ -211,6 +221,8 @@ namespace PrintConductor
 			collationMode = (CollationMode)ini.GetInt(section, "Collate", 1);
 			printAttachments = (PrintAttachments)ini.GetInt(section, "PrintAttachments", 1);
 			copyCount = ini.GetInt(section, "Copies", 1);
+			singleJob = ini.GetBool(section, "SingleJob", false);
+			CoverSheetCopies = ini.GetInt(section, "CoverSheetCopies", 0);
 			duplexMode = (DuplexMode)ini.GetInt(section, "Duplex", -1);
 			colorMode = (PrinterColorMode)ini.GetInt(section, "PrinterColor", -1);
 			printAreaMargins = ini.GetBool(section, "PrintAreaMargins30InMM", false);
@@ -219,10 +231,10 @@ namespace PrintConductor
 			paperSizeId = (PaperSizeId)ini.GetInt(section, "PaperSizeId", -1);
 			scaleToFitPage = ini.GetBool(section, "ScaleToFitPage", false);
 			keepSpecialLayoutOnScaling = ini.GetBool(section, "KeepSpecialLayoutOnScaling", false);
-			reversePrintOrderMode = (ReversePrintOrderMode)ini.GetInt(section, "ReversePrintOrderMode", (int)ReversePrintOrderMode.BothFalse);
+			reversePrintOrderMode = (ReversePrintOrderMode)ini.GetInt(section, "ReversePrintOrderMode", (int)ReversePrintOrderMode.Direct);
 			printerResolution = (PrinterResolution)ini.GetInt(section, "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode());
 			zoomScaleMode = (ScaleMode)ini.GetInt(section, "ScaleMode", 0);
-			coverPageMode = (CoverPageMode)ini.GetInt(section, "CoverPageMode", (int)CoverPageMode.Separate);
+			coverPageMode = (CoverPageMode)ini.GetInt(section, "CoverPageMode", (int)CoverPageMode.CoverForEachCopy);
 			firstPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased);
 			interPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument);
 			lastPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument);
@@ -276,10 +288,10 @@ namespace PrintConductor
 						// Only names longer than the two-character "ft" prefix are parsed, with
 						// the enum name matched case-insensitively, and only for file types the
 						// printer knows helpers for; anything else is skipped silently.
-						if (name.Length > 2 && Enum.TryParse(name.Substring(2), true, out fileType) && printer.EachFiletypesHelpers().ContainsKey(fileType))
+						if (name.Length > 2 && Enum.TryParse(name.Substring(2), true, out fileType) && printer.FileHelpers.ContainsKey(fileType))
 						{
 							HelperId helperId = (HelperId)iniPreferHelper.GetInt(@"PreferredHelper", name, -1);
-							List<HelperId> candidates = printer.EachFiletypesHelpers()[fileType];
+							List<HelperId> candidates = printer.FileHelpers[fileType];
 							// A choice equal to the first candidate is not stored, so
 							// preferredHelper holds only overrides of the default helper for that
 							// file type.
@@ -291,12 +303,12 @@ namespace PrintConductor
 
 			ini.EnumNames(section, @"Tray.")?.ForEach(name =>
 			{
-				if (name.Length >= 12 && printer.fileInfo.GetFileType(@".dx" + name.Substring(10), out FileType fileType, false) == ExitCode.Success && printer.EachFiletypesHelpers().ContainsKey(fileType))
+				if (name.Length >= 12 && printer.fileInfo.GetFileType(@".dx" + name.Substring(10), out FileType fileType, false) == ERetcode.rc_Ok && printer.FileHelpers.ContainsKey(fileType))
 				{
 					HelperId helperId = ini.GetEnum<HelperId>(section, name, HelperId.Unknown);
 					if (helperId != HelperId.Unknown)
 					{
-						List<HelperId> hIds = printer.EachFiletypesHelpers()[fileType];
+						List<HelperId> hIds = printer.FileHelpers[fileType];
 						if (hIds.IsNullOrEmpty() == false && helperId != hIds[0])
 							preferredHelper.Add(fileType, helperId);
 					}
@@ -330,6 +342,8 @@ namespace PrintConductor
 			to.SetInt(section, "PrintAttachments", (int)printAttachments);
 			to.SetInt(section, "Collate", (int)collationMode);
 			to.SetInt(section, "Copies", copyCount);
+			to.SetBool(section, "SingleJob", singleJob);
+			to.SetInt(section, "CoverSheetCopies", CoverSheetCopies);
 			to.SetInt(section, "Duplex", (int)duplexMode);
 			to.SetInt(section, "PrinterColor", (int)colorMode);
 			to.SetInt(section, "PageRangeSelection", (int)pageRangeSelection);
@@ -385,11 +399,11 @@ namespace PrintConductor
 			pl.AddLongUpDown(null, "印刷物の部数:", "Copies", T._("Copies"), from.GetInt("印刷物の部数:", "Copies", 1), 1L, 1L, int.MaxValue, 1L, null);
 			pl.AddListBox(null, "印刷物の部数:", "Collate", T._("Collate"), from.GetInt("印刷物の部数:", "Collate", (int)CollationMode.ByDocuments), (int)CollationMode.ByDocuments, LocalizedEnums.NamesOf<CollationMode>(LocalizedEnums.GetNameOf_CollationMode));
 			pl.AddListBox(null, "印刷物の部数:", "Duplex", T._("用紙の両面へ印刷する"), from.GetInt("印刷物の部数:", "Duplex", (int)DuplexMode.AsInPrinter), (int)DuplexMode.AsInPrinter, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
-			pl.AddListBox(null, "印刷物の部数:", "ReversePrintOrderMode", T._("印刷順序の逆転"), from.GetInt("印刷物の部数:", "ReversePrintOrderMode", (int)ReversePrintOrderMode.BothFalse), (int)ReversePrintOrderMode.BothFalse, LocalizedEnums.NamesOf<ReversePrintOrderMode>(LocalizedEnums.GetNameOf_ReversePrintOrderMode));
+			pl.AddListBox(null, "印刷物の部数:", "ReversePrintOrderMode", T._("印刷順序の逆転"), from.GetInt("印刷物の部数:", "ReversePrintOrderMode", (int)ReversePrintOrderMode.Direct), (int)ReversePrintOrderMode.Direct, LocalizedEnums.NamesOf<ReversePrintOrderMode>(LocalizedEnums.GetNameOf_ReversePrintOrderMode));
 
 			// Built from the same table as the paper size checks, so the list shows the current
 			// printer's sizes plus the generic choices.
-			List<Tuple<string, int>> idOfNames_PaperSizeIdOrPaperKind = NameOf_PaperSizeIdOrPaperKind().ToOther();
+			List<Tuple<string, int>> idOfNames_PaperSizeIdOrPaperKind = Tp_DataStructExtender.ToTupleList(NameOf_PaperSizeIdOrPaperKind(), null);
 			pl.AddListBox(null, "印刷物の部数:", "PaperSizeId", T._("用紙: サイズ"), from.GetInt("印刷物の部数:", "PaperSizeId", (int)PaperSizeId.AsInPrinter), (int)PaperSizeId.AsInPrinter, idOfNames_PaperSizeIdOrPaperKind);
 			pl.AddListBox(null, "印刷物の部数:", "PageOrientation", T._("用紙: 向き"), from.GetInt("印刷物の部数:", "PageOrientation", (int)PageOrientation.AsInDocument), (int)PageOrientation.AsInDocument, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
 			pl.AddEnum(null, "印刷物の部数:", "PageRangeSelection", T._("印刷対象ページ"), (PageRangeSelection)from.GetInt("印刷物の部数:", "PageRangeSelection", (int)PageRangeSelection.All), PageRangeSelection.All);
@@ -398,7 +412,7 @@ namespace PrintConductor
 			pl.AddListBox(null, "印刷物の部数:", "PrinterColor", T._("印刷ステータスのカラー印刷"), from.GetInt("印刷物の部数:", "PrinterColor", (int)PrinterColorMode.AsInPrinter), (int)PrinterColorMode.AsInPrinter, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
 			pl.AddListBox(null, "印刷物の部数:", "PrinterResolution", T._("印刷ステータスの解像度"), from.GetInt("印刷物の部数:", "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode()), PrinterResolution.AsInPrinter.GetHashCode(), LocalizedEnums.NamesOf<PrinterResolution>(LocalizedEnums.GetNameOf_PrinterResolution));
 			pl.AddListBox(null, "印刷物の部数:", "ScaleMode", T._("拡大縮小"), from.GetInt("印刷物の部数:", "ScaleMode", 0), 0, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
-			pl.AddListBox(null, "印刷物の部数:", "CoverPageMode", T._("区切りページモード"), from.GetInt("印刷物の部数:", "CoverPageMode", (int)CoverPageMode.Separate), (int)CoverPageMode.Separate, LocalizedEnums.NamesOf<CoverPageMode>(LocalizedEnums.GetNameOf_CoverPageMode));
+			pl.AddListBox(null, "印刷物の部数:", "CoverPageMode", T._("区切りページモード"), from.GetInt("印刷物の部数:", "CoverPageMode", (int)CoverPageMode.CoverForEachCopy), (int)CoverPageMode.CoverForEachCopy, LocalizedEnums.NamesOf<CoverPageMode>(LocalizedEnums.GetNameOf_CoverPageMode));
 			pl.AddBool(null, "印刷物の部数:", "ScaleToFitPage", T._("印刷時にページサイズに合わせて縮小"), from.GetBool("印刷物の部数:", "ScaleToFitPage", false));
 			pl.AddBool(null, "印刷物の部数:", "KeepSpecialLayoutOnScaling", T._("段組を保持したままページサイズに合わせて調整"), from.GetBool("印刷物の部数:", "KeepSpecialLayoutOnScaling", false));
 			pl.AddBool(null, "印刷物の部数:", "Watermark関連の重要注釈を出力に含める", T._("Watermark関連の注釈"), from.GetBool("印刷物の部数:", "Watermark関連の重要注釈を出力に含める", false));
@@ -411,10 +425,10 @@ namespace PrintConductor
 
 			pl.AddListBox(null, "印刷物の部数:", "PrintAttachments", T._("印刷対象"), from.GetInt("印刷物の部数:", "PrintAttachments", 1), 1, LocalizedEnums.NamesOf<PrintAttachments>(LocalizedEnums.GetNameOf_PrintAttachments));
 
-			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind = NameOf_SourceTrayIdOrPaperSourceRawKind().ToOther();
+			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), null);
 			// The first page list is built with an argument taken from AsInDocument, so it can
 			// differ from the list for the other pages.
-			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind2 = NameOf_SourceTrayIdOrPaperSourceRawKind().ToOther((int)SourceTrayId.AsInDocument);
+			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind2 = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), (int)SourceTrayId.AsInDocument);
 			pl.AddListBox(null, "印刷物の部数:", "1頁目の用紙トレイ", T._("先頭ページの用紙トレイ"), from.GetInt("印刷物の部数:", "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased), (int)SourceTrayId.PageSizeBased, idOfNames_SourceTrayIdOrPaperSourceRawKind2);
 			pl.AddListBox(null, "印刷物の部数:", "2頁以降の用紙トレイ", T._("二ページ目以後の用紙トレイ"), from.GetInt("印刷物の部数:", "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
 			pl.AddListBox(null, "印刷物の部数:", "最終頁の用紙トレイ", T._("最終ページの用紙トレイ"), from.GetInt("印刷物の部数:", "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
@@ -427,12 +441,12 @@ namespace PrintConductor
 			// entry is present.
 			if (from.EntryExists("印刷物の部数:", "PrinterDevMoDe", -1))
 			{
-				pl.AddString(null, "印刷物の部数:", "PrinterDevMoDe", T._("プリンターの初期化情報"), maskValue: "|binary data|");
+				pl.AddString(null, "印刷物の部数:", "PrinterDevMoDe", T._("プリンターの初期化情報"), "|binary data|");
                 pl.Last().Enabled = false;
 			}
 
 			PropertyItemList piPreferCmdHelper = new PropertyItemList();
-			foreach (KeyValuePair<FileType, List<HelperId>> item in printer.EachFiletypesHelpers())
+			foreach (KeyValuePair<FileType, List<HelperId>> item in printer.FileHelpers)
 				if (item.Value.Count >= 2)
 				{
 					List<HelperId> candidates = item.Value;
@@ -446,7 +460,7 @@ namespace PrintConductor
 							// Copies the list first so the swap reorders only what the editor
 							// shows and never the list returned by EachFiletypesHelpers.
 							candidates = candidates.ToList(); /* To Clone a sequence into List<>. */
-							candidates.Swap(0, hIndex);
+							Func.Swap(candidates, 0, hIndex);
 						}
 					}
 					// The first candidate is the value shown, and item.Value[0] stays the default,
