@@ -204,6 +204,7 @@ namespace TaskProcessor.Communicator
 			base.OnFillGlobalSettings(ini);
 			ini.SetBool(Tags.GLOBAL_SETTINGS, Tags.cad_tryUseSHXFonts , cad_tryUseSHXFonts);
 			ini.SetStringList(Tags.GLOBAL_SETTINGS, Tags.cad_SHXFontFolders, cad_SHXFontFolders);
+			ini.SetString(Tags.GLOBAL_SETTINGS, "Language", language);
 		}
 
 		/// <summary>
