@@ -301,16 +301,17 @@ namespace PrintConductor
 					});
 			}
 
-			ini.EnumNames(section, @"Tray.")?.ForEach(name =>
+			// The "ft.<type>" entries that Save writes; read after the blob, so they win over it.
+			ini.EnumNames(section, @"ft.")?.ForEach(name =>
 			{
-				if (name.Length >= 12 && printer.fileInfo.GetFileType(@".dx" + name.Substring(10), out FileType fileType, false) == ERetcode.rc_Ok && printer.FileHelpers.ContainsKey(fileType))
+				if (name.Length > 3 && Enum.TryParse(name.Substring(3), true, out FileType fileType) && printer.FileHelpers.ContainsKey(fileType))
 				{
 					HelperId helperId = ini.GetEnum<HelperId>(section, name, HelperId.Unknown);
 					if (helperId != HelperId.Unknown)
 					{
 						List<HelperId> hIds = printer.FileHelpers[fileType];
 						if (hIds.IsNullOrEmpty() == false && helperId != hIds[0])
-							preferredHelper.Add(fileType, helperId);
+							preferredHelper[fileType] = helperId;
 					}
 				}
 			});
