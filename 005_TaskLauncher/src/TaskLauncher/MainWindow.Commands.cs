@@ -83,6 +83,7 @@ namespace TaskLauncher
                 ini.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
                 if (ini.EntryExists(Tags.Command, Tags.sourceTray))
                     ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter));
+                SetPrintQuery(ini);
 
                 string printResult = "";
                 ERetcode rc = Pw.PrintFile(ini, ref printResult, ref errorDetails);
@@ -106,6 +107,69 @@ namespace TaskLauncher
             }
         }
 
+        /// <summary>
+        /// The app's print settings (its WorkerCfg, written into the command's section) and then the
+        /// file's own settings ([params], from FileEntry_SeparateSettings and the cover page) go to
+        /// [Query] under the names PrintWrapper reads.
+        /// </summary>
+        static void SetPrintQuery(IniFile ini)
+        {
+            string[,] names = {
+                { Tags.Command, "PrinterName", Common.en_PrinterName }, { Tags.Command, "PrinterDevMoDe", Common.en_PrinterRawDevmode },
+                { Tags.Command, "Copies", "Copies" }, { Tags.Command, "Collate", "Collate" }, { Tags.Command, "Duplex", "DuplexMode" },
+                { Tags.Command, "PrinterColor", "ColorMode" }, { Tags.Command, "PageRangeSelection", "PageRangeSelection" },
+                { Tags.Command, "PageOrientation", "PageOrientation" }, { Tags.Command, "ReversePrintOrderMode", "ReverseOrder" },
+                { Tags.Command, "PaperSizeId", "PaperSizeID" }, { Tags.Command, "1頁目の用紙トレイ", Common.en_SourceTrayID },
+                { Tags.Command, "PrinterResolution", "ResolutionID" }, { Tags.Command, "ScaleMode", "ScaleMode" },
+                { Tags.Command, "PrintAttachments", "PrintAttachments" }, { Tags.Command, "CoverPageMode", "CoverPageMode" },
+                { "params", "Copies", "Copies" }, { "params", "DuplexMode", "DuplexMode" }, { "params", "PageOrientation", "PageOrientation" },
+                { "params", "PageRange", Common.en_PageRange }, { "params", "InputBinNumber", Common.en_SourceTrayID },
+                { "params", "PageSizeID", "PaperSizeID" }, { "params", "ColorMode", "ColorMode" }, { "params", "CustomText", "CustomText" },
+                { "params", "prn_cover_page", "CoverPageTemplate" },
+            };
+            for (int i = 0; i < names.GetLength(0); i++) {
+                byte[] blob = ini.GetBlob(names[i, 0], names[i, 1]);
+                object value = ini.GetValue(names[i, 0], names[i, 1]);
+                if (blob != null)
+                    ini.SetBlob(Common.sn_Query, names[i, 2], blob);
+                else if (value != null && !"".Equals(value))
+                    ini.SetValue(Common.sn_Query, names[i, 2], value);
+            }
+            // A report or cover page printed with a tray of its own (Printer.PreparePrintRangeSetting_*).
+            int tray = ini.GetInt(Tags.Command, Tags.lastUsedPrintRange, (int)SourceTrayId.AsInPrinter);
+            if (tray != ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter))
+                ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, tray);
+            // The helper chosen for a file type (ft.<type>) and the text watermark.
+            foreach (string name in ini.EnumNames(Tags.Command, "ft.") ?? new List<string>())
+                if (name.Length > 3)
+                    ini.SetString(Common.sn_Query, "SetHelper_" + name.Substring(3), ini.GetString(Tags.Command, name, ""));
+            if (ini.SectionExists("TextWatermark")) {
+                IniFile wm = ini.Clone("TextWatermark");
+                wm.RenameSection("TextWatermark", "PrintTextWatermark");
+                ini.Add(wm, true);
+            }
+        }
+
+        /// <summary>
+        /// The app's question which helpers print each file type (Printer.TryLoadInfo): PrintWrapper's
+        /// answer, under the app's names (Tags.File_Array + type, Tags.All_Possible_Apps_Type).
+        /// </summary>
+        ERetcode RunPrintHelpersCommand(ref string result, ref string errorDetails)
+        {
+            string formats = "";
+            ERetcode rc = Pw.GetPrintFormats(new IniFile(), ref formats, ref errorDetails);
+            var pr = new IniFile();
+            pr.LoadFromString(formats);
+            var res = new IniFile();
+            res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+            foreach (string name in pr.EnumNames(Common.sn_Result, "F_") ?? new List<string>())
+                if (name.StartsWith("F_"))
+                    res.SetStringList(Tags.Result, Tags.File_Array + name.Substring(2), pr.GetStringList(Common.sn_Result, name));
+            res.SetStringList(Tags.Result, Tags.All_Possible_Apps_Type, pr.GetStringList(Common.sn_Result, "AllPossibleApps"));
+            result = res.ToString();
+            return rc;
+        }
+
         ERetcode RunCommand(string cmd, IniFile ini, ref string result, ref string errorDetails)
         {
             string filepath = ini.GetString("", "filepath", "");
@@ -122,6 +186,9 @@ namespace TaskLauncher
                     q.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
                     rc = GetFileMetadata(q, out List<FileMetadataBase> metadata, ref errorDetails);
                     WriteMetadata(metadata, res);
+                    // The app reads a mail's delivery time from [MailMetadata] DeliveryTime.
+                    if (res.EntryExists("MSG", "MSG.MessageDeliveryTime"))
+                        res.SetString("MailMetadata", "DeliveryTime", res.GetString("MSG", "MSG.MessageDeliveryTime", ""));
                     break;
                 }
                 case NCMD_GET_PAGE_COUNT:

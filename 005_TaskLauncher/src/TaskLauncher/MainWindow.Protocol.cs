@@ -125,6 +125,8 @@ namespace TaskLauncher
                 return RunFormatsCommand(ini, ref result);
             if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_CMD)
                 return RunPrintCommand(ini, ref result, ref errorDetails);
+            if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_FILE_HELPERS_CMD)
+                return RunPrintHelpersCommand(ref result, ref errorDetails);
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {

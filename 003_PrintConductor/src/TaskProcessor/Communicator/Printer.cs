@@ -55,7 +55,7 @@ namespace TaskProcessor.Communicator
 			printCommand.SetBool(Tags.Command, Tags.printCoverPage, PrintCoverPage);
 			// Page range, tray and printer settings go into the same Command section as the file
 			// entries.
-			PrintRange.SavePrintSetting(printCommand, Tags.Command, RememberPrinterNameAndSettings);
+			SavePrintSetting(printCommand, Tags.Command);
 
 			printCommand.SetStringList(Tags.Command, Tags.filePwd, srcPwd);
 			printCommand.AddStringList(Tags.Command, Tags.filePwd, SecondaryPrinters);
@@ -126,7 +126,7 @@ namespace TaskProcessor.Communicator
 			printCommand.SetString(Tags.Command, Tags.fileName, Tags.PRINT_FLIST_CMD);
 			printCommand.SetInt(Tags.Command, Tags.rasterizationResolution, rasterizationResolution);
 
-			PrintRange.SavePrintSetting(printCommand, Tags.Command, RememberPrinterNameAndSettings);
+			SavePrintSetting(printCommand, Tags.Command);
 
 			printCommand.Add(flist);
 			var rc = SendCommand(printCommand);
@@ -170,7 +170,11 @@ namespace TaskProcessor.Communicator
 			PrintRange.Load(ini, section);
 		}
 
-		public void SavePrintSetting(Utils.IniFile ini, string section)
+		/// <summary>
+		/// Also writes the settings of each print command: an app that keeps its own print
+		/// settings (printer, copies, duplex, trays ...) adds them by overriding it.
+		/// </summary>
+		public virtual void SavePrintSetting(Utils.IniFile ini, string section)
 		{
 			PrintRange.SavePrintSetting(ini, section, RememberPrinterNameAndSettings);
 		}
@@ -264,13 +268,13 @@ namespace TaskProcessor.Communicator
 
 			foreach (var name in names)
 			{
-				// Names of two characters or fewer are skipped. After the first two characters are
+				// Names no longer than the File_Array prefix are skipped. After the prefix is
 				// dropped, the rest must parse as a FileType (case-insensitive) or the name is
 				// ignored.
-				if (name.Length <= 2) continue;
+				if (name.Length <= Tags.File_Array.Length) continue;
 
 				var ftype = Utils.FileType.Unknown;
-				if (Enum.TryParse(name.Substring(2), true, out ftype))
+				if (Enum.TryParse(name.Substring(Tags.File_Array.Length), true, out ftype))
 					fileHelpers[ftype] = get.GetEnumList<Utils.HelperId>(Tags.Result, name);
 			}
 

@@ -8,9 +8,6 @@ namespace TaskProcessor.Communicator
 	// The members of Printer that the app calls and no file held (added by fc-app while fc-tp was idle).
 	partial class Printer
 	{
-		/// <summary>The print settings of the printer printed to: name, DEVMODE, copies, duplex, tray ...</summary>
-		public PrintSettings settings = new PrintSettings();
-
 		/// <summary>
 		/// Names in the progress data that the task process sends while it works (OnCallback): the
 		/// task launcher writes [Callback] Progress, Position (page, page count) and State (the
