@@ -127,14 +127,7 @@ namespace TaskLauncher
                 { "params", "PageSizeID", "PaperSizeID" }, { "params", "ColorMode", "ColorMode" }, { "params", "CustomText", "CustomText" },
                 { "params", "prn_cover_page", "CoverPageTemplate" },
             };
-            for (int i = 0; i < names.GetLength(0); i++) {
-                byte[] blob = ini.GetBlob(names[i, 0], names[i, 1]);
-                object value = ini.GetValue(names[i, 0], names[i, 1]);
-                if (blob != null)
-                    ini.SetBlob(Common.sn_Query, names[i, 2], blob);
-                else if (value != null && !"".Equals(value))
-                    ini.SetValue(Common.sn_Query, names[i, 2], value);
-            }
+            SetQuery(ini, names);
             // A report or cover page printed with a tray of its own (Printer.PreparePrintRangeSetting_*).
             int tray = ini.GetInt(Tags.Command, Tags.lastUsedPrintRange, (int)SourceTrayId.AsInPrinter);
             if (tray != ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter))
@@ -147,6 +140,115 @@ namespace TaskLauncher
                 IniFile wm = ini.Clone("TextWatermark");
                 wm.RenameSection("TextWatermark", "PrintTextWatermark");
                 ini.Add(wm, true);
+            }
+        }
+
+        /// <summary>Each entry given as { section, name, [Query] name } that holds a value goes to [Query] under the last name.</summary>
+        static void SetQuery(IniFile ini, string[,] names)
+        {
+            for (int i = 0; i < names.GetLength(0); i++) {
+                byte[] blob = ini.GetBlob(names[i, 0], names[i, 1]);
+                object value = ini.GetValue(names[i, 0], names[i, 1]);
+                if (blob != null)
+                    ini.SetBlob(Common.sn_Query, names[i, 2], blob);
+                else if (value != null && !"".Equals(value))
+                    ini.SetValue(Common.sn_Query, names[i, 2], value);
+            }
+        }
+
+        /// <summary>
+        /// The app's print of a file list as one job (SinglePrintJob.Print through Printer.PrintFileList):
+        /// the files of the FILE_&lt;n&gt; sections, in order, with the command's print settings and the
+        /// section's copies; a file marked so is deleted once printed. The printed files come back as
+        /// Tags.printedFiles and one Tags.File_Array entry each (path, type, colour).
+        /// </summary>
+        ERetcode RunPrintListCommand(IniFile ini, ref string result, ref string errorDetails)
+        {
+            SetPrintQuery(ini);
+            ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
+            ini.SetInt(Common.sn_Query, "PrintAttachments", (int)PrintAttachments.Ignore);
+            ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, false);
+            int copies = ini.GetInt(Common.sn_Query, "Copies", 1);
+            var res = new IniFile();
+            ERetcode rc = ERetcode.rc_Ok;
+            int printed = 0;
+            int count = ini.GetInt(SinglePrintJob.MAIL_INFO_SECTION, SinglePrintJob.START_JOB_UID, 0);
+            for (int n = 0; n < count && rc == ERetcode.rc_Ok; n++) {
+                string section = "FILE_" + n;
+                string file = ini.GetString(section, SinglePrintJob.FILE_NAME, "");
+                ini.SetString(Common.sn_Query, Common.en_Filepath, file);
+                ini.SetInt(Common.sn_Query, "Copies", ini.GetInt(section, SinglePrintJob.COPIES_PER_DOC, copies));
+                string printResult = "";
+                rc = Pw.PrintFile(ini.Clone(), ref printResult, ref errorDetails);
+                if (rc == ERetcode.rc_Ok) {
+                    string source = ini.GetString(section, SinglePrintJob.SOURCE_FILE_NAME, LongPath.GetFileName(file));
+                    res.SetString(Tags.Result, Tags.File_Array + printed, source, 0);
+                    res.SetInt(Tags.Result, Tags.File_Array + printed, (int)GetType(source), 1);
+                    res.SetInt(Tags.Result, Tags.File_Array + printed++, 0, 2);
+                }
+                if (ini.GetBool(section, SinglePrintJob.DELETE_AFTER_PRINT, false))
+                    Func.DeleteFile(file);
+            }
+            res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+            res.SetInt(Tags.Result, Tags.printedFiles, printed);
+            result = res.ToString();
+            return rc;
+        }
+
+        /// <summary>
+        /// The app's conversion (TaskInvoker.ConvertFile, its section and key names from the __Res
+        /// holder): the file (taken out of its archive first when given) goes to [Query] for
+        /// ConvertFile with the options under ConvertFileWrapper's names; the output files come back
+        /// in [PRINT_CONDUCTOR_SECTION] as RESULT_FILE and RESULT_FILES&lt;n&gt;, the attachments they
+        /// came from as SOURCE_FILES&lt;n&gt;.
+        /// </summary>
+        ERetcode RunConvertCommand(IniFile ini, ref string result, ref string errorDetails)
+        {
+            string rq = __Res.GetString("TaskIni_rqst_Section");
+            string filepath = ini.GetString(rq, __Res.GetString("CommunicatorSrvr_Task_SrcFile"), "");
+            string archive = ini.GetString(rq, __Res.GetString("CommunicatorSrvr_Task_SrcArchive"), "");
+            var srcPwd = ini.GetStringList(rq, __Res.GetString("CommunicatorSrvr_Task_SrcPswrds"));
+            string tempFolder = null;
+            try {
+                string converted = filepath;
+                if (!archive.IsNullOrEmpty()) {
+                    tempFolder = Func.GetUniqueFolder(tempFolderPath, "cnv", true);
+                    ERetcode xrc = Archive.ExtractFileTo(archive, filepath, tempFolder, out converted, srcPwd);
+                    if (xrc != ERetcode.rc_Ok)
+                        return xrc;
+                }
+                ini.SetString(Common.sn_Query, Common.en_Filepath, converted);
+                ini.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
+                ini.SetFileType(Common.sn_Query, Common.en_OutFormat, fileInfo, ini.GetFileType(rq, __Res.GetString("CommunicatorSrvr_Task_OutFileType"), fileInfo));
+                string[,] names = {
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_OutputDir"), Common.en_OutFolder },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_PageRange"), Common.en_PageRange },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_Resolution"), Common.en_RasterizationResolution },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_AtchsOperation"), "ConvertAttachments" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_Grayscale"), "Grayscale" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_OutFileName"), "OutFileNameTemplate" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_OutFileOpers"), "ExistingFileActions" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifMultipage"), "MultipageType" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TxtMultipage"), "MultipageType" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TxtOcr"), "Ocr" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifMergeFile"), "CombineFile" },
+                };
+                SetQuery(ini, names);
+                var outFiles = new List<string>();
+                ERetcode rc = ConvertFile(ini, outFiles, ref errorDetails, out List<Archive.Entry> extracted);
+                var res = new IniFile();
+                res.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
+                if (outFiles.Count > 0)
+                    res.SetString(Printer.PRINT_CONDUCTOR_SECTION, SinglePrintJob.RESULT_FILE, outFiles[0]);
+                for (int i = 0; i < outFiles.Count; i++)
+                    res.SetString(Printer.PRINT_CONDUCTOR_SECTION, SinglePrintJob.RESULT_FILES + i, outFiles[i]);
+                for (int i = 0; extracted != null && i < extracted.Count; i++)
+                    res.SetString(Printer.PRINT_CONDUCTOR_SECTION, SinglePrintJob.SOURCE_FILES + i, extracted[i].path);
+                result = res.ToString();
+                return rc;
+            }
+            finally {
+                Func.DeleteFolder(tempFolder);
             }
         }
 

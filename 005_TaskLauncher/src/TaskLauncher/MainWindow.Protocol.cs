@@ -127,6 +127,10 @@ namespace TaskLauncher
                 return RunPrintCommand(ini, ref result, ref errorDetails);
             if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_FILE_HELPERS_CMD)
                 return RunPrintHelpersCommand(ref result, ref errorDetails);
+            if (ini.GetString(TaskProcessor.Communicator.Tags.Command, TaskProcessor.Communicator.Tags.fileName, "") == TaskProcessor.Communicator.Tags.PRINT_FLIST_CMD)
+                return RunPrintListCommand(ini, ref result, ref errorDetails);
+            if (ini.SectionExists(TaskProcessor.Communicator.__Res.GetString("TaskIni_rqst_Section")))
+                return RunConvertCommand(ini, ref result, ref errorDetails);
             string verb = ini.GetString(Common.sn_Query, Common.en_Verb, "");
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
