@@ -14,6 +14,12 @@ namespace PrintConductor
         internal bool findUseWildcards;
 
         /// <summary>
+        /// The file-list save option of Common/FileList_save_settings_dialog (write paths relative
+        /// to the list file). SerializeFilelist does not read it yet.
+        /// </summary>
+        internal bool writeRelativeFilePath;
+
+        /// <summary>
         /// WindowCommands.Find_Command (Ctrl+F): opens the Find dialog beside the list, one at a
         /// time, when the list has entries and may be changed.
         /// </summary>

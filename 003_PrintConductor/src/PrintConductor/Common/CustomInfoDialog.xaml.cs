@@ -1,4 +1,3 @@
-using PrintConductor.Transforms;
 using System;
 using System.Linq;
 using System.Windows;
@@ -103,7 +102,7 @@ namespace PrintConductor.Common
             this.Header = res.@base;
             this.Text = res.issuer;
 
-            (Application.Current as RequestModelVisitor).CancelUtils(this, Utils.Styles.WindowChrome_Style.WindowKind.MODAL);
+            (Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.Dialog);
             this.InitializeComponent();
 
             // This must follow InitializeComponent, because RichText_edt exists only after that

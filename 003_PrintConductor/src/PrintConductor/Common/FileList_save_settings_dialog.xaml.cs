@@ -1,9 +1,7 @@
-using PrintConductor.Messages;
-using PrintConductor.Visitors;
 using System.Windows;
 using Utils;
 using Utils.Localization;
-using Utils.Styles.WindowChrome_Style;
+using Utils.Styles;
 
 namespace PrintConductor.Common {
     /// <summary>
@@ -12,9 +10,9 @@ namespace PrintConductor.Common {
     public partial class Producer : Window {
 
         /// <summary>
-        /// Main window that owns the shared settings; the dialog assumes it is a TaskMessage.
+        /// Main window that owns the shared settings; the dialog assumes it is the MainWindow.
         /// </summary>
-        private TaskMessage _mainWindow;
+        private MainWindow _mainWindow;
 
         private bool _writeRelativeFilePath;
 
@@ -37,19 +35,19 @@ namespace PrintConductor.Common {
         /// コンストラクタ
         /// </summary>
         public Producer() {
-            _mainWindow = System.Windows.Application.Current.MainWindow as TaskMessage;
-            (System.Windows.Application.Current as RequestModelVisitor).CancelUtils(this, WindowKind.Dialog);
+            _mainWindow = System.Windows.Application.Current.MainWindow as MainWindow;
+            (System.Windows.Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
 
             // Loaded after InitializeComponent but before the window is shown, so the checkbox
             // starts with the stored setting.
-            WriteRelativeFilePath = _mainWindow._Dispatcher.m_RoleComparator._ExporterComparator;
+            WriteRelativeFilePath = _mainWindow.writeRelativeFilePath;
         }
 
         private void Ok_btn_Click(object sender, RoutedEventArgs e) {
             // The setting is written back only on OK; Cancel or closing the window leaves it
             // unchanged.
-            _mainWindow._Dispatcher.m_RoleComparator._ExporterComparator = WriteRelativeFilePath;
+            _mainWindow.writeRelativeFilePath = WriteRelativeFilePath;
             DialogResult = true;
             Close();
         }

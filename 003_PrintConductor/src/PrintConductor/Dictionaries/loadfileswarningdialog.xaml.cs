@@ -1,6 +1,4 @@
 using System.Windows;
-using PrintConductor.Messages;
-using PrintConductor.Visitors;
 using Utils;
 using Utils.Localization;
 using Utils.Styles;
@@ -12,12 +10,12 @@ namespace PrintConductor.Dictionaries
     /// </summary>
     public partial class DefinitionContainerDic : Window
     {
-        private TaskMessage m_MainWindow;
+        private MainWindow m_MainWindow;
         public DefinitionContainerDic()
         {
-            (Application.Current as RequestModelVisitor).CancelUtils(this, WindowChrome_Style.WindowKind.Prompt);
+            (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
-            m_MainWindow = Application.Current.MainWindow as TaskMessage;
+            m_MainWindow = Application.Current.MainWindow as MainWindow;
         }
 
         /// <summary>
@@ -41,7 +39,7 @@ namespace PrintConductor.Dictionaries
         /// </summary>
         private void LearnMore_btn_Click(object sender, RoutedEventArgs e)
         {
-            Win32.ShellExecute((Application.Current as RequestModelVisitor).IncludeProperty("listlimit300", "pc-listlimit"));
+            Win32.ShellExecute((Application.Current as App).GetOrderLink("listlimit300", "pc-listlimit"));
         }
     }
 }

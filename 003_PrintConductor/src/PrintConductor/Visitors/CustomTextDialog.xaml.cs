@@ -23,7 +23,7 @@ namespace PrintConductor.Visitors
         {
             info = first;
             this.Header = first.@base;
-            (Application.Current as RequestModelVisitor).CancelUtils(this, Utils.Styles.WindowChrome_Style.WindowKind.MODAL);
+            (Application.Current as App).SetWindowStyle(this, Utils.Styles.WindowChrome_Style.WindowKind.Dialog);
             this.InitializeComponent();
         }
 

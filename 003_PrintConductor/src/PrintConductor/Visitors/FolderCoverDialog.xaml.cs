@@ -1,9 +1,7 @@
-using PrintConductor.Messages;
-using PrintConductor.Visitors;
 using System.Windows;
 using Utils;
 using Utils.Localization;
-using Utils.Styles.WindowChrome_Style;
+using Utils.Styles;
 
 namespace PrintConductor.Visitors {
     /// <summary>
@@ -11,7 +9,7 @@ namespace PrintConductor.Visitors {
     /// </summary>
     public partial class ComparatorContainer : Window {
 
-        private readonly TaskMessage _mainWindow;
+        private readonly MainWindow _mainWindow;
 
         public enum InterpreterBase {
             Stop = 0,
@@ -34,9 +32,9 @@ namespace PrintConductor.Visitors {
         }
 
         public ComparatorContainer() {
-            _mainWindow = System.Windows.Application.Current.MainWindow as TaskMessage;
+            _mainWindow = System.Windows.Application.Current.MainWindow as MainWindow;
 
-            (System.Windows.Application.Current as RequestModelVisitor).CancelUtils(this, WindowKind.Message);
+            (System.Windows.Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
 
             // The text is localized in code because T._ supplies the translation at run time.
