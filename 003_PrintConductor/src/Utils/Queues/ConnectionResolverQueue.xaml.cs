@@ -65,14 +65,14 @@ namespace Utils.Queues {
     /// <summary>
     /// Загрузка ini файла
     /// </summary>
-    public override void Deserialize(IniFile ident, string section, string template) {
+    public override void Get(IniFile ident, string section, string template) {
     }
 
 
     /// <summary>
     /// Сохранение ini файла
     /// </summary>
-    public override void Serialize(IniFile task, string result, string name) {
+    public override void Set(IniFile task, string result, string name) {
     }
     #endregion
 
