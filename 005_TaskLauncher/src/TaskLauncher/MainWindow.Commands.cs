@@ -58,7 +58,8 @@ namespace TaskLauncher
         /// <summary>
         /// The app's print command (TaskProcessor.Communicator.Printer.PrintFile, its section and
         /// key names from the Tags holder): the file (taken out of archpath first when given), page
-        /// range, resolution, cover page flag, passwords and tray go to [Query] for PrintWrapper,
+        /// range, resolution, cover page flag, passwords, tray and the print settings (SetPrintQuery)
+        /// go to [Query] for PrintWrapper,
         /// whose printed files come back as Tags.files and one Tags.File_Array section each.
         /// </summary>
         ERetcode RunPrintCommand(IniFile ini, ref string result, ref string errorDetails)
@@ -226,7 +227,6 @@ namespace TaskLauncher
                     { rq, __Res.GetString("CommunicatorSrvr_Task_Resolution"), Common.en_RasterizationResolution },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_AtchsOperation"), "ConvertAttachments" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_Grayscale"), "Grayscale" },
-                    { rq, __Res.GetString("CommunicatorSrvr_Task_OutFileName"), "OutFileNameTemplate" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_OutFileOpers"), "ExistingFileActions" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TifMultipage"), "MultipageType" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TxtMultipage"), "MultipageType" },
@@ -234,6 +234,8 @@ namespace TaskLauncher
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TifMergeFile"), "CombineFile" },
                 };
                 SetQuery(ini, names);
+                // The output name template is left to ConvertFileWrapper's own: the app's default
+                // is a hidden string, which would name every output alike.
                 var outFiles = new List<string>();
                 ERetcode rc = ConvertFile(ini, outFiles, ref errorDetails, out List<Archive.Entry> extracted);
                 var res = new IniFile();
