@@ -14,7 +14,7 @@ namespace PrintConductor {
   public class TaskProcPrinter : TaskProcessor.Communicator.Printer {
     MainWindow m;
     /// <summary>The print settings (printer, DEVMODE, copies, duplex, trays ...), kept with the printer's section of the INI.</summary>
-    internal new WorkerCfg settings;
+    internal WorkerCfg settings;
 
     public TaskProcPrinter() {
       settings = new WorkerCfg(this);
@@ -25,7 +25,7 @@ namespace PrintConductor {
       settings.Load(ini, section);
     }
 
-    new public void SavePrintSetting(IniFile ini, string section) {
+    public override void SavePrintSetting(IniFile ini, string section) {
       base.SavePrintSetting(ini, section);
       settings.Save(ini, section, RememberPrinterNameAndSettings);
     }
