@@ -13,7 +13,8 @@ namespace TaskLauncher
     /// The app's info commands (TaskProcessor.Communicator.Communicator): the command in the
     /// "__hid_cmd__" entry of the unnamed section, with filepath, srcPwd and, for a file inside an
     /// archive, archive beside it. Counts are answered in [Extractor] under the command's name,
-    /// attachments in [file_&lt;n&gt;] sections, metadata in a section named by its kind ("MSG").
+    /// attachments in [file_&lt;n&gt;] sections, metadata in a section named by its kind ("MSG"); a
+    /// list read from Excel goes to the file the query names (ExcelFileList).
     /// </summary>
     public partial class MainWindow
     {
@@ -21,6 +22,7 @@ namespace TaskLauncher
         const string NCMD_GET_ATTACHMENTS = Communicator.NCMD_GET_ATTACHMENTS;
         const string NCMD_GET_PAGE_COUNT = Communicator.NCMD_GET_PAGE_COUNT;
         const string NCMD_GET_PAGE_COUNT2 = Communicator.NCMD_GET_PAGE_COUNT2;
+        const string NCMD_GET_FROM_XLS = Communicator.NCMD_GET_FROM_XLS;
 
         /// <summary>
         /// The command of an info query, or "" when the query is not one. It is read from the
@@ -298,6 +300,10 @@ namespace TaskLauncher
                 case NCMD_GET_PAGE_COUNT:
                 case NCMD_GET_PAGE_COUNT2:
                     rc = CountPages(filepath, ini.GetString("", "archive", ""), srcPwd, cmd == NCMD_GET_PAGE_COUNT2, res);
+                    break;
+                case NCMD_GET_FROM_XLS:
+                    // The list goes to the file the query names (outIniFilepath).
+                    rc = ExcelFileList.Convert(ini, ref errorDetails);
                     break;
                 default:
                     errorDetails += "Unknown command \"" + cmd + "\"";
