@@ -497,6 +497,7 @@ Friend Class CDIHelper
         CLogging.SpannedMsgToLog(m_sLogFilePath, "CDIHelper::GetDocInfo(...) entry point")
         ' Returned as is when nMode has none of the flags below set.
         Dim rc As ERetCode = ERetCode.rc_UndefinedError
+        If Not CFileTools.IsFileExists(dataExchange.sFile) Then Return ERetCode.rc_FileNotFound
         ' The keeper lives across all requested steps and is disposed at End Using, also on
         ' the early Returns inside.
         Using New CSrcFileKeeper(dataExchange.sFile, m_sLogFilePath, m_sHelperFolder)
@@ -577,6 +578,7 @@ Friend Class CDIHelper
     Public Function ExtractEmbeddedFiles(ByRef dataExchange As Extract_DataExchange, ByVal ls As CLoadingSettings) As ERetCode
         CLogging.SpannedMsgToLog(m_sLogFilePath, "CDIHelper::ExtractEmbeddedFiles(...) entry point")
         If Not m_HelpersDict.Any() Then Return ERetCode.rc_NotInitialized
+        If Not CFileTools.IsFileExists(dataExchange.sFile) Then Return ERetCode.rc_FileNotFound
         If Not CFileTools.IsFileExists(dataExchange.sOutFolder) Then
             Try
                 CFileTools.CreateFolder(dataExchange.sOutFolder)

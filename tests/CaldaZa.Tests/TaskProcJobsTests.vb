@@ -174,10 +174,13 @@ Public Class TaskProcJobsTests
     End Sub
 
     <Fact>
-    Public Sub MissingFileIsNotPrinted()
-        Dim de As New Print_DataExchange With {.sFile = InFolder("none.pdf"), .helperID = EHelperID.ABCPDF}
+    Public Sub MissingFileAnswersFileNotFound()
+        Dim sFile = InFolder("none.pdf")
+        Dim de As New Print_DataExchange With {.sFile = sFile, .helperID = EHelperID.ABCPDF}
         Assert.Equal(ERetCode.rc_FileNotFound, m_TaskProc.PrintFile(de))
         Assert.False(de.bCanTryAnotherHelper)
+        Assert.Equal(ERetCode.rc_FileNotFound, m_TaskProc.GetDocInfo(New GetInfo_DataExchange With {.sFile = sFile, .nMode = EGetInfoMode.GetPages}))
+        Assert.Equal(ERetCode.rc_FileNotFound, m_TaskProc.ExtractEmbeddedFiles(New Extract_DataExchange With {.sFile = sFile, .helperID = EHelperID.ABCPDF, .sOutFolder = InFolder("out")}))
     End Sub
 
     <Fact>
