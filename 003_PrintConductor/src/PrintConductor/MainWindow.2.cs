@@ -36,27 +36,27 @@ namespace PrintConductor {
 					{
 						switch(this.propertyName)
 						{
-							case "status": rc=(int)fea.status - (int)feb.status; break;
+							case "status": case "SECTION1": rc=(int)fea.status - (int)feb.status; break;
 							// StrCmpLogicalW orders digits by numeric value, so "file2" sorts
 							// before "file10".
-							case "Name": rc=NativeMethods.StrCmpLogicalW(fea.Name,feb.Name);break;
+							case "Name": case "SECTION2": rc=NativeMethods.StrCmpLogicalW(fea.Name,feb.Name);break;
 							case "Date": rc=DateTime.Compare(fea.Date,feb.Date);break;
 							// Subtracting the sizes as long and reducing to the sign avoids the
 							// overflow a cast of the difference to int could give.
 							case "Size": long comp=fea._fsize-feb._fsize; rc=comp<0 ? -1 : (comp>0?1:0); break;
 							case "Fullpath": rc=NativeMethods.StrCmpLogicalW(fea.Fullpath,feb.Fullpath);break;
-							case "PostDate": rc=DateTime.Compare(fea.mailingDeliverytime,feb.mailingDeliverytime);break;
+							case "PostDate": case "MailDeliveryTime": rc=DateTime.Compare(fea.mailingDeliverytime,feb.mailingDeliverytime);break;
 							case "Pages": comp=fea.pages-feb.pages; rc=comp<0 ? -1 : (comp>0?1:0); break;
-							case "ItemCopies": comp=fea.ItemCopies-feb.ItemCopies; rc=comp<0 ? -1 : (comp>0?1:0); break;
-							case "ItemPageRange": rc=string.Compare(fea.ItemPageRange,feb.ItemPageRange,StringComparison.InvariantCultureIgnoreCase); break;
-							case "ItemPaperSource_Display": rc=string.Compare(fea.ItemPaperSource_Display,feb.ItemPaperSource_Display,StringComparison.InvariantCultureIgnoreCase); break;
-							case "ItemPaperSize_Display": rc=string.Compare(fea.ItemPaperSize_Display,feb.ItemPaperSize_Display,StringComparison.InvariantCultureIgnoreCase); break;
-							case "ItemDuplexMode_Display": rc=string.Compare(fea.ItemDuplexMode_Display,feb.ItemDuplexMode_Display,StringComparison.InvariantCultureIgnoreCase); break;
-							case "ItemOrientation_Display": rc=string.Compare(fea.ItemOrientation_Display,feb.ItemOrientation_Display,StringComparison.InvariantCultureIgnoreCase); break;
-							case "ItemColorMode_Display": rc=string.Compare(fea.ItemColorMode_Display,feb.ItemColorMode_Display,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemCopies": case "Copies": comp=fea.ItemCopies-feb.ItemCopies; rc=comp<0 ? -1 : (comp>0?1:0); break;
+							case "ItemPageRange": case "PageRange": rc=string.Compare(fea.ItemPageRange,feb.ItemPageRange,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemPaperSource_Display": case "PaperSource": rc=string.Compare(fea.ItemPaperSource_Display,feb.ItemPaperSource_Display,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemPaperSize_Display": case "PaperSize": rc=string.Compare(fea.ItemPaperSize_Display,feb.ItemPaperSize_Display,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemDuplexMode_Display": case "Duplex": rc=string.Compare(fea.ItemDuplexMode_Display,feb.ItemDuplexMode_Display,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemOrientation_Display": case "Orientation": rc=string.Compare(fea.ItemOrientation_Display,feb.ItemOrientation_Display,StringComparison.InvariantCultureIgnoreCase); break;
+							case "ItemColorMode_Display": case "Color": rc=string.Compare(fea.ItemColorMode_Display,feb.ItemColorMode_Display,StringComparison.InvariantCultureIgnoreCase); break;
 							// Unlike the columns above, this compares case-sensitively under the
 							// current culture.
-							case "ItemCustomText": rc=string.Compare(fea.ItemCustomText,feb.ItemCustomText); break;
+							case "ItemCustomText": case "CustomText": rc=string.Compare(fea.ItemCustomText,feb.ItemCustomText); break;
 						}
 						// Negating the result reverses the order; a 0 stays 0, so ties stay ties.
 						if(direction==ListSortDirection.Descending) rc = -rc;

@@ -236,11 +236,14 @@ namespace PrintConductor
             FileList.PreviewDragOver += new DragEventHandler(FileList_PreviewDragOver);
             FileList.DragLeave += new DragEventHandler(FileList_DragLeave);
             FileList.DragEnter += new DragEventHandler(FileList_DragEnter);
+            FileList.QueryContinueDrag += new QueryContinueDragEventHandler(FileList_QueryContinueDrag);
+            m0xyww8iCj = false;
             DataObject data = new DataObject("outersource.fileentry.list", list);
             System.Windows.DragDrop.DoDragDrop(FileList, data, DragDropEffects.Move);
             FileList.PreviewDragOver -= new DragEventHandler(FileList_PreviewDragOver);
             FileList.DragLeave -= new DragEventHandler(FileList_DragLeave);
             FileList.DragEnter -= new DragEventHandler(FileList_DragEnter);
+            FileList.QueryContinueDrag -= new QueryContinueDragEventHandler(FileList_QueryContinueDrag);
             // Every adorner is taken off the layer and the list is emptied, so the next drag
             // starts with none. The state is then reset, so mouse moves before the next press
             // cannot start another drag.

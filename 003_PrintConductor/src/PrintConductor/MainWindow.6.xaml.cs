@@ -412,6 +412,9 @@ namespace PrintConductor
 			case "DESCR":
 			case "PAGES":
 			case "RESULT":
+			// the list's own headers (tags of MainWindow.xaml) that the comparer orders
+			case "SECTION1": case "SECTION2": case "Date": case "Size": case "Pages": case "MailDeliveryTime": case "Copies":
+			case "PageRange": case "PaperSource": case "PaperSize": case "Duplex": case "Orientation": case "Color": case "CustomText":
 				if (lcv != null)
 					lcv.CustomSort = new ColumnComparer(type, dir);
 				break;
