@@ -743,7 +743,8 @@ namespace PrintConductor
 				{
 					TaskbarItemInfo.ProgressState = (globalStatus == GlobalStatus.Paused) ? TaskbarItemProgressState.Paused : TaskbarItemProgressState.Normal;
 
-					OnPropertyChanged("StartStopButtonContent");
+					OnPropertyChanged("StartBtnText_ToolTip");
+					OnPropertyChanged("SBInfo_Status");
 					OnPropertyChanged("IsStartStopButtonEnabled");
 					OnPropertyChanged("HeightOfActivity");
 					OnPropertyChanged("IsUserActivityEnabled");

@@ -315,7 +315,7 @@ namespace PrintConductor
               Int32 sindex = xZkeRXE4ZM;
               xZkeRXE4ZM = -3;
 
-              OnPropertyChanged("IsReadyForStart");
+              OnPropertyChanged("SBInfo_Status");
 
               StyledMessageBox.Result result = StyledMessageBox.Show(T._("PCLのファイルPCL.PJLは、エミュレーターでの使用のみを意図しています。"), T._("印刷をやめる"), T._("ようこそ"), StyledMessageBox.ButtonKind.CustomButtonClose, MessageBoxImage.Information);
 
@@ -379,7 +379,7 @@ namespace PrintConductor
       if(sp_job != null)
       {
         xZkeRXE4ZM = -1;
-        OnPropertyChanged("xPrintedOkCnt");
+        OnPropertyChanged("SBInfo_Status");
         if(sp_job.Print(printedFiles, printErrors, ref tRVeJqDgff) != ERetcode.rc_Ok)
         {
           bprnCnt = 0;
