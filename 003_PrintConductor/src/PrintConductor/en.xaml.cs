@@ -113,7 +113,8 @@ namespace PrintConductor
     /// </summary>
     private void SelectPrinterCBChanged(object s, SelectionChangedEventArgs e)
     {
-      string pName = ((s as ComboBox).SelectedItem as ComboBoxItem).Content as string;
+      // LoadPrinterList empties the box first (FinalizeIni, after new settings): no item is selected then.
+      string pName = ((s as ComboBox).SelectedItem as ComboBoxItem)?.Content as string;
       if(!string.IsNullOrEmpty(pName))
       {
         printProcessor.settings.PrinterName = pName;
