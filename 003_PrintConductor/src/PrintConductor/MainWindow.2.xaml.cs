@@ -263,7 +263,7 @@ namespace PrintConductor
             ListViewItem listViewItem;
             // Mail attachments arrive as parallel arrays: names from FileGroupDescriptorW and
             // contents from FileContents, matched by index.
-            if (e.Data.GetDataPresent("InnerSource.Message"))
+            if (e.Data.GetDataPresent("FileGroupDescriptorW"))
             {
                 try
                 {
