@@ -165,7 +165,7 @@ namespace PrintConductor
                 // This must run before the registry writes below, because
                 // GetCurrentMicrosoftPDFPrinter reads the same CurrentUser value that is then
                 // overwritten with its result.
-                string defaultPDFPrinterX64 = GetCurrentMicrosoftPDFPrinter();
+                ap.defaultPDFPrinterX64 = GetCurrentMicrosoftPDFPrinter();
 
                 iniSettings.FirstSave();
 
@@ -183,7 +183,7 @@ namespace PrintConductor
                 }
                 // Registry.SetValue takes a full key name, so the hive's ToString() (its name) is
                 // joined with the subkey path, and the key is created if it is absent.
-                Registry.SetValue(Registry.CurrentUser + @"\" + regPath, "Product", defaultPDFPrinterX64);
+                Registry.SetValue(Registry.CurrentUser + @"\" + regPath, "Product", ap.defaultPDFPrinterX64);
 
                 using (RegistryKey rk = Registry.LocalMachine.OpenSubKey(regPath, true))
                 {
@@ -192,7 +192,7 @@ namespace PrintConductor
                 }
                 // Writing under LocalMachine normally needs elevated rights; a failure here is
                 // caught below.
-                Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "Product", defaultPDFPrinterX64);
+                Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "Product", ap.defaultPDFPrinterX64);
                 Registry.SetValue(Registry.LocalMachine + @"\" + regPath, "SN", Serial);
 
 
