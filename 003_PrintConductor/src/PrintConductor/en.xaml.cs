@@ -275,6 +275,10 @@ namespace PrintConductor
 
       if(printProcessor.settings.singleJob)
       {
+        // The single job takes the run's attachments, collation, copies and cover-page mode from
+        // tpData.
+        WorkerCfg s = printProcessor.settings;
+        printProcessor.tpData = new TpData { printAttachments = s.printAttachments, collationMode = s.collationMode, numCopies = s.copyCount, coverPageMode = s.coverPageMode };
         sp_job = new SinglePrintJob(printProcessor);
       }
       // This flag is consumed by the first non-single-job print, so the eml lock override goes
@@ -357,8 +361,8 @@ namespace PrintConductor
       DateTime job_start = DateTime.Now;
       // Collation by set of documents prints the whole list once per copy with copies forced to 1,
       // re-buffering between passes but not after the last; the original count is put back
-      // afterwards.
-      if(printProcessor.settings.collationMode == CollationMode.BySetOfDocuments && printProcessor.settings.copyCount > 1)
+      // afterwards. A single job repeats the set itself (SinglePrintJob.Print).
+      if(sp_job == null && printProcessor.settings.collationMode == CollationMode.BySetOfDocuments && printProcessor.settings.copyCount > 1)
       {
         int copies_tmp = printProcessor.settings.copyCount;
         printProcessor.settings.copyCount = 1;
@@ -502,7 +506,7 @@ namespace PrintConductor
           {
             if(sp_job != null)
             {
-              fecs.rc = sp_job.AddFile(fecs.Fullpath, fecs.Archive, coverPage, fecs.separateSettings?.ToIniFile("params"));
+              fecs.rc = sp_job.AddFile(fecs.Fullpath, fecs.Archive, coverPage, fecs.separateSettings?.ToIniFile(SinglePrintJob.MAIL_INFO_SECTION));
             }
             else
             {

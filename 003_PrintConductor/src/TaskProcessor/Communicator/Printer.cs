@@ -127,6 +127,9 @@ namespace TaskProcessor.Communicator
 			printCommand.SetInt(Tags.Command, Tags.rasterizationResolution, rasterizationResolution);
 
 			SavePrintSetting(printCommand, Tags.Command);
+			// The job's copies, not the app's copy count: one for each set of a by-set run
+			// (SinglePrintJob.Print); a document's own copies stand in its FILE_n section.
+			printCommand.SetInt(Tags.Command, "Copies", tpData.numCopies);
 
 			printCommand.Add(flist);
 			var rc = SendCommand(printCommand);

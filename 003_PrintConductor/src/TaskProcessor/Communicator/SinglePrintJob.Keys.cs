@@ -4,7 +4,9 @@ namespace TaskProcessor.Communicator
 	{
 		/// <summary>
 		/// Section and key names of the job INI and of the conversion options and results; each
-		/// value is the constant's own name, so writer and reader agree.
+		/// value is the constant's own name, so writer and reader agree, but for a document's copies
+		/// and custom text, which come from the item's own settings (FileEntry_SeparateSettings,
+		/// written under MAIL_INFO_SECTION) under the names it writes.
 		/// </summary>
 		internal const string SINGLE_JOB_FOLDER_PREFIX = "SINGLE_JOB_FOLDER_PREFIX";
 		internal const string MAIL_INFO_SECTION = "MAIL_INFO_SECTION";
@@ -15,8 +17,8 @@ namespace TaskProcessor.Communicator
 		internal const string SOURCE_FILES = "SOURCE_FILES";
 		internal const string FILE_NAME = "FILE_NAME";
 		internal const string SOURCE_FILE_NAME = "SOURCE_FILE_NAME";
-		internal const string COPIES_PER_DOC = "COPIES_PER_DOC";
-		internal const string CUSTOM_TEXT = "CUSTOM_TEXT";
+		internal const string COPIES_PER_DOC = "Copies";
+		internal const string CUSTOM_TEXT = "CustomText";
 		internal const string MARGINS_IN_CM_LRT = "MARGINS_IN_CM_LRT";
 		internal const string MARGINS_IN_CM_B = "MARGINS_IN_CM_B";
 		internal const string DELETE_AFTER_PRINT = "DELETE_AFTER_PRINT";

@@ -116,7 +116,9 @@ namespace TaskProcessor.Communicator
                         separateSettings.RenameSection(MAIL_INFO_SECTION, section);
                         jobIni.Add(separateSettings, true);
                     }
-                    var copiesPerDoc = jobIni.GetInt(section, COPIES_PER_DOC, tp.tpData.numCopies);
+                    // Collated by set, the run's copies are whole sets (Print), so a document
+                    // stands once in the set unless it has copies of its own.
+                    var copiesPerDoc = jobIni.GetInt(section, COPIES_PER_DOC, tp.tpData.collationMode == CollationMode.BySetOfDocuments ? 1 : tp.tpData.numCopies);
                     // With a cover per copy, N copies become N single-copy sections, each preceded
                     // by its own cover section. For example, 3 copies add 2 more cover/document
                     // pairs after the first.
