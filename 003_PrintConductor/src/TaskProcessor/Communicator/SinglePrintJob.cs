@@ -215,9 +215,14 @@ namespace TaskProcessor.Communicator
             {
                 int saveNumCopies = tp.tpData.numCopies;
                 tp.tpData.numCopies = 1;
+                // The task process deletes a file marked DELETE_AFTER_PRINT once printed, so the
+                // cover pages are so marked only in the last set.
+                var keepFiles = jobIni.Clone();
+                for (int k = 0; k < jobIndex; k++)
+                    keepFiles.RemoveEntry($"FILE_{k}", DELETE_AFTER_PRINT);
                 for (int i = 0; i < saveNumCopies; i++)
                 {
-                    rc = tp.PrintFileList(jobIni, printedFiles, failedFiles);
+                    rc = tp.PrintFileList(i < saveNumCopies - 1 ? keepFiles : jobIni, printedFiles, failedFiles);
                     if (rc != ERetcode.rc_Ok)
                     {
                         break;
