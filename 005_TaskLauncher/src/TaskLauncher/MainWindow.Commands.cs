@@ -125,12 +125,10 @@ namespace TaskLauncher
                 { Tags.Command, "PaperSizeId", "PaperSizeID" }, { Tags.Command, "1頁目の用紙トレイ", Common.en_SourceTrayID },
                 { Tags.Command, "PrinterResolution", "ResolutionID" }, { Tags.Command, "ScaleMode", "ScaleMode" },
                 { Tags.Command, "PrintAttachments", "PrintAttachments" }, { Tags.Command, "CoverPageMode", "CoverPageMode" },
-                { "params", "Copies", "Copies" }, { "params", "DuplexMode", "DuplexMode" }, { "params", "PageOrientation", "PageOrientation" },
-                { "params", "PageRange", Common.en_PageRange }, { "params", "InputBinNumber", Common.en_SourceTrayID },
-                { "params", "PageSizeID", "PaperSizeID" }, { "params", "ColorMode", "ColorMode" }, { "params", "CustomText", "CustomText" },
                 { "params", "prn_cover_page", "CoverPageTemplate" },
             };
-            SetQuery(ini, names);
+            PrintQuery.Set(ini, names);
+            PrintQuery.SetFileSettings(ini, "params");
             // A report or cover page printed with a tray of its own (Printer.PreparePrintRangeSetting_*).
             int tray = ini.GetInt(Tags.Command, Tags.lastUsedPrintRange, (int)SourceTrayId.AsInPrinter);
             if (tray != ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter))
@@ -146,23 +144,11 @@ namespace TaskLauncher
             }
         }
 
-        /// <summary>Each entry given as { section, name, [Query] name } that holds a value goes to [Query] under the last name.</summary>
-        static void SetQuery(IniFile ini, string[,] names)
-        {
-            for (int i = 0; i < names.GetLength(0); i++) {
-                byte[] blob = ini.GetBlob(names[i, 0], names[i, 1]);
-                object value = ini.GetValue(names[i, 0], names[i, 1]);
-                if (blob != null)
-                    ini.SetBlob(Common.sn_Query, names[i, 2], blob);
-                else if (value != null && !"".Equals(value))
-                    ini.SetValue(Common.sn_Query, names[i, 2], value);
-            }
-        }
-
         /// <summary>
         /// The app's print of a file list as one job (SinglePrintJob.Print through Printer.PrintFileList):
         /// the files of the FILE_&lt;n&gt; sections, in order, with the command's print settings and the
-        /// section's copies; a file marked so is deleted once printed. The printed files come back as
+        /// section's own (copies, duplex, page range, tray ... as for [params], PrintQuery.SetFileSettings);
+        /// a file marked so is deleted once printed. The printed files come back as
         /// Tags.printedFiles and one Tags.File_Array entry each (path, type, colour).
         /// </summary>
         ERetcode RunPrintListCommand(IniFile ini, ref string result, ref string errorDetails)
@@ -171,7 +157,6 @@ namespace TaskLauncher
             ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
             ini.SetInt(Common.sn_Query, "PrintAttachments", (int)PrintAttachments.Ignore);
             ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, false);
-            int copies = ini.GetInt(Common.sn_Query, "Copies", 1);
             var res = new IniFile();
             ERetcode rc = ERetcode.rc_Ok;
             int printed = 0;
@@ -179,10 +164,12 @@ namespace TaskLauncher
             for (int n = 0; n < count && rc == ERetcode.rc_Ok; n++) {
                 string section = "FILE_" + n;
                 string file = ini.GetString(section, SinglePrintJob.FILE_NAME, "");
-                ini.SetString(Common.sn_Query, Common.en_Filepath, file);
-                ini.SetInt(Common.sn_Query, "Copies", ini.GetInt(section, SinglePrintJob.COPIES_PER_DOC, copies));
+                // Each file starts from the command's settings; its own stand in its section.
+                IniFile query = ini.Clone();
+                query.SetString(Common.sn_Query, Common.en_Filepath, file);
+                PrintQuery.SetFileSettings(query, section);
                 string printResult = "";
-                rc = Pw.PrintFile(ini.Clone(), ref printResult, ref errorDetails);
+                rc = Pw.PrintFile(query, ref printResult, ref errorDetails);
                 if (rc == ERetcode.rc_Ok) {
                     string source = ini.GetString(section, SinglePrintJob.SOURCE_FILE_NAME, LongPath.GetFileName(file));
                     res.SetString(Tags.Result, Tags.File_Array + printed, source, 0);
@@ -235,7 +222,7 @@ namespace TaskLauncher
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TxtOcr"), "Ocr" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TifMergeFile"), "CombineFile" },
                 };
-                SetQuery(ini, names);
+                PrintQuery.Set(ini, names);
                 // The output name template is left to ConvertFileWrapper's own: the app's default
                 // is a hidden string, which would name every output alike.
                 var outFiles = new List<string>();
