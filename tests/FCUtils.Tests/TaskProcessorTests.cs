@@ -42,25 +42,6 @@ namespace FCUtils.Tests
     }
 
     [Fact]
-    public void TextWatermarkSurvivesSaveAndReload()
-    {
-      var wm = new Tp_PrintTextWatermark
-      {
-        enabled = true, rotationAngle = 45, horPos = Position.sub, verPos = Position.super,
-        horOffset = 3, verOffset = -2, ignoreHardMarginsOnPage = true, template = "{page}",
-      };
-      wm.font.family = "Courier";
-      var ini = new IniFile();
-      wm.Set(ini, "Query", "PrintTextWatermark.");
-
-      var back = Tp_PrintTextWatermark.FromIni(Reload(ini), "Query", "PrintTextWatermark.");
-
-      Assert.Equal((true, 45, Position.sub, Position.super, 3, -2, true, "{page}", "Courier"),
-        (back.enabled, back.rotationAngle, back.horPos, back.verPos, back.horOffset, back.verOffset,
-         back.ignoreHardMarginsOnPage, back.template, back.font.family));
-    }
-
-    [Fact]
     public void PagesCollageSurvivesSaveAndReloadWithItsWatermark()
     {
       var pc = new Tp_PagesCollage

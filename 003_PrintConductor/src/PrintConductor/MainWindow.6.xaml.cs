@@ -35,6 +35,7 @@ namespace PrintConductor
 			app.SetWindowStyle(this, WindowChrome_Style.WindowKind.MainWindow);
 			WindowChrome_Style.Instance.OnHelpClick += About_Click;
 			InitializeComponent();
+			Title = App.Name;
 			this.MinWidth  -= 64;
 			this.MinHeight -= 64;
 		}

@@ -17,7 +17,8 @@ namespace PrintConductor
         {
             (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
-            Text_txt.Text = string.Format(T._("A new version of {0} is now available! You are currently using version {1}.{2}."), "Print Conductor", 7, 0);
+            Title = App.Name;
+            Text_txt.Text = string.Format(T._("A new version of {0} is now available! You are currently using version {1}.{2}."), App.Name, 7, 0);
         }
 
         public bool? ShowDialog(string link)
