@@ -86,7 +86,7 @@ namespace FCUtils.Tests
       Assert.Equal(((bool?)true, (int?)4, 150, 200), (tiff2.Ocr, tiff2.InsertTo, tiff2.HorResolution, tiff2.VerResolution));
     }
 
-    // Save passed its comments as the number format, so Mode and Sampling came back as 0.
+    // Mode and Sampling are written as numbers and read back as such.
     [Fact]
     public void JpegModeAndSamplingSurviveSaveAndReload()
     {
@@ -106,7 +106,7 @@ namespace FCUtils.Tests
   /// </summary>
   public class TaskProcessorCommunicatorTests
   {
-    // The lists' keys were cut from "extractor_..." at the wrong place, so no list named a type.
+    // A list's type is the part of its key after "extractor_".
     [Fact]
     public void FileTypeComesFromTheExtractorListThatHoldsTheExtension()
     {
