@@ -298,7 +298,7 @@ namespace TaskLauncher
 
 
             // The start value is a failure. If no codec runs at all, the result is then
-            // eRC_ConversionFailed and not OK.
+            // rc_FileConvertingFailed and not OK.
             rc = ERetcode.rc_FileConvertingFailed;
             try {
                 MacrosWrapper mw1 = new MacrosWrapper() {
@@ -581,7 +581,7 @@ namespace TaskLauncher
 
             /// <summary>
             /// Builds the save settings for this codec's destination type. A destination not listed
-            /// here returns eRC_UnsupportedFormat, which ends this alternative.
+            /// here returns rc_FileFormatNotSupported, which ends this alternative.
             /// </summary>
             private ERetcode Fill_FormatSaveSettings(Convert_DataExchange cde, bool lastStepInChain)
             {
@@ -799,7 +799,7 @@ namespace TaskLauncher
 
 
         /// <summary>
-        /// Appends an OCR group of PDF to PDF to the chain. It returns eRC_Fail when the OCR helper
+        /// Appends an OCR group of PDF to PDF to the chain. It returns rc_Error when the OCR helper
         /// is not registered, and in that case the chain is left unchanged.
         /// </summary>
         private ERetcode AddOCRStep(List<List<Codec>> chain)
@@ -879,7 +879,7 @@ namespace TaskLauncher
         /// Finds the helpers for src to dst. When no helper converts directly, it first builds a
         /// chain to an intermediate format by recursion, then appends the remaining step to the
         /// last chain. A direct chain is added to chainList here only when clist is non-empty.
-        /// Otherwise rc keeps the last result, eRC_FormatCombinationNotSupported by default.
+        /// Otherwise rc keeps the last result, rc_InvalidConversion by default.
         /// </summary>
         private ERetcode BuildCodecChain1(IniFile ini, List<List<List<Codec>>> chainList, FileType src, FileType dst)
         {
