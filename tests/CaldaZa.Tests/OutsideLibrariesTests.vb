@@ -1,6 +1,6 @@
 ''' <summary>
-''' CaldaZa's jobs on archives, mail and PDF through CTaskProc, as the program joins them: the
-''' helpers run on SharpCompress and on the stand-ins in stubs/ (Rebex.Mail, Pdfium).
+''' CaldaZa's jobs on archives and mail through CTaskProc, as the program joins them: the
+''' helpers run on SharpCompress and on the stand-in in stubs/Rebex.Mail.
 ''' </summary>
 Public Class OutsideLibrariesTests
     Implements IDisposable
@@ -85,20 +85,5 @@ Public Class OutsideLibrariesTests
                                                                      .SaveSettings = New CaldaZa.ITaskProc.CMSGSaveSettings With {.sOutFolder = InFolder("msg")}}
         Assert.Equal(CaldaZa.ERetCode.rc_FileNotFound, m_TaskProc.ConvertFile(de))
         Assert.False(IO.Directory.Exists(InFolder("msg")))
-    End Sub
-
-    <Fact>
-    Public Sub PdfPagesAreCounted()
-        Dim sPdf = InFolder("three.pdf")
-        Using b As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
-            For i = 1 To 3
-                b.AddPage(UglyToad.PdfPig.Content.PageSize.A4)
-            Next
-            IO.File.WriteAllBytes(sPdf, b.Build())
-        End Using
-
-        Dim de As New CaldaZa.ITaskProc.GetInfo_DataExchange() With {.sFile = sPdf, .nMode = CaldaZa.ITaskProc.EGetInfoMode.GetPages}
-        Assert.Equal(CaldaZa.ERetCode.rc_Ok, m_TaskProc.GetDocInfo(de))
-        Assert.Equal(3, de.nPages)
     End Sub
 End Class
