@@ -42,25 +42,6 @@ namespace FCUtils.Tests
     }
 
     [Fact]
-    public void TextWatermarkSurvivesSaveAndReload()
-    {
-      var wm = new Tp_PrintTextWatermark
-      {
-        enabled = true, rotationAngle = 45, horPos = Position.sub, verPos = Position.super,
-        horOffset = 3, verOffset = -2, ignoreHardMarginsOnPage = true, template = "{page}",
-      };
-      wm.font.family = "Courier";
-      var ini = new IniFile();
-      wm.Set(ini, "Query", "PrintTextWatermark.");
-
-      var back = Tp_PrintTextWatermark.FromIni(Reload(ini), "Query", "PrintTextWatermark.");
-
-      Assert.Equal((true, 45, Position.sub, Position.super, 3, -2, true, "{page}", "Courier"),
-        (back.enabled, back.rotationAngle, back.horPos, back.verPos, back.horOffset, back.verOffset,
-         back.ignoreHardMarginsOnPage, back.template, back.font.family));
-    }
-
-    [Fact]
     public void PagesCollageSurvivesSaveAndReloadWithItsWatermark()
     {
       var pc = new Tp_PagesCollage
@@ -105,7 +86,7 @@ namespace FCUtils.Tests
       Assert.Equal(((bool?)true, (int?)4, 150, 200), (tiff2.Ocr, tiff2.InsertTo, tiff2.HorResolution, tiff2.VerResolution));
     }
 
-    // Save passed its comments as the number format, so Mode and Sampling came back as 0.
+    // Mode and Sampling are written as numbers and read back as such.
     [Fact]
     public void JpegModeAndSamplingSurviveSaveAndReload()
     {
@@ -125,7 +106,7 @@ namespace FCUtils.Tests
   /// </summary>
   public class TaskProcessorCommunicatorTests
   {
-    // The lists' keys were cut from "extractor_..." at the wrong place, so no list named a type.
+    // A list's type is the part of its key after "extractor_".
     [Fact]
     public void FileTypeComesFromTheExtractorListThatHoldsTheExtension()
     {
