@@ -2,10 +2,7 @@ namespace Utils
 {
     public static partial class Const
     {
-        /// <summary>
-        /// Key suffix of an "enabled" flag: Tp_DataStructExtender writes a watermark's flag under
-        /// its key prefix plus this, where WatermarkPickerItem reads it back.
-        /// </summary>
+        // plain constant: the key suffix under which Tp_DataStructExtender writes a watermark's "enabled" flag and WatermarkPickerItem reads it
         public const string id_enabled = "enabled";
     }
 }

@@ -8,14 +8,14 @@ namespace Utils.Controls
 {
     internal static class Constants
     {
-        public const string CR = "\r";
-        public const string LF = "\n";
+        public const string CR = "\r"; // plain constant: the line break DelimitedTextConverter and FolderStringListComboBox write, split again at '\n'
+        public const string LF = "\n"; // plain constant, as CR
     }
 
     /// <summary>
     /// Macro names inserted into watermark texts, and the marker written around each.
     /// </summary>
-    internal static class Macros
+    internal class Macros
     {
         public static string Escape => Token();
         public static string CURRENT_DATE => Token();
@@ -36,25 +36,10 @@ namespace Utils.Controls
     }
 
     /// <summary>
-    /// Menu captions of the watermark macros.
+    /// Menu captions of the watermark macros: the token of a caption is its macro's name, as in Macros.
     /// </summary>
-    internal static class WatermarkPickerComboBoxResources
+    internal class WatermarkPickerComboBoxResources : Macros
     {
-        public static string CURRENT_DATE => Token();
-        public static string CURRENT_TIME => Token();
-        public static string INPUT_FILE_PATH => Token();
-        public static string INPUT_FILE_NAME => Token();
-        public static string INPUT_FILE_NAME_WITHOUT_EXT => Token();
-        public static string INPUT_FILE_EXT => Token();
-        public static string INPUT_FILE_DATE_CREATED => Token();
-        public static string INPUT_FILE_DATE_MODIFIED => Token();
-        public static string INPUT_FILE_DATE_ACCESSED => Token();
-        public static string PAGE_INDEX => Token();
-        public static string PAGE_COUNT => Token();
-        public static string PAGE_COUNT_PHYSICAL => Token();
-        public static string PAGE_FORMAT => Token();
-
-        private static string Token([CallerMemberName] string name = null) => name;
     }
 
     /// <summary>
@@ -99,7 +84,7 @@ namespace Utils.Extensions
 namespace Utils.Helpers
 {
     /// <summary>
-    /// Captions of RecurseSubfoldersConverter; Shell.DQuotes is the double quote character.
+    /// Captions of RecurseSubfoldersConverter.
     /// </summary>
     internal static class Consts
     {
@@ -117,7 +102,9 @@ namespace Utils.Helpers
 
             internal static class Shell
             {
-                public const string DQuotes = "\"";
+                public static string DQuotes => Token();
+
+                private static string Token([CallerMemberName] string name = null) => name;
             }
         }
     }
