@@ -4,26 +4,25 @@ using System.Reflection;
 using System.Windows;
 using Utils;
 using Utils.Controls;
-using PrintConductor.Items;
 using Utils.Localization;
 
-namespace PrintConductor.Schemes
+namespace PrintConductor
 {
-    internal class InstanceStrategy : ResolverImporter
+    internal class ProductManager : Utils.Activation
     {
-        internal InstanceStrategy(string item, int result_start, int dic_Ptr, bool isvalue2) : base(item, result_start, dic_Ptr, isvalue2, true)
+        internal ProductManager(string item, int result_start, int dic_Ptr, bool isvalue2) : base(item, result_start, dic_Ptr, isvalue2)
         {
         }
         
         /// <summary>
-        /// Without admin rights, relaunches this executable elevated with "-savekey" and the key,
-        /// and waits for that process to finish.
+        /// For all users without admin rights, relaunches this executable elevated with "-act" and the
+        /// key (App.OnStart saves it there), and waits for that process to finish.
         /// </summary>
-        public override bool CollectField(string var1)
+        public override bool SaveActivationKey(string var1)
         {
-            if (m_CandidateImporter && !Win32.IsRunAsAdmin())
+            if (forAllUsers && !Win32.IsRunAsAdmin())
             {
-                RichMsgBox.Show(String.Format("You need Admin rights to activate {0}.\nPlease confirm the next dialog window to continue.".@_(), "Print Conductor"), "Warning".@_(), RichMsgBox.ButtonKind.OK, MessageBoxImage.Warning);
+                StyledMessageBox.Show(String.Format("You need Admin rights to activate {0}.\nPlease confirm the next dialog window to continue.".@_(), "Print Conductor"), "Warning".@_(), StyledMessageBox.ButtonKind.OK, MessageBoxImage.Warning);
                 try
                 {
                     Process.Start(new ProcessStartInfo
@@ -31,7 +30,7 @@ namespace PrintConductor.Schemes
                         UseShellExecute = true,
                         FileName = Assembly.GetExecutingAssembly().Location,
                         WorkingDirectory = LongPath.GetDirectoryName(Assembly.GetExecutingAssembly().Location),
-                        Arguments = "-savekey " + var1,
+                        Arguments = "-act " + var1,
                         Verb = "runas"
                     }).WaitForExit();
                     // True only means the elevated process ran and exited; its own outcome is not
@@ -45,8 +44,8 @@ namespace PrintConductor.Schemes
                     return false;
                 }
             }
-            // Already elevated, or the check is disabled: the key is handled in-process.
-            return base.CollectField(var1);
+            // Already elevated, or the key is the current user's: it is stored in-process.
+            return base.SaveActivationKey(var1);
         }
     }
 }
