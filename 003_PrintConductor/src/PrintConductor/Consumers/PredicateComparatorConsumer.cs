@@ -8,48 +8,39 @@ using Utils.Controls;
 using System.Security;
 using System.Security.Cryptography.X509Certificates;
 
-using PrintConductor.Visitors;
-using PrintConductor.Common;
-using static PrintConductor.Consumers.HelperComparator;
 
-namespace PrintConductor.Consumers
+namespace FindReplace
 {
 	/// <summary>
-	/// Adapts a WPF TextBox to FacadeModel: text, selection and change batching.
+	/// Adapts a WPF TextBox to IEditor: text, selection and change batching.
 	/// </summary>
-	public class PredicateComparatorConsumer : FacadeModel
+	public class TextBoxAdapter : IEditor
 	{
 		private TextBox m_PropertyModel;
 
-		public PredicateComparatorConsumer(TextBox config)
+		public TextBoxAdapter(TextBox config)
 		{
 			m_PropertyModel = config;
 		}
 
 		public string Text => m_PropertyModel.Text;
 
-		public int VisitGlobal()
-		{
-			return m_PropertyModel.SelectionStart;
-		}
+		public int SelectionStart => m_PropertyModel.SelectionStart;
 
-		public int RegisterGlobal()
-		{
-			return m_PropertyModel.SelectionLength;
-		}
+		public int SelectionLength => m_PropertyModel.SelectionLength;
 
-		public void NewGlobal()
+		public void BeginChange()
 		{
-			// Pair with LoginGlobal so that edits in between form one change unit.
+			// Pair with EndChange so that edits in between form one change unit.
 			m_PropertyModel.BeginChange();
 		}
 
-		public void LoginGlobal()
+		public void EndChange()
 		{
 			m_PropertyModel.EndChange();
 		}
 
-		public void RateGlobal(int var1, int cont_High)
+		public void Select(int var1, int cont_High)
 		{
 			m_PropertyModel.Select(var1, cont_High);
 		}

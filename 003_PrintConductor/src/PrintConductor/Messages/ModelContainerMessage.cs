@@ -4,9 +4,9 @@ using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Media;
 
-namespace PrintConductor.Messages
+namespace FindReplace
 {
-    public class ModelContainerMessage : Common.FacadeModel
+    public class RichTextBoxAdapter : IEditor
     {
         #region Variables
         RichTextBox _UtilsModel = null;
@@ -18,7 +18,7 @@ namespace PrintConductor.Messages
 
         #region Constructors
 
-        public ModelContainerMessage (RichTextBox info)
+        public RichTextBoxAdapter (RichTextBox info)
         {
             _UtilsModel = info;
         }
@@ -46,32 +46,29 @@ namespace PrintConductor.Messages
 
         #region Methods
 
-        public int VisitGlobal()
+        public int SelectionStart
         {
-            return ReflectUtils
+            get { return ReflectUtils
             (_UtilsModel.Document.ContentStart, 
-            _UtilsModel.Selection.Start);
+            _UtilsModel.Selection.Start); }
         }
 
-        public int RegisterGlobal()
-        {
-            return _UtilsModel.Selection.Text.Length; 
-        }
+        public int SelectionLength => _UtilsModel.Selection.Text.Length;
 
         /// <summary>
-        /// Paired with LoginGlobal so edits in between form one change block.
+        /// Paired with EndChange so edits in between form one change block.
         /// </summary>
-        public void NewGlobal()
+        public void BeginChange()
         {
             _UtilsModel.BeginChange();
         }
 
-        public void LoginGlobal()
+        public void EndChange()
         {
             _UtilsModel.EndChange();
         }
 
-        public void RateGlobal(int no_setup, int col_counter)
+        public void Select(int no_setup, int col_counter)
         {
             TextPointer start = _UtilsModel.Document.ContentStart;
 
@@ -100,8 +97,8 @@ namespace PrintConductor.Messages
 
 
         /// <summary>
-        /// start and length are plain-text character offsets, counted like VisitGlobal and
-        /// RegisterGlobal.
+        /// start and length are plain-text character offsets, counted like SelectionStart and
+        /// SelectionLength.
         /// </summary>
         public void Replace(int start, int length, string ReplaceWith)
         {
