@@ -92,6 +92,14 @@ namespace PrintConductor
             return "http://www.vendor.example/opr/version.txt" + suffix;
         }
 
+        /// <summary>
+        /// The version XML the update dialog (Classes/PropertyStrategy) reads: number, release notes, UpdateURL.
+        /// </summary>
+        public string GetVersionInfoXmlLink(string suffix)
+        {
+            return "https://www.vendor.example/printconductor-version-info.xml" + suffix;
+        }
+
         [MethodImpl(MethodImplOptions.NoInlining)]
         public string GetGeneralLink()
 		{

@@ -79,10 +79,10 @@ namespace PrintConductor
 				aVersion[0]=aVersion[0].Replace(',','.');
 				decimal newVersion;
 				if(decimal.TryParse(aVersion[0],NumberStyles.Any, CultureInfo.InvariantCulture, out newVersion)){
-					// The dialog appears only when the server version is above 7; the raw version
-					// text and the second token are both passed on to build the link.
+					// The dialog appears only when the server version is above 7; it reads the
+					// release notes and the download address from the version XML.
 					if(newVersion>7m)
-						new NewVersionDialog(){Owner=this as Window}.ShowDialog(this.app.GetNewVersionLink(aVersion[0],aVersion[1]));
+						new Classes.PropertyStrategy(null){Owner=this as Window}.ShowDialog();
 				}else
 					return false;
 

@@ -3,7 +3,6 @@ using Utils.Controls;
 using System;
 using System.Windows;
 using PrintConductor.Structs;
-using PrintConductor.Schemes;
 using Utils.Localization;
 using Utils.Styles;
 using System.Windows.Threading;
@@ -13,15 +12,15 @@ namespace PrintConductor.Classes
     public partial class PropertyStrategy
     {
         private readonly ParserImporter algoStrategy;
-        private readonly IssuerStatusSchema m_ItemStrategy = Application.Current as IssuerStatusSchema;
-        private readonly Advisor m_FacadeStrategy = (Application.Current as IssuerStatusSchema).MainWindow as Advisor;
+        private readonly App m_ItemStrategy = Application.Current as App;
+        private readonly MainWindow m_FacadeStrategy = Application.Current.MainWindow as MainWindow;
         private string watcherStrategy;
 
         public PropertyStrategy(ParserImporter task)
         {
-            // Without a supplied update descriptor, a fresh one for version 11.0 is used.
-            algoStrategy = task ?? new ParserImporter(11, 0);
-            (Application.Current as IssuerStatusSchema).ManageValue(this, WindowChrome_Style.WindowKind.Dialog);
+            // Without a supplied update descriptor, a fresh one for version 7.0 is used.
+            algoStrategy = task ?? new ParserImporter(7, 0);
+            (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
         }
 
@@ -37,14 +36,14 @@ namespace PrintConductor.Classes
         private void MoveInstance()
         {
             // Only fills the banner once update data is present; before that the text stays empty.
-            if (algoStrategy.CalculateTag())
+            if (algoStrategy.VersionXmlLoaded)
             {
-                if (!algoStrategy.VerifyTag(out watcherStrategy, out _))
-                    m_ItemStrategy._QueueStrategy.Error("Can not read product version");
+                if (!algoStrategy.GetNewVersion(out watcherStrategy, out _))
+                    m_FacadeStrategy.log.Error("Can not read product version");
                 Text_txt.Text = String.Format("{0} version {1} is now available! You are currently using version {2}.{3}".@_("Means: New version was released!"),
                                               "Print Conductor",
                                               watcherStrategy,
-                                              11,
+                                              7,
                                               0);
             }
         }
@@ -56,21 +55,21 @@ namespace PrintConductor.Classes
                 BusyIndicator_prg.Show();
                 // Fetches update information only if it is not already loaded, so a passed-in
                 // descriptor avoids a second request.
-                if (!algoStrategy.CalculateTag())
-                    if (!algoStrategy.OrderTag(m_ItemStrategy.ForgotValue(""), m_FacadeStrategy.RestartWrapper(), m_ItemStrategy._QueueStrategy))
+                if (!algoStrategy.VersionXmlLoaded)
+                    if (!algoStrategy.DownloadVersionXml(m_ItemStrategy.GetVersionInfoXmlLink(""), m_FacadeStrategy.GetUserAgent(), m_FacadeStrategy.log))
                         return false;
                 MoveInstance();
-                if (!algoStrategy.ComputeTag())
+                if (!algoStrategy.DecodeVersionXML())
                     return false;
                 // The browser stays hidden until the notes finish loading, then the handler shows
                 // it.
                 News_brw.LoadCompleted += DisableInstance;
-                News_brw.NavigateToString(algoStrategy._TaskImporter);
+                News_brw.NavigateToString(algoStrategy.Schema);
                 return true;
             }
             catch (Exception err)
             {
-                m_ItemStrategy._QueueStrategy.Error(err.ToString());
+                m_FacadeStrategy.log.Error(err.ToString());
             }
             finally
             {
@@ -83,7 +82,7 @@ namespace PrintConductor.Classes
 
         private void CalculateInstance(object sender, RoutedEventArgs e)
         {
-            Win32.ShellExecute(m_ItemStrategy.WriteValue());
+            Win32.ShellExecute(m_ItemStrategy.GetGeneralLink());
             DialogResult = true;
             Close();
         }
@@ -91,13 +90,13 @@ namespace PrintConductor.Classes
         private void CallInstance(object sender, RoutedEventArgs e)
         {
             // Without an update URL the dialog stays open and only logs the error.
-            string s = algoStrategy.ListTag("/Product/Version/UpdateURL");
+            string s = algoStrategy.GetVersionTag("/Product/Version/UpdateURL");
             if (s.IsNullOrEmpty())
             {
-                m_ItemStrategy._QueueStrategy.Error("Can not read tag: \"/Product/Version/UpdateURL\"");
+                m_FacadeStrategy.log.Error("Can not read tag: \"/Product/Version/UpdateURL\"");
                 return;
             }
-            Win32.ShellExecute(m_ItemStrategy.DeleteValue(watcherStrategy, s));
+            Win32.ShellExecute(m_ItemStrategy.GetNewVersionLink(watcherStrategy, s));
             DialogResult = true;
             Close();
         }

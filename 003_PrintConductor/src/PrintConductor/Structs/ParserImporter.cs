@@ -13,7 +13,7 @@ namespace PrintConductor.Structs
 		private readonly int client_verMinor;
 
 
-		private XmlLogger config;
+		private Logger config;
 		private string verXml;
 
 
@@ -38,7 +38,7 @@ namespace PrintConductor.Structs
 		}
 
 
-		public bool DownloadVersionXml(string noti, string userAgent, XmlLogger config)
+		public bool DownloadVersionXml(string noti, string userAgent, Logger config)
 		{
 			// Any previously downloaded XML is dropped first. A failed download then leaves
 			// VersionXmlLoaded false.
@@ -53,7 +53,7 @@ namespace PrintConductor.Structs
 				};
 				if (!wc.GetFile(out verXml, noti, userAgent))
 				{
-					config.ErrorWithDetails("Get version-XML failed", wc.errorMsg);
+					config.Error("Get version-XML failed: " + wc.errorMsg);
 					return false;
 				}
 				config.Ok("Check for updates: version-XML downloaded");
@@ -171,7 +171,7 @@ namespace PrintConductor.Structs
 		}
 
 
-		public bool CheckVersionTxt(string noti, string userAgent, XmlLogger config, out bool newPrereleaseAvailable, out string newVersionString)
+		public bool CheckVersionTxt(string noti, string userAgent, Logger config, out bool newPrereleaseAvailable, out string newVersionString)
 		{
 			newPrereleaseAvailable = false;
 			newVersionString = null;
@@ -182,7 +182,7 @@ namespace PrintConductor.Structs
 				};
 				if (!wc.GetFile(out string verTxt, noti, userAgent))
 				{
-					config.ErrorWithDetails("Get version-TXT failed", wc.errorMsg);
+					config.Error("Get version-TXT failed: " + wc.errorMsg);
 					return false;
 				}
 				config.Ok("Check for updates: version-TXT downloaded");
