@@ -15,7 +15,7 @@ namespace FCUtils.Tests
 
       public override void OnSave_InstallInfoData(ref InstallInfoData iinfo, IniFile ini)
       {
-        iinfo.appType = AppType.atCommerc;
+        iinfo.appType = AppType.atFree;
         iinfo.appEdition = 0x06;
         ini.SetLong("Settings", "CfgFlags", 1);
       }
@@ -34,7 +34,7 @@ namespace FCUtils.Tests
         var loaded = new Registration("PrintConductor");
         var data = new InstallInfoData();
         Assert.Equal(ERetcode.rc_Ok, loaded.LoadFromFile(ref data, out string details));
-        Assert.Equal(AppType.atCommerc, data.appType);
+        Assert.Equal(AppType.atFree, data.appType);
         Assert.Equal(0x06UL, data.appEdition);
         Assert.Equal(1, loaded.CfgFlags);
 
