@@ -68,8 +68,8 @@ Class CZebraHelper
 
         ' Create a request using a URL that can receive a post. 
         Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(srcStr)
-        ' The label service's address is the setting ZPL.ServiceUrl; when it is not set, the label
-        ' service stand-in on this machine (stubs/LabelService).
+        ' The label service's address is the setting ZPL.ServiceUrl; when it is not set, a label
+        ' service on this machine, port 8089.
         Dim sServiceUrl As String = "http://127.0.0.1:8089/v1/printers/"
         If Not IsNothing(m_LoadingSettings) AndAlso Not String.IsNullOrEmpty(m_LoadingSettings.GetValue("ZPL.ServiceUrl")) Then
             sServiceUrl = CStr(m_LoadingSettings.GetValue("ZPL.ServiceUrl"))

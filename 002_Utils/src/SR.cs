@@ -1,8 +1,8 @@
 namespace Utils
 {
 	/// <summary>
-	/// Holder of the logger's hidden strings (SR.*). The strings themselves are not in the tree:
-	/// each member returns its own name as a stable token, so that writer and reader agree.
+	/// Holder of the logger's hidden strings (SR.*). Nothing is decoded: each member returns its
+	/// own name as a stable token, so that writer and reader agree.
 	/// </summary>
 	internal static class SR
 	{

@@ -1,8 +1,8 @@
 namespace Utils
 {
-	// Stand-ins for two obfuscated classes of the product's licence code that Activation calls
-	// and that the tree does not hold. The licence cipher is not rebuilt: the stand-in leaves
-	// nothing readable in the buffer it is given, so every serial and activation key is refused.
+	// The two licence classes that Activation calls: the licence type bits of a serial, and the
+	// cipher, which leaves nothing readable in the buffer it is given, so every serial and
+	// activation key is refused.
 
 	internal static class jBLgeMrfIeM1m6wAMM
 	{

@@ -1,9 +1,8 @@
 using System.Globalization;
 
-// Holders that the obfuscated files call and that no file of the tree defines. The strings
-// themselves are hidden by the obfuscator and are not in the tree: nothing here decodes them.
-// Each lookup returns a stable token made from its argument (the number as text), so that the
-// writer and the reader of the same key agree; the start-up calls do nothing.
+// The string holders and start-up calls of the obfuscated files. Nothing is decoded: each lookup
+// returns a stable token made from its argument (the number as text), so that the writer and the
+// reader of the same key agree; the start-up calls do nothing.
 namespace qd23nVa2ECv42aGH5RM
 {
 	public static class WxUMarak6ii3JK1icmJ

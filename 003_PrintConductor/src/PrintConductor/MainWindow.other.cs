@@ -15,7 +15,7 @@ namespace PrintConductor
 
         /// <summary>
         /// The file-list save option of Common/FileList_save_settings_dialog (write paths relative
-        /// to the list file). SerializeFilelist does not read it: the main version writes full paths.
+        /// to the list file). SerializeFilelist does not read it and writes full paths.
         /// </summary>
         internal bool writeRelativeFilePath;
 

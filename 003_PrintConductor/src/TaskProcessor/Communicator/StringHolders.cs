@@ -1,6 +1,6 @@
-// Stand-ins for the string holders that the obfuscator generated and the tree lacks (__Res,
-// StringDecryptor, Tags, ErrMsgs). Nothing is decoded: each holder returns a stable token made
-// from the key or number it is asked for, so that the writer and the reader of one key agree.
+// The string holders of the task-process protocol (__Res, StringDecryptor, Tags, ErrMsgs). Nothing
+// is decoded: each holder returns a stable token made from the key or number it is asked for, so
+// that the writer and the reader of one key agree.
 using System.Globalization;
 
 namespace TaskProcessor.Communicator

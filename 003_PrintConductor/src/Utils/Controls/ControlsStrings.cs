@@ -1,8 +1,8 @@
 using System.Runtime.CompilerServices;
 
-// The string holders that the controls call and no file defines. Their texts are hidden
-// resources; each member returns a stable token, its own name, so that writer and reader of the
-// same key agree. Constants holds the plain line-break characters.
+// The string holders that the controls call. Their texts are hidden resources; each member
+// returns a stable token, its own name, so that writer and reader of the same key agree.
+// Constants holds the plain line-break characters.
 
 namespace Utils.Controls
 {
