@@ -184,6 +184,8 @@ Namespace ITaskProc
         PrintPaperSizeID
         PrintSelectSrcTray
         PrintSelectSrcTrayByPaperSize
+        PrintAsImage
+        PrintPagesCollage
     End Enum
 
     ''' <summary>
@@ -268,6 +270,12 @@ Namespace ITaskProc
     Public Enum EMultipageMode
         Split = Utils.MultipageType.Split
         AsIs = Utils.MultipageType.AsIs
+    End Enum
+
+    ''' <summary>How a page is turned to the sheet before it is placed.</summary>
+    Public Enum EAutoRotation
+        None
+        FitPageDimensions
     End Enum
 
     Public Enum EHAlign
@@ -388,10 +396,14 @@ Namespace ITaskProc
         ''' <summary>Inches; 0 or less means the default page size.</summary>
         Public pageCreationWidth As Decimal = 0
         Public pageCreationHeight As Decimal = 0
+        ''' <summary>The source's metadata, handed on through every step of a chain.</summary>
+        Public metadataList As List(Of FileMetadataBase) = Nothing
     End Class
 
     Public Class CMultipageSaveSettings : Inherits CSaveSettings
         Public nMultipageMode As EMultipageMode = EMultipageMode.AsIs
+        ''' <summary>Where a combined file takes the new pages: a page index, -1 at the end.</summary>
+        Public insertTo As Integer = -1
     End Class
 
     Public Class CPDFSaveSettings : Inherits CMultipageSaveSettings
@@ -411,17 +423,30 @@ Namespace ITaskProc
 
     Public Class CJPEGSaveSettings : Inherits CSaveSettings
         Public nResolution As Integer = 0
+        Public nPixelType As EPixelType = EPixelType.PT_RGB_24
+        Public nJPGQuality As Integer = 85
+        ''' <summary>dpi written into the file; -1 takes nResolution.</summary>
+        Public nHorResolution As Integer = -1
+        Public nVerResolution As Integer = -1
     End Class
 
     Public Class CPNGSaveSettings : Inherits CSaveSettings
         Public nResolution As Integer = 0
+        Public nPixelType As EPixelType = EPixelType.PT_RGB_24
     End Class
 
     Public Class CTIFFSaveSettings : Inherits CSaveSettings
         Public nResolution As Integer = 0
+        Public nPixelType As EPixelType = EPixelType.PT_RGB_24
+        Public nTIFFCompression As Utils.TiffCompression = Utils.TiffCompression.cmprsPackbits
+        Public bDithering As Boolean = True
     End Class
 
     Public Class CGIFSaveSettings : Inherits CSaveSettings
+        Public nColors As Integer = 256
+        Public bInterlace As Boolean = False
+        Public bCreateGlobalPalette As Boolean = True
+        Public bNearbyFramesInterpolation As Boolean = False
     End Class
 
     Public Class CXLSXSaveSettings : Inherits CSaveSettings
@@ -452,12 +477,20 @@ Namespace ITaskProc
         Public sTemplate As String = ""
         Public nHorPosition As EHAlign = EHAlign.Center
         Public nVertPosition As EVAlign = EVAlign.Bottom
+        ''' <summary>Degrees, counter-clockwise.</summary>
+        Public nRotAngle As Integer = 0
+        Public nHorOffset As Integer = 0
+        Public nVerOffset As Integer = 0
+        Public bIgnoreHardMarginsOnPage As Boolean = False
     End Class
 
     ''' <summary>Several source pages on one sheet, in a grid.</summary>
     Public Class PagesCollage
         Public nHorPagesOnTheSheet As Integer = 1
         Public nVerPagesOnTheSheet As Integer = 1
+        ''' <summary>Gaps between the cells.</summary>
+        Public horSpace As Decimal = 0.5D
+        Public verSpace As Decimal = 0.5D
         Public bDrawFrameRect As Boolean = False
         Public sbFrameRectBrush As New Drawing.SolidBrush(Drawing.Color.Black)
         Public printTextWatermark As New CPrintTextWatermark
@@ -485,6 +518,12 @@ Namespace ITaskProc
         Public bVectorizeText As Boolean = False
         Public bPrintCutMarks As Boolean = False
         Public bDisplayPrintArea As Boolean = False
+        Public nAutoRotate As EAutoRotation = EAutoRotation.FitPageDimensions
+        Public nHorAlign As EHAlign = EHAlign.Center
+        Public nVerAlign As EVAlign = EVAlign.Center
+        Public nHorOffset As Integer = 0
+        Public nVerOffset As Integer = 0
+        Public bOverprint As Boolean = False
         Public printTextWatermark As New CPrintTextWatermark
         Public PagesCollage As New PagesCollage
     End Class
@@ -625,6 +664,8 @@ Namespace ITaskProc
 
     Public Class OCR_DataExchange : Inherits CDataExchange
         Public SaveSettings As Object = Nothing
+        Public nOCRResolution As Integer = 300
+        Public OCRLanguages As New HashSet(Of Utils.OCRLanguage)
         Public saOutFilesList As New List(Of CFileData)
 
         Public Sub New()
@@ -634,6 +675,8 @@ Namespace ITaskProc
             MyBase.New(src)
             If IsNothing(src) Then Return
             SaveSettings = src.SaveSettings
+            nOCRResolution = src.nOCRResolution
+            OCRLanguages = New HashSet(Of Utils.OCRLanguage)(src.OCRLanguages)
         End Sub
     End Class
 

@@ -564,10 +564,19 @@ namespace TaskLauncher
                     return rc;
                 ocr = new OCR_DataExchange(null) {
                     sFile = fd.m_sFileName,
+                    nOCRResolution = cini.GetInt("Query", "RasterizationResolution", 300),
                     jobIniFile = cini,
                     mw = fd.m_MacrosWrapper
                 };
                 ocr.saPassword.UnionWithCheckNull(cini.GetStringList("Query", "SrcPwd"));
+
+                ocr.OCRLanguages = new HashSet<OCRLanguage>();
+
+                // The languages are stored as integers and cast to OCRLanguage. If the list is
+                // missing, the set stays empty.
+                var langs = cini.GetIntList("Query", "OCRLanguages");
+                if (langs != null)
+                    langs.ForEach((lang) => { ocr.OCRLanguages.Add((OCRLanguage)lang); });
 
                 // OCR always writes PDF with every page. The page range is applied later by the
                 // edit step.
@@ -591,11 +600,20 @@ namespace TaskLauncher
                         ss = new CDOCXSaveSettings();
                         break;
                     case FileType.Gif:
-                        ss = new CGIFSaveSettings();
+                        ss = new CGIFSaveSettings() {
+                            nColors = cini.GetInt("Query", "Gif.Colors", 256),
+                            bInterlace = cini.GetBool("Query", "Gif.Interlace", false),
+                            bCreateGlobalPalette = cini.GetBool("Query", "Gif.CreateGlobalPalette", true),
+                            bNearbyFramesInterpolation = cini.GetBool("Query", "Gif.NearbyFramesInterpolation", false)
+                        };
                         break;
                     case FileType.Jpeg:
                         ss = new CJPEGSaveSettings() {
                             nResolution = cini.GetInt("Query", "RasterizationResolution", 300),
+                            nPixelType = (EPixelType)cini.GetInt("Query", "Jpeg.PixelType", (int)EPixelType.PT_RGB_24),
+                            nJPGQuality = cini.GetInt("Query", "Jpeg.Quality", 85),
+                            nHorResolution = cini.GetInt("Query", "Jpeg.HorResolution", -1),
+                            nVerResolution = cini.GetInt("Query", "Jpeg.VerResolution", -1),
                         };
                         break;
                     case FileType.Pdf:
@@ -610,6 +628,7 @@ namespace TaskLauncher
                         break;
                     case FileType.Png:
                         ss = new CPNGSaveSettings() {
+                            nPixelType = (EPixelType)cini.GetInt("Query", "PixelType", (int)EPixelType.PT_RGB_24),
                             nResolution = cini.GetInt("Query", "RasterizationResolution", 300)
                         };
                         break;
@@ -621,7 +640,10 @@ namespace TaskLauncher
                         break;
                     case FileType.Tiff:
                         ss = new CTIFFSaveSettings() {
-                            nResolution = cini.GetInt("Query", "RasterizationResolution", 300)
+                            nPixelType = (EPixelType)cini.GetInt("Query", "PixelType", (int)EPixelType.PT_RGB_24),
+                            nTIFFCompression = (TiffCompression)cini.GetInt("Query", "Compression", (int)TiffCompression.cmprsPackbits),
+                            nResolution = cini.GetInt("Query", "RasterizationResolution", 300),
+                            bDithering = cini.GetBool("Query", "Dithering", true)
                         };
                         break;
                     case FileType.Xps:
@@ -632,6 +654,9 @@ namespace TaskLauncher
                     default:
                         return ERetcode.rc_FileFormatNotSupported;
                 }
+                // Metadata is shared by every step through the wrapper, so intermediate files
+                // carry it as well.
+                ss.metadataList = mw.Cfw.metadataList;
 
                 EMultipageMode mptype;
                 // When the section exists, only the codec flagged for edit operations applies the
@@ -670,6 +695,7 @@ namespace TaskLauncher
                         // it defaults to "Combine." plus the destination extension, for example
                         // "Combine.pdf".
                         cde.mw.outFileNameTemplate = cini.GetString("Query", "CombineFile", "Combine." + mw.fileInfo.GetFileExtensionByType(dstf));
+                        (ss as CMultipageSaveSettings).insertTo = cini.GetInt("Query", "InsertTo", -1);
                     }
                 }
                 cde.SaveSettings = ss;
@@ -1420,7 +1446,7 @@ namespace TaskLauncher
         }
 
         internal List<Codec> codecs = new List<Codec>();
-        private List<FileMetadataBase> metadataList;
+        internal List<FileMetadataBase> metadataList;
 
         /// <summary>
         /// Maps a source and destination pair to the helpers the user prefers, in order. The map is

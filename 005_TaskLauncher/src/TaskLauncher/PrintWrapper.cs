@@ -512,6 +512,13 @@ namespace TaskLauncher {
                         continue;
                     }
                 }
+                if(ini.GetBool("Query", "PrintAsImage", false)) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintAsImage, fileType)) {
+                        postponned.Add(hid);
+                        log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintAsImage\n", hid, suffix));
+                        continue;
+                    }
+                }
                 if(ini.GetInt("Query", "PaperSizeID", -1) != -1) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintPaperSizeID, fileType)) {
                         postponned.Add(hid);
@@ -537,6 +544,14 @@ namespace TaskLauncher {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintInGrayscale, fileType)) {
                         postponned.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintInGrayscale\n", hid, suffix));
+                        continue;
+                    }
+                }
+                TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage", "");
+                if(pc.enabled) {
+                    if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintPagesCollage, fileType)) {
+                        postponned.Add(hid);
+                        log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PagesCollage\n", hid, suffix));
                         continue;
                     }
                 }
@@ -749,14 +764,22 @@ namespace TaskLauncher {
                 nPaperSizeID = ini.GetInt("Query", "PaperSizeID", -1),
                 nSourceTrayID = ini.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.PageSizeBased),
                 nResolutionID = ini.GetInt("Query", "ResolutionID", -1), 
+                nAutoRotate = (ITaskProc.EAutoRotation)ini.GetInt("Query", "AutoRotate", (int)ITaskProc.EAutoRotation.FitPageDimensions),
+                nHorAlign = (ITaskProc.EHAlign)ini.GetInt("Query", "HorAlign", (int)ITaskProc.EHAlign.Center),
+                nVerAlign = (ITaskProc.EVAlign)ini.GetInt("Query", "VerAlign", (int)ITaskProc.EVAlign.Center),
                 nScaleMode = (ITaskProc.EScaleMode)ini.GetInt("Query", "ScaleMode", (int)ITaskProc.EScaleMode.AsIs),
+                nHorOffset = ini.GetInt("Query", "HorOffset", 0),
+                nVerOffset = ini.GetInt("Query", "VerOffset", 0),
                 bPrintCutMarks = ini.GetBool("Query", "PrintCutMarks", false),
+                bOverprint = ini.GetBool("Query", "Overprint", false),
             };
             {
                 TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage", "");
                 if(pc.enabled) {
                     ps.PagesCollage.nHorPagesOnTheSheet = pc.horPagesOnTheSheet;
                     ps.PagesCollage.nVerPagesOnTheSheet = pc.verPagesOnTheSheet;
+                    ps.PagesCollage.horSpace = pc.horSpace;
+                    ps.PagesCollage.verSpace = pc.verSpace;
                     ps.PagesCollage.bDrawFrameRect = pc.drawFrameRect;
                     ps.PagesCollage.sbFrameRectBrush = new System.Drawing.SolidBrush(Func.ToSystemDrawingColor(pc.frameRectColor));
                     // The collage has its own watermark, copied only when it is enabled.

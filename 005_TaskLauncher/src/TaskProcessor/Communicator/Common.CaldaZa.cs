@@ -11,9 +11,8 @@ namespace TaskLauncher
     {
         /// <summary>
         /// Copies the settings into the print engine's watermark object. The engine receives only
-        /// the font family, size and color, the position and the template: weight, italic,
-        /// underline, the enabled flag, rotation, offsets and the hard-margins flag have no place
-        /// in it.
+        /// the font family, size and color: weight, italic, underline and the enabled flag are not
+        /// passed.
         /// </summary>
         public static void To_CPrintTextWatermark(this Tp_PrintTextWatermark self, CaldaZa.ITaskProc.CPrintTextWatermark to)
         {
@@ -26,8 +25,12 @@ namespace TaskLauncher
             // Right/Bottom.
             to.nHorPosition = (CaldaZa.ITaskProc.EHAlign)((int)self.horPos + 1);
             to.nVertPosition = (CaldaZa.ITaskProc.EVAlign)((int)self.verPos + 1);
+            to.nRotAngle = self.rotationAngle;
+            to.nHorOffset = self.horOffset;
+            to.nVerOffset = self.verOffset;
 
             to.sTemplate = self.template;
+            to.bIgnoreHardMarginsOnPage = self.ignoreHardMarginsOnPage;
         }
     }
 }
