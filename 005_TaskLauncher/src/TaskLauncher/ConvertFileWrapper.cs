@@ -866,12 +866,10 @@ namespace TaskLauncher
                     case FileType.Rtf:
                         break;
                     case FileType.Pdf:
-                        AddCodec(clist, EHelperID.PatagamesPdfium, FileType.Pdf, FileType.Pdf);
-                        break;
                     case FileType.Jpeg:
                     case FileType.Png:
                     case FileType.Tiff:
-                        AddCodec(clist, EHelperID.GPHelper, dst, dst);
+                        AddCodec(clist, EHelperID.ABCPDF, dst, dst);
                         break;
                 }
                 if (!clist.IsNullOrEmpty()) {
@@ -885,14 +883,7 @@ namespace TaskLauncher
             if (ini.GetInt("Query", "MultipageType", (int)EMultipageMode.Split) == (int)(EMultipageMode)MultipageType.Append) {
                 if (dst == FileType.Pdf || dst == FileType.Tiff) {
                     var clist = new List<Codec>();
-                    switch (dst) {
-                        case FileType.Pdf:
-                            AddCodec(clist, EHelperID.PatagamesPdfium, FileType.Pdf, FileType.Pdf);
-                            break;
-                        case FileType.Tiff:
-                            AddCodec(clist, EHelperID.GPHelper, FileType.Tiff, FileType.Tiff);
-                            break;
-                    }
+                    AddCodec(clist, EHelperID.ABCPDF, dst, dst);
                     if(!clist.IsNullOrEmpty())
                         chainList.ForEach((lst) => { lst.Add(clist); });
                 }

@@ -84,8 +84,6 @@ namespace TaskLauncher
                 ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
                 ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, ini.GetBool(Tags.Command, Tags.printCoverPage, false));
                 ini.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
-                if (ini.EntryExists(Tags.Command, Tags.sourceTray))
-                    ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter));
                 SetPrintQuery(ini);
 
                 string printResult = "";
@@ -111,12 +109,14 @@ namespace TaskLauncher
         }
 
         /// <summary>
-        /// The app's print settings (its WorkerCfg, written into the command's section) and then the
-        /// file's own settings ([params], from FileEntry_SeparateSettings and the cover page) go to
-        /// [Query] under the names PrintWrapper reads.
+        /// The command's tray, the app's print settings (its WorkerCfg, written into the command's
+        /// section) and then the file's own settings ([params], from FileEntry_SeparateSettings and
+        /// the cover page) go to [Query] under the names PrintWrapper reads.
         /// </summary>
         static void SetPrintQuery(IniFile ini)
         {
+            if (ini.EntryExists(Tags.Command, Tags.sourceTray))
+                ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter));
             string[,] names = {
                 { Tags.Command, "PrinterName", Common.en_PrinterName }, { Tags.Command, "PrinterDevMoDe", Common.en_PrinterRawDevmode },
                 { Tags.Command, "Copies", "Copies" }, { Tags.Command, "Collate", "Collate" }, { Tags.Command, "Duplex", "DuplexMode" },
@@ -375,8 +375,8 @@ namespace TaskLauncher
                 log.AppendTPLog(rc);
                 res.SetInt("Extractor", NCMD_GET_PAGE_COUNT, de.nPages);
                 if (colour) {
-                    res.SetInt("Extractor", "__colorpagecount__", de.nColorPages);
-                    res.SetInt("Extractor", "__bwpagecount__", de.nGrayPages);
+                    res.SetInt("Extractor", "colorpagecount", de.nColorPages);
+                    res.SetInt("Extractor", "bwpagecount", de.nGrayPages);
                 }
                 return rc;
             }

@@ -159,11 +159,15 @@ namespace TaskLauncher
                     files.Add(new Archive.Entry { path = outPath, archive = filepath, size = e.size, lastModifiedTime = e.lastModifiedTime });
                 }
             }
-            else if (attachments && FilesInfo.CanHasAttachments(ft)) {
-                var de = new Extract_DataExchange { sFile = filepath, sOutFolder = outFolder };
+            else if (attachments && TaskProcSettings.TryGetExtractHelper(ft, out EHelperID helper)) {
+                // The helper of the file's type; all files when no include mask is given; the
+                // extracted files keep their own names.
+                var de = new Extract_DataExchange { sFile = filepath, sOutFolder = outFolder, helperID = helper };
                 de.saPassword.UnionWithCheckNull(srcPwd);
-                de.saAttachmentFilesIncludeMasks.UnionWithCheckNull(includeMasks);
+                de.saAttachmentFilesIncludeMasks.UnionWithCheckNull(includeMasks.IsNullOrEmpty() ? new List<string> { "*" } : includeMasks);
                 de.saAttachmentFilesExcludeMasks.UnionWithCheckNull(excludeMasks);
+                de.mw.srcFilepath = filepath;
+                de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}";
                 log.ClearTPLog();
                 rc = (ERetcode)tpImpl.ExtractEmbeddedFiles(ref de);
                 log.AppendTPLog(rc);

@@ -95,7 +95,8 @@ namespace TaskLauncher
 
         /// <summary>
         /// The reply is the result INI the verb wrote, or a [Result] with the return code only; error
-        /// details go with it as a UTF-16 blob.
+        /// details go with it as a UTF-16 blob, where DataTransfer reads them (section and key from
+        /// the same string holder).
         /// </summary>
         static string BuildReply(ERetcode rc, string result, string errorDetails)
         {
@@ -103,16 +104,17 @@ namespace TaskLauncher
             if (result.IsNullOrEmpty() || !reply.LoadFromString(result))
                 reply.SetInt(Common.sn_Result, Common.en_Retcode, (int)rc);
             if (!errorDetails.IsNullOrEmpty())
-                reply.SetBlob(Common.sn_Result, "ErrorDetails", Encoding.Unicode.GetBytes(errorDetails));
+                reply.SetBlob(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(84728), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(90512), Encoding.Unicode.GetBytes(errorDetails));
             return reply.ToString();
         }
 
-        static readonly string[] settingsSections = { "setting", "loading", Common.sn_General, Common.sn_LoadingSettings, "ConvertSettings" };
+        static readonly string[] settingsSections = { "setting", "loading", TaskProcessor.Communicator.Tags.GLOBAL_SETTINGS, "CAD", TaskProcessor.Communicator.__Res.GetString("TaskInvoker_Settings_Section") };
 
         /// <summary>
         /// Takes the query to the call its [Query] Verb names, or the app's info, format or print
         /// command (MainWindow.Commands.cs). A message without either is taken as settings when it holds
-        /// a settings section; anything else is an unknown command.
+        /// a settings section or nothing (the app's loading message when it enables no helper);
+        /// anything else is an unknown command.
         /// </summary>
         ERetcode Dispatch(IniFile ini, string query, ref string result, ref string errorDetails)
         {
@@ -135,8 +137,9 @@ namespace TaskLauncher
             con.Print(verb.IsNullOrEmpty() ? "Settings\n" : verb + ": " + ini.GetString(Common.sn_Query, Common.en_Filepath, "") + "\n");
             switch (verb) {
                 case "":
-                    if (!settingsSections.Any(ini.SectionExists)) {
-                        errorDetails += "No [Query] Verb in a query of sections " + string.Join(", ", ini.EnumSections() ?? new List<string>());
+                    var sections = ini.EnumSections() ?? new List<string>();
+                    if (sections.Count > 0 && !settingsSections.Any(ini.SectionExists)) {
+                        errorDetails += "No [Query] Verb in a query of sections " + string.Join(", ", sections);
                         return ERetcode.rc_UndefinedAction;
                     }
                     return ApplySettings(ini, ref result, ref errorDetails);

@@ -69,6 +69,8 @@ namespace TaskLauncher
         internal string tempFolderPath = Path.GetTempPath();
         internal FilesInfo fileInfo = new FilesInfo();
         int timeoutMs = Common.defaultTimeout;
+        /// <summary>CaldaZa's ABCpdf helper is on unless the app's list of enabled helpers leaves it out.</summary>
+        bool useABC = true;
 
         ConvertFileWrapper cfw;
         PrintWrapper pw;
@@ -99,8 +101,10 @@ namespace TaskLauncher
         }
 
         /// <summary>
-        /// (Re)starts CaldaZa with the current temp folder and timeout; its own log goes beside the
-        /// temp files. The wrappers ask CaldaZa about its helpers, so they are made anew.
+        /// (Re)starts CaldaZa with the current temp folder, timeout and ABCpdf switch; its own log
+        /// goes beside the temp files. Its loading settings start from the task process's defaults
+        /// and are kept over a restart. The wrappers ask CaldaZa about its helpers, so they are made
+        /// anew.
         /// </summary>
         void InitTaskProc()
         {
@@ -108,15 +112,15 @@ namespace TaskLauncher
             log.tpLogFilepath = LongPath.Combine(tempFolderPath, "TaskProc.log");
             var gs = new CGlobalSettings {
                 Callback = OnTaskProcCallback,
+                m_bUseABC = useABC,
                 m_sLogFilePath = log.tpLogFilepath,
                 m_sTempFolderPath = tempFolderPath,
                 nTimeoutInMilliseconds = timeoutMs,
             };
-            var loadingSettings = tpImpl?.LoadingSettings;
+            var loadingSettings = tpImpl?.LoadingSettings ?? TaskProcSettings.Defaults();
             tpImpl = new CaldaZa.CTaskProc();
             tpImpl.Init(gs);
-            if (loadingSettings != null)
-                tpImpl.LoadingSettings = loadingSettings;
+            tpImpl.LoadingSettings = loadingSettings;
             cfw = null;
             pw = null;
         }
@@ -129,9 +133,9 @@ namespace TaskLauncher
 
         /// <summary>
         /// A message without a verb carries settings: the app's start-up [setting] (temp folder,
-        /// job log, verbosity, timeout) and [loading] (the enabled helpers), and the task process's
-        /// own [General] DisabledHelpers, [LoadingSettings] (CaldaZa's loading options by key) and
-        /// [ConvertSettings] (the user's helper order per conversion).
+        /// job log, verbosity, timeout) with its [GLOBAL_SETTINGS], and its loading message:
+        /// [loading] (the enabled helpers; ABCpdf among them turns CaldaZa's ABCpdf helper on) with
+        /// the format options of its converter (TaskProcSettings.MapAppSettings).
         /// </summary>
         ERetcode ApplySettings(IniFile ini, ref string result, ref string errorDetails)
         {
@@ -151,20 +155,17 @@ namespace TaskLauncher
                     restart = true;
                 }
             }
-            if (ini.SectionExists(Common.sn_General))
-                log.VerbosityLevel = ini.GetEnum(Common.sn_General, Common.en_LogVerbosity, log.VerbosityLevel);
             var enabled = ini.GetEnumList<HelperId>("loading", "enabledHelpers");
-            if (enabled != null)
+            if (enabled != null) {
                 SetDisabledHelpers(GetAllHelperIds().Where(x => !enabled.Contains((HelperId)x)));
-            var disabled = ini.GetEnumList<HelperId>(Common.sn_General, Common.en_DisabledHelpers);
-            if (disabled != null)
-                SetDisabledHelpers(disabled.Select(x => (EHelperID)x));
+                if (enabled.Contains(HelperId.ABCPDF) != useABC) {
+                    useABC = !useABC;
+                    restart = true;
+                }
+            }
             if (restart)
                 InitTaskProc();
-            if (ini.SectionExists(Common.sn_LoadingSettings))
-                LoadLoadingSettings(ini);
-            if (ini.SectionExists("ConvertSettings"))
-                Cfw.SetConvertSettings(ini, ref result, ref errorDetails);
+            TaskProcSettings.MapAppSettings(ini, tpImpl.LoadingSettings);
             return ERetcode.rc_Ok;
         }
 
@@ -182,27 +183,6 @@ namespace TaskLauncher
             // The wrappers keep the helper lists they were made with.
             cfw = null;
             pw = null;
-        }
-
-        /// <summary>
-        /// Each entry of [LoadingSettings] becomes the CaldaZa loading option of that key, as a
-        /// Boolean, Integer or Decimal where the text reads as one, else as the text.
-        /// </summary>
-        void LoadLoadingSettings(IniFile ini)
-        {
-            var ls = tpImpl.LoadingSettings ?? new CLoadingSettings();
-            foreach (string key in ini.EnumNames(Common.sn_LoadingSettings) ?? new List<string>()) {
-                string text = ini.GetString(Common.sn_LoadingSettings, key, "");
-                object value = text;
-                if (bool.TryParse(text, out bool b))
-                    value = b;
-                else if (int.TryParse(text, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, out int i))
-                    value = i;
-                else if (decimal.TryParse(text, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, out decimal d))
-                    value = d;
-                ls.SetValue(key, value);
-            }
-            tpImpl.LoadingSettings = ls;
         }
     }
 }

@@ -25,7 +25,11 @@ namespace TaskLauncher
             Set(ini, names);
         }
 
-        /// <summary>Each entry given as { section, name, [Query] name } that holds a value goes to [Query] under the last name.</summary>
+        /// <summary>
+        /// Each entry given as { section, name, [Query] name } that holds a value goes to [Query] under
+        /// the last name. A page range equal to the app's "all pages" value (a hidden string, compared
+        /// through the same holder) becomes "all".
+        /// </summary>
         public static void Set(IniFile ini, string[,] names)
         {
             for (int i = 0; i < names.GetLength(0); i++) {
@@ -36,6 +40,8 @@ namespace TaskLauncher
                 else if (value != null && !"".Equals(value))
                     ini.SetValue(Common.sn_Query, names[i, 2], value);
             }
+            if (ini.GetString(Common.sn_Query, Common.en_PageRange, "") == TaskProcessor.Communicator.__Res.GetString("FileFilter_RangeAll"))
+                ini.SetString(Common.sn_Query, Common.en_PageRange, "all");
         }
     }
 }

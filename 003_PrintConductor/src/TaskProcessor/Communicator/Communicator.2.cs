@@ -561,8 +561,8 @@ namespace TaskProcessor.Communicator
                 this.log?.Ok("Econverted, ");
 
                 // continue, read COLOR & GRAYSCALE:BW page file count
-                colorPagesCount = ini.GetInt("Extractor", "__colorpagecount__", 0, nullDefault: 0);
-                bwPagesCount = ini.GetInt("Extractor", "__bwpagecount__", 0, nullDefault: 0);
+                colorPagesCount = ini.GetInt("Extractor", "colorpagecount", 0, nullDefault: 0);
+                bwPagesCount = ini.GetInt("Extractor", "bwpagecount", 0, nullDefault: 0);
                 pagesCount = ini.GetInt("Extractor", NCMD_GET_PAGE_COUNT, 0, nullDefault: 0);
             }
             else
