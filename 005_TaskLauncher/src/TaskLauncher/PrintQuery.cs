@@ -40,7 +40,7 @@ namespace TaskLauncher
                 else if (value != null && !"".Equals(value))
                     ini.SetValue(Common.sn_Query, names[i, 2], value);
             }
-            if (ini.GetString(Common.sn_Query, Common.en_PageRange, "") == TaskProcessor.Communicator.__Res.GetString("FileFilter_RangeAll"))
+            if (ini.GetString(Common.sn_Query, Common.en_PageRange, "") == TaskProcSettings.Res("FileFilter_RangeAll"))
                 ini.SetString(Common.sn_Query, Common.en_PageRange, "all");
         }
     }

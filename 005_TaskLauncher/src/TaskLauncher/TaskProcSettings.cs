@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Drawing;
+using System.Reflection;
 using System.Drawing.Printing;
 
 using Utils;
@@ -15,6 +16,19 @@ namespace TaskLauncher
     /// </summary>
     public static class TaskProcSettings
     {
+        static readonly MethodInfo resGetString = typeof(IniFile).Assembly.GetType("TaskProcessor.Communicator.__Res")
+            .GetMethod("GetString", BindingFlags.NonPublic | BindingFlags.Static);
+
+        /// <summary>
+        /// A string of the app's __Res holder (internal to FCUtils), reached by reflection: Mono
+        /// checks an assembly's friends by reading all its attributes, which fails on FCUtils' WPF
+        /// ThemeInfo, so this code and its tests run there too.
+        /// </summary>
+        internal static string Res(string name)
+        {
+            return (string)resGetString.Invoke(null, new object[] { name });
+        }
+
         /// <summary>
         /// The defaults the helpers read (margins in 1/100 inch, page sizes in inches): text pages
         /// A4 with 10-point Courier New, HTML and mail pages A4, CAD by the default layout, ZPL
@@ -67,11 +81,11 @@ namespace TaskLauncher
         /// </summary>
         public static void MapAppSettings(IniFile ini, CLoadingSettings ls)
         {
-            string s = __Res.GetString("TaskInvoker_Settings_Section");
+            string s = Res("TaskInvoker_Settings_Section");
             if (ini.SectionExists(s)) {
-                string worksheet = ini.GetString(s, __Res.GetString("TaskInvoker_cad_worksheetName"), "");
+                string worksheet = ini.GetString(s, Res("TaskInvoker_cad_worksheetName"), "");
                 // The app's own default name is a hidden string: it keeps the default layout.
-                if (!worksheet.IsNullOrEmpty() && worksheet != __Res.GetString("TaskInvoker_cad_worksheetName_Default"))
+                if (!worksheet.IsNullOrEmpty() && worksheet != Res("TaskInvoker_cad_worksheetName_Default"))
                     ls.SetValue("CAD.WorksheetName", worksheet);
                 SetBool(ini, s, "TaskInvoker_cad_splitWorksheets", ls, "CAD.SplitWorksheets");
                 SetBool(ini, s, "TaskInvoker_cad_skipModelView", ls, "CAD.SkipModelView");
@@ -80,33 +94,33 @@ namespace TaskLauncher
                 SetInt(ini, s, "TaskInvoker_Filter_Unicode", ls, "TEXT.CodePage");
                 SetInt(ini, s, "TaskInvoker_zpl_DPmm", ls, "ZPL.dpmm");
                 SetInt(ini, s, "TaskInvoker_zpl_ProxyPort", ls, "ZPL.ProxyPort");
-                if (ini.EntryExists(s, __Res.GetString("TaskInvoker_zpl_ProxyHost")))
-                    ls.SetValue("ZPL.ProxyHost", ini.GetString(s, __Res.GetString("TaskInvoker_zpl_ProxyHost"), ""));
-                if (ini.EntryExists(s, __Res.GetString("TaskInvoker_Filter_LineSpacing")))
-                    ls.SetValue("TEXT.LineSpacing", ini.GetFloat(s, __Res.GetString("TaskInvoker_Filter_LineSpacing"), 0.15M));
-                if (ini.EntryExists(s, __Res.GetString("TaskInvoker_zpl_PaperWidth")))
-                    ls.SetValue("ZPL.Width", ini.GetFloat(s, __Res.GetString("TaskInvoker_zpl_PaperWidth"), 4M) * 25.4M);
-                if (ini.EntryExists(s, __Res.GetString("TaskInvoker_zpl_PaperHeight")))
-                    ls.SetValue("ZPL.Height", ini.GetFloat(s, __Res.GetString("TaskInvoker_zpl_PaperHeight"), 6M) * 25.4M);
-                if (ini.GetBool(s, __Res.GetString("TaskInvoker_DOC_PrintMarkups"), false))
-                    ls.SetValue("DOC.MarkupMode", (EDOCMarkupMode)ini.GetInt(s, __Res.GetString("TaskInvoker_DOC_PrintMarkupsMode"), (int)EDOCMarkupMode.AsIs));
+                if (ini.EntryExists(s, Res("TaskInvoker_zpl_ProxyHost")))
+                    ls.SetValue("ZPL.ProxyHost", ini.GetString(s, Res("TaskInvoker_zpl_ProxyHost"), ""));
+                if (ini.EntryExists(s, Res("TaskInvoker_Filter_LineSpacing")))
+                    ls.SetValue("TEXT.LineSpacing", ini.GetFloat(s, Res("TaskInvoker_Filter_LineSpacing"), 0.15M));
+                if (ini.EntryExists(s, Res("TaskInvoker_zpl_PaperWidth")))
+                    ls.SetValue("ZPL.Width", ini.GetFloat(s, Res("TaskInvoker_zpl_PaperWidth"), 4M) * 25.4M);
+                if (ini.EntryExists(s, Res("TaskInvoker_zpl_PaperHeight")))
+                    ls.SetValue("ZPL.Height", ini.GetFloat(s, Res("TaskInvoker_zpl_PaperHeight"), 6M) * 25.4M);
+                if (ini.GetBool(s, Res("TaskInvoker_DOC_PrintMarkups"), false))
+                    ls.SetValue("DOC.MarkupMode", (EDOCMarkupMode)ini.GetInt(s, Res("TaskInvoker_DOC_PrintMarkupsMode"), (int)EDOCMarkupMode.AsIs));
                 SetMargins(ini, s, "TaskInvoker_Filter_Margins", ls, "TEXT.PageMargins");
                 SetMargins(ini, s, "TaskInvoker_Filter_HtmlMargins", ls, "HTML.PageMargins");
                 SetMargins(ini, s, "TaskInvoker_cad_PageMargins", ls, "CAD.PageMargins");
-                Paper.PD pd = Paper.PD.FromIni(ini, s, __Res.GetString("TaskInvoker_pdf_FromHtmlPageSize"), "Default");
+                Paper.PD pd = Paper.PD.FromIni(ini, s, Res("TaskInvoker_pdf_FromHtmlPageSize"), "Default");
                 if (pd.inchX > 0 && pd.inchY > 0)
                     ls.SetValue("PDF.FromHtmlPageSize", new CPageSize { width = pd.inchX, height = pd.inchY });
-                pd = Paper.PD.FromIni(ini, s, __Res.GetString("TaskInvoker_pdf_FromMailPageSize"), "Default");
+                pd = Paper.PD.FromIni(ini, s, Res("TaskInvoker_pdf_FromMailPageSize"), "Default");
                 if (pd.inchX > 0 && pd.inchY > 0)
                     ls.SetValue("PDF.FromMailPageSize", new CPageSize { width = pd.inchX, height = pd.inchY });
-                pd = Paper.PD.FromIni(ini, s, __Res.GetString("TaskInvoker_Filter_PaperSize"), "Default");
+                pd = Paper.PD.FromIni(ini, s, Res("TaskInvoker_Filter_PaperSize"), "Default");
                 if (pd.inchX > 0 && pd.inchY > 0)
                     ls.SetValue("TEXT.PaperSize", new PaperSize(pd.name, (int)(pd.inchX * 100), (int)(pd.inchY * 100)));
-                pd = Paper.PD.FromIni(ini, s, __Res.GetString("TaskInvoker_cad_paperSizeLimit"), "Default");
+                pd = Paper.PD.FromIni(ini, s, Res("TaskInvoker_cad_paperSizeLimit"), "Default");
                 if (pd.inchX > 0 && pd.inchY > 0)
                     ls.SetValue("CAD.PaperSizeLimit", new PaperSize(pd.name, (int)(pd.inchX * 100), (int)(pd.inchY * 100)));
-                if (ini.EntryExists(s, __Res.GetString("TaskInvoker_Filter_Font") + "Font")) {
-                    Tp_Font font = Tp_Font.FromIni(ini, s, __Res.GetString("TaskInvoker_Filter_Font"));
+                if (ini.EntryExists(s, Res("TaskInvoker_Filter_Font") + "Font")) {
+                    Tp_Font font = Tp_Font.FromIni(ini, s, Res("TaskInvoker_Filter_Font"));
                     ls.SetValue("TEXT.LogFont", new CLogFont { sFaceName = font.family, nWeight = font.weight, nFlags = font.italic ? 64 : 0 });
                     ls.SetValue("TEXT.FontSize", font.size);
                     ls.SetValue("TEXT.Color", Color.FromArgb((int)font.color));
@@ -121,21 +135,21 @@ namespace TaskLauncher
 
         static void SetBool(IniFile ini, string section, string key, CLoadingSettings ls, string lsKey)
         {
-            if (ini.EntryExists(section, __Res.GetString(key)))
-                ls.SetValue(lsKey, ini.GetBool(section, __Res.GetString(key), false));
+            if (ini.EntryExists(section, Res(key)))
+                ls.SetValue(lsKey, ini.GetBool(section, Res(key), false));
         }
 
         static void SetInt(IniFile ini, string section, string key, CLoadingSettings ls, string lsKey)
         {
-            if (ini.EntryExists(section, __Res.GetString(key)))
-                ls.SetValue(lsKey, ini.GetInt(section, __Res.GetString(key), 0));
+            if (ini.EntryExists(section, Res(key)))
+                ls.SetValue(lsKey, ini.GetInt(section, Res(key), 0));
         }
 
         static void SetMargins(IniFile ini, string section, string key, CLoadingSettings ls, string lsKey)
         {
-            if (!ini.EntryExists(section, __Res.GetString(key) + "Margins"))
+            if (!ini.EntryExists(section, Res(key) + "Margins"))
                 return;
-            Tp_Margins m = Tp_Margins.FromIni(ini, section, __Res.GetString(key), 0, 0, 0, 0);
+            Tp_Margins m = Tp_Margins.FromIni(ini, section, Res(key), 0, 0, 0, 0);
             ls.SetValue(lsKey, new CPageMargins(MmToHundredths(m.left), MmToHundredths(m.top), MmToHundredths(m.right), MmToHundredths(m.bottom)));
         }
 
