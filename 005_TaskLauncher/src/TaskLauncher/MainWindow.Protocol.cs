@@ -78,7 +78,9 @@ namespace TaskLauncher
             log.OpenJobLog();
             try {
                 var ini = new IniFile();
-                rc = ini.LoadFromString(query) ? Dispatch(ini, query, ref result, ref errorDetails) : ERetcode.rc_BadData;
+                // An empty INI (the app's loading message with no helper enabled) loads as nothing.
+                bool empty = query.Trim('\uFEFF', '\0', ' ', '\r', '\n').Length == 0;
+                rc = ini.LoadFromString(query) || empty ? Dispatch(ini, query, ref result, ref errorDetails) : ERetcode.rc_BadData;
             }
             catch (Exception ex) {
                 errorDetails += ex.ToString();
