@@ -37,6 +37,14 @@ namespace PrintConductor
         {
             get { return (this.ItemType == ListItemType.Pause); }
         }
+        /// <summary>
+        /// A file row a run has printed. A run also marks the pause rows it passes Completed, but
+        /// they print nothing.
+        /// </summary>
+        internal bool IsPrinted
+        {
+            get { return status == Status.Completed && !IsPause; }
+        }
         internal bool separateSettingsChanged;
         /// <summary>
         /// The file was made for this session only (a dropped mail attachment) and is deleted

@@ -37,19 +37,28 @@ namespace PrintConductor
             customText = null;
         }
 
-        public IniFile ToIniFile(string section)
+        public IniFile ToIniFile(string section, int setCopies = 0)
         {
             IniFile ini = new IniFile();
-            AddToIniFile(section, ini);
+            AddToIniFile(section, ini, setCopies);
             return ini;
         }
         /// <summary>
-        /// Enums are stored as their integer values, so renumbering an enum changes what saved
-        /// files mean.
+        /// The copies of this file in each set of a run that repeats the list setCopies times
+        /// (collated by set). copies is seeded from the run's count, so a file whose copies still
+        /// equal it stands once in each set; other copies are its own and go into every set.
         /// </summary>
-        public void AddToIniFile(string section, IniFile ini)
+        internal int CopiesPerSet(int setCopies)
         {
-            ini.SetInt(section, "Copies", copies);
+            return copies == setCopies ? 1 : copies;
+        }
+        /// <summary>
+        /// Enums are stored as their integer values, so renumbering an enum changes what saved
+        /// files mean. In a run collated by set (setCopies > 0) Copies is the copies per set.
+        /// </summary>
+        public void AddToIniFile(string section, IniFile ini, int setCopies = 0)
+        {
+            ini.SetInt(section, "Copies", setCopies > 0 ? CopiesPerSet(setCopies) : copies);
             ini.SetInt(section, "DuplexMode", (int)duplexMode);
             ini.SetInt(section, "PageOrientation", (int)pageOrientation);
             ini.SetString(section, "PageRange", pageRange);

@@ -122,6 +122,9 @@ namespace PrintConductor
 
             _window.reportServer                = GetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, Constants.DefaultHTTPServer);
 
+            // Whether a run starts with the print estimation report; no control sets it, only the INI.
+            _window.l6feFsWHA0                  = GetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, false);
+
             var v                 = GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask);
 
             if (!v.IsNullOrEmpty())
@@ -221,6 +224,7 @@ namespace PrintConductor
             SetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, (int)_window.log.VerbosityLevel);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, _app.language);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, _window.reportServer);
+            SetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, _window.l6feFsWHA0);
 
             _window.printProcessor.SaveAdditionalSettings(this);
 
@@ -247,7 +251,9 @@ namespace PrintConductor
         {
             Clear();
 
-            SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, _app.language);
+            // At install no settings were loaded yet, so the language is the installing user's
+            // (as in GetInstallTimeDefaultIni).
+            SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, _app.language ?? InstallationHelper.CurrentCultureName());
             SetBool(PrintCommon.Constants.Sections.General, Constants.RanFirstTime, true);
 
             return SaveToFile(FilePath);

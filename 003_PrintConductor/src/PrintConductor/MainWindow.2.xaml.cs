@@ -637,6 +637,23 @@ namespace PrintConductor
             }
         }
 
+        /// <summary>
+        /// "Remove printed", the end of a run and the start-up take the printed rows off the list.
+        /// </summary>
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemovePrintedItemsFromLst()
+        {
+            files.Where(x => x.IsPrinted).ToList().ForEach(RemoveFileEntry);
+            FileList.Items.Refresh();
+            this.NotifyAllPropertiesChanged();
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void RemovePrinted_Click(object sender, RoutedEventArgs e)
+        {
+            RemovePrintedItemsFromLst();
+        }
+
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void DeleteTemporaryFiles()
         {

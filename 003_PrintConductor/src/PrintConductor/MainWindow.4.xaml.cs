@@ -470,7 +470,8 @@ namespace PrintConductor
 			if (PcStatus != GlobalStatus.Idle)
 				PcStatus = GlobalStatus.Idle;
 
-			NotifyAllPropertiesChanged();
+			// RemoveFinishedFiles: the restored list keeps its rows' statuses.
+			RemovePrintedItemsFromLst();
 
 			UpdateCaptionResources();
 			LoadSettings2();
@@ -484,8 +485,9 @@ namespace PrintConductor
 
 			foreach (var arg in app.args)
 			{
-				// Arguments starting with '-' are options. Only existing files are queued.
-				if (arg[0] == '-')
+				// Arguments starting with '-' are options, and an empty argument names no file.
+				// Only existing files are queued.
+				if (arg.Length == 0 || arg[0] == '-')
 					continue;
 
 				if (!Func.FileExists(arg))
@@ -594,7 +596,8 @@ namespace PrintConductor
 
 		void MainWindow_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			if (MfYe9YxuoY && !files.IsEmpty())
+			// A close finished by the timer after a run (status Terminating) was asked already.
+			if (MfYe9YxuoY && !files.IsEmpty() && PcStatus != GlobalStatus.Terminating)
 			{
 				var suppressFutureMsg = false;
 

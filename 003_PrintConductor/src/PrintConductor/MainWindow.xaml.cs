@@ -99,7 +99,7 @@ namespace PrintConductor
         private bool tRVeJqDgff;                // first file of a run: ignore the eml lock
         private List<string> KbIeaBHh2l = new List<string>();
         private string htyeErY3Sa;              // configuration chosen in BuildConfsLst
-        private bool l6feFsWHA0;                // show the estimation before a run
+        internal bool l6feFsWHA0;               // show the estimation before a run (IniSettings: [Interface] ShowPrintEstimationDialog)
         private bool k0desoNTw8 = true;         // show the statistics after a good run
         private bool Msne3EeFo6;
         internal bool checkForNewVersions, SkipMissingFiles, SkipPasswordProtectedFiles;

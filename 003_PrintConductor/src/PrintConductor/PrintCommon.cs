@@ -16,6 +16,7 @@ namespace PrintCommon
             public const string Printer                 = "Printer";
             public const string Actions                 = "Actions";
             public const string HttpHeaders             = "HttpHeaders";
+            public const string Interface               = "Interface";
         }
 
         // [General]
@@ -45,6 +46,9 @@ namespace PrintCommon
         public const string NewestPrinter               = "NewestPrinter";
         public const string DefaultPrinter              = "DefaultPrinter";
         public const string DefaultPrinterConfigOverride = "DefaultPrinterConfigOverride";
+
+        // [Interface]
+        public const string ShowPrintEstimationDialog   = "ShowPrintEstimationDialog";
 
         // Defaults. Error and event reports go to this machine unless the INI names another server.
         public const string DefaultHTTPServer           = "localhost";

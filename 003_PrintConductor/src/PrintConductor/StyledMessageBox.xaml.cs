@@ -65,6 +65,10 @@ namespace PrintConductor
                 ClientGrid.RowDefinitions[2].Height = new GridLength(0);
                 ClientGrid.RowDefinitions[3].Height = new GridLength(0);
             }
+            // Show sets the checkbox's text and state after InitializeComponent, when the
+            // bindings have already read them, so they are read again here.
+            OptionalCheckBox_cbx.GetBindingExpression(ContentControl.ContentProperty)?.UpdateTarget();
+            OptionalCheckBox_cbx.GetBindingExpression(System.Windows.Controls.Primitives.ToggleButton.IsCheckedProperty)?.UpdateTarget();
 
             // The width is fixed only after sizing to content, so the text box takes the grid
             // width minus its 20 left and 20 right margins.

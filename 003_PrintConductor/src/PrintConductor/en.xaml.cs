@@ -250,6 +250,10 @@ namespace PrintConductor
         }
         else ResetFileStatuses();
       }
+      // The loop below skips completed rows so that a resumed run goes on where it stopped; a
+      // fresh start prints every row again.
+      else if(PcStatus == GlobalStatus.Idle)
+        ResetFileStatuses();
 
       if(l6feFsWHA0)
       {
@@ -273,6 +277,9 @@ namespace PrintConductor
       try
       {
 
+      // Collated by set, the run's copies are whole sets: a row's own copies count per set
+      // (FileEntry_SeparateSettings.CopiesPerSet); 0 when the run is not repeated by set.
+      int setCopies = printProcessor.settings.collationMode == CollationMode.BySetOfDocuments && printProcessor.settings.copyCount > 1 ? printProcessor.settings.copyCount : 0;
       if(printProcessor.settings.singleJob)
       {
         // The single job takes the run's attachments, collation, copies and cover-page mode from
@@ -287,7 +294,7 @@ namespace PrintConductor
 
       void PrintAndCount(FileEntry fecs)
       {
-        ERetcode rc = PrintFl(fecs, printedFiles, printErrors, coverPage, sp_job);
+        ERetcode rc = PrintFl(fecs, printedFiles, printErrors, coverPage, sp_job, setCopies);
         if(rc == ERetcode.rc_Ok) bprnCnt++;
         else if(rc != ERetcode.rc_Cancel) cnt_failed++;
       }
@@ -369,6 +376,9 @@ namespace PrintConductor
         for(int i1 = 0; i1 < copies_tmp; i1++)
         {
           PrintItems();
+          // Stop (or closing) ends the run, not only the current pass.
+          if(IsCancelling())
+            break;
           if(i1 != (copies_tmp - 1))
             ResetFileStatuses();
         }
@@ -428,7 +438,7 @@ namespace PrintConductor
         do_next = (!dlgr.HasValue) ? false : dlgr.Value;
       }
 
-      if(do_next && removePrintedItemsFromTheList) RemoveEmptyEntries();
+      if(do_next && removePrintedItemsFromTheList) RemovePrintedItemsFromLst();
 
       }
       finally
@@ -482,7 +492,7 @@ namespace PrintConductor
       }
     }
 
-    private ERetcode PrintFl(FileEntry fecs, List<Tuple<string, FileType, int>> printedFiles, List<Tuple<string, ERetcode>> printErrors, string coverPage, SinglePrintJob sp_job)
+    private ERetcode PrintFl(FileEntry fecs, List<Tuple<string, FileType, int>> printedFiles, List<Tuple<string, ERetcode>> printErrors, string coverPage, SinglePrintJob sp_job, int setCopies)
     {
       // Starts as a print error so that an exception part way through leaves the item marked
       // failed.
@@ -506,13 +516,13 @@ namespace PrintConductor
           {
             if(sp_job != null)
             {
-              fecs.rc = sp_job.AddFile(fecs.Fullpath, fecs.Archive, coverPage, fecs.separateSettings?.ToIniFile(SinglePrintJob.MAIL_INFO_SECTION));
+              fecs.rc = sp_job.AddFile(fecs.Fullpath, fecs.Archive, coverPage, fecs.separateSettings?.ToIniFile(SinglePrintJob.MAIL_INFO_SECTION, setCopies));
             }
             else
             {
               IniFile ini_sett = new IniFile();
               if(fecs.HasSeparateSettings)
-                fecs.separateSettings.AddToIniFile("params", ini_sett);
+                fecs.separateSettings.AddToIniFile("params", ini_sett, setCopies);
               
               if(printProcessor.PrintCoverPage && !string.IsNullOrEmpty(coverPage))
                 ini_sett.SetBlob("params", "prn_cover_page", coverPage.ToUtf16ByteArray());
