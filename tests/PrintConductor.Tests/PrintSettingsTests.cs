@@ -1,5 +1,7 @@
+using System.Linq;
 using TaskProcessor.Communicator;
 using Utils;
+using Utils.Controls;
 using Xunit;
 
 namespace PrintConductor.Tests
@@ -38,6 +40,28 @@ namespace PrintConductor.Tests
       Assert.Equal(1, read.CoverSheetCopies);
       Assert.Equal(7, read.trays["A4"]);
       Assert.Equal(8, read.trays["Letter"]);
+    }
+
+    [Fact]
+    public void AnEditOfThePrintSettingsTakesEffect()
+    {
+      var ini = new IniFile();
+      new WorkerCfg(new Printer()) { copyCount = 2, singleJob = true, PrinterName = "PDF" }.Save(ini, "Printer", false);
+
+      // Edit settings: the rows show the saved values; OK writes the rows back as the settings.
+      var rows = new PropertyItemList();
+      new WorkerCfg(new Printer()).FillPropertyList(rows, in ini, "Printer");
+      var copies = rows.OfType<UpDownItem>().Single(i => i.Name == "Copies");
+      Assert.Equal(2, copies.Value);
+      copies.Value = 5;
+      var result = new IniFile();
+      rows.ForEach(i => i.SaveToIni(result));
+
+      var read = new WorkerCfg(new Printer());
+      read.Load(IniFile.FromString(result.ToString()), "Printer");
+      Assert.Equal(5, read.copyCount);
+      Assert.True(read.singleJob);
+      Assert.Equal("PDF", read.PrinterName);
     }
   }
 }

@@ -261,7 +261,11 @@ namespace PrintConductor
             Dictionary<int, string> papers = new Dictionary<int, string>();
             Dictionary<int, string> trays = new Dictionary<int, string>();
 
-            public void Refresh()
+            /// <summary>
+            /// printerName is the printer the engine prints to; passed in, as the settings dialog
+            /// refreshes off the UI thread, where the main window can't be read.
+            /// </summary>
+            public void Refresh(string printerName)
             {
                 var p = new Dictionary<int, string>();
                 var t = new Dictionary<int, string>
@@ -270,10 +274,9 @@ namespace PrintConductor
                     { (int)Utils.SourceTrayId.PageSizeBased, Utils.Localization.T._("By page size") },
                     { (int)Utils.SourceTrayId.AsInDocument, Utils.Localization.T._("As in document") },
                 };
-                var mw = Application.Current.MainWindow as MainWindow;
                 var ps = new System.Drawing.Printing.PrinterSettings();
-                if (mw != null && !string.IsNullOrEmpty(mw.printProcessor.settings.PrinterName))
-                    ps.PrinterName = mw.printProcessor.settings.PrinterName;
+                if (!string.IsNullOrEmpty(printerName))
+                    ps.PrinterName = printerName;
                 if (ps.IsValid)
                 {
                     foreach (System.Drawing.Printing.PaperSize paper in ps.PaperSizes)

@@ -35,6 +35,8 @@ namespace PrintConductor
 			try
 			{
 				Pg_pg.ShowSearchPanel = false;
+				// The trays and paper sizes of the printer the engine prints to.
+				window.app.printerInfo.Refresh(window.printProcessor.settings.PrinterName);
 				// The -3 passed here and the -2 and -1 given to the list boxes are handed to
 				// ToTupleList and AddListBox as they stand.
 				List<Tuple<string, int>> traysList = Tp_DataStructExtender.ToTupleList(window.app.printerInfo.GetTrayListWithNames(), -3);

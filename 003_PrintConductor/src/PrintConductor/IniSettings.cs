@@ -272,7 +272,7 @@ namespace PrintConductor
             // communication
             list.AddSeparator(PrintCommon.Constants.Sections.Communicator);
             _window.printProcessor.CreateUIFromIniAdditional(list, in from);
-            _window.printProcessor.settings.FillPropertyList(list, in from);
+            _window.printProcessor.settings.FillPropertyList(list, in from, PrintCommon.Constants.Sections.Printer);
 
             // system
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, _("Show system (Windows debugger outputs) in the log"), from.GetBool(PrintCommon.Constants.Sections.General, PrintCommon.Constants.System, false));

@@ -7,6 +7,7 @@ using System.Windows.Controls;
 using Utils;
 using Utils.Localization;
 using Utils.Styles;
+using TaskTags = TaskProcessor.Communicator.Tags;
 namespace PrintConductor
 {
 	public partial class SettingsDialog : Window, INotifyPropertyChanged
@@ -565,7 +566,7 @@ namespace PrintConductor
 		/// </summary>
 		private void OnWorker_DoWork(object sender, System.ComponentModel.DoWorkEventArgs e)
 		{
-			_mainWin.app.printerInfo.Refresh();
+			_mainWin.app.printerInfo.Refresh(_mainWin.printProcessor.settings.PrinterName);
 			_mainWin.settings.Reload();
 			_settings = _mainWin.settings.Clone(null);
 			_install = _mainWin.settings.GetInstallTimeDefaultIni(_mainWin);
@@ -617,26 +618,37 @@ namespace PrintConductor
 				Properties.Settings.Default.SettingsDialogTabIndex = Tab_cnt.SelectedIndex;
 		}
 
+		// The Common tab reads and writes the entries the settings are loaded from: copies,
+		// collation and the first page's tray are the print settings (WorkerCfg, printer section),
+		// the page range is the engine's (TaskInvoker, communicator section), the cover and report
+		// page options are the printer's additional settings.
+		const string Printer = PrintCommon.Constants.Sections.Printer;
+		const string Communicator = PrintCommon.Constants.Sections.Communicator;
+		const string Additional = TaskTags.ADDITIONAL_SETTINGS;
+		const string FirstPageTray = "1頁目の用紙トレイ";
+		static readonly string PageRangeKey = TaskProcessor.Communicator.__Res.GetString("CommunicatorSrvr_Task_PageRange");
+		static readonly string AllPages = TaskProcessor.Communicator.__Res.GetString("FileFilter_RangeAll");
+
 		/// <summary>
 		/// Reads the Common tab from _settings. The report page checkbox is always shown checked
 		/// and cannot be changed, whatever the INI holds.
 		/// </summary>
 		private void import_common()
 		{
-			update_paper_source_list(PaperSource_cbx, PaperSource_txt, _settings.GetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSourceTrayId", -2, 0), true);
-			var PageRange = _settings.GetString("$ZATECORD$_Settings", "$ZATECORD$_PageRange", "$ZATECORD$_AllPages", 0);
-			AllPages_rbt.IsChecked = PageRange == "$ZATECORD$_AllPages";
+			update_paper_source_list(PaperSource_cbx, PaperSource_txt, _settings.GetInt(Printer, FirstPageTray, -2, 0), true);
+			var PageRange = _settings.GetString(Communicator, PageRangeKey, AllPages, 0);
+			AllPages_rbt.IsChecked = PageRange == AllPages;
 			PageRange_rbt.IsChecked = !AllPages_rbt.IsChecked;
 			// The edit box stays empty for the all-pages marker, so it never shows that marker as
 			// a range.
-			PageRange_edt.Text = PageRange == "$ZATECORD$_AllPages" ? "" : PageRange;
-			Copies_spn.Value = _settings.GetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_Copies", 1, 0);
-			set_collation_cbx_value(Collation_cbx, (Utils.CollationMode)_settings.GetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_Collation", 1, 0));
-			PrintCoverPage_cbx.IsChecked = _settings.GetBool("$ZATECORD$_Common", "$ZATECORD$_PrintCoverPage", false, 0);
+			PageRange_edt.Text = PageRange == AllPages ? "" : PageRange;
+			Copies_spn.Value = _settings.GetInt(Printer, "Copies", 1, 0);
+			set_collation_cbx_value(Collation_cbx, (Utils.CollationMode)_settings.GetInt(Printer, "Collate", 1, 0));
+			PrintCoverPage_cbx.IsChecked = _settings.GetBool(Additional, TaskTags.printCoverPage, false, 0);
 			PrintReportPage_cbx.IsChecked = true;
 			PrintReportPage_cbx.IsEnabled = false;
 			PrintReportPage_cbx.Content = T.@_("$ZATECORD$_PrintReportPageCaption", "");
-			update_cover_page_name_list(CoverPageName_cbx, _settings.GetString("$ZATECORD$_Common", "$ZATECORD$_CoverPageName", "$ZATECORD$_Default", 0));
+			update_cover_page_name_list(CoverPageName_cbx, _settings.GetString(Additional, TaskTags.coverPageTemplate, TaskTags.defaultCoverPageTemplate, 0));
 		}
 
 		/// <summary>
@@ -645,22 +657,22 @@ namespace PrintConductor
 		/// </summary>
 		private void export_common(IniFile to)
 		{
-			to.SetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_PaperSourceTrayId",
+			to.SetInt(Printer, FirstPageTray,
 				(int)((PaperSource_cbx.SelectedItem as ComboBoxItem)?.Tag ?? Utils.SourceTrayId.PageSizeBased), 0, null);
 			// An unset radio state counts as all pages. A range made only of whitespace is also
 			// stored as all pages, so an empty range is never saved.
 			if (AllPages_rbt.IsChecked ?? true)
-				to.SetString("$ZATECORD$_Settings", "$ZATECORD$_PageRange", "$ZATECORD$_AllPages", 0);
+				to.SetString(Communicator, PageRangeKey, AllPages, 0);
 			else
-				to.SetString("$ZATECORD$_Settings", "$ZATECORD$_PageRange", PageRange_edt.Text.Trim().IsEmpty() ? "$ZATECORD$_AllPages" : PageRange_edt.Text.Trim(), 0);
-			to.SetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_Copies", (int)Copies_spn.Value, 0, null);
-			to.SetInt("$ZATECORD$_GeneralSettings", "$ZATECORD$_Collation",
+				to.SetString(Communicator, PageRangeKey, PageRange_edt.Text.Trim().IsEmpty() ? AllPages : PageRange_edt.Text.Trim(), 0);
+			to.SetInt(Printer, "Copies", (int)Copies_spn.Value, 0, null);
+			to.SetInt(Printer, "Collate",
 				(int)((Collation_cbx.SelectedItem as ComboBoxItem)?.Tag ?? Utils.CollationMode.ByDocuments), 0, null);
-			to.SetBool("$ZATECORD$_Common", "$ZATECORD$_PrintCoverPage", PrintCoverPage_cbx.IsChecked ?? false, 0);
+			to.SetBool(Additional, TaskTags.printCoverPage, PrintCoverPage_cbx.IsChecked ?? false, 0);
 			// The report page option is always stored as true. The checkbox is fixed as checked
 			// and disabled in import_common.
-			to.SetBool("$ZATECORD$_Common", "$ZATECORD$_PrintReportPage", true, 0);
-			to.SetString("$ZATECORD$_Common", "$ZATECORD$_CoverPageName", CoverPageName_cbx.Text, 0);
+			to.SetBool(Additional, TaskTags.printReportPage, true, 0);
+			to.SetString(Additional, TaskTags.coverPageTemplate, CoverPageName_cbx.Text, 0);
 		}
 
 		/// <summary>

@@ -392,59 +392,64 @@ namespace PrintConductor
 		}
 
 		/// <summary>
-		/// Every editor row reads its current value from the "印刷物の部数:" section of from and also
-		/// gets a default, so the editor can mark values that differ from it.
+		/// Every editor row reads its current value from the given section of from (the one Load and
+		/// Save use) and also gets a default, so the editor can mark values that differ from it.
 		/// </summary>
-		internal void FillPropertyList(PropertyItemList pl, in IniFile from)
+		internal void FillPropertyList(PropertyItemList pl, in IniFile from, string section)
 		{
-			pl.AddLongUpDown(null, "印刷物の部数:", "Copies", T._("Copies"), from.GetInt("印刷物の部数:", "Copies", 1), 1L, 1L, int.MaxValue, 1L, null);
-			pl.AddListBox(null, "印刷物の部数:", "Collate", T._("Collate"), from.GetInt("印刷物の部数:", "Collate", (int)CollationMode.ByDocuments), (int)CollationMode.ByDocuments, LocalizedEnums.NamesOf<CollationMode>(LocalizedEnums.GetNameOf_CollationMode));
-			pl.AddListBox(null, "印刷物の部数:", "Duplex", T._("用紙の両面へ印刷する"), from.GetInt("印刷物の部数:", "Duplex", (int)DuplexMode.AsInPrinter), (int)DuplexMode.AsInPrinter, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
-			pl.AddListBox(null, "印刷物の部数:", "ReversePrintOrderMode", T._("印刷順序の逆転"), from.GetInt("印刷物の部数:", "ReversePrintOrderMode", (int)ReversePrintOrderMode.Direct), (int)ReversePrintOrderMode.Direct, LocalizedEnums.NamesOf<ReversePrintOrderMode>(LocalizedEnums.GetNameOf_ReversePrintOrderMode));
+			pl.AddLongUpDown(null, section, "Copies", T._("Copies"), from.GetInt(section, "Copies", 1), 1L, 1L, int.MaxValue, 1L, null);
+			pl.AddListBox(null, section, "Collate", T._("Collate"), from.GetInt(section, "Collate", (int)CollationMode.ByDocuments), (int)CollationMode.ByDocuments, LocalizedEnums.NamesOf<CollationMode>(LocalizedEnums.GetNameOf_CollationMode));
+			pl.AddListBox(null, section, "Duplex", T._("用紙の両面へ印刷する"), from.GetInt(section, "Duplex", (int)DuplexMode.AsInPrinter), (int)DuplexMode.AsInPrinter, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+			pl.AddListBox(null, section, "ReversePrintOrderMode", T._("印刷順序の逆転"), from.GetInt(section, "ReversePrintOrderMode", (int)ReversePrintOrderMode.Direct), (int)ReversePrintOrderMode.Direct, LocalizedEnums.NamesOf<ReversePrintOrderMode>(LocalizedEnums.GetNameOf_ReversePrintOrderMode));
 
 			// Built from the same table as the paper size checks, so the list shows the current
 			// printer's sizes plus the generic choices.
 			List<Tuple<string, int>> idOfNames_PaperSizeIdOrPaperKind = Tp_DataStructExtender.ToTupleList(NameOf_PaperSizeIdOrPaperKind(), null);
-			pl.AddListBox(null, "印刷物の部数:", "PaperSizeId", T._("用紙: サイズ"), from.GetInt("印刷物の部数:", "PaperSizeId", (int)PaperSizeId.AsInPrinter), (int)PaperSizeId.AsInPrinter, idOfNames_PaperSizeIdOrPaperKind);
-			pl.AddListBox(null, "印刷物の部数:", "PageOrientation", T._("用紙: 向き"), from.GetInt("印刷物の部数:", "PageOrientation", (int)PageOrientation.AsInDocument), (int)PageOrientation.AsInDocument, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
-			pl.AddEnum(null, "印刷物の部数:", "PageRangeSelection", T._("印刷対象ページ"), (PageRangeSelection)from.GetInt("印刷物の部数:", "PageRangeSelection", (int)PageRangeSelection.All), PageRangeSelection.All);
+			pl.AddListBox(null, section, "PaperSizeId", T._("用紙: サイズ"), from.GetInt(section, "PaperSizeId", (int)PaperSizeId.AsInPrinter), (int)PaperSizeId.AsInPrinter, idOfNames_PaperSizeIdOrPaperKind);
+			pl.AddListBox(null, section, "PageOrientation", T._("用紙: 向き"), from.GetInt(section, "PageOrientation", (int)PageOrientation.AsInDocument), (int)PageOrientation.AsInDocument, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+			pl.AddEnum(null, section, "PageRangeSelection", T._("印刷対象ページ"), (PageRangeSelection)from.GetInt(section, "PageRangeSelection", (int)PageRangeSelection.All), PageRangeSelection.All);
 
-			pl.AddEnum(null, "印刷物の部数:", "AutoRotation", T._("自動回転スキャン"), (AutoRotation)from.GetInt("印刷物の部数:", "AutoRotation", (int)AutoRotation.Clockwise), AutoRotation.Clockwise);
-			pl.AddListBox(null, "印刷物の部数:", "PrinterColor", T._("印刷ステータスのカラー印刷"), from.GetInt("印刷物の部数:", "PrinterColor", (int)PrinterColorMode.AsInPrinter), (int)PrinterColorMode.AsInPrinter, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
-			pl.AddListBox(null, "印刷物の部数:", "PrinterResolution", T._("印刷ステータスの解像度"), from.GetInt("印刷物の部数:", "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode()), PrinterResolution.AsInPrinter.GetHashCode(), LocalizedEnums.NamesOf<PrinterResolution>(LocalizedEnums.GetNameOf_PrinterResolution));
-			pl.AddListBox(null, "印刷物の部数:", "ScaleMode", T._("拡大縮小"), from.GetInt("印刷物の部数:", "ScaleMode", 0), 0, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
-			pl.AddListBox(null, "印刷物の部数:", "CoverPageMode", T._("区切りページモード"), from.GetInt("印刷物の部数:", "CoverPageMode", (int)CoverPageMode.CoverForEachCopy), (int)CoverPageMode.CoverForEachCopy, LocalizedEnums.NamesOf<CoverPageMode>(LocalizedEnums.GetNameOf_CoverPageMode));
-			pl.AddBool(null, "印刷物の部数:", "ScaleToFitPage", T._("印刷時にページサイズに合わせて縮小"), from.GetBool("印刷物の部数:", "ScaleToFitPage", false));
-			pl.AddBool(null, "印刷物の部数:", "KeepSpecialLayoutOnScaling", T._("段組を保持したままページサイズに合わせて調整"), from.GetBool("印刷物の部数:", "KeepSpecialLayoutOnScaling", false));
-			pl.AddBool(null, "印刷物の部数:", "Watermark関連の重要注釈を出力に含める", T._("Watermark関連の注釈"), from.GetBool("印刷物の部数:", "Watermark関連の重要注釈を出力に含める", false));
-			pl.AddListBox(null, "印刷物の部数:", "水平位置", T._("ビューアーの水平位置"), from.GetInt("印刷物の部数:", "水平位置", 0), 0, LocalizedEnums.GetNamesOf_HorizontalPosition());
-			pl.AddListBox(null, "印刷物の部数:", "垂直位置", T._("ビューアーの垂直位置"), from.GetInt("印刷物の部数:", "垂直位置", 0), 0, LocalizedEnums.GetNamesOf_VerticalPosition());
-			pl.AddInt(null, "印刷物の部数:", "左余白値", T._("左余白値"), from.GetInt("印刷物の部数:", "左余白値", 0));
-			pl.AddInt(null, "印刷物の部数:", "上余白値", T._("上余白値"), from.GetInt("印刷物の部数:", "上余白値", 0));
-			pl.AddBool(null, "印刷物の部数:", "ジョブログに記録", T._("ジョブログに記録"), from.GetBool("印刷物の部数:", "ジョブログに記録", false));
-			pl.AddBool(null, "印刷物の部数:", "ジョブログに記録: 詳しく", T._("ジョブログに記録: 詳しく"), from.GetBool("印刷物の部数:", "ジョブログに記録: 詳しく", true));
+			pl.AddEnum(null, section, "AutoRotation", T._("自動回転スキャン"), (AutoRotation)from.GetInt(section, "AutoRotation", (int)AutoRotation.Clockwise), AutoRotation.Clockwise);
+			pl.AddListBox(null, section, "PrinterColor", T._("印刷ステータスのカラー印刷"), from.GetInt(section, "PrinterColor", (int)PrinterColorMode.AsInPrinter), (int)PrinterColorMode.AsInPrinter, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+			pl.AddListBox(null, section, "PrinterResolution", T._("印刷ステータスの解像度"), from.GetInt(section, "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode()), PrinterResolution.AsInPrinter.GetHashCode(), LocalizedEnums.NamesOf<PrinterResolution>(LocalizedEnums.GetNameOf_PrinterResolution));
+			pl.AddListBox(null, section, "ScaleMode", T._("拡大縮小"), from.GetInt(section, "ScaleMode", 0), 0, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
+			pl.AddListBox(null, section, "CoverPageMode", T._("区切りページモード"), from.GetInt(section, "CoverPageMode", (int)CoverPageMode.CoverForEachCopy), (int)CoverPageMode.CoverForEachCopy, LocalizedEnums.NamesOf<CoverPageMode>(LocalizedEnums.GetNameOf_CoverPageMode));
+			pl.AddBool(null, section, "ScaleToFitPage", T._("印刷時にページサイズに合わせて縮小"), from.GetBool(section, "ScaleToFitPage", false));
+			pl.AddBool(null, section, "KeepSpecialLayoutOnScaling", T._("段組を保持したままページサイズに合わせて調整"), from.GetBool(section, "KeepSpecialLayoutOnScaling", false));
+			pl.AddBool(null, section, "Watermark関連の重要注釈を出力に含める", T._("Watermark関連の注釈"), from.GetBool(section, "Watermark関連の重要注釈を出力に含める", false));
+			pl.AddListBox(null, section, "水平位置", T._("ビューアーの水平位置"), from.GetInt(section, "水平位置", 0), 0, LocalizedEnums.GetNamesOf_HorizontalPosition());
+			pl.AddListBox(null, section, "垂直位置", T._("ビューアーの垂直位置"), from.GetInt(section, "垂直位置", 0), 0, LocalizedEnums.GetNamesOf_VerticalPosition());
+			pl.AddInt(null, section, "左余白値", T._("左余白値"), from.GetInt(section, "左余白値", 0));
+			pl.AddInt(null, section, "上余白値", T._("上余白値"), from.GetInt(section, "上余白値", 0));
+			pl.AddBool(null, section, "ジョブログに記録", T._("ジョブログに記録"), from.GetBool(section, "ジョブログに記録", false));
+			pl.AddBool(null, section, "ジョブログに記録: 詳しく", T._("ジョブログに記録: 詳しく"), from.GetBool(section, "ジョブログに記録: 詳しく", true));
 
-			pl.AddListBox(null, "印刷物の部数:", "PrintAttachments", T._("印刷対象"), from.GetInt("印刷物の部数:", "PrintAttachments", 1), 1, LocalizedEnums.NamesOf<PrintAttachments>(LocalizedEnums.GetNameOf_PrintAttachments));
+			pl.AddListBox(null, section, "PrintAttachments", T._("印刷対象"), from.GetInt(section, "PrintAttachments", 1), 1, LocalizedEnums.NamesOf<PrintAttachments>(LocalizedEnums.GetNameOf_PrintAttachments));
 
 			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), null);
 			// The first page list is built with an argument taken from AsInDocument, so it can
 			// differ from the list for the other pages.
 			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind2 = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), (int)SourceTrayId.AsInDocument);
-			pl.AddListBox(null, "印刷物の部数:", "1頁目の用紙トレイ", T._("先頭ページの用紙トレイ"), from.GetInt("印刷物の部数:", "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased), (int)SourceTrayId.PageSizeBased, idOfNames_SourceTrayIdOrPaperSourceRawKind2);
-			pl.AddListBox(null, "印刷物の部数:", "2頁以降の用紙トレイ", T._("二ページ目以後の用紙トレイ"), from.GetInt("印刷物の部数:", "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
-			pl.AddListBox(null, "印刷物の部数:", "最終頁の用紙トレイ", T._("最終ページの用紙トレイ"), from.GetInt("印刷物の部数:", "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
-			pl.AddListBox(null, "印刷物の部数:", "バックカバーの用紙トレイ", T._("バックカバーの用紙トレイ"), from.GetInt("印刷物の部数:", "バックカバーの用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
-			pl.AddPaperSizePicker(null, "印刷物の部数:", mainSfx, T._("ユーザー定義の紙サイズ"), Paper.PD.FromIni(from, "印刷物の部数:", mainSfx, paramHvSfx), Measurement.Unit.Inch, true);
-			pl.AddBool(null, "印刷物の部数:", "PrintAreaMargins30InMM", T._("PrintAreaMargins30InMM"), from.GetBool("印刷物の部数:", "PrintAreaMargins30InMM", false));
-			pl.AddBool(null, "印刷物の部数:", nameof(autoRotation), T._("ユーザー定義の紙サイズ"), from.GetBool("印刷物の部数:", nameof(autoRotation), false));
-			pl.AddString(null, "印刷物の部数:", nameof(PrinterName), T._("プリント先のプリンター"), from.GetString("印刷物の部数:", nameof(PrinterName), ""));
+			pl.AddListBox(null, section, "1頁目の用紙トレイ", T._("先頭ページの用紙トレイ"), from.GetInt(section, "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased), (int)SourceTrayId.PageSizeBased, idOfNames_SourceTrayIdOrPaperSourceRawKind2);
+			pl.AddListBox(null, section, "2頁以降の用紙トレイ", T._("二ページ目以後の用紙トレイ"), from.GetInt(section, "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
+			pl.AddListBox(null, section, "最終頁の用紙トレイ", T._("最終ページの用紙トレイ"), from.GetInt(section, "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
+			pl.AddListBox(null, section, "バックカバーの用紙トレイ", T._("バックカバーの用紙トレイ"), from.GetInt(section, "バックカバーの用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
+			pl.AddPaperSizePicker(null, section, mainSfx, T._("ユーザー定義の紙サイズ"), Paper.PD.FromIni(from, section, mainSfx, paramHvSfx), Measurement.Unit.Inch, true);
+			pl.AddBool(null, section, "PrintAreaMargins30InMM", T._("PrintAreaMargins30InMM"), from.GetBool(section, "PrintAreaMargins30InMM", false));
+			pl.AddBool(null, section, nameof(autoRotation), T._("ユーザー定義の紙サイズ"), from.GetBool(section, nameof(autoRotation), false));
+			pl.AddString(null, section, nameof(PrinterName), T._("プリント先のプリンター"), from.GetString(section, nameof(PrinterName), ""));
+			pl.AddBool(null, section, "SingleJob", T._("SingleJob"), from.GetBool(section, "SingleJob", false));
+			pl.AddInt(null, section, "CoverSheetCopies", T._("CoverSheetCopies"), from.GetInt(section, "CoverSheetCopies", 0));
 			// The DEVMODE is binary and is shown masked and read-only; the row exists only if the
-			// entry is present.
-			if (from.EntryExists("印刷物の部数:", "PrinterDevMoDe", -1))
+			// entry is present, and it writes the entry back as it was read.
+			if (from.EntryExists(section, "PrinterDevMoDe", -1))
 			{
-				pl.AddString(null, "印刷物の部数:", "PrinterDevMoDe", T._("プリンターの初期化情報"), "|binary data|");
-                pl.Last().Enabled = false;
+				pl.Add(new ReadOnlyEntryItem { Section = section, Name = "PrinterDevMoDe", DisplayName = T._("プリンターの初期化情報"), Entry = from.GetEntry(section, "PrinterDevMoDe"), Text = "|binary data|", Enabled = false });
 			}
+			// The paper-to-tray table (Tray.N: paper name, tray id) has no editor; its entries are
+			// kept as they are.
+			foreach (string name in from.EnumNames(section, @"Tray.") ?? new List<string>())
+				pl.Add(new ReadOnlyEntryItem { Section = section, Name = name, Entry = from.GetEntry(section, name), Text = from.GetString(section, name, ""), Enabled = false });
 
 			PropertyItemList piPreferCmdHelper = new PropertyItemList();
 			foreach (KeyValuePair<FileType, List<HelperId>> item in printer.FileHelpers)
@@ -469,7 +474,7 @@ namespace PrintConductor
 					piPreferCmdHelper.AddEnum(null, "PreferredHelper", "ft" + item.Key.ToString(), item.Key.ToString().ToUpperInvariant(), candidates[0], item.Value[0], candidates /* an IEnumerable<HelperId> */);
 				}
 			// The sub-grid is summarised as "TYPE=Helper" pairs built from its own INI data.
-			pl.AddSubGrid(null, "印刷物の部数:", "PreferredHelper", T._("プリントのために使用するAドットNET関連ヘルパー：初期優先値"), piPreferCmdHelper, new IniFile(), iniData =>
+			pl.AddSubGrid(null, section, "PreferredHelper", T._("プリントのために使用するAドットNET関連ヘルパー：初期優先値"), piPreferCmdHelper, new IniFile(), iniData =>
             {
 				string v = "";
 				List<string> names = iniData.EnumNames("PreferredHelper", "ft");
