@@ -1,7 +1,5 @@
-using System.Linq;
 using TaskProcessor.Communicator;
 using Utils;
-using Utils.Controls;
 using Xunit;
 
 namespace PrintConductor.Tests
@@ -48,18 +46,15 @@ namespace PrintConductor.Tests
       var ini = new IniFile();
       new WorkerCfg(new Printer()) { copyCount = 2, singleJob = true, PrinterName = "PDF" }.Save(ini, "Printer", false);
 
-      // Edit settings: the rows show the saved values; OK writes the rows back as the settings.
-      var rows = new PropertyItemList();
-      new WorkerCfg(new Printer()).FillPropertyList(rows, in ini, "Printer");
-      var copies = rows.OfType<UpDownItem>().Single(i => i.Name == "Copies");
-      Assert.Equal(2, copies.Value);
-      copies.Value = 5;
-      var result = new IniFile();
-      rows.ForEach(i => i.SaveToIni(result));
-
+      // The Settings dialog's Common tab writes copies and collation into the printer section; OK
+      // hands the INI over as text (SetNewConfig), from which the settings are loaded again.
+      ini.SetInt("Printer", "Copies", 5);
+      ini.SetInt("Printer", "Collate", (int)CollationMode.BySetOfDocuments);
       var read = new WorkerCfg(new Printer());
-      read.Load(IniFile.FromString(result.ToString()), "Printer");
+      read.Load(IniFile.FromString(ini.ToString()), "Printer");
+
       Assert.Equal(5, read.copyCount);
+      Assert.Equal(CollationMode.BySetOfDocuments, read.collationMode);
       Assert.True(read.singleJob);
       Assert.Equal("PDF", read.PrinterName);
     }

@@ -37,14 +37,6 @@ namespace PrintConductor
         {
             get { return (this.ItemType == ListItemType.Pause); }
         }
-        /// <summary>
-        /// A file row a run has printed. A run also marks the pause rows it passes Completed, but
-        /// they print nothing.
-        /// </summary>
-        internal bool IsPrinted
-        {
-            get { return status == Status.Completed && !IsPause; }
-        }
         internal bool separateSettingsChanged;
         /// <summary>
         /// The file was made for this session only (a dropped mail attachment) and is deleted
@@ -617,5 +609,18 @@ namespace PrintConductor
             Error,
             Completed
         };
+    }
+
+    /// <summary>The print run's rule on a row's status.</summary>
+    static class RowStatus
+    {
+        /// <summary>
+        /// A file row a run has printed. A run also marks the pause rows it passes Completed, but
+        /// they print nothing.
+        /// </summary>
+        internal static bool IsPrinted(this FileEntry.Status status, FileEntry.ListItemType type)
+        {
+            return status == FileEntry.Status.Completed && type != FileEntry.ListItemType.Pause;
+        }
     }
 }

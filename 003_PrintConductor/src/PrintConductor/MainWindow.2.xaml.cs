@@ -643,7 +643,7 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void RemovePrintedItemsFromLst()
         {
-            files.Where(x => x.IsPrinted).ToList().ForEach(RemoveFileEntry);
+            files.Where(x => x.status.IsPrinted(x.ItemType)).ToList().ForEach(RemoveFileEntry);
             FileList.Items.Refresh();
             this.NotifyAllPropertiesChanged();
         }
