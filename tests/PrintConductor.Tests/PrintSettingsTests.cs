@@ -39,5 +39,24 @@ namespace PrintConductor.Tests
       Assert.Equal(7, read.trays["A4"]);
       Assert.Equal(8, read.trays["Letter"]);
     }
+
+    [Fact]
+    public void AnEditOfThePrintSettingsTakesEffect()
+    {
+      var ini = new IniFile();
+      new WorkerCfg(new Printer()) { copyCount = 2, singleJob = true, PrinterName = "PDF" }.Save(ini, "Printer", false);
+
+      // The Settings dialog's Common tab writes copies and collation into the printer section; OK
+      // hands the INI over as text (SetNewConfig), from which the settings are loaded again.
+      ini.SetInt("Printer", "Copies", 5);
+      ini.SetInt("Printer", "Collate", (int)CollationMode.BySetOfDocuments);
+      var read = new WorkerCfg(new Printer());
+      read.Load(IniFile.FromString(ini.ToString()), "Printer");
+
+      Assert.Equal(5, read.copyCount);
+      Assert.Equal(CollationMode.BySetOfDocuments, read.collationMode);
+      Assert.True(read.singleJob);
+      Assert.Equal("PDF", read.PrinterName);
+    }
   }
 }

@@ -610,4 +610,17 @@ namespace PrintConductor
             Completed
         };
     }
+
+    /// <summary>The print run's rule on a row's status.</summary>
+    static class RowStatus
+    {
+        /// <summary>
+        /// A file row a run has printed. A run also marks the pause rows it passes Completed, but
+        /// they print nothing.
+        /// </summary>
+        internal static bool IsPrinted(this FileEntry.Status status, FileEntry.ListItemType type)
+        {
+            return status == FileEntry.Status.Completed && type != FileEntry.ListItemType.Pause;
+        }
+    }
 }
