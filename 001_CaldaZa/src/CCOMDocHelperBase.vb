@@ -130,6 +130,36 @@ Friend MustInherit Class CCOMDocHelperBase
         Return ERetCode.rc_Ok
     End Function
 
+    ''' <summary>Counts the pages of the open document, in the helpers that count pages.</summary>
+    Protected Overridable Function CalculateTotalPagesQuantityInternal(ByRef doc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+        Return ERetCode.rc_UnsupportedFeature
+    End Function
+
+    ''' <summary>Prints the open document, in the helpers that print.</summary>
+    Protected Overridable Function PrintFileInternal(ByRef doc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
+        Return ERetCode.rc_UnsupportedFeature
+    End Function
+
+    ''' <summary>
+    ''' True when the helper overrides sName; an operation it doesn't offer is refused before the
+    ''' program starts.
+    ''' </summary>
+    Private Function Offers(ByVal sName As String) As Boolean
+        Return Me.GetType().GetMethod(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).DeclaringType IsNot GetType(CCOMDocHelperBase)
+    End Function
+
+    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        If Not Offers("CalculateTotalPagesQuantityInternal") Then Return ERetCode.rc_UnsupportedFeature
+        m_LoadingSettings = ls
+        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
+    End Function
+
+    Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
+        If Not Offers("PrintFileInternal") Then Return ERetCode.rc_UnsupportedFeature
+        m_LoadingSettings = ls
+        Return ProcessFile(dataExchange, AddressOf PrintFileInternal)
+    End Function
+
     ''' <summary>
     ''' Page and sheet counts of a document of nDocPages pages, by the range and the printer.
     ''' </summary>

@@ -15,11 +15,12 @@ Friend Class CCOMHelper
     End Sub
 
     ''' <summary>
-    ''' True only for a non-null COM object.
+    ''' True for a non-null COM object, and where the platform has no COM (not Windows) for any
+    ''' non-null object, such as the stand-in that CreateObject made.
     ''' </summary>
     Public Shared Function ValidateObject(x As Object) As Boolean
         If IsNothing(x) Then Return False
-        Return System.Runtime.InteropServices.Marshal.IsComObject(x)
+        Return System.Runtime.InteropServices.Marshal.IsComObject(x) OrElse Environment.OSVersion.Platform <> PlatformID.Win32NT
     End Function
 
     Public Delegate Function FileProcessingFunc(ByRef myDoc As Object, ByRef dataExchange As ITaskProc.CDataExchange) As ERetCode

@@ -29,7 +29,7 @@ Friend Class CExcelHelper
         Return nPages
     End Function
 
-    Private Function CalculateTotalPagesQuantityInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+    Protected Overrides Function CalculateTotalPagesQuantityInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Return SetPagesQuantity(dataExchange, CountPages(xlsDoc))
     End Function
 
@@ -47,21 +47,11 @@ Friend Class CExcelHelper
         xlsDoc.ExportAsFixedFormat(format, sOutFile)
     End Sub
 
-    Private Function PrintFileInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
+    Protected Overrides Function PrintFileInternal(ByRef xlsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
         Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
         xlsDoc.PrintOut(, , ps.nCopies, False, ps.sPrinterName, False, CBool(ps.nCollate))
         dataExchange.nPrintedPages = CountPages(xlsDoc) * ps.nCopies
         Return ERetCode.rc_Ok
-    End Function
-
-    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf PrintFileInternal)
     End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode

@@ -18,7 +18,7 @@ Friend Class CInventorViewHelper
         doc.Close(True)
     End Sub
 
-    Private Function PrintFileInternal(ByRef invDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
+    Protected Overrides Function PrintFileInternal(ByRef invDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
         Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
         Dim pm As Object = invDoc.PrintManager
         If Not String.IsNullOrEmpty(ps.sPrinterName) Then pm.Printer = ps.sPrinterName
@@ -28,11 +28,6 @@ Friend Class CInventorViewHelper
         pm.SubmitPrint()
         dataExchange.nPrintedPages = ps.nCopies
         Return ERetCode.rc_Ok
-    End Function
-
-    Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf PrintFileInternal)
     End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode

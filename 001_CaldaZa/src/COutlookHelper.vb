@@ -36,7 +36,7 @@ Friend Class COutlookHelper
         Return sDocFile
     End Function
 
-    Private Function CalculateTotalPagesQuantityInternal(ByRef mailDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+    Protected Overrides Function CalculateTotalPagesQuantityInternal(ByRef mailDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Dim docInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = SaveAsDOC(mailDoc, dataExchange.sFile), .sPageRange = dataExchange.sPageRange,
                                                                               .nDuplexMode = dataExchange.nDuplexMode, .sPrinterName = dataExchange.sPrinterName}
         Dim rc As ERetCode = m_WordHelper.CalculateTotalPagesQuantity(docInfo, m_LoadingSettings)
@@ -53,11 +53,6 @@ Friend Class COutlookHelper
             dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(fd))
         Next
         Return rc
-    End Function
-
-    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
     End Function
 
     Public Overrides Function ConvertFile(ByRef dataExchange As ITaskProc.Convert_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode

@@ -176,7 +176,7 @@ Partial Class CPowerPointHelper
       ' opens editable and titled, with no window.
       pptDoc = m_COMSrv.Presentations.Open(sFile, 0, 0, 0)
 
-      If Not System.Runtime.InteropServices.Marshal.IsComObject(pptDoc) Then Return ERetCode.rc_FileLoadingFailed
+      If Not CCOMHelper.ValidateObject(pptDoc) Then Return ERetCode.rc_FileLoadingFailed
     Catch ex As Exception
       CLogging.ErrorMsgToLog(m_sLogFilePath, "CPowerPointHelper::OpenFile('" & sFile & "') throws an exception: '" & ex.Message & "'")
       Return ERetCode.rc_FileLoadingFailed

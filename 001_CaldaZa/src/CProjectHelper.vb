@@ -30,7 +30,7 @@ Friend Class CProjectHelper
         m_COMSrv.FileCloseEx(Constants.projDoNotSave)
     End Sub
 
-    Private Function CalculateTotalPagesQuantityInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+    Protected Overrides Function CalculateTotalPagesQuantityInternal(ByRef mppDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Dim sPdfFile As String = CFileTools.CreateUnicueFileName(CFileTools.CombinePath(m_sHelperFolder, CFileTools.GetFileName(dataExchange.sFile) & ".pdf"), False)
         m_COMSrv.DocumentExport(sPdfFile, Constants.projPDF)
         Dim pdfInfo As New ITaskProc.GetInfo_DataExchange(dataExchange) With {.sFile = sPdfFile, .sPageRange = dataExchange.sPageRange,
@@ -54,11 +54,6 @@ Friend Class CProjectHelper
     Protected Overrides Sub ExportDoc(ByVal mppDoc As Object, ByVal format As Object, ByVal sOutFile As String)
         m_COMSrv.DocumentExport(sOutFile, format)
     End Sub
-
-    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
         Return FillConvertPrintInfo(appInfo, dataExchange, ITaskProc.EAppID.MsProject,

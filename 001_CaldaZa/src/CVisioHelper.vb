@@ -34,7 +34,7 @@ Friend Class CVisioHelper
         Return nPages
     End Function
 
-    Private Function CalculateTotalPagesQuantityInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
+    Protected Overrides Function CalculateTotalPagesQuantityInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.GetInfo_DataExchange) As ERetCode
         Return SetPagesQuantity(dataExchange, CountPages(vsDoc))
     End Function
 
@@ -52,7 +52,7 @@ Friend Class CVisioHelper
         vsDoc.ExportAsFixedFormat(format, sOutFile, Constants.visDocExIntentPrint, Constants.visPrintAll)
     End Sub
 
-    Private Function PrintFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
+    Protected Overrides Function PrintFileInternal(ByRef vsDoc As Object, ByRef dataExchange As ITaskProc.Print_DataExchange) As ERetCode
         Dim ps As ITaskProc.CPrintSettings = dataExchange.PrintSettings
         If Not String.IsNullOrEmpty(ps.sPrinterName) Then vsDoc.Printer = ps.sPrinterName
         For i As Integer = 1 To ps.nCopies
@@ -60,16 +60,6 @@ Friend Class CVisioHelper
         Next
         dataExchange.nPrintedPages = CountPages(vsDoc) * ps.nCopies
         Return ERetCode.rc_Ok
-    End Function
-
-    Public Overrides Function CalculateTotalPagesQuantity(ByRef dataExchange As ITaskProc.GetInfo_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf CalculateTotalPagesQuantityInternal)
-    End Function
-
-    Public Overrides Function PrintFile(ByRef dataExchange As ITaskProc.Print_DataExchange, ByVal ls As ITaskProc.CLoadingSettings) As ERetCode
-        m_LoadingSettings = ls
-        Return ProcessFile(dataExchange, AddressOf PrintFileInternal)
     End Function
 
     Public Overrides Function FillHelperInfo(ByVal appInfo As Utils.AppsInfo, ByVal dataExchange As ITaskProc.CHelperInfo) As ERetCode
