@@ -121,7 +121,8 @@ Friend Class COpenOfficeHelper
         End Select
     End Function
     Private Function ExportToRTF(ByVal ooDoc As Object, ByVal sOutFile As String) As ERetCode
-        Dim uri As New Uri(sOutFile)
+        ' The work paths are written with "\"; a file URI takes the platform's separator.
+        Dim uri As New Uri(sOutFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
         Try
             Dim args(1) As Object
             args(0) = MakePropertyValue("Overwrite", True, m_ServiceManager)
@@ -133,7 +134,7 @@ Friend Class COpenOfficeHelper
         Return ERetCode.rc_FileConvertingFailed
     End Function
     Private Function ExportToPDF(ByVal ooDoc As Object, ByVal sOutFile As String, ByVal sPDFExporter As String) As ERetCode
-        Dim uri As New Uri(sOutFile)
+        Dim uri As New Uri(sOutFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
         Try
             Dim args(1) As Object
             args(0) = MakePropertyValue("FilterName", sPDFExporter, m_ServiceManager)

@@ -258,13 +258,13 @@ namespace HostPrograms
             }
         }
 
-        // The paragraphs (w:p, a:p) of a part, each the text of its runs; a part without them gives its text nodes.
+        // The paragraphs (w:p, a:p, p) of a part, each the text of its runs (t) or its own text; a part without them gives its text nodes.
         private static List<string> Paragraphs(XDocument part)
         {
             var paras = part.Descendants().Where(d => d.Name.LocalName == "p").ToList();
             if (paras.Count == 0)
                 return part.Descendants().Where(d => !d.HasElements && d.Value.Trim().Length > 0).Select(d => d.Value.Trim()).ToList();
-            return paras.Select(p => string.Concat(p.Descendants().Where(t => t.Name.LocalName == "t").Select(t => t.Value))).ToList();
+            return paras.Select(p => p.Descendants().Any(t => t.Name.LocalName == "t") ? string.Concat(p.Descendants().Where(t => t.Name.LocalName == "t").Select(t => t.Value)) : p.Value).ToList();
         }
     }
 
