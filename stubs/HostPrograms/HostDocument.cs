@@ -186,7 +186,8 @@ namespace HostPrograms
                     return ReadPackage(path);
                 if (sig.StartsWith("%PDF"))
                     using (var pdf = UglyToad.PdfPig.PdfDocument.Open(path))
-                        return pdf.GetPages().Select(p => string.Join("\n", p.GetWords().Select(w => w.Text))).ToList();
+                        return pdf.GetPages().Select(p => string.Join("\n", p.GetWords().GroupBy(w => Math.Round(w.BoundingBox.Bottom)).OrderByDescending(g => g.Key)
+                            .Select(g => string.Join(" ", g.OrderBy(w => w.BoundingBox.Left).Select(w => w.Text))))).ToList();
             }
             catch (Exception ex) when (!(ex is COMException))
             {
