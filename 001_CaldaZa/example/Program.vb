@@ -53,6 +53,8 @@ Module Program
                     Dim sFormat As String = If(args.Length > 4, args(4), "pdf").ToUpperInvariant()
                     Dim ss As Object = Activator.CreateInstance(GetType(CSaveSettings).Assembly.GetType("CaldaZa.ITaskProc.C" & sFormat & "SaveSettings", True))
                     ss.sOutFolder = IO.Path.GetFullPath(sArg)
+                    ' Raster output at the task process's default resolution (RasterizationResolution).
+                    If ss.GetType().GetField("nResolution") IsNot Nothing Then ss.nResolution = 300
                     Dim de As New Convert_DataExchange With {.sFile = sFile, .helperID = helper, .SaveSettings = ss}
                     ' Output files are named after the source, as the task process's template gives.
                     de.mw.srcFilepath = sFile

@@ -2,8 +2,8 @@
 // CaldaZa's CABCHelper and CABCImageHelper call. PDF work is real and handed on: PDFsharp reads
 // (with password), counts, reorders, combines pages (a source page drawn into the current rectangle),
 // sets /Rotate, lists embedded files and saves with or without encryption; PdfPig extracts page text;
-// System.Drawing reads image frames. Rendering (GetData, Rendering.Save), HTML capture, XPS output and
-// PDF/A conformance are a renderer's work: the stand-in refuses them with NotSupportedException.
+// System.Drawing reads image frames; PDFium renders pages (XRendering: GetData, Rendering.Save).
+// HTML capture, XPS output and PDF/A conformance are refused with NotSupportedException.
 // XSettings.InstallLicense knows no valid key and always answers False.
 using System;
 using System.Collections.Generic;
@@ -89,12 +89,21 @@ namespace WebSupergoo.ABCpdf10
         public void SetCryptMethods(CryptMethodType method) { Method = method; }
     }
 
+    // Rendering of the current page through PDFium (stubs/PDFium): the page is drawn into the
+    // current Rect at DotsPerInchX / DotsPerInchY. Extensions pick the output: .png, .jpg, .bmp,
+    // .gif, .tif (SaveAppend adds a frame to an existing TIFF) and .emf. Mono's metafile player draws
+    // no bitmap records, so the EMF carries the rendered page as filled rectangles: each run of one
+    // colour in a row, grown over the rows that repeat it (colours reduced to 16 levels a channel;
+    // white is left out).
     public class XRendering
     {
         public enum Compression { None = 0, Deflate = 1, Lzw = 2, G4 = 3, Jpeg = 4 }
         public enum ColorSpaceType { Rgb = 0, Cmyk = 1, Gray = 2 }
 
-        public double DotsPerInch { get; set; } = 72;
+        private readonly Doc m_Doc;
+        internal XRendering(Doc doc) { m_Doc = doc; }
+
+        public double DotsPerInch { get => DotsPerInchX; set { DotsPerInchX = value; DotsPerInchY = value; } }
         public double DotsPerInchX { get; set; } = 72;
         public double DotsPerInchY { get; set; } = 72;
         public object ColorSpace { get; set; }
@@ -105,8 +114,163 @@ namespace WebSupergoo.ABCpdf10
         public bool AutoRotate { get; set; } = true;
         public Compression SaveCompression { get; set; }
 
-        public byte[] GetData(string type) => throw new NotSupportedException("Page rendering is not available in this ABCpdf stand-in.");
-        public void Save(string path) => throw new NotSupportedException("Page rendering is not available in this ABCpdf stand-in.");
+        private System.Drawing.Bitmap Render()
+        {
+            int flags = (DrawAnnotations ? PDFiumRender.Pdfium.Annotations : 0)
+                      | (ColorSpace != null && Convert.ToInt32(ColorSpace) == (int)ColorSpaceType.Gray ? PDFiumRender.Pdfium.Grayscale : 0);
+            var bmp = PDFiumRender.Pdfium.Render(m_Doc.Snapshot(), m_Doc.PageNumber - 1,
+                (int)Math.Round(m_Doc.Rect.Width * DotsPerInchX / 72), (int)Math.Round(m_Doc.Rect.Height * DotsPerInchY / 72), flags);
+            bmp.SetResolution((float)DotsPerInchX, (float)DotsPerInchY);
+            return bmp;
+        }
+
+        public byte[] GetData(string type)
+        {
+            using (var bmp = Render())
+            {
+                if (Ext(type) == ".emf") return Emf(bmp);
+                using (var ms = new MemoryStream())
+                {
+                    bmp.Save(ms, Format(type));
+                    return ms.ToArray();
+                }
+            }
+        }
+
+        public void Save(string path)
+        {
+            using (var bmp = Render())
+            {
+                var ext = Ext(path);
+                if (ext == ".emf") { File.WriteAllBytes(path, Emf(bmp)); return; }
+                if ((ext == ".tif" || ext == ".tiff") && SaveAppend && File.Exists(path))
+                {
+                    AppendTiff(path, bmp);
+                    return;
+                }
+                // Through a managed stream, which takes the host's path form (MONO_IOMAP) as well.
+                using (var fs = File.Create(path))
+                    bmp.Save(fs, Format(ext));
+            }
+        }
+
+        private static string Ext(string type) => (type.StartsWith(".") ? type : Path.GetExtension(type)).ToLowerInvariant();
+
+        private static System.Drawing.Imaging.ImageFormat Format(string type)
+        {
+            switch (Ext(type))
+            {
+                case ".png": return System.Drawing.Imaging.ImageFormat.Png;
+                case ".jpg": case ".jpeg": return System.Drawing.Imaging.ImageFormat.Jpeg;
+                case ".bmp": return System.Drawing.Imaging.ImageFormat.Bmp;
+                case ".gif": return System.Drawing.Imaging.ImageFormat.Gif;
+                case ".tif": case ".tiff": return System.Drawing.Imaging.ImageFormat.Tiff;
+                default: throw new NotSupportedException("No rendering to " + type + " in this ABCpdf stand-in.");
+            }
+        }
+
+        // Rewrites the TIFF with its frames and the new page as the last frame.
+        private static void AppendTiff(string path, System.Drawing.Bitmap page)
+        {
+            var frames = new List<System.Drawing.Bitmap>();
+            using (var old = System.Drawing.Image.FromStream(new MemoryStream(File.ReadAllBytes(path))))
+                for (int i = 0; i < old.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page); i++)
+                {
+                    old.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, i);
+                    frames.Add(new System.Drawing.Bitmap(old));
+                }
+            frames.Add(page);
+            var codec = System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders().First(c => c.FormatID == System.Drawing.Imaging.ImageFormat.Tiff.Guid);
+            var ep = new System.Drawing.Imaging.EncoderParameters(1);
+            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.MultiFrame);
+            var fs = File.Create(path);
+            frames[0].Save(fs, codec, ep);
+            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.FrameDimensionPage);
+            for (int i = 1; i < frames.Count; i++)
+                frames[0].SaveAdd(frames[i], ep);
+            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.Flush);
+            frames[0].SaveAdd(ep);
+            fs.Dispose();
+            for (int i = 0; i < frames.Count - 1; i++)
+                frames[i].Dispose();
+        }
+
+        // EMF: header, then per colour a solid brush, the null pen and one EMR_POLYPOLYGON16 of the
+        // colour's runs (4-point rectangles, device pixels), then EOF.
+        private static byte[] Emf(System.Drawing.Bitmap bmp)
+        {
+            int w = bmp.Width, h = bmp.Height;
+            var runs = new Dictionary<int, List<int[]>>();
+            // A run that repeats the one below it in the row above grows that rectangle.
+            var open = new Dictionary<(int, int, int), int[]>();
+            var bd = bmp.LockBits(new System.Drawing.Rectangle(0, 0, w, h), System.Drawing.Imaging.ImageLockMode.ReadOnly, System.Drawing.Imaging.PixelFormat.Format32bppArgb);
+            var row = new int[w];
+            for (int y = 0; y < h; y++)
+            {
+                System.Runtime.InteropServices.Marshal.Copy(bd.Scan0 + y * bd.Stride, row, 0, w);
+                var next = new Dictionary<(int, int, int), int[]>();
+                for (int x = 0; x < w;)
+                {
+                    int c = row[x] & 0xF0F0F0, x0 = x;
+                    while (x < w && (row[x] & 0xF0F0F0) == c) x++;
+                    if (c == 0xF0F0F0) continue;
+                    if (open.TryGetValue((x0, x, c), out var r)) r[3] = y + 1;
+                    else
+                    {
+                        if (!runs.TryGetValue(c, out var list)) runs[c] = list = new List<int[]>();
+                        list.Add(r = new[] { x0, y, x, y + 1 });
+                    }
+                    next[(x0, x, c)] = r;
+                }
+                open = next;
+            }
+            bmp.UnlockBits(bd);
+
+            var ms = new MemoryStream();
+            var bw = new BinaryWriter(ms);
+            int records = 0;
+            // EMR_HEADER: bounds and frame (0.01 mm), signature, version, size and record count
+            // (set at the end), handles, device size in pixels and millimetres.
+            double mmw = w * 25.4 / bmp.HorizontalResolution, mmh = h * 25.4 / bmp.VerticalResolution;
+            foreach (int v in new[] { 1, 88, 0, 0, w - 1, h - 1, 0, 0, (int)(mmw * 100), (int)(mmh * 100), 0x464D4520, 0x10000, 0, 0 })
+                bw.Write(v);
+            bw.Write((short)2); bw.Write((short)0);
+            foreach (int v in new[] { 0, 0, 0, w, h, (int)mmw, (int)mmh })
+                bw.Write(v);
+            records++;
+            // EMR_SELECTOBJECT of the stock NULL_PEN.
+            bw.Write(37); bw.Write(12); bw.Write(unchecked((int)0x80000008)); records++;
+            foreach (var kv in runs)
+            {
+                int c = kv.Key | (kv.Key >> 4);
+                // EMR_CREATEBRUSHINDIRECT into slot 1 (BS_SOLID, COLORREF 0x00BBGGRR), EMR_SELECTOBJECT.
+                bw.Write(39); bw.Write(24); bw.Write(1); bw.Write(0); bw.Write(((c & 0xFF) << 16) | (c & 0xFF00) | ((c >> 16) & 0xFF)); bw.Write(0);
+                bw.Write(37); bw.Write(12); bw.Write(1);
+                records += 2;
+                // EMR_POLYPOLYGON16, at most 8000 rectangles a record.
+                for (int i = 0; i < kv.Value.Count; i += 8000)
+                {
+                    var part = kv.Value.GetRange(i, Math.Min(8000, kv.Value.Count - i));
+                    bw.Write(91); bw.Write(32 + part.Count * 4 + part.Count * 16);
+                    bw.Write(0); bw.Write(0); bw.Write(w - 1); bw.Write(h - 1);
+                    bw.Write(part.Count); bw.Write(part.Count * 4);
+                    foreach (var r in part) bw.Write(4);
+                    foreach (var r in part)
+                        foreach (var xy in new[] { r[0], r[1], r[2], r[1], r[2], r[3], r[0], r[3] })
+                            bw.Write((short)xy);
+                    records++;
+                }
+                // EMR_DELETEOBJECT of slot 1.
+                bw.Write(40); bw.Write(12); bw.Write(1); records++;
+            }
+            // EMR_EOF.
+            bw.Write(14); bw.Write(20); bw.Write(0); bw.Write(16); bw.Write(20); records++;
+            bw.Flush();
+            var data = ms.ToArray();
+            BitConverter.GetBytes(data.Length).CopyTo(data, 48);
+            BitConverter.GetBytes(records).CopyTo(data, 52);
+            return data;
+        }
     }
 
     public class XImage : IDisposable
@@ -150,6 +314,7 @@ namespace WebSupergoo.ABCpdf10
 
         public Doc()
         {
+            Rendering = new XRendering(this);
             MediaBox = new XRect("0 0 612 792");
             Rect = new XRect("0 0 612 792");
             CropBox = new XRect("0 0 612 792");
@@ -159,7 +324,7 @@ namespace WebSupergoo.ABCpdf10
         public XRect Rect { get; }
         public XRect CropBox { get; }
         public XHtmlOptions HtmlOptions { get; } = new XHtmlOptions();
-        public XRendering Rendering { get; } = new XRendering();
+        public XRendering Rendering { get; }
         public XEncryption Encryption { get; } = new XEncryption();
         public XColor Color { get; } = new XColor();
         public XPoint Pos { get; } = new XPoint();

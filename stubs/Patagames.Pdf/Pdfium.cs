@@ -5,7 +5,7 @@
 // The work is done by PdfPig (reading, and writing through PdfDocumentBuilder with the standard 14
 // fonts). The licence key handed to PdfCommon.Initialize is kept but never accepted: this
 // stand-in knows no valid key, so IsLicensed stays False, as for the real library without a key.
-// Rendering to bitmaps is a renderer's work and is not offered.
+// Pages are rendered by PDFium (stubs/PDFium).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -111,7 +111,7 @@ namespace Patagames.Pdf.Net
             stream.Write(data, 0, data.Length);
         }
 
-        private byte[] Build()
+        internal byte[] Build()
         {
             var builder = new PdfDocumentBuilder();
             var fonts = new Dictionary<Standard14Font, PdfDocumentBuilder.AddedFont>();
@@ -238,12 +238,18 @@ namespace Patagames.Pdf.Net
         // Content is written when the document is saved.
         public bool GenerateContent(bool bFormContent = false) => true;
 
-        // Rendering is a renderer's work.
+        // Rendering is handed on to PDFium (stubs/PDFium): the document as it would be saved, this page.
         public void Render(PdfBitmap bitmap, int x, int y, int width, int height, PageRotate rotate, RenderFlags flags)
-            => throw new NotSupportedException("Page rendering is not available in this Pdfium stand-in.");
+            => PDFiumRender.Pdfium.RenderInto(bitmap.Image, Document.Build(), Document.Pages.IndexOf(this), x, y, width, height, (int)rotate, (int)flags);
 
         public void Render(System.Drawing.Graphics graphics, System.Drawing.Point origin, System.Drawing.Size size, PageRotate rotate, RenderFlags flags)
-            => throw new NotSupportedException("Page rendering is not available in this Pdfium stand-in.");
+        {
+            using (var bmp = new System.Drawing.Bitmap(size.Width, size.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb))
+            {
+                PDFiumRender.Pdfium.RenderInto(bmp, Document.Build(), Document.Pages.IndexOf(this), 0, 0, size.Width, size.Height, (int)rotate, (int)flags);
+                graphics.DrawImage(bmp, origin);
+            }
+        }
 
         public void Dispose() { }
     }
