@@ -224,7 +224,7 @@ Friend Class CDIHelper
 
         Try
             Select Case nFileType
-                Case Utils.FileType.Doc, Utils.FileType.Docx
+                Case Utils.FileType.Msg, Utils.FileType.Eml
                     rc = rebexHlp.GetFileMetadata(dataExchange, ls)
                 Case Utils.FileType.PDF
                     rc = PDFiumHlp.GetFileMetadata(dataExchange, ls)

@@ -403,6 +403,7 @@ Namespace ITaskProc
     End Class
 
     Public Class CXPSSaveSettings : Inherits CMultipageSaveSettings
+        Public bText2Curves As Boolean = False
         Public bMinSize As Boolean = False
     End Class
 
