@@ -110,7 +110,7 @@ Public Class TaskProcJobsTests
     ''' <summary>
     ''' The folder cups-pdf writes its PDFs to: Out of /etc/cups/cups-pdf.conf (set up by .ci/run).
     ''' </summary>
-    Private Shared Function CupsPdfOutFolder() As String
+    Friend Shared Function CupsPdfOutFolder() As String
         Dim sOut As String = IO.File.ReadAllLines("/etc/cups/cups-pdf.conf").Select(Function(s) s.Trim()).
             Where(Function(s) s.StartsWith("Out ")).Select(Function(s) s.Substring(4).Trim()).DefaultIfEmpty("/var/spool/cups-pdf/${USER}").Last()
         ' cups-pdf takes the home folder of the job's user from the user database.
