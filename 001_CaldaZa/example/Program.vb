@@ -64,7 +64,7 @@ Module Program
             .SetValue("ZPL.ProxyHost", "")
             .SetValue("ZPL.ProxyPort", 0)
             ' GhostPCL where the task process looks for it, if it is there.
-            Dim sGhostPCL As String = HostPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "thirdparty", "pcl", "gpcl6win32.exe"))
+            Dim sGhostPCL As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "thirdparty", "pcl", "gpcl6win32.exe")
             If IO.File.Exists(sGhostPCL) Then .SetValue("PCL.GhostPCLPath", sGhostPCL)
         End With
         Dim rc As ERetCode
