@@ -49,7 +49,7 @@ Public Class PrintedPagesAndMetadataTests
         de.mw.srcFilepath = sPdf
         Assert.Equal(ERetCode.rc_Ok, m_TaskProc.PrintFile(de))
 
-        ' cups-pdf's PDF of three pages appears after PrintFile returns.
+        ' cups-pdf's PDF of three pages appears after PrintFile returns (other jobs may land there too).
         Dim naInk As Integer() = {}
         Dim sw = Diagnostics.Stopwatch.StartNew()
         While naInk.Length <> 3 AndAlso sw.Elapsed.TotalSeconds < 60
@@ -57,7 +57,10 @@ Public Class PrintedPagesAndMetadataTests
             For Each sNew In If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}).Where(Function(s) Not saBefore.Contains(s))
                 Try
                     naInk = InkPerPage(sNew)
-                    If naInk.Length = 3 Then IO.File.Delete(sNew)
+                    If naInk.Length = 3 Then
+                        IO.File.Delete(sNew)
+                        Exit For
+                    End If
                 Catch ex As Exception
                 End Try
             Next
