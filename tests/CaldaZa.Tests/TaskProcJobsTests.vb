@@ -1,7 +1,8 @@
 ''' <summary>
 ''' CTaskProc's jobs as a host sends them (the loading settings the task process gives, ABCpdf on),
-''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer, combining
-''' PDFs; then the error paths CTaskProc and CDIHelper check.
+''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer (the pages
+''' rendered through PDFium), combining PDFs, a mail's metadata; then the error paths CTaskProc and
+''' CDIHelper check.
 ''' </summary>
 Public Class TaskProcJobsTests
     Implements IDisposable
@@ -63,6 +64,19 @@ Public Class TaskProcJobsTests
         End Using
     End Function
 
+    ' Dark pixels of each page of a PDF drawn at 20 dpi.
+    Private Shared Function InkPerPage(ByVal sPdf As String) As Integer()
+        Dim data = IO.File.ReadAllBytes(sPdf)
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(data)
+            Return Enumerable.Range(0, doc.NumberOfPages).Select(
+                Function(i)
+                    Using bmp = PDFiumRender.Pdfium.Render(data, i, 165, 234, 0)
+                        Return Enumerable.Range(0, bmp.Width * bmp.Height).Count(Function(n) bmp.GetPixel(n Mod bmp.Width, n \ bmp.Width).GetBrightness() < 0.5)
+                    End Using
+                End Function).ToArray()
+        End Using
+    End Function
+
     <Fact>
     Public Sub TextIsConvertedToPdfPages()
         Dim sText = InFolder("long.txt")
@@ -110,7 +124,7 @@ Public Class TaskProcJobsTests
     ''' <summary>
     ''' The folder cups-pdf writes its PDFs to: Out of /etc/cups/cups-pdf.conf (set up by .ci/run).
     ''' </summary>
-    Friend Shared Function CupsPdfOutFolder() As String
+    Private Shared Function CupsPdfOutFolder() As String
         Dim sOut As String = IO.File.ReadAllLines("/etc/cups/cups-pdf.conf").Select(Function(s) s.Trim()).
             Where(Function(s) s.StartsWith("Out ")).Select(Function(s) s.Substring(4).Trim()).DefaultIfEmpty("/var/spool/cups-pdf/${USER}").Last()
         ' cups-pdf takes the home folder of the job's user from the user database.
@@ -122,7 +136,14 @@ Public Class TaskProcJobsTests
     Public Sub PdfIsPrintedToTheCupsPdfPrinter()
         Dim sOutFolder As String = CupsPdfOutFolder()
         Dim saBefore As New HashSet(Of String)(If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}))
-        Dim sPdf = MakePdf("two.pdf", 2)
+        ' Two A4 pages, each with a black square of 3 x 3 inches.
+        Dim sPdf = InFolder("squares.pdf")
+        Using b As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+            For i = 1 To 2
+                b.AddPage(UglyToad.PdfPig.Content.PageSize.A4).DrawRectangle(New UglyToad.PdfPig.Core.PdfPoint(100, 400), 216, 216, 1, True)
+            Next
+            IO.File.WriteAllBytes(sPdf, b.Build())
+        End Using
 
         Dim de As New Print_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF, .bStartNewPrintSession = True}
         de.PrintSettings.sPrinterName = "PDF"
@@ -134,18 +155,26 @@ Public Class TaskProcJobsTests
 
         ' CUPS runs the job after PrintFile returns: wait for cups-pdf's PDF, complete, of two pages.
         Dim saPages As String() = {}
+        Dim naInk As Integer() = {}
         Dim sw = Diagnostics.Stopwatch.StartNew()
         While saPages.Length <> 2 AndAlso sw.Elapsed.TotalSeconds < 60
             Threading.Thread.Sleep(500)
             For Each sNew In If(IO.Directory.Exists(sOutFolder), IO.Directory.GetFiles(sOutFolder, "*.pdf"), {}).Where(Function(s) Not saBefore.Contains(s))
                 Try
                     saPages = PageTexts(sNew)
-                    If saPages.Length = 2 Then IO.File.Delete(sNew)
+                    If saPages.Length = 2 Then
+                        naInk = InkPerPage(sNew)
+                        IO.File.Delete(sNew)
+                        Exit For
+                    End If
                 Catch ex As Exception
                 End Try
             Next
         End While
         Assert.Equal({"printed page 0001", "printed page 0002"}, saPages.Select(Function(s) s.Trim()))
+        ' Each page carries its rendered square: about 5% of a page (about 1700 of 38610 pixels at 20 dpi).
+        Assert.All(naInk, Sub(n) Assert.InRange(n, 500, 4000))
+        Assert.Equal(2, naInk.Length)
     End Sub
 
     <Fact>
@@ -199,4 +228,16 @@ Public Class TaskProcJobsTests
         Assert.True(de.bCanTryAnotherHelper)
         Assert.Equal(2, CountPages(sPdf, "wrong", "right"))
     End Sub
+
+    <Fact>
+    Public Sub MailMetadataAnswersTheDeliveryDate()
+        Dim sEml = InFolder("mail.eml")
+        IO.File.WriteAllText(sEml, "From: a@example.com" & vbCrLf & "To: b@example.com" & vbCrLf & "Subject: s" & vbCrLf &
+                                   "X-Outlook-MessageDeliveryDate: Mon, 14 Dec 2026 10:00:05 +0000" & vbCrLf & vbCrLf & "body" & vbCrLf)
+        Dim de As New GetInfo_DataExchange With {.sFile = sEml, .nMode = EGetInfoMode.GetFileMetadata}
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.GetDocInfo(de))
+        Dim m As FileMetadataMSG = Assert.IsType(Of FileMetadataMSG)(Assert.Single(de.metadataList))
+        Assert.Equal("Mon, 14 Dec 2026 10:00:05 +0000", m.info("MSG.MessageDeliveryTime").Trim())
+    End Sub
+
 End Class
