@@ -16,7 +16,7 @@ Friend Class CCOMHelper
 
     ''' <summary>
     ''' True for a non-null COM object, and where the platform has no COM (not Windows) for any
-    ''' non-null object, such as the stand-in that CreateObject made.
+    ''' non-null object, such as the .NET object that CreateObject made.
     ''' </summary>
     Public Shared Function ValidateObject(x As Object) As Boolean
         If IsNothing(x) Then Return False
