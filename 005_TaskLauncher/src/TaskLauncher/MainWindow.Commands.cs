@@ -221,8 +221,13 @@ namespace TaskLauncher
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TxtMultipage"), "MultipageType" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TxtOcr"), "Ocr" },
                     { rq, __Res.GetString("CommunicatorSrvr_Task_TifMergeFile"), "CombineFile" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifMergeNum"), "InsertTo" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifColormode"), "PixelType" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifCompression"), "Compression" },
+                    { rq, __Res.GetString("CommunicatorSrvr_Task_TifDithering"), "Dithering" },
                 };
                 PrintQuery.Set(ini, names);
+                ini.SetIntList(Common.sn_Query, "OCRLanguages", ini.GetIntList(rq, __Res.GetString("CommunicatorSrvr_Task_OutOcrLanguages")));
                 // The output name template is left to ConvertFileWrapper's own: the app's default
                 // is a hidden string, which would name every output alike.
                 var outFiles = new List<string>();
