@@ -1,8 +1,9 @@
 // Plain stand-ins for CorelDRAW, SolidWorks, Solid Edge, Inventor View and Mathcad Prime reached by
-// CreateObject("CorelDRAW.Application"), ("SldWorks.Application"), ("InventorView.Application"),
-// ("MathcadPrime.Application") and the ProgId "SolidEdge.Application": the programs can't be had
-// here. They map the members the helpers call for page counts, PDF export and printing onto
-// HostDocument (no drawing is rendered: a drawing's pages carry its text, see there).
+// CreateObject("CorelDRAW.Application"), ("SldWorks.Application"), ("InventorView.Application")
+// and ("MathcadPrime.Application"); Solid Edge's, by full class name SolidEdge.Application, is not
+// reached under Mono (its helper goes through GetActiveObject / GetTypeFromProgID, which Mono lacks).
+// The programs can't be had here. They map the members the helpers call for page counts, PDF
+// export and printing onto HostDocument (no drawing is rendered: a drawing's pages carry its text).
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -52,6 +52,7 @@ namespace Word
         public bool DisplayDocumentInformationPanel { get; set; }
         public object ActivePrinter { get; set; }
         public HostSettings Options { get; } = new HostSettings();
+        public HostSettings ActiveWindow { get; } = new HostSettings();
         public HostSettings AddIns => Options;
         public HostSettings WordBasic => Options;
         public Documents Documents { get; }
@@ -94,6 +95,17 @@ namespace Word
         public void Activate() { }
         public void Repaginate() { }
 
+        // Characters Start..End of the text (pages joined by line ends); text put there replaces them
+        // in the page that holds Start (the message header CWordHelper puts before a mail's text).
+        public Range Range(object Start = null, object End = null) => new Range(this, Convert.ToInt32(Start ?? 0), Convert.ToInt32(End ?? Text.Length));
+
+        internal void Replace(int start, int end, string text)
+        {
+            int n = 0;
+            for (; n < m_Pages.Count - 1 && start > m_Pages[n].Length; n++) { start -= m_Pages[n].Length + 1; end -= m_Pages[n].Length + 1; }
+            m_Pages[n] = m_Pages[n].Substring(0, start) + text + m_Pages[n].Substring(Math.Max(start, Math.Min(end, m_Pages[n].Length)));
+        }
+
         // 2 = wdStatisticPages, the only statistic the stand-in keeps.
         public int ComputeStatistics(int statistic, object includeFootnotesAndEndnotes = null)
             => statistic == 2 ? PageCount : throw new COMException("Statistic " + statistic + " is not kept.", E_CantOpen);
@@ -125,6 +137,22 @@ namespace Word
     public class Fields
     {
         public int Update() => 0;
+    }
+
+    public class Range
+    {
+        private readonly Document m_Doc;
+        private readonly int m_Start, m_End;
+        public Range(Document doc, int start, int end) { m_Doc = doc; m_Start = Math.Min(start, doc.Text.Length); m_End = Math.Max(m_Start, Math.Min(end, doc.Text.Length)); }
+        public HostFont Font { get; } = new HostFont();
+        public string Text { get => m_Doc.Text.Substring(m_Start, m_End - m_Start); set => m_Doc.Replace(m_Start, m_End, value); }
+        public void Select() { }
+    }
+
+    // A range's font: kept as written (no layout).
+    public class HostFont
+    {
+        public object Size { get; set; }
     }
 }
 
