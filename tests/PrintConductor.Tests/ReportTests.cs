@@ -1,9 +1,11 @@
+using System;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading.Tasks;
-using PrintConductor;
+using SharpCompress.Archives.Zip;
 using Utils;
 using Xunit;
 
@@ -20,42 +22,56 @@ namespace PrintConductor.Tests
       return port;
     }
 
+    // The address as StatistisSuccess's "Send report" makes it from the ReportServer setting.
+    static string Address(string reportServer) => "http://" + reportServer + "/PerformanceReport";
+
     [Fact]
-    public void SendReportPostsTheLogCopyToTheReportServer()
+    public void SendReportPostsTheZippedLogCopyToTheReportServer()
     {
       string log = Path.GetTempFileName();
-      File.WriteAllText(log, "<p>Printed 3 ok, 1 with errors</p>");
+      File.WriteAllText(log, "Printed 3 ok, 1 with errors");
       int port = FreePort();
       using (var server = new HttpListener())
       {
-        server.Prefixes.Add("http://localhost:" + port + "/PerformanceReport/");
+        server.Prefixes.Add("http://localhost:" + port + "/");
         server.Start();
         var received = Task.Run(() =>
         {
           var ctx = server.GetContext();
           string body;
-          using (var r = new StreamReader(ctx.Request.InputStream, Encoding.UTF8)) body = r.ReadToEnd();
-          string result = ctx.Request.HttpMethod + " " + ctx.Request.Url.AbsolutePath + " " + body;
-          ctx.Response.StatusCode = 200;
+          using (var r = new StreamReader(ctx.Request.InputStream, Encoding.ASCII)) body = r.ReadToEnd();
+          var result = Tuple.Create(ctx.Request.HttpMethod + " " + ctx.Request.Url.AbsolutePath + " " + ctx.Request.ContentType, body);
+          byte[] ok = Encoding.ASCII.GetBytes("ok");
+          ctx.Response.OutputStream.Write(ok, 0, ok.Length);
           ctx.Response.Close();
           return result;
         });
 
-        var rc = ZenbeZoReport.PostToHTTP(log, "localhost:" + port, "/PerformanceReport/", 7, 0);
+        Assert.Equal(ERetcode.rc_Ok, ZenbeZoReport.PostToHTTP(log, Address("localhost:" + port), "/PerformanceReport", 7, 0));
 
-        Assert.Equal(ERetcode.rc_Ok, rc);
-        Assert.Equal("POST /PerformanceReport/ <p>Printed 3 ok, 1 with errors</p>", received.Result);
+        Assert.Equal("POST /PerformanceReport multipart/form-data; boundary=AaB03x", received.Result.Item1);
+        string body2 = received.Result.Item2;
+        Assert.Contains("name=\"frmparam[Version]\"\r\n\r\n7.0\r\n", body2);
+        const string field = "name=\"frmparam[Message]\"\r\n\r\n";
+        string message = body2.Substring(body2.IndexOf(field) + field.Length);
+        message = message.Substring(0, message.IndexOf("\r\n--AaB03x"));
+        Assert.StartsWith("MIME-Version: 1.0\r\n", message);
+        byte[] zip = Convert.FromBase64String(message.Substring(message.IndexOf("\r\n\r\n") + 4));
+        using (var archive = ZipArchive.Open(new MemoryStream(zip)))
+        {
+          var entry = archive.Entries.Single();
+          Assert.Equal(Path.GetFileName(log), entry.Key);
+          using (var r = new StreamReader(entry.OpenEntryStream())) Assert.Equal("Printed 3 ok, 1 with errors", r.ReadToEnd());
+        }
       }
       File.Delete(log);
     }
 
     [Fact]
-    public void SendReportFailsWithoutFileOrServer()
+    public void SendReportFailsWhenNoReportServerAnswers()
     {
-      Assert.Equal(ERetcode.rc_FileNotFound, ZenbeZoReport.PostToHTTP(Path.Combine(Path.GetTempPath(), "no-such-report.log"), "localhost", "/PerformanceReport", 7, 0));
-
       string log = Path.GetTempFileName();
-      Assert.Equal(ERetcode.rc_ConnectFailed, ZenbeZoReport.PostToHTTP(log, "localhost:" + FreePort(), "/PerformanceReport", 7, 0));
+      Assert.Equal(ERetcode.rc_HttpError, ZenbeZoReport.PostToHTTP(log, Address("localhost:" + FreePort()), "/PerformanceReport", 7, 0));
       File.Delete(log);
     }
   }

@@ -137,7 +137,7 @@ namespace PrintConductor {
       string f = Func.GetUniqueFilepath(m.printProcessor.TempFolderPath, "PreportCopy_", ".log");
       ERetcode rv = ERetcode.rc_CantCreateFile;
       if (m.log.CopyTo(f)) {
-        rv = ZenbeZoReport.PostToHTTP(f, m.reportServer, "/PerformanceReport", 7, 0);
+        rv = ZenbeZoReport.PostToHTTP(f, "http://" + m.reportServer + "/PerformanceReport", "/PerformanceReport", 7, 0);
         m.log.Log("Report was sent with result: " + Func.GetErrorCodeString(rv) + "\r\n");
       }
       return rv;

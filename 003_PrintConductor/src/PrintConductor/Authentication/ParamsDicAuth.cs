@@ -1,10 +1,10 @@
-namespace PrintConductor.Authentication
+namespace PrintConductor
 {
    /// <summary>
    /// Contract for a wizard page; the shown method returns another instance of the same contract.
    /// </summary>
-   public interface ParamsDicAuth
+   public interface IWizard_Dialog
    {
-      ParamsDicAuth ShowAsWizardPage();
+      IWizard_Dialog ShowAsWizardPage();
    }
 }

@@ -6,9 +6,9 @@ using SharpCompress.Archives;
 using SharpCompress.Archives.Zip;
 using Utils;
 
-namespace PrintConductor.Schemes
+namespace PrintConductor
 {
-    public static class VisitorStatusSchema
+    public static class ZenbeZoReport
     {
         private static void ForgotAdvisor(ref string asset, string ord, string field)
         {
@@ -18,15 +18,15 @@ namespace PrintConductor.Schemes
             asset += "--AaB03x\r\nContent-Disposition: form-data; name=\"frmparam[" + ord + "]\"" + "\r\n\r\n" + field + "\r\n";
         }
 
-        public static RC VerifyAdvisor(string init, string cust, string dir, int sum_pol2,  int insert_CALLER3At)
+        public static ERetcode PostToHTTP(string init, string cust, string dir, int sum_pol2,  int insert_CALLER3At)
         {
             string reg = "";
              
             // The attachment is built before any network call, so an unreadable or missing file
             // returns early without sending a request.
-            RC rc = ComputeAdvisor(init, out reg);
+            ERetcode rc = ComputeAdvisor(init, out reg);
 
-            if (rc != RC.OK) return rc;
+            if (rc != ERetcode.rc_Ok) return rc;
 
             try
             {
@@ -50,23 +50,23 @@ namespace PrintConductor.Schemes
                     // ASCII encoding turns any non-ASCII character in a field into '?'.
                     byte[] response = http.UploadData(cust, "POST", Encoding.ASCII.GetBytes(data));
                     // An empty reply counts as failure, and the catch below maps every exception
-                    // to SERVERERROR.
+                    // to rc_HttpError.
                     if (response.Length == 0) throw new Exception("null");
                 }
             }
             catch
             {
-                return RC.SERVERERROR;
+                return ERetcode.rc_HttpError;
             }
 
-            return RC.OK;
+            return ERetcode.rc_Ok;
         }
 
         /// <summary>
         /// Zips the file at task in memory and returns it in reg as a base64 MIME attachment. Every
-        /// failure returns UNEXPECTED with reg set to "".
+        /// failure returns rc_UndefinedError with reg set to "".
         /// </summary>
-        static RC ComputeAdvisor(string task, out string reg)
+        static ERetcode ComputeAdvisor(string task, out string reg)
         {
             try
             {
@@ -89,7 +89,7 @@ namespace PrintConductor.Schemes
                 if (zip_buf == null)
                 {
                     reg = "";
-                    return RC.UNEXPECTED;
+                    return ERetcode.rc_UndefinedError;
                 }
 
                 // InsertLineBreaks wraps the base64 text every 76 characters.
@@ -101,10 +101,10 @@ namespace PrintConductor.Schemes
             catch
             {
                 reg = "";
-                return RC.UNEXPECTED;
+                return ERetcode.rc_UndefinedError;
             }
 
-            return RC.OK;
+            return ERetcode.rc_Ok;
         }
     }
 }
