@@ -13,21 +13,10 @@ using System.Windows.Threading;
 namespace Utils
 {
 	/// <summary>
-	/// WPF helpers of Func: message pumping, tree searches, text and screen measures, icons.
+	/// WPF helpers of Func: tree searches, text and screen measures, icons.
 	/// </summary>
 	public static partial class Func
 	{
-		/// <summary>
-		/// Lets the dispatcher run everything queued at background priority or above.
-		/// </summary>
-		public static void DoEvents()
-		{
-			var frame = new DispatcherFrame();
-			Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background,
-				new DispatcherOperationCallback(f => { ((DispatcherFrame)f).Continue = false; return null; }), frame);
-			Dispatcher.PushFrame(frame);
-		}
-
 		/// <summary>
 		/// The first descendant in the visual tree (depth first) that the predicate accepts.
 		/// </summary>

@@ -414,16 +414,6 @@ namespace Utils
 			}
 		}
 
-		/// <summary>
-		/// The struct read from the bytes, or null when they are missing or too short for it.
-		/// </summary>
-		public static T? BytesToStructPtr<T>(byte[] bytes) where T : struct
-		{
-			if (bytes == null || bytes.Length < Marshal.SizeOf(typeof(T)))
-				return null;
-			return BytesToStruct<T>(bytes);
-		}
-
 		public static byte[] StructToBytes<T>(T value) where T : struct
 		{
 			var bytes = new byte[Marshal.SizeOf(typeof(T))];
@@ -632,15 +622,6 @@ namespace Utils
 
 		#endregion
 
-		#region Colors
-
-		public static System.Windows.Media.SolidColorBrush ToSolidColorBrush(uint argb)
-		{
-			return new System.Windows.Media.SolidColorBrush(ToColor(argb));
-		}
-
-		#endregion
-
 		#region Processes
 
 		/// <summary>
@@ -660,22 +641,6 @@ namespace Utils
 				process.WaitForExit(5000);
 			}
 			catch { }
-		}
-
-		/// <summary>
-		/// Runs the action and swallows what it throws; false when it threw.
-		/// </summary>
-		public static bool SafeRun(Action action)
-		{
-			try
-			{
-				action();
-				return true;
-			}
-			catch
-			{
-				return false;
-			}
 		}
 
 		#endregion

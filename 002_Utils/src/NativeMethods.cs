@@ -472,9 +472,6 @@ namespace Utils
 		[DllImport("user32.dll", SetLastError = true)]
 		public static extern bool MoveWindow(IntPtr hWnd, int x, int y, int nWidth, int nHeight, bool bRepaint);
 
-		[DllImport("user32.dll", SetLastError = true)]
-		public static extern bool SetWindowPos(IntPtr hWnd, IntPtr hWndInsertAfter, int x, int y, int cx, int cy, uint uFlags);
-
 		[DllImport("user32.dll")]
 		public static extern int GetDlgCtrlID(IntPtr hWnd);
 

@@ -51,7 +51,7 @@ namespace PrintConductor
             Back_btn.IsEnabled = false;
             Next_btn.IsEnabled = false;
             Progress_prg.Value = 50;
-            Utils.Func.DoEvents();
+            Utils.DispatcherHelper.DoEvents();
             this.Dispatcher.BeginInvoke(new Action(delegate() 
             { 
                 DoAction(); 
@@ -185,7 +185,7 @@ namespace PrintConductor
             RightPanel_grd.RowDefinitions[0].Height = new GridLength(0);
             Status_txt.Text = "";
             RightPanel_grd.RowDefinitions[1].Height = new GridLength(0);
-            Utils.Func.DoEvents();
+            Utils.DispatcherHelper.DoEvents();
         }
         private void ActivatingByWebForm()
         {

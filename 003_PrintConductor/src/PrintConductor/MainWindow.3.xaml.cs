@@ -526,7 +526,7 @@ namespace PrintConductor
 				// Cancelling only changes the state; DoEvents lets the loading code see the new
 				// state and the hidden panel be redrawn right away.
 				PcStatus=GlobalStatus.Cancelling;
-				Utils.Func.DoEvents();
+				Utils.DispatcherHelper.DoEvents();
 			}//if
 		}//CancelLoadFiles_Click
 	}//class MainWindow

@@ -276,7 +276,7 @@ namespace PrintConductor
 			if ((DateTime.Now - startTime).TotalSeconds > 1 && LoadFilesPanelVisible != Visibility.Visible)
 				LoadFilesPanelVisible = Visibility.Visible;
 			LoadingFile_txt.Text = path;
-			Func.DoEvents();
+			DispatcherHelper.DoEvents();
 
 			AppId appId;
 			int index;
@@ -783,7 +783,7 @@ namespace PrintConductor
 		public bool IsCancelling()
 		{
 			// Pumps pending messages so that a cancel click made during a long loop is seen.
-			Func.DoEvents();
+			DispatcherHelper.DoEvents();
 			return PcStatus == GlobalStatus.Cancelling || PcStatus == GlobalStatus.Terminating;
 		}
 

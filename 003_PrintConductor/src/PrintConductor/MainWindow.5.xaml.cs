@@ -26,7 +26,7 @@ namespace PrintConductor
 
             // Lets pending layout run so the caption templates switched above are built before the
             // tree is searched for the caption TextBlock.
-            Func.DoEvents();
+            DispatcherHelper.DoEvents();
 
             TextBlock fimor = (TextBlock)Func.FindChild(this, node => node.GetType() == typeof(TextBlock) && 
                 ((TextBlock)node).Name == qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(6980));

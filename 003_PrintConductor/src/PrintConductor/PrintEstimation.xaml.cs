@@ -200,7 +200,7 @@ namespace PrintConductor
                 _mwnd.LoadFilesPanelVisible = Visibility.Visible;
                 // Pumps the dispatcher so the loading panel repaints and a cancel click can change
                 // PcStatus during the loop.
-                Func.DoEvents();
+                DispatcherHelper.DoEvents();
 
                 int i = 1;
                 int CopyCount;
@@ -225,7 +225,7 @@ namespace PrintConductor
                     // Skipped pause entries don't advance i.
                     _mwnd.LoadingFiles_txt.Text = string.Format(T._("Simulating processing file {0} of {1}", ""), i++, _mwnd.FileList.Items.Count);
                     _mwnd.LoadingFile_txt.Text = fe.Fullpath;
-                    Func.DoEvents();
+                    DispatcherHelper.DoEvents();
 
                     int pages = 0;
                     int pbw = 0, pcolor = 0;

@@ -40,7 +40,7 @@ namespace PrintConductor {
     }
 
     override protected void OnWaitForTL() {
-      Func.DoEvents();
+      DispatcherHelper.DoEvents();
     }
 
     override protected void OnAbnormalExit(string reason) {

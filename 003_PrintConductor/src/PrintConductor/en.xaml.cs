@@ -343,7 +343,7 @@ namespace PrintConductor
 
             PcStatus = GlobalStatus.Processing;
 
-            Func.DoEvents();
+            DispatcherHelper.DoEvents();
 
             if (printProcessor.PrintFolderCoverPage) {
               if (fileEntryPrev == null || !fileEntry.Path.Equals(fileEntryPrev.Path, StringComparison.InvariantCultureIgnoreCase)) {
@@ -504,7 +504,7 @@ namespace PrintConductor
         FileList.Items.Refresh();
         // Lets the UI repaint and handle a cancel click between files, since the loop runs on the
         // UI thread.
-        Func.DoEvents();
+        DispatcherHelper.DoEvents();
         log.PrintStart(fecs);
         bool repeat;
         do
@@ -571,7 +571,7 @@ namespace PrintConductor
           }
         }
         FileList.Items.Refresh();
-        Func.DoEvents();
+        DispatcherHelper.DoEvents();
       }
       catch(Exception e)
       {

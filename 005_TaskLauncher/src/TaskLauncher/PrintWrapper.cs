@@ -364,7 +364,7 @@ namespace TaskLauncher {
             } else {
                 mw.con.Error("TL.Error: " + errorDetails + "\n" + Func.GetErrorCodeString(rc) + "\n");
             }
-            Func.DoEvents();
+            DispatcherHelper.DoEvents();
             return rc;
         }
 
@@ -740,7 +740,7 @@ namespace TaskLauncher {
             } else {
                 mw.con.Error("GetConversionsForFormat: \"" + Func.GetErrorCodeString(rc) + "\"\n");
             }
-            Func.DoEvents();
+            DispatcherHelper.DoEvents();
             return rc;
         }
         #region static methods

@@ -5,7 +5,7 @@ using TaskProcessor.Communicator;
 namespace Utils.Controls
 {
     /// <summary>
-    /// Base of the panels shown in the drop-down of a CustomDialogPickerComboBox. A panel reads its
+    /// Base of the panels shown in the drop-down of a picker combo box. A panel reads its
     /// settings from and writes them to an INI section (Get/Set), gives the one-line Title that the
     /// closed box shows, and keeps or restores its data as the drop-down opens and closes
     /// (UpdateData).
