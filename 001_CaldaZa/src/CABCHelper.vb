@@ -495,6 +495,14 @@ Inherits CPrintingBase
                     End If
 
                     If CCommon.GenerateFilePath(cpi, m_sLogFilePath, dataExchange.mw, sOutFile) Then
+                        ' Append (a combine file): the pages already in the file come first, then this document's.
+                        If dataExchange.SaveSettings.nMultipageMode = ITaskProc.EMultipageMode.Append AndAlso CFileTools.IsFileExists(sOutFile) Then
+                            Dim combineDoc As New WebSupergoo.ABCpdf10.Doc
+                            combineDoc.Read(sOutFile, Nothing)
+                            If AppendPages(abcDoc, combineDoc) <> ERetCode.rc_Ok Then Return ERetCode.rc_FileConvertingFailed
+                            CloseDoc(abcDoc)
+                            abcDoc = combineDoc
+                        End If
                         If dataExchange.SaveSettings.nPDFType = ITaskProc.PDFType.pdfa Then
                             retCode = SavePDFFile(abcDoc, sOutFile, sPdfPassword, WebSupergoo.ABCpdf10.Operations.PdfConformance.PdfA)
                         Else

@@ -270,6 +270,7 @@ Namespace ITaskProc
     Public Enum EMultipageMode
         Split = Utils.MultipageType.Split
         AsIs = Utils.MultipageType.AsIs
+        Append = Utils.MultipageType.Append
     End Enum
 
     ''' <summary>How a page is turned to the sheet before it is placed.</summary>

@@ -188,6 +188,20 @@ Public Class TaskProcJobsTests
     End Sub
 
     <Fact>
+    Public Sub AppendingConversionsAddTheirPagesToTheCombineFile()
+        ' As ConvertFileWrapper combines a mail's attachments: ABCpdf's last step, Append, into one file.
+        IO.Directory.CreateDirectory(InFolder("out"))
+        For Each sPdf In {MakePdf("a.pdf", 2), MakePdf("b.pdf", 1)}
+            Dim de As New Convert_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF,
+                .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out"), .nMultipageMode = EMultipageMode.Append, .nOverwriteExistingFile = ExistingFileActions.Overwrite}}
+            de.mw.srcFilepath = sPdf
+            de.mw.outFileNameTemplate = "combine.pdf"
+            Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+        Next
+        Assert.Equal({"a.pdf page 1", "a.pdf page 2", "b.pdf page 1"}, PageTexts(IO.Path.Combine(InFolder("out"), "combine.pdf")))
+    End Sub
+
+    <Fact>
     Public Sub HelperThatIsNotThereAnswersUnsupportedFeature()
         Dim sPdf = MakePdf("one.pdf", 1)
         Dim conv As New Convert_DataExchange With {.sFile = sPdf, .helperID = CType(9999, EHelperID),
