@@ -415,7 +415,7 @@ namespace Utils
                             body[line] = csect;
                         }
                     }
-                    else if (csect != null && Char.IsLetter(line[0]))
+                    else if (csect != null && Char.IsLetterOrDigit(line[0]))
                     {
                         // Entry + Value
                         string[] val = line.Split(new char[] { '=' }, 2);

@@ -241,7 +241,10 @@ namespace PrintConductor
             if (dialog.ShowDialog() == true)
             {
                 log.Details(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(8482));
-                LoadSettings(dialog.GetResultIni().ToString());
+                // The dialog's result goes over the current settings, so what has no row is kept.
+                IniFile result = settings.Clone();
+                result.Add(dialog.GetResultIni());
+                LoadSettings(result.ToString());
                 settings.Save();
                 FinalizeIni();
                 return;

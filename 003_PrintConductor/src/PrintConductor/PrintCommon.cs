@@ -11,8 +11,9 @@ namespace PrintCommon
         public static class Sections
         {
             public const string General                 = "General";
-            public const string Communicator            = "Communicator";
-            public const string Converter               = "Converter";
+            // The sections TaskInvoker's settings editor writes the communicator and converter rows under.
+            public static readonly string Communicator  = TaskProcessor.Communicator.__Res.GetString("PropItems_Task_Section");
+            public static readonly string Converter     = TaskProcessor.Communicator.__Res.GetString("PropItems_Convert_Section");
             public const string Printer                 = "Printer";
             public const string Actions                 = "Actions";
             public const string HttpHeaders             = "HttpHeaders";

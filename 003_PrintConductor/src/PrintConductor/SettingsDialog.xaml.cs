@@ -623,7 +623,7 @@ namespace PrintConductor
 		// the page range is the engine's (TaskInvoker, communicator section), the cover and report
 		// page options are the printer's additional settings.
 		const string Printer = PrintCommon.Constants.Sections.Printer;
-		const string Communicator = PrintCommon.Constants.Sections.Communicator;
+		static readonly string Communicator = PrintCommon.Constants.Sections.Communicator;
 		const string Additional = TaskTags.ADDITIONAL_SETTINGS;
 		const string FirstPageTray = "1頁目の用紙トレイ";
 		static readonly string PageRangeKey = TaskProcessor.Communicator.__Res.GetString("CommunicatorSrvr_Task_PageRange");

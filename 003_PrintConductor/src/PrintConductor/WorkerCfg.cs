@@ -474,7 +474,12 @@ namespace PrintConductor
 					piPreferCmdHelper.AddEnum(null, "PreferredHelper", "ft" + item.Key.ToString(), item.Key.ToString().ToUpperInvariant(), candidates[0], item.Value[0], candidates /* an IEnumerable<HelperId> */);
 				}
 			// The sub-grid is summarised as "TYPE=Helper" pairs built from its own INI data.
-			pl.AddSubGrid(null, section, "PreferredHelper", T._("プリントのために使用するAドットNET関連ヘルパー：初期優先値"), piPreferCmdHelper, new IniFile(), iniData =>
+			// Its result starts as the current choices (as Load reads them from the blob), so an OK
+			// that leaves the sub-grid alone keeps them.
+			IniFile preferred = new IniFile();
+			foreach (KeyValuePair<FileType, HelperId> pair in preferredHelper)
+				preferred.SetInt(@"PreferredHelper", "ft" + pair.Key.ToString(), (int)pair.Value);
+			pl.AddSubGrid(null, section, "PreferredHelper", T._("プリントのために使用するAドットNET関連ヘルパー：初期優先値"), piPreferCmdHelper, preferred, iniData =>
             {
 				string v = "";
 				List<string> names = iniData.EnumNames("PreferredHelper", "ft");
