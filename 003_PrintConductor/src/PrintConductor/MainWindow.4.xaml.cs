@@ -470,11 +470,11 @@ namespace PrintConductor
 			if (PcStatus != GlobalStatus.Idle)
 				PcStatus = GlobalStatus.Idle;
 
-			// RemoveFinishedFiles: the restored list keeps its rows' statuses.
-			RemovePrintedItemsFromLst();
-
 			UpdateCaptionResources();
 			LoadSettings2();
+
+			// The restored list keeps its rows' statuses: its printed rows are taken off.
+			RemovePrintedItemsFromLst();
 
 			if (CreateSessionOnStartup())
 				Application.Current.Dispatcher.BeginInvoke(new Action(SaveList), DispatcherPriority.ContextIdle);  // async to avoid GUI locks

@@ -203,6 +203,9 @@ namespace PrintConductor
       return false;
     }
 
+    /// <summary>The set a by-set run was stopped in, where its resume goes on.</summary>
+    int stoppedSet;
+
     private void LaunchTasks(bool selected_only)
     {
       // A second launch while processing acts as a cancel request; the running loop sees
@@ -268,6 +271,7 @@ namespace PrintConductor
       List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>> printedFiles = this.printedFiles ?? new List<Tuple<string /*fullpath*/, FileType, int /*page_cnt*/>>();
       List<Tuple<string /*fullpath */, ERetcode>> printErrors = this.printResults ?? new List<Tuple<string /*fullpath */, ERetcode>>();
       SinglePrintJob sp_job = null;
+      bool resuming = PcStatus == GlobalStatus.Paused;
       PcStatus = GlobalStatus.Processing;
       int cnt_failed = 0;
       // Each item advances progress by 1/N of the full bar, for example 0.25 per item when 4 items
@@ -316,7 +320,9 @@ namespace PrintConductor
 
             if (GlobalCounterOk >= 300 && GlobalCounterOk % 100 == 0) {
               UpdateCaptionResources();
+              // A "no" ends the run, as Stop does.
               if (new SuspectCommercialUsingDialog(GlobalCounterOk) { Owner = this }.ShowDialog() != true) {
+                PcStatus = GlobalStatus.Cancelling;
                 return;
               }
             }
@@ -368,17 +374,21 @@ namespace PrintConductor
       DateTime job_start = DateTime.Now;
       // Collation by set of documents prints the whole list once per copy with copies forced to 1,
       // re-buffering between passes but not after the last; the original count is put back
-      // afterwards. A single job repeats the set itself (SinglePrintJob.Print).
+      // afterwards. A resumed run goes on from the set where Stop came. A single job repeats the
+      // set itself (SinglePrintJob.Print).
       if(sp_job == null && printProcessor.settings.collationMode == CollationMode.BySetOfDocuments && printProcessor.settings.copyCount > 1)
       {
         int copies_tmp = printProcessor.settings.copyCount;
         printProcessor.settings.copyCount = 1;
-        for(int i1 = 0; i1 < copies_tmp; i1++)
+        for(int i1 = resuming ? stoppedSet : 0; i1 < copies_tmp; i1++)
         {
           PrintItems();
           // Stop (or closing) ends the run, not only the current pass.
           if(IsCancelling())
+          {
+            stoppedSet = i1;
             break;
+          }
           if(i1 != (copies_tmp - 1))
             ResetFileStatuses();
         }
