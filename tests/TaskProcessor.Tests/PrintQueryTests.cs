@@ -1,5 +1,6 @@
 using TaskLauncher;
 using Utils;
+using ITaskProc = CaldaZa.ITaskProc;
 using Xunit;
 
 namespace TaskProcessor.Tests
@@ -7,6 +8,7 @@ namespace TaskProcessor.Tests
   public class PrintQueryTests
   {
     const string Query = "Query"; // Common.sn_Query (internal to FCUtils)
+    const string Command = "Command"; // Tags.Command (internal to FCUtils)
 
     [Fact]
     public void AFilesOwnSettingsReachPrintWrappersQueryNames()
@@ -38,6 +40,29 @@ namespace TaskProcessor.Tests
       Assert.Equal(7, doc.GetInt(Query, "SourceTrayID", 0));
       Assert.Equal(9, doc.GetInt(Query, "PaperSizeID", 0));
       Assert.Equal("For Ann", doc.GetString(Query, "CustomText", ""));
+    }
+
+    [Fact]
+    public void TheAppsRotationAlignmentAndOffsetsReachPrintWrappersQueryNames()
+    {
+      // The app's print settings as WorkerCfg.Save writes them into the print command's section.
+      var ini = new IniFile();
+      ini.SetInt(Command, "AutoRotation", (int)AutoRotation.None);
+      ini.SetInt(Command, "水平位置", (int)Position.sub);
+      ini.SetInt(Command, "垂直位置", (int)Position.super);
+      ini.SetInt(Command, "左余白値", 12);
+      ini.SetInt(Command, "上余白値", 7);
+      PrintQuery.SetPrintQuery(ini);
+
+      Assert.Equal((int)ITaskProc.EAutoRotation.None, ini.GetInt(Query, "AutoRotate", -1));
+      Assert.Equal((int)ITaskProc.EHAlign.Left, ini.GetInt(Query, "HorAlign", -1));
+      Assert.Equal((int)ITaskProc.EVAlign.Bottom, ini.GetInt(Query, "VerAlign", -1));
+      Assert.Equal(12, ini.GetInt(Query, "HorOffset", 0));
+      Assert.Equal(7, ini.GetInt(Query, "VerOffset", 0));
+
+      ini.SetInt(Command, "AutoRotation", (int)AutoRotation.Counterclockwise);
+      PrintQuery.SetPrintQuery(ini);
+      Assert.Equal((int)ITaskProc.EAutoRotation.FitPageDimensions, ini.GetInt(Query, "AutoRotate", -1));
     }
   }
 }

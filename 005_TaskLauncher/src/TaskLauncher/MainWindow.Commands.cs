@@ -26,7 +26,7 @@ namespace TaskLauncher
 
         /// <summary>
         /// The command of an info query, or "" when the query is not one. It is read from the
-        /// text, since IniFile takes only entry names that start with a letter.
+        /// text, since IniFile takes only entry names that start with a letter or a digit.
         /// </summary>
         static string GetCommand(string query)
         {
@@ -60,7 +60,7 @@ namespace TaskLauncher
         /// <summary>
         /// The app's print command (TaskProcessor.Communicator.Printer.PrintFile, its section and
         /// key names from the Tags holder): the file (taken out of archpath first when given), page
-        /// range, resolution, cover page flag, passwords, tray and the print settings (SetPrintQuery)
+        /// range, resolution, cover page flag, passwords, tray and the print settings (PrintQuery.SetPrintQuery)
         /// go to [Query] for PrintWrapper,
         /// whose printed files come back as Tags.files and one Tags.File_Array section each.
         /// </summary>
@@ -84,7 +84,7 @@ namespace TaskLauncher
                 ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
                 ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, ini.GetBool(Tags.Command, Tags.printCoverPage, false));
                 ini.SetStringList(Common.sn_Query, Common.en_SrcPwd, srcPwd);
-                SetPrintQuery(ini);
+                PrintQuery.SetPrintQuery(ini);
 
                 string printResult = "";
                 ERetcode rc = Pw.PrintFile(ini, ref printResult, ref errorDetails);
@@ -109,42 +109,6 @@ namespace TaskLauncher
         }
 
         /// <summary>
-        /// The command's tray, the app's print settings (its WorkerCfg, written into the command's
-        /// section) and then the file's own settings ([params], from FileEntry_SeparateSettings and
-        /// the cover page) go to [Query] under the names PrintWrapper reads.
-        /// </summary>
-        static void SetPrintQuery(IniFile ini)
-        {
-            if (ini.EntryExists(Tags.Command, Tags.sourceTray))
-                ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter));
-            string[,] names = {
-                { Tags.Command, "PrinterName", Common.en_PrinterName }, { Tags.Command, "PrinterDevMoDe", Common.en_PrinterRawDevmode },
-                { Tags.Command, "Copies", "Copies" }, { Tags.Command, "Collate", "Collate" }, { Tags.Command, "Duplex", "DuplexMode" },
-                { Tags.Command, "PrinterColor", "ColorMode" }, { Tags.Command, "PageRangeSelection", "PageRangeSelection" },
-                { Tags.Command, "PageOrientation", "PageOrientation" }, { Tags.Command, "ReversePrintOrderMode", "ReverseOrder" },
-                { Tags.Command, "PaperSizeId", "PaperSizeID" }, { Tags.Command, "1頁目の用紙トレイ", Common.en_SourceTrayID },
-                { Tags.Command, "PrinterResolution", "ResolutionID" }, { Tags.Command, "ScaleMode", "ScaleMode" },
-                { Tags.Command, "PrintAttachments", "PrintAttachments" }, { Tags.Command, "CoverPageMode", "CoverPageMode" },
-                { "params", "prn_cover_page", "CoverPageTemplate" },
-            };
-            PrintQuery.Set(ini, names);
-            PrintQuery.SetFileSettings(ini, "params");
-            // A report or cover page printed with a tray of its own (Printer.PreparePrintRangeSetting_*).
-            int tray = ini.GetInt(Tags.Command, Tags.lastUsedPrintRange, (int)SourceTrayId.AsInPrinter);
-            if (tray != ini.GetInt(Tags.Command, Tags.sourceTray, (int)SourceTrayId.AsInPrinter))
-                ini.SetInt(Common.sn_Query, Common.en_SourceTrayID, tray);
-            // The helper chosen for a file type (ft.<type>) and the text watermark.
-            foreach (string name in ini.EnumNames(Tags.Command, "ft.") ?? new List<string>())
-                if (name.Length > 3)
-                    ini.SetString(Common.sn_Query, "SetHelper_" + name.Substring(3), ini.GetString(Tags.Command, name, ""));
-            if (ini.SectionExists("TextWatermark")) {
-                IniFile wm = ini.Clone("TextWatermark");
-                wm.RenameSection("TextWatermark", "PrintTextWatermark");
-                ini.Add(wm, true);
-            }
-        }
-
-        /// <summary>
         /// The app's print of a file list as one job (SinglePrintJob.Print through Printer.PrintFileList):
         /// the files of the FILE_&lt;n&gt; sections, in order, with the command's print settings and the
         /// section's own (copies, duplex, page range, tray ... as for [params], PrintQuery.SetFileSettings);
@@ -153,7 +117,7 @@ namespace TaskLauncher
         /// </summary>
         ERetcode RunPrintListCommand(IniFile ini, ref string result, ref string errorDetails)
         {
-            SetPrintQuery(ini);
+            PrintQuery.SetPrintQuery(ini);
             ini.SetInt(Common.sn_Query, Common.en_RasterizationResolution, ini.GetInt(Tags.Command, Tags.rasterizationResolution, 300));
             ini.SetInt(Common.sn_Query, "PrintAttachments", (int)PrintAttachments.Ignore);
             ini.SetBool(Common.sn_Query, Common.en_PrintCoverPage, false);
