@@ -16,7 +16,7 @@ namespace TaskProcessor.Communicator
 
 	/// <summary>
 	/// Strings of the save-settings classes, asked for by number: the token is the number after an
-	/// "s", since an INI entry name has to start with a letter.
+	/// "s".
 	/// </summary>
 	internal static class StringDecryptor
 	{
