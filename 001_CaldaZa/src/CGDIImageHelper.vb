@@ -48,7 +48,7 @@ Friend Class CGDIImageHelper
         m_cbData = New ITaskProc.CDataCallback
         m_cbData.grains.Add(New ITaskProc.CDataCallback.CGrain With {.pid = ITaskProc.EProcID.GetColorPageCount, .duration = 1D})
         Try
-            Using img As Image = Image.FromFile(dataExchange.sFile)
+            Using fs As System.IO.Stream = System.IO.File.OpenRead(dataExchange.sFile), img As Image = Image.FromStream(fs)
                 Dim dim0 As New Imaging.FrameDimension(If(img.FrameDimensionsList.Any(), img.FrameDimensionsList(0), Imaging.FrameDimension.Page.Guid))
                 Dim nFrames As Integer = Math.Max(1, img.GetFrameCount(dim0))
                 If Not StartGrainCallback(m_Callback, m_cbData, nFrames) Then Return ERetCode.rc_UserAbort

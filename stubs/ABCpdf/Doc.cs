@@ -2,7 +2,8 @@
 // CaldaZa's CABCHelper and CABCImageHelper call. PDF work is real and handed on: PDFsharp reads
 // (with password), counts, reorders, combines pages (a source page drawn into the current rectangle),
 // sets /Rotate, lists embedded files and saves with or without encryption; PdfPig extracts page text;
-// System.Drawing reads image frames; PDFium renders pages (XRendering: GetData, Rendering.Save).
+// System.Drawing reads image frames; PDFium renders pages (XRendering: GetData, Rendering.Save),
+// LibTiff.NET adds the pages of a multi-page TIFF.
 // HTML capture, XPS output and PDF/A conformance are refused with NotSupportedException.
 // XSettings.InstallLicense knows no valid key and always answers False.
 using System;
@@ -14,6 +15,7 @@ using PdfSharp.Drawing;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
 using PdfSharp.Pdf.Advanced;
+using LT = BitMiracle.LibTiff.Classic;
 
 namespace WebSupergoo.ABCpdf10
 {
@@ -91,10 +93,10 @@ namespace WebSupergoo.ABCpdf10
 
     // Rendering of the current page through PDFium (stubs/PDFium): the page is drawn into the
     // current Rect at DotsPerInchX / DotsPerInchY. Extensions pick the output: .png, .jpg, .bmp,
-    // .gif, .tif (SaveAppend adds a frame to an existing TIFF) and .emf. Mono's metafile player draws
-    // no bitmap records, so the EMF carries the rendered page as filled rectangles: each run of one
-    // colour in a row, grown over the rows that repeat it (colours reduced to 16 levels a channel;
-    // white is left out).
+    // .gif, .tif (SaveAppend adds a page to an existing TIFF through LibTiff.NET) and .emf. Mono's
+    // metafile player draws no bitmap records, so the EMF carries the rendered page as filled
+    // rectangles: each run of one colour in a row, grown over the rows that repeat it (colours
+    // reduced to 16 levels a channel; white is left out).
     public class XRendering
     {
         public enum Compression { None = 0, Deflate = 1, Lzw = 2, G4 = 3, Jpeg = 4 }
@@ -169,30 +171,43 @@ namespace WebSupergoo.ABCpdf10
             }
         }
 
-        // Rewrites the TIFF with its frames and the new page as the last frame.
-        private static void AppendTiff(string path, System.Drawing.Bitmap page)
+        // Adds the page to the TIFF as a new image directory at its end, through LibTiff.NET
+        // (libgdiplus adds no frames): 8-bit RGB, compressed as SaveCompression asks where
+        // LibTiff writes that for RGB (Deflate, LZW, JPEG), else uncompressed.
+        private void AppendTiff(string path, System.Drawing.Bitmap page)
         {
-            var frames = new List<System.Drawing.Bitmap>();
-            using (var old = System.Drawing.Image.FromStream(new MemoryStream(File.ReadAllBytes(path))))
-                for (int i = 0; i < old.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page); i++)
+            int w = page.Width, h = page.Height;
+            var bd = page.LockBits(new System.Drawing.Rectangle(0, 0, w, h), System.Drawing.Imaging.ImageLockMode.ReadOnly, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
+            var px = new byte[bd.Stride * h];
+            System.Runtime.InteropServices.Marshal.Copy(bd.Scan0, px, 0, px.Length);
+            page.UnlockBits(bd);
+            using (var tif = LT.Tiff.Open(path, "a") ?? throw new IOException("Can't open the TIFF " + path))
+            {
+                tif.SetField(LT.TiffTag.SUBFILETYPE, LT.FileType.PAGE);
+                tif.SetField(LT.TiffTag.IMAGEWIDTH, w);
+                tif.SetField(LT.TiffTag.IMAGELENGTH, h);
+                tif.SetField(LT.TiffTag.SAMPLESPERPIXEL, 3);
+                tif.SetField(LT.TiffTag.BITSPERSAMPLE, 8);
+                tif.SetField(LT.TiffTag.PHOTOMETRIC, LT.Photometric.RGB);
+                tif.SetField(LT.TiffTag.PLANARCONFIG, LT.PlanarConfig.CONTIG);
+                tif.SetField(LT.TiffTag.COMPRESSION, SaveCompression == Compression.Deflate ? LT.Compression.ADOBE_DEFLATE
+                    : SaveCompression == Compression.Lzw ? LT.Compression.LZW : SaveCompression == Compression.Jpeg ? LT.Compression.JPEG : LT.Compression.NONE);
+                tif.SetField(LT.TiffTag.ROWSPERSTRIP, 16);
+                tif.SetField(LT.TiffTag.XRESOLUTION, page.HorizontalResolution);
+                tif.SetField(LT.TiffTag.YRESOLUTION, page.VerticalResolution);
+                tif.SetField(LT.TiffTag.RESOLUTIONUNIT, LT.ResUnit.INCH);
+                var row = new byte[w * 3];
+                for (int y = 0; y < h; y++)
                 {
-                    old.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, i);
-                    frames.Add(new System.Drawing.Bitmap(old));
+                    // GDI+ rows are B, G, R.
+                    for (int i = 0; i < row.Length; i += 3)
+                    {
+                        row[i] = px[y * bd.Stride + i + 2]; row[i + 1] = px[y * bd.Stride + i + 1]; row[i + 2] = px[y * bd.Stride + i];
+                    }
+                    tif.WriteScanline(row, y);
                 }
-            frames.Add(page);
-            var codec = System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders().First(c => c.FormatID == System.Drawing.Imaging.ImageFormat.Tiff.Guid);
-            var ep = new System.Drawing.Imaging.EncoderParameters(1);
-            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.MultiFrame);
-            var fs = File.Create(path);
-            frames[0].Save(fs, codec, ep);
-            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.FrameDimensionPage);
-            for (int i = 1; i < frames.Count; i++)
-                frames[0].SaveAdd(frames[i], ep);
-            ep.Param[0] = new System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, (long)System.Drawing.Imaging.EncoderValue.Flush);
-            frames[0].SaveAdd(ep);
-            fs.Dispose();
-            for (int i = 0; i < frames.Count - 1; i++)
-                frames[i].Dispose();
+                tif.WriteDirectory();
+            }
         }
 
         // EMF: header, then per colour a solid brush, the null pen and one EMR_POLYPOLYGON16 of the
@@ -276,14 +291,18 @@ namespace WebSupergoo.ABCpdf10
     public class XImage : IDisposable
     {
         private System.Drawing.Image m_Image;
+        private Stream m_Stream;
         private string m_sFile;
         private int m_nFrame = 1;
 
         public void SetFile(string path)
         {
-            m_Image?.Dispose();
+            Dispose();
             m_sFile = path;
-            m_Image = System.Drawing.Image.FromFile(path);
+            // Through a managed stream, which takes the host's path form (MONO_IOMAP) as well;
+            // GDI+ reads the frames from it while the image lives.
+            m_Stream = File.OpenRead(path);
+            m_Image = System.Drawing.Image.FromStream(m_Stream);
         }
 
         public int FrameCount => m_Image.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page);
@@ -301,7 +320,7 @@ namespace WebSupergoo.ABCpdf10
 
         internal System.Drawing.Image Image => m_Image;
 
-        public void Dispose() { m_Image?.Dispose(); m_Image = null; }
+        public void Dispose() { m_Image?.Dispose(); m_Image = null; m_Stream?.Dispose(); m_Stream = null; }
     }
 
     public class Doc : IDisposable
