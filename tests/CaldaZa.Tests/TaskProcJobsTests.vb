@@ -1,8 +1,8 @@
 ''' <summary>
 ''' CTaskProc's jobs as a host sends them (the loading settings the task process gives, ABCpdf on),
 ''' on files made here: text to PDF, a PDF's attachment, printing to CUPS's PDF printer (the pages
-''' rendered through PDFium), combining PDFs, a mail's metadata; then the error paths CTaskProc and
-''' CDIHelper check.
+''' rendered through PDFium), combining PDFs, a mail's metadata, an image's colour and TIFF pages;
+''' then the error paths CTaskProc and CDIHelper check.
 ''' </summary>
 Public Class TaskProcJobsTests
     Implements IDisposable
@@ -75,6 +75,27 @@ Public Class TaskProcJobsTests
                     End Using
                 End Function).ToArray()
         End Using
+    End Function
+
+    ' Two 8 x 8 RGB pages, red then gray, as the host names the file: backslash-separated from the root.
+    Private Function MakeTiff(ByVal sName As String) As String
+        Dim sTif = InFolder(sName)
+        Using tif = Tiff.Open(sTif, "w")
+            For Each px In {New Byte() {255, 0, 0}, New Byte() {128, 128, 128}}
+                tif.SetField(TiffTag.IMAGEWIDTH, 8)
+                tif.SetField(TiffTag.IMAGELENGTH, 8)
+                tif.SetField(TiffTag.SAMPLESPERPIXEL, 3)
+                tif.SetField(TiffTag.BITSPERSAMPLE, 8)
+                tif.SetField(TiffTag.PHOTOMETRIC, Photometric.RGB)
+                tif.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG)
+                tif.SetField(TiffTag.ROWSPERSTRIP, 8)
+                For y = 0 To 7
+                    tif.WriteScanline(Enumerable.Repeat(px, 8).SelectMany(Function(b) b).ToArray(), y)
+                Next
+                tif.WriteDirectory()
+            Next
+        End Using
+        Return "/" & sTif.Substring(1).Replace("/"c, "\"c)
     End Function
 
     <Fact>
@@ -185,6 +206,18 @@ Public Class TaskProcJobsTests
         Next
         Assert.Equal(ERetCode.rc_Ok, m_TaskProc.CombineFilesList(de))
         Assert.Equal({"a.pdf page 1", "a.pdf page 2", "b.pdf page 1"}, PageTexts(de.sFile))
+    End Sub
+
+    <Fact>
+    Public Sub ImageColourPagesAreCountedFromAHostFormPath()
+        Dim de As New GetInfo_DataExchange With {.sFile = MakeTiff("pages.tif"), .nMode = EGetInfoMode.GetColorPages}
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.GetDocInfo(de))
+        Assert.Equal({1, 1}, {de.nColorPages, de.nGrayPages})
+    End Sub
+
+    <Fact>
+    Public Sub TiffPagesAreCounted()
+        Assert.Equal(2, CountPages(MakeTiff("pages.tif")))
     End Sub
 
     <Fact>
