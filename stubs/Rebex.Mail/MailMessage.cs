@@ -1,8 +1,9 @@
 // Stand-in for Rebex.Mail.MailMessage (Rebex.Mail is a paid library that the package feed does not serve).
 // Only the members CaldaZa's CRebexHelper calls. Messages are read with MimeKit (.eml, MIME) and
 // MsgReader (Outlook .msg); they are held as headers, addresses, text and HTML views and attachments,
-// and saved back as MIME with MimeKit. Outlook .msg is written only for a message loaded from .msg
-// (MsgReader saves the original storage); decryption needs keys this stand-in does not hold.
+// and saved back as MIME with MimeKit. Outlook .msg: a message loaded from .msg saves its original
+// storage (MsgReader); any other is written with MsgKit (sender, recipients, subject, date, text and
+// HTML body, attachments). Decryption needs keys this stand-in does not hold.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -220,12 +221,35 @@ namespace Rebex.Mail
         {
             if (format == MailFormat.OutlookMsg)
             {
-                if (m_Msg == null)
-                    throw new NotSupportedException("Writing Outlook .msg is supported only for a message read from .msg.");
-                m_Msg.Save(fileName);
+                if (m_Msg != null)
+                    m_Msg.Save(fileName);
+                else
+                    SaveMsg(fileName);
                 return;
             }
             ToMime().WriteTo(fileName);
+        }
+
+        private void SaveMsg(string fileName)
+        {
+            var from = new InternetAddressList(From).Mailboxes.FirstOrDefault();
+            using (var email = new MsgKit.Email(new MsgKit.Sender(from?.Address ?? "", from?.Name ?? ""), Subject ?? ""))
+            {
+                foreach (var a in new InternetAddressList(To).Mailboxes)
+                    email.Recipients.AddTo(a.Address, a.Name ?? "");
+                foreach (var a in new InternetAddressList(CC).Mailboxes)
+                    email.Recipients.AddCc(a.Address, a.Name ?? "");
+                foreach (var a in new InternetAddressList(Bcc).Mailboxes)
+                    email.Recipients.AddBcc(a.Address, a.Name ?? "");
+                if (Date != null)
+                    email.SentOn = Date.UniversalTime;
+                email.BodyText = BodyText;
+                email.BodyHtml = BodyHtml;
+                foreach (var a in Attachments)
+                    email.Attachments.Add(new MemoryStream(a.GetContent()), a.DisplayName);
+                using (var fs = File.Create(fileName))
+                    email.Save(fs);
+            }
         }
     }
 
@@ -292,7 +316,7 @@ namespace Rebex.Mail
             }
         }
 
-        private byte[] GetContent()
+        internal byte[] GetContent()
         {
             using (var ms = new MemoryStream())
             {
