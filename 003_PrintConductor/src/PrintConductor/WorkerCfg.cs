@@ -301,7 +301,9 @@ namespace PrintConductor
 					});
 			}
 
-			// The "ft.<type>" entries that Save writes; read after the blob, so they win over it.
+			// The "ft.<type>" entries that Save writes. The blob (Edit settings' result, put over the
+			// current settings) holds the whole choice, so with it they are not read.
+			if (hb == null)
 			ini.EnumNames(section, @"ft.")?.ForEach(name =>
 			{
 				if (name.Length > 3 && Enum.TryParse(name.Substring(3), true, out FileType fileType) && printer.FileHelpers.ContainsKey(fileType))
