@@ -496,9 +496,10 @@ Inherits CPrintingBase
 
                     If CCommon.GenerateFilePath(cpi, m_sLogFilePath, dataExchange.mw, sOutFile) Then
                         ' Append (a combine file): the pages already in the file come first, then this document's.
+                        ' The file was saved with the same destination password, which opens it again.
                         If dataExchange.SaveSettings.nMultipageMode = ITaskProc.EMultipageMode.Append AndAlso CFileTools.IsFileExists(sOutFile) Then
                             Dim combineDoc As New WebSupergoo.ABCpdf10.Doc
-                            combineDoc.Read(sOutFile, Nothing)
+                            combineDoc.Read(sOutFile, New WebSupergoo.ABCpdf10.XReadOptions With {.Password = sPdfPassword})
                             If AppendPages(abcDoc, combineDoc) <> ERetCode.rc_Ok Then Return ERetCode.rc_FileConvertingFailed
                             CloseDoc(abcDoc)
                             abcDoc = combineDoc

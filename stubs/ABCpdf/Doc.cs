@@ -315,8 +315,9 @@ namespace WebSupergoo.ABCpdf10
 
         public int Width => m_Image.Width;
         public int Height => m_Image.Height;
-        public double HRes => m_Image.HorizontalResolution;
-        public double VRes => m_Image.VerticalResolution;
+        // An image that records no resolution (GDI+ answers 0 for such a TIFF) answers 96 dpi.
+        public double HRes => m_Image.HorizontalResolution > 0 ? m_Image.HorizontalResolution : 96;
+        public double VRes => m_Image.VerticalResolution > 0 ? m_Image.VerticalResolution : 96;
 
         internal System.Drawing.Image Image => m_Image;
 

@@ -58,8 +58,8 @@ Public Class TaskProcJobsTests
         Return de.nPages
     End Function
 
-    Private Shared Function PageTexts(ByVal sPdf As String) As String()
-        Using doc = UglyToad.PdfPig.PdfDocument.Open(sPdf)
+    Private Shared Function PageTexts(ByVal sPdf As String, Optional ByVal sPassword As String = "") As String()
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(sPdf, New UglyToad.PdfPig.ParsingOptions With {.Password = sPassword})
             Return doc.GetPages().Select(Function(p) p.Text).ToArray()
         End Using
     End Function
@@ -210,16 +210,20 @@ Public Class TaskProcJobsTests
 
     <Fact>
     Public Sub AppendingConversionsAddTheirPagesToTheCombineFile()
-        ' As ConvertFileWrapper combines a mail's attachments: ABCpdf's last step, Append, into one file.
-        IO.Directory.CreateDirectory(InFolder("out"))
-        For Each sPdf In {MakePdf("a.pdf", 2), MakePdf("b.pdf", 1)}
-            Dim de As New Convert_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF,
-                .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out"), .nMultipageMode = EMultipageMode.Append, .nOverwriteExistingFile = ExistingFileActions.Overwrite}}
-            de.mw.srcFilepath = sPdf
-            de.mw.outFileNameTemplate = "combine.pdf"
-            Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+        ' As ConvertFileWrapper combines a mail's attachments: ABCpdf's last step, Append, into one file,
+        ' with no output password and with one (the file then opens with it).
+        For Each sPwd In {"", "secret"}
+            Dim sOut = InFolder("out" & sPwd)
+            IO.Directory.CreateDirectory(sOut)
+            For Each sPdf In {MakePdf("a.pdf", 2), MakePdf("b.pdf", 1)}
+                Dim de As New Convert_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF,
+                    .SaveSettings = New CPDFSaveSettings With {.sOutFolder = sOut, .sDstPassword = sPwd, .nMultipageMode = EMultipageMode.Append, .nOverwriteExistingFile = ExistingFileActions.Overwrite}}
+                de.mw.srcFilepath = sPdf
+                de.mw.outFileNameTemplate = "combine.pdf"
+                Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+            Next
+            Assert.Equal({"a.pdf page 1", "a.pdf page 2", "b.pdf page 1"}, PageTexts(IO.Path.Combine(sOut, "combine.pdf"), sPwd))
         Next
-        Assert.Equal({"a.pdf page 1", "a.pdf page 2", "b.pdf page 1"}, PageTexts(IO.Path.Combine(InFolder("out"), "combine.pdf")))
     End Sub
 
     <Fact>
