@@ -164,8 +164,8 @@ namespace Utils
 			}
 
 			// Reached when the file has data but no signature matches. It returns the same code as
-			// a read failure, whereas the byte-array overload returns rc_UnsupportedFileType here.
-			return ERetcode.rc_FileAccessDenied;
+			// the byte-array overload, rc_UnsupportedFileType.
+			return ERetcode.rc_UnsupportedFileType;
 		}
 		///=========================================================================
 
