@@ -59,7 +59,9 @@ namespace Utils
 
             public Value(Value rhs)
             {
-                FromString(rhs.ToString());
+                type = rhs.type;
+                format = rhs.format;
+                value = (rhs.value is byte[] b) ? b.Clone() : rhs.value;
             }
 
             /// <summary>
@@ -943,6 +945,8 @@ namespace Utils
                 // that value for the caller to overwrite.
                 ent.ValuesFromString("-1");
                 sect.entries[name] = ent;
+                if (index < 0)
+                    index = 0;
             }
             // Update or Append value
             if (index < 0) // allow new appending
