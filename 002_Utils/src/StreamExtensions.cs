@@ -49,7 +49,9 @@ namespace Utils
         {
             int s = Marshal.SizeOf(typeof(T));
             byte[] data = new byte[s];
-            stream.Read(data, 0, s);
+            int read = 0, n;
+            while (read < s && (n = stream.Read(data, read, s - read)) > 0) read += n;
+            if (read < s) return default(T);
 
             T theStructure = default(T);
             GCHandle handle = GCHandle.Alloc(data, GCHandleType.Pinned);
@@ -92,7 +94,7 @@ namespace Utils
             {
                 int size = Marshal.SizeOf(typeof(T));
                 pdata = Marshal.AllocHGlobal(size);
-                Marshal.StructureToPtr(data, pdata, true);
+                Marshal.StructureToPtr(data, pdata, false);
 
                 byte[] buffer = new byte[size];
                 Marshal.Copy(pdata, buffer, 0, size);
