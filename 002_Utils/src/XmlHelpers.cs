@@ -2,6 +2,7 @@ namespace Utils {
   using System;
   using System.IO;
   using System.IO.Compression;
+  using System.Linq;
   using System.Text;
   using System.Xml;
 
@@ -95,7 +96,8 @@ namespace Utils {
         // With no XML declaration, the bytes are treated as UTF-8.
         var encodingName = "utf-8";
         if(doc.FirstChild.NodeType == XmlNodeType.XmlDeclaration) {
-          encodingName = ((XmlDeclaration)doc.FirstChild).Encoding;
+          var declared = ((XmlDeclaration)doc.FirstChild).Encoding;
+          if(!string.IsNullOrEmpty(declared)) encodingName = declared;
         }
         Encoding encoding = Encoding.GetEncoding(encodingName);
 
@@ -113,10 +115,10 @@ namespace Utils {
           remove = 3;
         }
 
-        // UTF-16LE input is returned as read, BOM included, whatever writeBOM says, and its
-        // declaration is not rewritten.
+        // UTF-16LE input is returned as read, except that a leading BOM is dropped when writeBOM
+        // is false, and its declaration is not rewritten.
         if(encoding == Encoding.Unicode)
-          return bytes;
+          return (!writeBOM && bytes[0] == 0xFF && bytes[1] == 0xFE) ? bytes.Skip(2).ToArray() : bytes;
 
         bytes = Encoding.Convert(encoding, Encoding.Unicode, bytes, remove, bytes.Length - remove);
 
