@@ -195,6 +195,9 @@ namespace PrintConductor.Adapter
 
         private void ViewReader(object first, RoutedEventArgs selection)
         {
+            if (_Proc == null)
+                return;
+
             // Any mapper other than text or Excel falls back to the "Generic" profile.
             var mappername = (((m_Schema.Mapper == Utils.TextFileMapper) || ((m_Schema.Mapper == Utils.ExcelFileMapper))) ? m_Schema.Mapper : "Generic");
             var tcm = TaskConfigurationMapper.GetTcmPath(m_Schema.Repository, mappername);
