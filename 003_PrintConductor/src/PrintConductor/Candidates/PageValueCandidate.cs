@@ -40,6 +40,7 @@ namespace PrintConductor.Candidates
         [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public global::System.Nullable<bool> LoginError()
         {
+            bool mainShowInTaskbar = global::System.Windows.Application.Current.MainWindow.ShowInTaskbar;
             global::System.Windows.Application.Current.MainWindow.ShowInTaskbar = false;
             // Set before showing, so a close without any button press still reports No.
             this.m_Answer = PrintConductor.Common.Comparator.No;
@@ -52,13 +53,14 @@ namespace PrintConductor.Candidates
 
             global::System.Windows.Application.Current.MainWindow.BitmapEffect = null;
             global::System.Windows.Application.Current.MainWindow.Opacity = 1;
+            global::System.Windows.Application.Current.MainWindow.ShowInTaskbar = mainShowInTaskbar;
 
             return this.DialogResult;
         }
         [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         private void EMail_TextChanged(object sender, global::System.Windows.Controls.TextChangedEventArgs e)
         {
-            global::System.Windows.Input.Keyboard.Focus(this.RemovePrintedItems_cbx);
+            global::System.Windows.Input.Keyboard.Focus(this.EMail_edt);
         }
 
         [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
