@@ -90,11 +90,13 @@ namespace PrintConductor.Common
             {
                 // TextRange.Text flattens the rich text to plain text, so formatting is not saved.
                 string val = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
-                // A failed write is swallowed; the dialog still closes and reports success.
+                // A failed write is reported and the dialog stays open.
                 File.WriteAllText(_DescriptorModel,val, Encoding.UTF8);
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(this, ex.Message);
+                return;
             }
             if (this != Application.Current.MainWindow)
             {
