@@ -170,7 +170,7 @@ namespace PrintConductor.Common
 
 		public override RC GetFileMetadata(string var1, in List<string> srcPwd, string dic, out Dictionary<string, string> cfg2, bool cancounter3)
 		{
-			RC ex = base.GetFileMetadata(var1, in srcPwd, dic, out cfg2, false);
+			RC ex = base.GetFileMetadata(var1, in srcPwd, dic, out cfg2, cancounter3);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
 				poolComparator.LoginContainer(turn_off: false);
