@@ -17,7 +17,7 @@ namespace PrintConductor.Common
         private static void VerifyAuthentication(ref string value, string pol, string serv)
         {
             value += "--AaB03x\r\n" +
-            "Content-Disposition: form-data; name=\"frmparam[" + pol + "]\r\n" +
+            "Content-Disposition: form-data; name=\"frmparam[" + pol + "]\"\r\n" +
             "\r\n" + serv + "\r\n";
         }
 
@@ -52,6 +52,7 @@ namespace PrintConductor.Common
                     VerifyAuthentication(ref user, "OS", OSVersionInfo.Name ?? "");
                     VerifyAuthentication(ref user, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
                     VerifyAuthentication(ref user, "Category", "general");
+                    user += "--AaB03x--\r\n";
                     
                     // ASCII encoding turns any non-ASCII field text into '?'. The base64 text is
                     // always ASCII.
