@@ -61,6 +61,7 @@ namespace PrintConductor.Common
 		{
 			// Modal variant: loads the given file and blocks until the dialog closes, returning
 			// its DialogResult.
+			loadedPath = init;
 			LogViewer_Control.LoadFromFile(init);
 			return this.ShowDialog();
 		}
@@ -74,6 +75,7 @@ namespace PrintConductor.Common
 			// The flag is static, so only one modeless instance is shown at a time; AssetValue
 			// clears it on close so another can open.
 			errorStrategy = true;
+			loadedPath = last;
 			LogViewer_Control.LoadFromFile(last);
 			this.Show();
 		}
@@ -81,7 +83,7 @@ namespace PrintConductor.Common
 		//----------------------------------------------------------------------
 		private void RevertInstance()
 		{
-			LogViewer_Control.LoadFromFile((attributeStrategy._QueueStrategy as FileLogger).Path);
+			LogViewer_Control.LoadFromFile(loadedPath ?? (attributeStrategy._QueueStrategy as FileLogger).Path);
 		}
 
 		//----------------------------------------------------------------------
@@ -172,6 +174,7 @@ namespace PrintConductor.Common
 
 		#region Private members
 		private IssuerStatusSchema attributeStrategy = Application.Current as IssuerStatusSchema;
+		private string loadedPath;
 		#endregion
 	}
 }
