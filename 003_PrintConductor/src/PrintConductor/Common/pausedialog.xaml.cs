@@ -37,7 +37,7 @@ namespace PrintConductor.Common
             if (!collection.IsNullOrEmpty()) collection = collection.Where(x => x.rc != Utils.RC.REMOVED_SUCCESSFULLY).ToList();
             // The failed-count sentence appears only when at least one entry is left after that
             // filtering.
-            if (collection.Count > 0)
+            if (!collection.IsNullOrEmpty())
             {
                 Text1_txt.Text = string.Format(T._("Job is paused.\n{0} documents printed successfully.\n{1} documents failed to print."), m_Prns.Count, collection.Count);
             }
