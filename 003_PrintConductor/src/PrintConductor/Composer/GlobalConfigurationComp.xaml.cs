@@ -103,7 +103,15 @@ namespace PrintConductor.Composer
 
             // Deserializes the path just stored by SearchPredicate, then marks missing files to be
             // skipped.
-            expression = Common.Serialization<Rules.Reponse>.DeserializeEncryptedFormat(ForgotReader());
+            try
+            {
+                expression = Common.Serialization<Rules.Reponse>.DeserializeEncryptedFormat(ForgotReader());
+            }
+            catch (Exception exc)
+            {
+                Msg.LogAndShowError(exc.Message);
+                return;
+            }
             DeleteReader(ThreadPredicate.Skip);
         }
         private void RevertPredicate(object def, RoutedEventArgs connection)
