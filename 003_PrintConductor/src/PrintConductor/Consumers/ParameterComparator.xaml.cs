@@ -18,6 +18,7 @@ namespace PrintConductor.Consumers
     /// </summary>
     private static bool initializerComparator;
     private RequestModelVisitor _AttrComparator = (Application.Current as RequestModelVisitor);
+    private bool _ModalComparator;
 
     public ParameterComparator(string v)
     {
@@ -35,6 +36,7 @@ namespace PrintConductor.Consumers
     {
       LogViewer.LoadFromFile(res);
 
+      _ModalComparator = true;
       return ShowDialog();
     }
 
@@ -51,9 +53,9 @@ namespace PrintConductor.Consumers
 
     private void ResetProperty(object sender, RoutedEventArgs e)
     {
-      // DialogResult is non-null only in modal use. Setting it while the window is modeless
+      // DialogResult may be set only in modal use. Setting it while the window is modeless
       // throws, so it is skipped then.
-      if (DialogResult != null)
+      if (_ModalComparator)
         DialogResult = true;
 
       Close();
