@@ -54,7 +54,7 @@ namespace PrintConductor.Consumers
 
 		/// <summary>
 		/// Opens the install log before the install runs and always closes it afterwards. An
-		/// exception is logged but still returns RC.OK.
+		/// exception is logged and returns RC.Error_InstallationError.
 		/// </summary>
 		public RC StopAuthentication(bool readi, bool calcresult, string util, UserResourceShareMode x2, UserResourceShareMode selection3, bool updatekey4)
 		{
@@ -75,7 +75,7 @@ namespace PrintConductor.Consumers
 				local._ConsumerBase?.PrintFooter();
 				local._ConsumerBase?.Close();
 			}
-			return RC.OK;
+			return RC.Error_InstallationError;
 		}
 
 		/// <summary>
