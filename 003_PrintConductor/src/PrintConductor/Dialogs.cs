@@ -126,10 +126,10 @@ namespace PrintConductor
 		private string printerName;
 		private string text;
 		/// <summary>
-		/// The worker is static, so every instance of this dialog shares it; RunWorkerAsync throws
-		/// if a previous dialog's work is still running.
+		/// Each instance of this dialog has its own worker, so a previous dialog's work that is
+		/// still running does not block a new one.
 		/// </summary>
-		private static AbortableBackgroundWorker worker = new AbortableBackgroundWorker();
+		private AbortableBackgroundWorker worker = new AbortableBackgroundWorker();
 		
 		/* ---------------------------------------- */
 		public PrinterInfoDialog()
@@ -151,8 +151,8 @@ namespace PrintConductor
 		/* ---------------------------------------- */
 		private void DoWork(object sender, DoWorkEventArgs e)
 		{
-			// Unhooking first keeps the shared worker from running this handler again for a later
-			// dialog, which would otherwise pile up handlers across openings.
+			// Unhooking first keeps the worker from running this handler again if it is started
+			// once more.
 			worker.DoWork -= DoWork;
 			try
 			{
