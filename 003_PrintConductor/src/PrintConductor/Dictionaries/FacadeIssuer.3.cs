@@ -693,8 +693,8 @@ namespace PrintConductor.Dictionaries
             }
 
             /// <summary>
-            /// Two slot references are equal when their indexes match. The owning container is not
-            /// compared. Any operand that is not a reference of this kind is unequal.
+            /// Two slot references are equal when their indexes and owning containers match.
+            /// Any operand that is not a reference of this kind is unequal.
             /// </summary>
             internal override bool SetupCollection(CollectionContainerMessage def)
             {
@@ -704,6 +704,11 @@ namespace PrintConductor.Dictionaries
                     {
                         var other = (ProccesorModelVisitor)def;
                         if (other.merchantIssuer != this.merchantIssuer)
+                        {
+                            return false;
+                        }
+
+                        if (other.m_ServiceIssuer != this.m_ServiceIssuer)
                         {
                             return false;
                         }
@@ -725,6 +730,11 @@ namespace PrintConductor.Dictionaries
                     {
                         var other = (ProccesorModelVisitor)operand;
                         if (other.merchantIssuer != this.merchantIssuer)
+                        {
+                            return true;
+                        }
+
+                        if (other.m_ServiceIssuer != this.m_ServiceIssuer)
                         {
                             return true;
                         }
