@@ -218,7 +218,7 @@ namespace PrintConductor.Dictionaries {
 
             internal override object ListCollection (Type item) {
                 if (m_SerializerIssuer == null) {
-                    return new GetterIssuer ((object)null);
+                    return null;
                 }
 
                 // A null request or a request for object falls back to the stored type, so the
@@ -265,6 +265,10 @@ namespace PrintConductor.Dictionaries {
                     return s.m_SerializerIssuer == null ? true : false;
                 }
 
+                if (s.m_SerializerIssuer == null) {
+                    return false;
+                }
+
                 return m_SerializerIssuer.SetupCollection (s.m_SerializerIssuer);
             }
 
@@ -289,6 +293,10 @@ namespace PrintConductor.Dictionaries {
 
                 if (m_SerializerIssuer == null) {
                     return s.m_SerializerIssuer == null ? false : true;
+                }
+
+                if (s.m_SerializerIssuer == null) {
+                    return true;
                 }
 
                 return m_SerializerIssuer.ManageCollection (s.m_SerializerIssuer);
