@@ -307,12 +307,12 @@ namespace PrintConductor.Dictionaries
       }
 
       /// <summary>
-      /// Inequality test. An AssetVal operand always gives false here. Compare SetupCollection,
-      /// which hands AssetVal operands to the GetterIssuer.
+      /// Inequality test. As in SetupCollection, AssetVal operands are handed to the
+      /// GetterIssuer.
       /// </summary>
       internal override bool ManageCollection (FacadeIssuer.CollectionContainerMessage config) {
         if (config.AssetVal())
-          return false;
+          return ((FacadeIssuer.GetterIssuer)config).ManageCollection(this);
 
         if (config.OrderCollection())
           return ((FacadeIssuer.IteratorIssuer)config).ManageCollection(this);
@@ -610,7 +610,7 @@ namespace PrintConductor.Dictionaries
       }
 
       public override FacadeIssuer.FactoryIssuer CountCollection() {
-        return new FacadeIssuer.FactoryIssuer((this.ComputeCollection() ? 1 : 0));
+        return new FacadeIssuer.FactoryIssuer((this.IncludeCollection() ? 1 : 0));
       }
 
       internal override bool ResetCollection() {
