@@ -443,12 +443,12 @@ internal partial class FacadeIssuer
 		}
 
 		/// <summary>
-		/// Tag 15 carries a char-like value. It is built from the sbyte view, the same way as tag
-		/// 1.
+		/// Tag 15 carries a char-like value. It is built from the ushort view, so the full 16-bit
+		/// code point is kept.
 		/// </summary>
 		public FactoryIssuer WriteVal()
 		{
-			return new FactoryIssuer((int)_ParamIssuer.m_ProccesorIssuer, (BridgeException)(byte)15);
+			return new FactoryIssuer((int)_ParamIssuer.parameterIssuer, (BridgeException)(byte)15);
 		}
 
 		public override FactoryIssuer FlushCollection()
