@@ -242,12 +242,17 @@ namespace PrintConductor.Dictionaries
                 IniFile litmap = exporter.m_Object.EditOperSettings;
                 exporter.m_Object.existingFileActions = ExistingFileMode.Overwrite;
                 exporter.m_Object.EditOperSettings = null;
-                verbose = exporter.m_Object.ConvertFile(new FileSource(text, null), ord, FileType.Pdf, out _, null);
-
-                // This restore is skipped when ConvertFile throws, and the overwrite mode and null
-                // settings then stay in place.
-                exporter.m_Object.existingFileActions = modeLiteral;
-                exporter.m_Object.EditOperSettings = litmap;
+                try
+                {
+                    verbose = exporter.m_Object.ConvertFile(new FileSource(text, null), ord, FileType.Pdf, out _, null);
+                }
+                finally
+                {
+                    // This restore also runs when ConvertFile throws, so the overwrite mode and null
+                    // settings never stay in place.
+                    exporter.m_Object.existingFileActions = modeLiteral;
+                    exporter.m_Object.EditOperSettings = litmap;
+                }
             }
             catch (Exception e)
             {
