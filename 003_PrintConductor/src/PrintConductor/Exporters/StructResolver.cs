@@ -55,10 +55,6 @@ namespace PrintConductor.Exporters
 		{
 			List<Tuple<string, int>> controlFlag;
 			List<Tuple<string, int>> MetaControlFlag;
-			// The current flags are captured before the reset, so the grid is rebuilt from the
-			// pre-reset values.
-			PostProxy(_TokenizerResolver, out controlFlag, out MetaControlFlag);
-
 			// Clearing the stack before assigning defaults means no entries from before the reset
 			// survive.
 			_TokenizerResolver.m_StackHelper = new List<Tuple<string, int>>();
@@ -67,7 +63,10 @@ namespace PrintConductor.Exporters
 			_TokenizerResolver.ControlFlag = DatabaseConfigurationFacade.instanceHelper.ContainsKey("Off") ? DatabaseConfigurationFacade.instanceHelper["Off"].ControlFlag : ApplicationBroker.virtualInstance ;
 			_TokenizerResolver.MetaControlFlag = DatabaseConfigurationFacade.instanceHelper.ContainsKey("Off") ? DatabaseConfigurationFacade.instanceHelper["Off"].MetaControlFlag : ApplicationBroker.compareItems;
 
-			Pg_pg.ContinueCandidate = LogoutProxy(this, _TokenizerResolver, utilsResolver, controlFlag, MetaControlFlag);
+			// The flags are captured after the reset, so the grid is rebuilt from the defaults.
+			PostProxy(_TokenizerResolver, out controlFlag, out MetaControlFlag);
+
+			Pg_pg.ContinueCandidate = m_ErrorResolver = LogoutProxy(this, _TokenizerResolver, utilsResolver, controlFlag, MetaControlFlag);
 
 			// Only the first reset records the file path; later resets keep the path already
 			// stored.
@@ -169,6 +168,8 @@ namespace PrintConductor.Exporters
 			// path is locked. The dialog result is set last, so a throw in any step keeps the
 			// dialog open.
 			BootstrapCreatorHost.structImpl.QueueProperty(_TokenizerResolver.m_DeclarationHelper);
+			if (m_ExporterResolver == null)
+				m_ExporterResolver = _TokenizerResolver.FilePath;
 			ConcatProxy(this, _TokenizerResolver, m_ExporterResolver, m_ErrorResolver);
 			CatalogSortModel.instanceHelper.AssignLocked(m_ExporterResolver);
 			DialogResult = true;
