@@ -26,6 +26,7 @@ set {; } }
         }
 
         public ComposerResolver() {
+            InitializeComponent();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
