@@ -29,7 +29,7 @@ namespace PrintConductor.Expressions
             }
 
             int line = this.m_TextBox.GetLineIndexFromCharacterIndex(this.m_TextBox.SelectionStart);
-            return this.m_TextBox.GetCharacterIndexFromLineIndex(line - 1) - 1;
+            return this.m_TextBox.GetCharacterIndexFromLineIndex(line);
         }
 
         /// <summary>
@@ -64,7 +64,7 @@ namespace PrintConductor.Expressions
 
         public void Replace(int start, int length, string ReplaceWith)
         {
-            this.m_TextBox.Text = ReplaceWith;
+            this.m_TextBox.Text = this.m_TextBox.Text.Remove(start, length).Insert(start, ReplaceWith);
         }
 
         static ManagerWrapperExpression()
