@@ -210,6 +210,7 @@ namespace PrintConductor
             {
                 if (lg != null)
                     lg.Error(ex.ToString() + ".");
+                return ERetcode.rc_InstallationError;
             }
             finally
             {
@@ -217,8 +218,8 @@ namespace PrintConductor
                     lg.Cleanup();
             }
 
-            // rc_Ok is returned even after an exception, because the catch only logs it; only the
-            // two early returns report rc_InstallationError.
+            // rc_Ok is returned only when every step succeeded; the two early returns and the
+            // catch report rc_InstallationError.
             return ERetcode.rc_Ok;
         }
 
