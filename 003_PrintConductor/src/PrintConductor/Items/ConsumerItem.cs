@@ -133,6 +133,7 @@ namespace PrintConductor.Items
 				return OnInstallImpl(loggerFile, silenceActivation, checkForUpdates, new_ver_url, tryActivationMode, type_id, nonInteractive);
 			} catch (Exception e) {
 				loggerFile?.Error(e.ToString());
+				return (RC)1232303173;
 			} finally {
 				loggerFile?.PrintFooter();
 				loggerFile?.Close();
