@@ -242,6 +242,7 @@ namespace PrintConductor
 			string[] aLines=Utils.LongFile.ReadAllLines(filename,Utils.Func.GetFileEncoding(filename,Encoding.UTF8));
 			if(!aLines.IsNullOrEmpty()){
 				list=new List<FileEntry_Exchange>();
+				bool streamList=false;
 				for(int i=0;i<aLines.Length;i++){
 					// A first line such as "sep=\t" is skipped so that the column separator hint
 					// of exported tables is not taken for a path.
@@ -261,6 +262,10 @@ namespace PrintConductor
 					//Определение форматов строк;
 					if(aLines[i].Contains("Файл\tПотоков печати\t")){
 						//Потоковый список;
+						streamList=true;
+						continue;
+					}//if
+					if(streamList){
 						string[] tokens=aLines[i].Split('\t');
 						// For tab-separated rows the columns are path, copies, tray, page range,
 						// duplex and orientation; any column beyond the row's length stays null.
