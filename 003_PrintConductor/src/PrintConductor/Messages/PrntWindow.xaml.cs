@@ -129,6 +129,7 @@ namespace PrintConductor.Messages
                         cliSum += coverPageData._Helper;
                         cliTotal += coverPageData.m_Instance;
                     }
+                    lastReadedFileInfo = fileInfo;
 
                     // Cover page for file
                     int sheetsCount = fileInfo.writerContainer?.reponseContainer ?? m_Object.ps.copies;
@@ -164,9 +165,9 @@ namespace PrintConductor.Messages
                     if (report._ResolverWatcher)
                     {
                         // A colour mode of -1 follows the printer's default; here colour is
-                        // assumed for the count when that default reports no colour, and a file
+                        // assumed for the count when that default reports colour, and a file
                         // whose own mode is -1 follows the same rule.
-                        bool is_ptw_color = (int)m_Object.ps.colorMode == -1 && m_Object.ps.selectedPrinterSettings.DefaultPageSettings.Color == false;
+                        bool is_ptw_color = (int)m_Object.ps.colorMode == -1 && m_Object.ps.selectedPrinterSettings.DefaultPageSettings.Color == true;
                         bool readcolor = false;
 
                         if (fileInfo.writerContainer == null)
@@ -835,6 +836,7 @@ namespace PrintConductor.Messages
             catch (Exception e)
             {
                 config.Error(e.ToString());
+                ret = RC.FileListLoadFailed;
             }
             finally
             {
