@@ -360,6 +360,7 @@ namespace PrintConductor.Messages
 
             // Определить контейнер данных
             var dataObject = new DataObject("dndFormat", accountDic);
+            this.strategy = false;
 
             // DoDragDrop blocks until the drop or cancel, so the handlers above are live only
             // while this drag runs. The unsubscribes below must follow it, or every later drag
@@ -604,7 +605,7 @@ namespace PrintConductor.Messages
                         int facade = this.FileList_view.Items.IndexOf(model[0]);
                         int optimizer = this.FileList_view.Items.IndexOf(param);
 
-                        if (facade >= 0 && optimizer >= 0 && facade != optimizer)
+                        if (facade >= 0 && optimizer >= 0 && facade != optimizer && !model.Contains(param))
                         {
                             // This records whether the block moves down (source above target) or
                             // up, and must be read before removal shifts the indexes.
