@@ -703,13 +703,18 @@ namespace PrintConductor.Messages
 			foreach (var item in cache)
 			{
 				LongFileInfo lfi;
-				if (!LongFileInfo.TryGetFileInfo(item, out lfi))
-					return false;
+				bool hasInfo = LongFileInfo.TryGetFileInfo(item, out lfi);
+				if (!hasInfo && !item.StartsWith("http", StringComparison.InvariantCultureIgnoreCase))
+				{
+					if (cache.Count == 1)
+						return false;
+					continue;
+				}
 
 				var field = new FieldContainer()
 				{
 					predicateContainer = item,
-					_StateContainer = lfi.Length
+					_StateContainer = hasInfo ? lfi.Length : 0
 				};
 
 				try
@@ -817,7 +822,8 @@ namespace PrintConductor.Messages
 						row +=
 							string.Format("{0}{1}{2}{3}{4}{5}{6}{7}{8}{9}{10}{11}{12}{13}{14}{15}{16}{17}{18}{19}",
 								tr.Pages_Display, csvSep, tr.DefineAlgo(), csvSep, tr.MapAlgo(), csvSep, tr.ItemPaperSource_Display, csvSep, tr.DisableAlgo(), csvSep, tr.ResolveAlgo(),
-								csvSep, tr.ItemDuplexMode_Display, csvSep, tr.ItemOrientation_Display, csvSep, tr.ItemColorMode_Display, csvSep, tr.ItemCustomText, csvSep);
+								csvSep, tr.ItemDuplexMode_Display, csvSep, tr.ItemOrientation_Display, csvSep, tr.ItemColorMode_Display, csvSep,
+								(tr.ItemCustomText != null && tr.ItemCustomText.IndexOf(csvSep) >= 0) ? "\"" + tr.ItemCustomText + "\"" : tr.ItemCustomText, csvSep);
 
 						if (!customTextIdx.IsNullOrEmpty())
 						{
