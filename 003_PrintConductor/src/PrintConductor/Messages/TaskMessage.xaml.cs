@@ -205,9 +205,9 @@ namespace PrintConductor.Messages
 			catch (Exception e)
 			{
 				config.Error("Error loading Cover page\n" + e.Message + "\n");
+				context = RC.Fail(RC.CANT_EXEC_SCRIPT);
 			}
-			// If reading throws, context is still the OK result from above, so the caller gets OK
-			// with whatever cont held before the failure.
+			// If reading throws, the caller gets a failure result.
 			return context;
 		}
 
@@ -779,7 +779,7 @@ namespace PrintConductor.Messages
 					if (item.IsCheckable  &&  !item.IsChecked)
 					{
 						string header = item.Header as string;
-						if (header != null  &&  header.StartsWith("Custom text ")  &&  int.TryParse(header.TrimStart("Custom text ", true, StringComparison.OrdinalIgnoreCase), out int cn))
+						if (header != null  &&  header.StartsWith("Custom text ")  &&  int.TryParse(header.TrimStart("Custom text ", true, StringComparison.OrdinalIgnoreCase).Split(' ')[0], out int cn))
 						{
 							DefineThread(cn);
 						}
