@@ -167,20 +167,25 @@ namespace PrintConductor.Messages
             {
                 // The CSV is first written to a unique temporary folder and then converted. The
                 // XLSX output goes to the folder the user chose.
-                string str = FSExtensions.GetUniqueFolder(_MainMessage.m_Object.TempFolderPath, "2xlsx", true) + "\\" + System.IO.Path.GetFileNameWithoutExtension(fileName) + ".csv";
+                string str = FSExtensions.GetUniqueFolder(_MainMessage.m_Object.TempFolderPath, "2xlsx", true) + "\\" + fileName + ".csv";
                 LongFile.WriteAllText(str, _reportCsv, System.Text.Encoding.UTF8);
                 ExistingFileMode originalExistingFileAction = _MainMessage.m_Object.existingFileActions;
                 IniFile originalEditOperSettings = _MainMessage.m_Object.EditOperSettings;
                 // Overwrite mode and null EditOperSettings apply only to this conversion. The
-                // originals are put back only when ConvertFile returns normally.
-                _MainMessage.m_Object.existingFileActions = ExistingFileMode.MODE_OVERWRITE;
-                _MainMessage.m_Object.EditOperSettings = null;
+                // originals are put back once ConvertFile finishes, even if it throws.
+                try
+                {
+                    _MainMessage.m_Object.existingFileActions = ExistingFileMode.MODE_OVERWRITE;
+                    _MainMessage.m_Object.EditOperSettings = null;
 
-                IniFile iniFile;
-                result = _MainMessage.m_Object.ConvertFile(new FileSource(str), dir, FileType.Xlsx, out iniFile);
-
-                _MainMessage.m_Object.existingFileActions = originalExistingFileAction;
-                _MainMessage.m_Object.EditOperSettings = originalEditOperSettings;
+                    IniFile iniFile;
+                    result = _MainMessage.m_Object.ConvertFile(new FileSource(str), dir, FileType.Xlsx, out iniFile);
+                }
+                finally
+                {
+                    _MainMessage.m_Object.existingFileActions = originalExistingFileAction;
+                    _MainMessage.m_Object.EditOperSettings = originalEditOperSettings;
+                }
             }
             catch (Exception ex)
             {
@@ -196,21 +201,26 @@ namespace PrintConductor.Messages
             {
                 // The PDF is produced by converting the report HTML from a unique temporary folder
                 // into the folder the user chose.
-                string str = FSExtensions.GetUniqueFolder(_MainMessage.m_Object.TempFolderPath, "2pdf", true) + "\\" + System.IO.Path.GetFileNameWithoutExtension(fileName) + ".html";
+                string str = FSExtensions.GetUniqueFolder(_MainMessage.m_Object.TempFolderPath, "2pdf", true) + "\\" + fileName + ".html";
                 LongFile.WriteAllText(str, _reportHtml, System.Text.Encoding.UTF8);
 
                 ExistingFileMode originalExistingFileAction = _MainMessage.m_Object.existingFileActions;
                 IniFile originalEditOperSettings = _MainMessage.m_Object.EditOperSettings;
-                // As with XLSX, these settings are swapped for the conversion and restored only
-                // when ConvertFile returns.
-                _MainMessage.m_Object.existingFileActions = ExistingFileMode.MODE_OVERWRITE;
-                _MainMessage.m_Object.EditOperSettings = null;
+                // As with XLSX, these settings are swapped for the conversion and restored once
+                // ConvertFile finishes, even if it throws.
+                try
+                {
+                    _MainMessage.m_Object.existingFileActions = ExistingFileMode.MODE_OVERWRITE;
+                    _MainMessage.m_Object.EditOperSettings = null;
 
-                IniFile outputSettings;
-                result = _MainMessage.m_Object.ConvertFile(new FileSource(str), dir, FileType.Pdf, out outputSettings);
-
-                _MainMessage.m_Object.existingFileActions = originalExistingFileAction;
-                _MainMessage.m_Object.EditOperSettings = originalEditOperSettings;
+                    IniFile outputSettings;
+                    result = _MainMessage.m_Object.ConvertFile(new FileSource(str), dir, FileType.Pdf, out outputSettings);
+                }
+                finally
+                {
+                    _MainMessage.m_Object.existingFileActions = originalExistingFileAction;
+                    _MainMessage.m_Object.EditOperSettings = originalEditOperSettings;
+                }
             }
             catch (Exception ex)
             {
