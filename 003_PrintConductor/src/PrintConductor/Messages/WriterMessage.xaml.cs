@@ -132,7 +132,7 @@ namespace PrintConductor.Messages
                 // The link opens in the default browser through the shell.
                 hyp.RequestNavigate += (sender, args) =>
                 {
-                    Process.Start(args.Uri.ToString());
+                    Win32.ShellExecute(args.Uri.ToString());
                 };
                 p1.Inlines.Add(hyp);
                 SalesRepresentative_txt.Document.Blocks.Add(p1);
