@@ -43,6 +43,7 @@ namespace PrintConductor.Records
         [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public global::System.Nullable<bool> TestError()
         {
+            bool mainShownInTaskbar = global::System.Windows.Application.Current.MainWindow.ShowInTaskbar;
             global::System.Windows.Application.Current.MainWindow.ShowInTaskbar = false;
             // Reset here so that a close by the title bar, which sets no answer, reads as No.
             this.m_Answer = PrintConductor.Common.Comparator.No;
@@ -54,6 +55,7 @@ namespace PrintConductor.Records
             this.ShowDialog();
             global::System.Windows.Application.Current.MainWindow.BitmapEffect = null;
             global::System.Windows.Application.Current.MainWindow.Opacity = 1;
+            global::System.Windows.Application.Current.MainWindow.ShowInTaskbar = mainShownInTaskbar;
             return this.DialogResult;
         }
 
