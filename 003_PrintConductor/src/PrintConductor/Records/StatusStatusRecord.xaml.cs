@@ -95,22 +95,27 @@ namespace PrintConductor.Records
 
             try
             {
-                string sourcepath = ((Communicator) _mainWindow.m_Event).TempFolderPath.GetUniqueFolder("2xlsx", true) + "\\" + System.IO.Path.GetFileNameWithoutExtension(fileName) + ".csv";
+                string sourcepath = ((Communicator) _mainWindow.m_Event).TempFolderPath.GetUniqueFolder("2xlsx", true) + "\\" + fileName + ".csv";
                 LongFile.WriteAllText(sourcepath, _reportCsv, Encoding.UTF8);
 
                 // The converter's shared existing-file mode and edit settings are saved. They are
                 // then forced to overwrite with no edits for this one conversion and put back
-                // afterwards. If ConvertFile throws, they are not put back.
+                // afterwards, even if ConvertFile throws.
                 ExistingFileMode mode = ((TaskInvoker) _mainWindow.m_Event).existingFileActions;
                 IniFile settings = ((TaskInvoker) _mainWindow.m_Event).EditOperSettings;
 
                 ((TaskInvoker) _mainWindow.m_Event).existingFileActions = ExistingFileMode.Overwrite;
                 ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = null;
 
-                rc = ((TaskInvoker) _mainWindow.m_Event).ConvertFile(new FileSource(sourcepath), folder, FileType.XLSX, out _);
-
-                ((TaskInvoker) _mainWindow.m_Event).existingFileActions = mode;
-                ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = settings;
+                try
+                {
+                    rc = ((TaskInvoker) _mainWindow.m_Event).ConvertFile(new FileSource(sourcepath), folder, FileType.XLSX, out _);
+                }
+                finally
+                {
+                    ((TaskInvoker) _mainWindow.m_Event).existingFileActions = mode;
+                    ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = settings;
+                }
             }
             catch (Exception ex)
             {
@@ -129,7 +134,7 @@ namespace PrintConductor.Records
 
             try
             {
-                string sourcepath = ((Communicator) _mainWindow.m_Event).TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + System.IO.Path.GetFileNameWithoutExtension(fileName) + ".html";
+                string sourcepath = ((Communicator) _mainWindow.m_Event).TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + fileName + ".html";
                 LongFile.WriteAllText(sourcepath, _reportHtml, Encoding.UTF8);
 
                 ExistingFileMode mode = ((TaskInvoker) _mainWindow.m_Event).existingFileActions;
@@ -138,10 +143,15 @@ namespace PrintConductor.Records
                 ((TaskInvoker) _mainWindow.m_Event).existingFileActions = ExistingFileMode.Overwrite;
                 ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = null;
 
-                rc = ((TaskInvoker) _mainWindow.m_Event).ConvertFile(new FileSource(sourcepath), folder, FileType.PDF, out _);
-
-                ((TaskInvoker) _mainWindow.m_Event).existingFileActions = mode;
-                ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = settings;
+                try
+                {
+                    rc = ((TaskInvoker) _mainWindow.m_Event).ConvertFile(new FileSource(sourcepath), folder, FileType.PDF, out _);
+                }
+                finally
+                {
+                    ((TaskInvoker) _mainWindow.m_Event).existingFileActions = mode;
+                    ((TaskInvoker) _mainWindow.m_Event).EditOperSettings = settings;
+                }
             }
             catch (Exception ex)
             {
