@@ -56,12 +56,18 @@ namespace PrintConductor.Records
             string text = "";
             try
             {
-                // Any read failure leaves the editor empty and the dialog stays open, so OK writes
-                // an empty file back.
+                // A missing file opens an empty editor. Any other read failure is reported and the
+                // window closes, so OK cannot write an empty file over it.
                 text = File.ReadAllText(_SerializerImporter);
             }
-            catch
+            catch (FileNotFoundException)
             {
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                Close();
+                return;
             }
             Text_edt.AppendText(text);
         }
@@ -93,8 +99,10 @@ namespace PrintConductor.Records
                 string contents = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
                 File.WriteAllText(_SerializerImporter, contents, Encoding.UTF8);
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(this, ex.Message, Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                return;
             }
 
             // DialogResult may only be set on a window shown with ShowDialog; the main window is
@@ -102,7 +110,7 @@ namespace PrintConductor.Records
             if (this != Application.Current.MainWindow)
                 DialogResult = true;
 
-            // FillTag reports true only after OK, even when the write failed.
+            // FillTag reports true only after OK, once the write has succeeded.
             PostTag(true);
             Close();
         }
