@@ -97,8 +97,8 @@ namespace PrintConductor.Rules
         public static void AssetEvent(IniFile item, string counter, string state, List<AccountPredicateRule> cont2)
         {
             {
-                // The unnumbered section comes first. Any PJL_Variable it lacks falls back to 0.
-                var buildfile = ForgotEvent(item, counter, 0); // PJL variable
+                // The unnumbered section comes first. If it lacks PJL_Variable, it keeps -1 and is skipped.
+                var buildfile = ForgotEvent(item, counter, -1); // PJL variable
                 
                 // Only add the struct if _something_ is set
                 if (buildfile.m_Attribute != -1)
