@@ -196,7 +196,7 @@ namespace PrintConductor.Schemes
 				((HelperId)31).ToString(),
 				((HelperId)37).ToString()
 			}));
-			base.SetStringList("General", "ExtractExcludeMask", new ProcessImporter<string>("*.xml"));
+			producerStatusSchema.SetStringList("General", "ExtractExcludeMask", new ProcessImporter<string>("*.xml"));
 			producerStatusSchema.ConcatInstance(false);
 			producerStatusSchema.ValidateInstance();
 			base.Clear();
