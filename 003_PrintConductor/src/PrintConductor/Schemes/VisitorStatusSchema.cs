@@ -47,6 +47,7 @@ namespace PrintConductor
                     ForgotAdvisor(ref data, "OS", Utils.OSVersionInfo.Name == null ? "" : Utils.OSVersionInfo.Name);
                     ForgotAdvisor(ref data, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
                     ForgotAdvisor(ref data, "Category", "general");
+                    data += "--AaB03x--\r\n";
                     // ASCII encoding turns any non-ASCII character in a field into '?'.
                     byte[] response = http.UploadData(cust, "POST", Encoding.ASCII.GetBytes(data));
                     // An empty reply counts as failure, and the catch below maps every exception
