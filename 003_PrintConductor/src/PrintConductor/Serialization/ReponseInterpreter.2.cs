@@ -821,12 +821,12 @@ namespace PrintConductor.Serialization
 			}
 
 			/// <summary>
-			/// The value is converted with a null target type before the store. Array.SetValue
+			/// The value is converted to the array's element type before the store. Array.SetValue
 			/// throws if the index is out of range or the value does not fit the element type.
 			/// </summary>
 			internal override void CustomizeConfiguration(MapMethodClass ident)
 			{
-				_PrototypeInterpreter.SetValue(ident.ValidateRecord(null), _IssuerInterpreter);
+				_PrototypeInterpreter.SetValue(ident.ValidateRecord(_PrototypeInterpreter.GetType().GetElementType()), _IssuerInterpreter);
 			}
 
 			internal override object ValidateRecord(Type param)
