@@ -163,11 +163,11 @@ namespace PrintConductor.Serialization
             }
 
             /// <summary>
-            /// Yields 1 when the value is zero, including -0.0, and 0 otherwise, including for NaN.
+            /// Yields 0 when the value is zero, including -0.0, and 1 otherwise, including for NaN.
             /// </summary>
             public override CodeImporterDef OrderRecord()
             {
-                return new CodeImporterDef(CustomizeRecord() ? 1 : 0);
+                return new CodeImporterDef(DeleteRecord() ? 1 : 0);
             }
 
             internal override bool RestartRecord()
