@@ -76,6 +76,7 @@ namespace PrintConductor.Structs {
                 }
             } catch (Exception ex) {
                 m_Utils.Error(ex.ToString());
+                rc = RC.LoadFileListFailed;
             } finally {
                 if (rc == RC.Success) {
                     string smsg = string.Format(@"File list ""{0}"" loaded. Found {1} file(s)", task, consumer);
