@@ -409,7 +409,7 @@ namespace PrintConductor.Structs {
     private async void LoginWrapper(object sender, CancelEventArgs e) {
       if (creator._SetterImporter && (FileList != null && FileList.Count > 0 || creator._ConsumerStrategy.FolderExists() || creator.m_AggregatorImporter > 0)) { // before exit...
         m_Utils.Info("Saving items queue on exit (\"Load/save files…\" preference is set)");
-        bool save_result = await Task.Run(SendWrapper);
+        bool save_result = SendWrapper();
         if (!save_result) {
           e.Cancel = true;
           return;
@@ -677,9 +677,11 @@ namespace PrintConductor.Structs {
       // below sets Unauthorized again.
       if (ConcatStatus() == FilterStrategySerializer.Locked)
         return;
+      activation.SetupStatus(FilterStrategySerializer.Locked);
       StartButton_btn.ButtonStyle = Utils.Controls.IconButton.IconButtonStyle.Printer;
       BusyMedroManager.CompleteMes();
       Func.DoEvents();
+      string selected_printer = SelectPrinter_cbx.Text;
 
       await Task.Run(async () => {
         activation.SetupStatus(FilterStrategySerializer.Locked);
@@ -740,7 +742,7 @@ namespace PrintConductor.Structs {
                   invoke_wrapper.perform.prname = PostWrapper(formatter.ExtractPulse(print_to));
                   bool ignore = invoke_wrapper.perform.prname == null;
                   if (ignore)
-                    invoke_wrapper.perform.prname = SelectPrinter_cbx.Text;
+                    invoke_wrapper.perform.prname = selected_printer;
                   if (invoke_wrapper.perform.prname != null) {
                     if (!ignore) print_from = invoke_wrapper.perform.prname;
                     else print_to = PostWrapper(formatter.ExtractPulse(print_to, invoke_wrapper.perform.prname));
@@ -774,7 +776,7 @@ namespace PrintConductor.Structs {
             }
             // The current settings are cloned only for the printer shown in the combo box. Any
             // other printer's settings are read from that printer.
-            invoke_wrapper.perform.printer = invoke_wrapper.perform.prname == SelectPrinter_cbx.Text ? m_Event.ps.Clone() : PrinterSettings2.FromPrinter(invoke_wrapper.perform.prname);
+            invoke_wrapper.perform.printer = invoke_wrapper.perform.prname == selected_printer ? m_Event.ps.Clone() : PrinterSettings2.FromPrinter(invoke_wrapper.perform.prname);
             invoke_wrapper.perform.printer.PrintFileName = @print_to;
             m_Event.ps._tracker.Emit($"===== OnPrintNow, job_tk={m_Event.GetHashCode()} " + Misc.GetDebugTickCount());
 
