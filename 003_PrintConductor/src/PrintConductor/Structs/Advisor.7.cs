@@ -256,6 +256,7 @@ namespace PrintConductor.Structs
 				{
 					if (ConcatStatus() == FilterStrategySerializer.Closing)
 					{
+						Close();
 						return;
 					}
 					if (ConcatStatus() == FilterStrategySerializer.Printing && context.printerStatus > 0)
@@ -435,8 +436,8 @@ namespace PrintConductor.Structs
 				}
 				SetupStatus(FilterStrategySerializer.Closing);
 				// The close is cancelled here and only the Closing state is set. The running print
-				// loop sees Closing after the end hook and returns without showing summaries. The
-				// window therefore stays open until printing stops.
+				// loop sees Closing after the end hook and closes the window without showing
+				// summaries. The window therefore stays open until printing stops.
 				e.Cancel = true;
 				return;
 			}
