@@ -377,8 +377,8 @@ namespace PrintConductor.Structs
                             int num5 = this.FileList_view.Items.IndexOf(list[0]);
                             int num6 = this.FileList_view.Items.IndexOf(visitorWrapper);
                             // The move is skipped when either item is no longer in the view or the
-                            // drop lands on the first dragged item itself.
-                            if (num5 >= 0 && num6 >= 0 && num5 != num6)
+                            // drop lands on one of the dragged items itself.
+                            if (num5 >= 0 && num6 >= 0 && num5 != num6 && list.Contains(visitorWrapper) == false)
                             {
                                 // The direction is fixed before removal. After removal the indices
                                 // shift, so the comparison can no longer be made.
