@@ -563,7 +563,7 @@ namespace PrintConductor.Structs
 			}
 			// The items are ordered descending and each is inserted at index 0, so they end up
 			// ascending at the top of the menu.
-			foreach (Mapping i in InstantiateMapping().Where(I => I.interpreter.StartsWith("CustomText(")).OrderByDescending(I => I.interpreter)) {
+			foreach (Mapping i in InstantiateMapping().Where(I => I.m_Importer.StartsWith("CustomText(")).OrderByDescending(I => I.m_Importer)) {
 				if (int.TryParse(i.m_Importer.TrimStart("CustomText(", true).TrimEnd(")", true), out var item_num))
 					CustomTextColumns_mnu.Items.Insert(0, new MenuItem() { Header = string.Format("Custom text {0} ({1})", item_num, i.interpreter), Tag = i, StaysOpenOnClick = true, IsCheckable = true, IsChecked = true });
 			}
