@@ -209,7 +209,7 @@ namespace PrintConductor.Structs
             {
                 // The temp file takes the report name so the converted PDF comes out as that name
                 // plus ".pdf" in the target folder.
-                string tempFilepath = (container.m_Event.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + Path.GetFileNameWithoutExtension(v)) + ".html";
+                string tempFilepath = (container.m_Event.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + v) + ".html";
                 LongFile.WriteAllText(tempFilepath, m_Process, Encoding.UTF8);
                 ExistingFileMode existingFileActions = container.m_Event.existingFileActions;
                 IniFile editOperSettings = container.m_Event.EditOperSettings;
