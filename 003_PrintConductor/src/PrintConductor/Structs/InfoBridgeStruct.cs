@@ -830,17 +830,19 @@ namespace PrintConductor.Structs
 			}
 		}
 
+		string itemCustomText;
+
 		public string ItemCustomText
 		{
 			get
 			{
-				return ItemProperties.Instance.itemCustomText;
+				return itemCustomText;
 			}
 			set
 			{
-				if (ItemProperties.Instance.itemCustomText != value)
+				if (itemCustomText != value)
 				{
-					ItemProperties.Instance.itemCustomText = value;
+					itemCustomText = value;
 					OnPropertyChanged("ItemCustomText");
 				}
 			}
