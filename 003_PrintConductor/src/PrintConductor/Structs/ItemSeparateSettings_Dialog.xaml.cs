@@ -309,11 +309,13 @@ namespace PrintConductor.Structs
 					}
 				}
 			}
-			catch
+			catch (Exception ex)
 			{
+				((IXLogger)(Application.Current as PrintConductor.Schemes.IssuerStatusSchema)._QueueStrategy).Error(ex.ToString());
+				return;
 			}
-			// Any exception while writing the settings back is swallowed, and the dialog still
-			// closes with DialogResult true, so some fields may already be written.
+			// An exception while writing the settings back is logged and the dialog stays open,
+			// so it only closes with DialogResult true after a complete write.
 			DialogResult = true;
 			Close();
 		}
