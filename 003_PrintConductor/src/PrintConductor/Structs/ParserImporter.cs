@@ -188,9 +188,9 @@ namespace PrintConductor.Structs
 				config.Ok("Check for updates: version-TXT downloaded");
 
 
-				// Split() with no arguments splits on any whitespace. The file must hold exactly
+				// The text is split on any whitespace, with empty tokens dropped. The file must hold exactly
 				// two tokens, the version first, and anything else is rejected.
-				string[] newVerTxt = verTxt.Split();
+				string[] newVerTxt = verTxt.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
 				if (2 != newVerTxt.Length)
 					return false;
 
