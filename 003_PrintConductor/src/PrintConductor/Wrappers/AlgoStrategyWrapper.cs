@@ -66,7 +66,7 @@ namespace PrintConductor.Wrappers
         {
             object text = this.m_RichTextBox.Selection.Text;
             System.Windows.Documents.TextPointer start_print = MoveForward(this.m_RichTextBox.Document.ContentStart, start_ident);
-            // GetIndentCount yields zero or a negative number, and StringBuilder.Insert throws
+            // GetIndentCount yields zero or a positive number; StringBuilder.Insert throws
             // ArgumentOutOfRangeException for a negative count.
             var indent_count = GetIndentCount(this.m_RichTextBox.Document.ContentStart, start_print);
             string new_sel_text = text as string;
@@ -96,7 +96,9 @@ namespace PrintConductor.Wrappers
 
         public void Replace(int start, int length, string ReplaceWith)
         {
-            this.m_RichTextBox.Document.Blocks.Clear();
+            global::System.Windows.Documents.TextPointer range_start = MoveForward(this.m_RichTextBox.Document.ContentStart, start);
+            global::System.Windows.Documents.TextPointer range_end = MoveForward(range_start, length);
+            new global::System.Windows.Documents.TextRange(range_start, range_end).Text = ReplaceWith;
         }
 
         /// <summary>
@@ -122,9 +124,9 @@ namespace PrintConductor.Wrappers
             string start_line_text = pointer.GetTextInRun(global::System.Windows.Documents.LogicalDirection.Backward);
             if (start_line_text == "\n")
             {
-                return position.GetOffsetToPosition(start);
+                return start.GetOffsetToPosition(position);
             }
-            return position.GetOffsetToPosition(start);
+            return start.GetOffsetToPosition(position);
         }
 
         static AlgoStrategyWrapper()
