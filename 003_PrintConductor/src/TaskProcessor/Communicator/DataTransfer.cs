@@ -515,6 +515,8 @@ Utils.ERetcode StartProcess()
       {
         log?.Error(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(90956));
 
+        ForceCloseProcess();
+
         return Utils.ERetcode.rc_ConnectFailed;
       }
     }
