@@ -169,8 +169,8 @@ namespace TaskProcessor.Communicator
                 LongFile.WriteAllText(tmpHtml, newContents, Encoding.UTF8);
 
                 IniFile converterOptions = new IniFile();
-                converterOptions.SetFloat(MAIL_INFO_SECTION, MARGINS_IN_CM_LRT, tp.tpData.coverPageMargins.inchX);
-                converterOptions.SetFloat(MAIL_INFO_SECTION, MARGINS_IN_CM_B, tp.tpData.coverPageMargins.inchY);
+                converterOptions.SetFloat(MAIL_INFO_SECTION, MARGINS_IN_CM_LRT, tp.tpData.coverPageMargins.inchX * 2.54m);
+                converterOptions.SetFloat(MAIL_INFO_SECTION, MARGINS_IN_CM_B, tp.tpData.coverPageMargins.inchY * 2.54m);
 
                 rc = tp.ConvertFile(tmpHtml, null, tempFolderPath, FileType.Pdf, out IniFile resultOptions, converterOptions);
                 if (rc == ERetcode.rc_Ok)
