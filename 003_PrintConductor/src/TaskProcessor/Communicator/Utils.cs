@@ -337,12 +337,16 @@ namespace TaskProcessor.Communicator
         public override void Load(Utils.IniFile ini, string section) 
         {
             base.Load(ini, section);
+            this.Compression = (Utils.TiffCompression)ini.GetInt(section, "Compression", (int)Utils.TiffCompression.cmprsAuto);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public override void Save(Utils.IniFile ini, string section, bool prefixed)
         {
             base.Save(ini, section, prefixed);
+
+            string prefix = (prefixed) ? this.Name + "_" : "";
+            ini.SetInt(section, prefix + "Compression", (int)this.Compression, 0);
         }
       }//
 
