@@ -208,12 +208,12 @@ namespace Utils
 										{
 											'"'
 										});
-										// The text before the last ';' is taken as the install
-										// root.
+										// The parent of the first folder before a ';' is taken as
+										// the install root.
 										int num = pathToGs.LastIndexOf(";");
 										if (num != -1)
 										{
-											pathToGs = pathToGs.Substring(0, num) + ((registryView == RegistryView.Registry64) ? "\\bin\\gsdll64.dll" : "\\bin\\gsdll32.dll");
+											pathToGs = Path.GetDirectoryName(pathToGs.Substring(0, pathToGs.IndexOf(';')).TrimEnd(new char[] { '\\' })) + ((registryView == RegistryView.Registry64) ? "\\bin\\gsdll64.dll" : "\\bin\\gsdll32.dll");
 											return File.Exists(pathToGs);
 										}
 										return false;
@@ -310,10 +310,10 @@ namespace Utils
 					}
 					if (this.type == AppId.OpenOffice)
 					{
-						int num = this.exePath.IndexOf("Applications\\soffice.exe\\shell\\open\\command");
+						int num = this.exePath.IndexOf("soffice.exe", StringComparison.OrdinalIgnoreCase);
 						if (num != -1)
 						{
-							this.exePath = this.exePath.Substring(0, num + 11);
+							this.exePath = this.exePath.Substring(0, num + 11).TrimStart(new char[] { '"' });
 						}
 					}
 					else if (this.type == AppId.AutoCad)
