@@ -163,11 +163,12 @@ namespace Utils
 			else
 				foreach (var pwd in param.srcPwd) // NOT IsNullOrWhiteSpaceANY because empty password allowed to "not protected archives"
 				{
-					// Each password restarts extraction from the first entry, and resultFiles is
-					// not cleared between attempts, so entries added by a failed attempt stay in
-					// the list.
+					// Each password restarts extraction from the first entry, so entries added by
+					// a failed attempt are removed from resultFiles before the next one.
+					var countBefore = resultFiles.Count;
 					rc = ExtractFilesByMaskToImpl2(arcFilepath, outFolder, resultFiles, param, pwd);
 					if (rc == 0) break;
+					resultFiles.RemoveRange(countBefore, resultFiles.Count - countBefore);
 				}
 
 			return rc;
@@ -197,6 +198,8 @@ namespace Utils
 				{
 					if (reader.Entry.IsDirectory) continue;
 					if (!Func.IsMatchTextWithWildCardsList(LongPath.GetFileName(reader.Entry.Key), param.extractIncludeMask, false))
+						continue;
+					if (param.extractExcludeMask != null && Func.IsMatchTextWithWildCardsList(LongPath.GetFileName(reader.Entry.Key), param.extractExcludeMask, false))
 						continue;
 					// This check is applied after the mask, since the mask only looks at the file
 					// name and not the directory part of the key.
