@@ -54,9 +54,9 @@ namespace Utils.Bridges
 		}
 		void ResetCandidate(object asset, RoutedEventArgs b)
 		{
-			// The result is inverted: Ok yields DialogResult false, and any other sender yields
-			// true.
-			this.DialogResult = ForgotCandidate(asset == Ok_btn);
+			// Ok yields DialogResult true, and any other sender yields
+			// false.
+			this.DialogResult = !ForgotCandidate(asset == Ok_btn);
 			
 			this.Close();
 		}
