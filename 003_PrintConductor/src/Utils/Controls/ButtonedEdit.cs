@@ -76,8 +76,11 @@ namespace Utils.Controls
             base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85154)] = num;
             base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85178)] = new Thickness(0.0, 0.0, this.IconRightPadding, 0.0);
             // The button is sized directly as well as through the resources above.
-            this.iconButton.Width = num2;
-            this.iconButton.Height = num;
+            if (this.iconButton != null)
+            {
+                this.iconButton.Width = num2;
+                this.iconButton.Height = num;
+            }
             base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85212)] = new Thickness(this.TextLeftPadding, 0.0, num3, 0.0);
         }
         public static readonly DependencyProperty IconFillProperty;
