@@ -19,6 +19,10 @@ namespace Utils.Controls
 
 		private Point? mouseDownPosition;
 
+		private string popupTemplateName;
+
+		private string toggleButtonTemplateName;
+
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public void Attach(Control element, string popupTemplateName, string toggleButtonTemplateName)
 		{
@@ -48,8 +52,10 @@ namespace Utils.Controls
 				}
 				else
 				{
-					// The template may not be expanded yet, so lookup is retried once on Loaded;
-					// that path always searches "PART_Popup", not popupTemplateName.
+					// The template may not be expanded yet, so lookup is retried once on Loaded
+					// with the same template names.
+					this.popupTemplateName = popupTemplateName;
+					this.toggleButtonTemplateName = toggleButtonTemplateName;
 					element.Loaded += this.OnElementLoaded;
 				}
 			}
@@ -62,16 +68,23 @@ namespace Utils.Controls
 			if ((frameworkElement = (frameworkElement as Control)) != null)
 			{
 				frameworkElement.Loaded -= this.OnElementLoaded;
-				DependencyObject dependencyObject = frameworkElement.Template.FindName("PART_Popup", frameworkElement) as Popup;
+				// A name the template lacks falls back to the standard popup part, which the retry
+				// searched before, so callers passing such a name still find their popup.
+				DependencyObject dependencyObject = (frameworkElement.Template.FindName(this.popupTemplateName, frameworkElement) as DependencyObject) ?? (frameworkElement.Template.FindName("PART_Popup", frameworkElement) as Popup);
 				if (dependencyObject != null)
 				{
 					this.popup = dependencyObject;
 					((FrameworkElement)this.popup).ApplyTemplate();
+					ToggleButton toggleButton = string.IsNullOrEmpty(this.toggleButtonTemplateName) ? null : (frameworkElement.Template.FindName(this.toggleButtonTemplateName, frameworkElement) as ToggleButton);
+					if (toggleButton != null)
+					{
+						toggleButton.PreviewMouseLeftButtonDown += this.OnToggleButtonPreviewMouseLeftButtonDown;
+					}
 					return;
 				}
 			}
 			// Also thrown when the sender is not a Control.
-			throw new SystemException("PART_Popup not found in the template");
+			throw new SystemException(this.popupTemplateName + " not found in the template");
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
