@@ -137,12 +137,12 @@ namespace Utils.Controls
         #region Event handling methods
 
         /// <summary>
-        /// Grab the current string list that can be edited, once, and stop listening for further openings.
+        /// Grab the current string list that can be edited, and stop listening until the dropdown closes.
         /// </summary>
         private void DropDown_Opened(object sender, System.EventArgs e)
         {
-            // Only the first opening takes a snapshot, so a cancel always restores the text from
-            // that first opening.
+            // Each opening except the folder button's reopening takes a snapshot, so a cancel
+            // restores the text from that opening.
             this.m_Text = Text;
             // Unsubscribes because the picker button reopens the dropdown, which would otherwise
             // overwrite the snapshot with partly edited text.
@@ -155,10 +155,12 @@ namespace Utils.Controls
         /// </summary>
         private void DropDown_Closed(object sender, System.EventArgs e)
         {
-            // Unlike the other control, m_CancelFlag is never reset here, so after one OK every
-            // later close keeps the edits.
+            // m_CancelFlag is reset here, so only a close caused by OK keeps the edits.
             if (!m_CancelFlag)
                 Text = m_Text ?? "";
+            m_CancelFlag = false;
+            m_DropDown.Opened -= new System.EventHandler(DropDown_Opened);
+            m_DropDown.Opened += new System.EventHandler(DropDown_Opened);
         }
 
         /// <summary>
@@ -200,6 +202,7 @@ namespace Utils.Controls
                         this.Text += Constants.CR + Constants.LF;
                     this.Text += sFolder;
                 }
+            m_DropDown.Opened -= new System.EventHandler(DropDown_Opened);
             //## Remove the popanim
             m_DropDown.PopupAnimation = PopupAnimation.None;
             this.FolderStringListCombo.IsDropDownOpen = true;
