@@ -173,7 +173,7 @@ namespace Utils.Controls
         // ==============================================================================
         private void OnCancel(object sender, RoutedEventArgs e)
         {
-            hasReverted = true;
+            hasReverted = false;
             // Setting the flag before closing matters: popup_Closed runs during this assignment
             // and reads the flag.
             MarginPickerCombo.IsDropDownOpen = false; // This will trigger popup_Closed
@@ -184,6 +184,7 @@ namespace Utils.Controls
         {
             // Closing goes through IsDropDownOpen, which the popup's IsOpen is bound to, so
             // popup_Closed runs here as well.
+            hasReverted = true;
             MarginPickerCombo.IsDropDownOpen = false; // This will trigger popup_Closed
         }
     }
