@@ -181,6 +181,7 @@ namespace Utils.Controls {
             this.Standard_rbt = (this.PaperSizePickerCombo.Template.FindName("Standard_rbt", this.PaperSizePickerCombo) as System.Windows.Controls.RadioButton);
             this.Custom_rbt = (this.PaperSizePickerCombo.Template.FindName("Custom_rbt", this.PaperSizePickerCombo) as System.Windows.Controls.RadioButton);
             this.PaperFormats_cbx = (this.PaperSizePickerCombo.Template.FindName("PaperFormats_cbx", this.PaperSizePickerCombo) as System.Windows.Controls.ComboBox);
+            this.PaperFormats_cbx.Items.Clear();
             foreach (Paper.PD W in Paper.pd) {
                 if ((((int)(W.format)) < 1024)) {
                     this.PaperFormats_cbx.Items.Add(W);
@@ -191,6 +192,7 @@ namespace Utils.Controls {
             }
             this.Unit_cbx = (this.PaperSizePickerCombo.Template.FindName("Unit_cbx", this.PaperSizePickerCombo) as System.Windows.Controls.ComboBox);
             this.Unit_cbx.SelectedValue = this.Unit.ToString().ToLowerInvariant();
+            this.Unit_cbx.SelectionChanged -= new System.Windows.Controls.SelectionChangedEventHandler(this.Unit_OnSelectionChanged);
             this.Unit_cbx.SelectionChanged += new System.Windows.Controls.SelectionChangedEventHandler(this.Unit_OnSelectionChanged);
             this.PaperSize = this.PaperSize;
         }
