@@ -203,6 +203,7 @@ namespace Utils.Controls
         private void OnPopUp_Opened (object sender, EventArgs e)
         {
             textBeforeOpening = Text;
+            wasSeletionChanged = false;
 
             // Opening with no entries switches straight to editable mode so the user can type the
             // first entry.
