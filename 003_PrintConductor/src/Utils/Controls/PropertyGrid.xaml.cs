@@ -295,9 +295,11 @@ namespace Utils.Controls
                             case "int":
                             case "short":
                             case "long64":
+                            case "int32":
+                            case "int64":
                                 if (e.values.Count == 1)
                                 {
-                                    var lv = (long)val;
+                                    var lv = System.Convert.ToInt64(val);
                                     lst.Add(new LongItem() { Section = section, Name = name, Value = lv });
                                     continue;
                                 }
@@ -307,7 +309,7 @@ namespace Utils.Controls
                             case "double":
                                 if (e.values.Count == 1)
                                 {
-                                    var dv = (decimal)val;
+                                    var dv = System.Convert.ToDecimal(val);
                                     lst.Add(new DecimalItem() { Section = section, Name = name, Value = dv });
                                     continue;
                                 }
