@@ -69,10 +69,12 @@ namespace Utils.Controls {
 		    		// empty; if Text is already set, the icon stays a magnifier until the text
 		    		// changes.
 		    		Resources["Icon_PathData"]=Magnifier_IconPathData;//Icon Hot area, ratio x/y & left margin
-		    		// Icon size is derived from the explicit Height, not the rendered height, so
-		    		// an unset Height (NaN) gives a NaN size. Example: Height 24, IconVertPadding
+		    		// Icon size is derived from the explicit Height; an unset Height (NaN) uses the
+		    		// rendered height, updated on size changes. Example: Height 24, IconVertPadding
 		    		// 3, IconXYRatio 1 gives an 18 by 18 icon.
-		    		double IconHgtMax = this.Height - 2*this.IconVertPadding;
+		    		double IconHgtMax = Math.Max(0, (double.IsNaN(this.Height) ? this.ActualHeight : this.Height) - 2*this.IconVertPadding);
+		    		SizeChanged -= SearchTextEdit_SizeChanged;
+		    		SizeChanged += SearchTextEdit_SizeChanged;
 		    		double IconWdtMax = IconHgtMax*IconXYRatio;
 		    		// The text area keeps 3 extra units beyond the icon width on the right so
 		    		// typed text does not run under the icon. With an 18-wide icon the right
@@ -89,6 +91,16 @@ namespace Utils.Controls {
 		    // The handler is attached only after the resources are first filled, so a TextChanged
 		    // raised earlier cannot replace them.
 		    txtMain.TextChanged += txtMain_TextChanged;
+	    }
+ private void SearchTextEdit_SizeChanged(object sender, SizeChangedEventArgs e) {
+		    		if (btn2Cross == null || !double.IsNaN(this.Height)) return;
+		    		double IconHgtMax = Math.Max(0, this.ActualHeight - 2*this.IconVertPadding);
+		    		double IconWdtMax = IconHgtMax*IconXYRatio;
+		    		Resources["IconWdth"] = IconWdtMax;
+		    		Resources["IconHgt"] = IconHgtMax;
+		    		btn2Cross.Width = IconWdtMax;
+		    		btn2Cross.Height = IconHgtMax;
+		    		Resources["BorderMargin"] = new Thickness(TextLeftPadding, 0, 3 + IconWdtMax, 0);
 	    }
  /// <summary>
  /// Changing these brush or geometry properties after the template is applied has no visible effect
