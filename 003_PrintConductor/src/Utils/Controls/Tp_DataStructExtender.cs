@@ -125,10 +125,15 @@ namespace Utils.Controls
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			public int Compare(Tuple<string, int> a, Tuple<string, int> b)
 			{
-				// Any entry with a negative key compares by the absolute size of the keys, not by
-				// text, so -1 ranks ahead of -2. Pairs of non-negative keys compare by their text.
-				if (a.Item2 < 0 || b.Item2 < 0)
+				// Entries with a negative key rank ahead of all others and compare among themselves
+				// by the absolute size of the keys, not by text, so -1 ranks ahead of -2. Pairs of
+				// non-negative keys compare by their text.
+				if (a.Item2 < 0 && b.Item2 < 0)
 					return Math.Abs(a.Item2) - Math.Abs(b.Item2);
+				if (a.Item2 < 0)
+					return -1;
+				if (b.Item2 < 0)
+					return 1;
 				return a.Item1.CompareTo(b.Item1);
 			}
 		}
