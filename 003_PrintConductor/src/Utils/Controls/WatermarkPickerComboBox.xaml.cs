@@ -147,6 +147,9 @@ namespace Utils.Controls
 			oldItalic = this.Italic;
 			oldUnderline = this.Underline;
 			oldTextColor = this.TextColor;
+			this.RotationAngle_edt.Value = this.RotationAngle;
+			this.AlignX_cbx.SelectedValue = (int)this.AlignX;
+			this.AlignY_cbx.SelectedValue = (int)this.AlignY;
 		}
 
 		bool IsValuesChanged;
