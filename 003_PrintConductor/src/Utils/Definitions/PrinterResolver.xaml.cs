@@ -31,6 +31,7 @@ namespace Utils.Definitions {
         }
 
         public PrinterResolver() {
+            InitializeComponent();
         }
 
         /// <summary>
