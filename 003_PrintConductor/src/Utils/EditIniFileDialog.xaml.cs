@@ -89,10 +89,14 @@ namespace Utils
                 // Each paragraph in the document's text ends with a line break, so the saved file
                 // gains a trailing newline.
                 string message = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
-                // A failed write is swallowed, and the dialog still closes as if OK succeeded.
+                // A failed write is reported, and the dialog stays open so the edits are kept.
                 File.WriteAllText(_filename, message, System.Text.UTF8Encoding.UTF8);
             }
-            catch { }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, this.Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                return;
+            }
 
             // DialogResult can only be set on a window shown with ShowDialog, so it is skipped
             // when this dialog is the application's main window. ModalOk reports OK in both cases.
