@@ -17,14 +17,15 @@ namespace Utils {
 			}
 
 			public Value(Value rhs) {
-				FromString(rhs.ToString());
+				type = rhs.type;
+				format = rhs.format;
+				value = (rhs.value is byte[] bytes) ? bytes.Clone() : rhs.value;
 			}
 
 			public void FromString(string from) {
-				// Throws on an empty string. The tokenizer never yields one, because a quoted
-				// token keeps its quotes and an unquoted token is only returned after reading a
-				// character.
-				char chr = from[0];
+				// An empty string, which the tokenizer yields for an empty unquoted field, falls
+				// through to Unknown.
+				char chr = from.Length > 0 ? from[0] : '\0';
 				// Only the outer quotes are stripped. The private-use characters written by
 				// ToString for embedded quotes and line breaks are turned back by the tokenizer,
 				// not here.
@@ -71,11 +72,10 @@ namespace Utils {
 				switch (type) {
 					case Valuetype.Long:
 						if (!format.IsNullOrEmpty()) {
-							// The stored format already begins with "0x" (for example "0x{0:X8}"),
-							// so the written text becomes "0x0x0000001F". That still parses
-							// because only the first two characters are removed before the hex
-							// parse.
-							return "0x" + String.Format(format, (Type.GetTypeCode(value.GetType()) == TypeCode.Int32) ? (int) value : (long) value);
+							// The stored format may already begin with "0x" (for example
+							// "0x{0:X8}"); the prefix is only added when the text lacks it.
+							string hexText = String.Format(format, (Type.GetTypeCode(value.GetType()) == TypeCode.Int32) ? (int) value : (long) value);
+							return hexText.StartsWith("0x", StringComparison.OrdinalIgnoreCase) ? hexText : "0x" + hexText;
 						}
 						break;
 					case Valuetype.Float:
@@ -321,7 +321,7 @@ namespace Utils {
 						var str = line.Split(new[] { '=' }, 2);
 						if (str.Length == 2) {
 							var entry = new Entry {
-								name = str[0]
+								name = str[0].Trim()
 							};
 							entry.ValuesFromString(str[1]);
 
