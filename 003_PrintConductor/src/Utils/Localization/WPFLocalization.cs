@@ -48,11 +48,12 @@ namespace Utils.Localization
 						cbx.SelectedIndex = index;
 					}
 				}
+				return (true);
 			}
 			catch
 			{
 			}
-			// Returns false on every path, including success.
+			// Returns false only when filling fails.
 			return (false);
 		}
 	}
