@@ -188,10 +188,13 @@ namespace Utils
             Print(dbgAttr, text);
         }
 
+        string openPath;
+
         [MethodImpl(MethodImplOptions.NoInlining)]
         public override bool Open(string path)
         {
             string fname = path;
+            openPath = path;
 
             // Any open file is closed first, which also runs removal and history trimming for the
             // previous log.
@@ -480,12 +483,12 @@ namespace Utils
                 SizeLimit -= Int32.MaxValue;
 
                 // The file is closed and a new one opened with an empty Filename, so
-                // compute_and_check_logFilename builds a fresh date-stamped name. With
-                // customFileLocation the empty path is used as it is.
+                // compute_and_check_logFilename builds a fresh date-stamped name. The path last
+                // passed to Open is passed again, so the custom locations keep their folder or file.
                 Close();
                 {
                     Filename = "";
-                    Open("");
+                    Open(openPath);
                 }
                 // The header goes into the new file, so every rollover file starts with the system
                 // and memory summary.
