@@ -174,7 +174,7 @@ namespace Utils
 
 					// The handle is closed here on the normal path and in the catch if anything
 					// throws. There is no finally block, so both paths must close it.
-					NativeMethods.CloseHandle(handle);
+					NativeMethods.FindClose(handle);
 				}
 				else
 				{
@@ -185,7 +185,7 @@ namespace Utils
 			}
 			catch (Exception)
 			{
-				NativeMethods.CloseHandle(handle);
+				NativeMethods.FindClose(handle);
 				throw;
 			}
 		}
@@ -256,12 +256,12 @@ namespace Utils
 							}
 						} while (NativeMethods.FindNextFileW(handle, out data));
 
-						NativeMethods.CloseHandle(handle);
+						NativeMethods.FindClose(handle);
 					}
 				}
 				catch (Exception)
 				{
-					NativeMethods.CloseHandle(handle);
+					NativeMethods.FindClose(handle);
 					throw;
 				}
 			}
@@ -309,12 +309,12 @@ namespace Utils
 							}
 						} while (NativeMethods.FindNextFileW(handle, out data));
 
-						NativeMethods.CloseHandle(handle);
+						NativeMethods.FindClose(handle);
 					}
 				}
 				catch (Exception)
 				{
-					NativeMethods.CloseHandle(handle);
+					NativeMethods.FindClose(handle);
 					throw;
 				}
 			}
@@ -350,6 +350,8 @@ namespace Utils
 					// The fixed prefix runs up to the first segment holding a wildcard. For
 					// example, C:\a\b*\c gives "C:\a", and matching resumes at segment 2.
 					searchPath = string.Join(@"\", parts, 0, i);
+					if (i == 1)
+						searchPath += @"\";
 					break;
 				}
 			}
@@ -384,7 +386,7 @@ namespace Utils
 
 			// We should also make direct files searches (in case the directories directly ended with a wildcard and thus no files were returned) 
 			if (!hasWildcards)
-				foldersWithWildcards.Add(path);
+				foldersWithWildcards = new List<string> { path };
 
 			foreach (var folder in foldersWithWildcards)
 			{
@@ -459,7 +461,7 @@ namespace Utils
 			int startIndex;
 			// Both start values skip the root segments.
 			if (prefix)
-				startIndex = 6;
+				startIndex = string.Equals(parts[3], "UNC", StringComparison.OrdinalIgnoreCase) ? 6 : 4;
 			else
 				startIndex = 4;
 
