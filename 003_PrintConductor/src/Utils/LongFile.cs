@@ -400,7 +400,7 @@ namespace Utils
 					dwCreationDisposition = TruncateExisting;
 					break;
 				case FileMode.Append:
-					dwCreationDisposition = (UInt32)FileMode.Append;
+					dwCreationDisposition = OpenAlways;
 					break;
 			}
 
@@ -444,7 +444,9 @@ namespace Utils
 			}
 			SafeFileHandle h = NativeMethods.CreateFileW(LongPathCommon.AddBackslashBackslashQuestionMark(path), dwaccess, dwShareMode, IntPtr.Zero, dwCreationDisposition, 0U, IntPtr.Zero);
 			if (h.IsInvalid) LongPathCommon.ThrowLastWin32Error();
-			return new FileStream(h, access);
+			FileStream fs = new FileStream(h, access);
+			if (mode == FileMode.Append) fs.Seek(0, SeekOrigin.End);
+			return fs;
 		}
 
 
