@@ -39,7 +39,7 @@ namespace Utils
 				}
 				catch { }
 
-				NativeMethods.CloseHandle(h);
+				NativeMethods.FindClose(h);
 			}
 		}
 
