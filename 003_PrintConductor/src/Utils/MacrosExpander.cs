@@ -76,12 +76,11 @@ namespace Utils
                             break;
                         }
 
-                        // When there is no closing bracket, j ends at the length; the text after
-                        // the opening bracket is appended only if the bracket is the last
-                        // character.
+                        // When there is no closing bracket, j ends at the length; the opening
+                        // bracket and the text after it are appended as they are.
                         i = j;
-                        if (i == template.Length - 1 && nextIndex > 0)
-                            result.Append(template.Substring(nextIndex));
+                        if (nextIndex > 0)
+                            result.Append(template.Substring(nextIndex - 1));
                     }
                     else
                     {
