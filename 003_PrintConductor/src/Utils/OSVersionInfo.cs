@@ -271,10 +271,10 @@ namespace Utils
 			int osProductType = 0;
 			int majorVersion;
 			int minorVersion;
-			// Environment.OSVersion can report 6.2 on later releases, so for 6.2 and up the real
-			// numbers are asked for. If that call fails, the reported numbers stay and
+			// Environment.OSVersion can report 6.2 on later releases, so for any 6.x the real
+			// numbers and product type are asked for. If that call fails, the reported numbers stay and
 			// osProductType stays 0.
-			if (Major == 6 && Minor >= 2 && Win32.GetRealOsVersion(out majorVersion, out minorVersion, out osProductType))
+			if (Major == 6 && Win32.GetRealOsVersion(out majorVersion, out minorVersion, out osProductType))
 			{
 				Major = majorVersion;
 				Minor = minorVersion;
