@@ -171,7 +171,7 @@ namespace Utils
 
 			UInt32 cByteNeeded = 0, cReturned = 0;
 			return NativeMethods.EnumPrinters(NativeMethods.PrinterEnumFlags.PRINTER_ENUM_LOCAL | NativeMethods.PrinterEnumFlags.PRINTER_ENUM_CONNECTIONS,
-				null, 4, IntPtr.Zero, 0, ref cByteNeeded, ref cReturned);
+				null, 4, IntPtr.Zero, 0, ref cByteNeeded, ref cReturned) || cByteNeeded > 0;
 		}
 
 		/// <summary>
