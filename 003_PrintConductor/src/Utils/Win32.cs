@@ -892,11 +892,19 @@ namespace Utils
 
 				Byte[] OpCode = new Byte[8];
 				Int32 flOldProtect;
-				if (!NativeMethods.VirtualProtect(FnPtr, (IntPtr)OpCode.Length, NativeMethods.PAGE_EXECUTE_READWRITE, out flOldProtect))
-					return 0;
-				if (NativeMethods.CallWindowProcW(FnPtr, IntPtr.Zero, 0, OpCode, (IntPtr)OpCode.Length) == IntPtr.Zero)
-					return 0;
-				return BitConverter.ToUInt64(OpCode, 0);
+				GCHandle hFn = GCHandle.Alloc(FnPtr, GCHandleType.Pinned);
+				try
+				{
+					if (!NativeMethods.VirtualProtect(FnPtr, (IntPtr)FnPtr.Length, NativeMethods.PAGE_EXECUTE_READWRITE, out flOldProtect))
+						return 0;
+					if (NativeMethods.CallWindowProcW(FnPtr, IntPtr.Zero, 0, OpCode, (IntPtr)OpCode.Length) == IntPtr.Zero)
+						return 0;
+					return BitConverter.ToUInt64(OpCode, 0);
+				}
+				finally
+				{
+					hFn.Free();
+				}
 			}
 			catch
 			{
@@ -1101,9 +1109,9 @@ namespace Utils
 					bi.lpszTitle = this.Description;
 					bi.hwndOwner = this.Parent;
 					bi.ulFlags = (UInt32)this.Flags;
-					// Buffer of 256 bytes for the display name the shell writes. It is always
+					// Buffer of MAX_PATH wide characters for the display name the shell writes. It is always
 					// freed in finally.
-					bi.pszDisplayName = Marshal.AllocHGlobal(256);
+					bi.pszDisplayName = Marshal.AllocHGlobal(260 * sizeof(char));
 					// The delegate is kept in bi for the length of the call, which is the only
 					// time the shell calls back.
 					bi.lpfn = new BrowseCallbackProc(BrowseCallback);
@@ -1785,19 +1793,19 @@ namespace Utils
 			[MethodImpl(MethodImplOptions.NoInlining)]
 			private string GetServerPath(string crRes, RegistryView regView/*Microsoft.Win32.RegistryView.Registry64*/)
 			{
-				string key = @"SOFTWARE\Classes\CLSID\" + crRes + @"\LocalServer32";
+				string key = @"CLSID\" + crRes + @"\LocalServer32";
 
 				string loc = Utils.Win32.RegGetValue(RegistryHive.ClassesRoot, key, "", "", regView) as string;
 				if (!loc.IsNullOrEmpty())
 					return loc;
 
-				key = @"SOFTWARE\Classes\CLSID\" + crRes + @"\InprocServer32";
+				key = @"CLSID\" + crRes + @"\InprocServer32";
 
 				loc = Utils.Win32.RegGetValue(RegistryHive.ClassesRoot, key, "", "", regView) as string;
 				if (!loc.IsNullOrEmpty())
 					return loc;
 
-				key = @"SOFTWARE\Classes\CLSID\" + crRes + @"\LocalServer32";
+				key = @"CLSID\" + crRes + @"\LocalServer32";
 
 				return Utils.Win32.RegGetValue(RegistryHive.ClassesRoot, key, "", "", regView) as string;
 			}
