@@ -205,12 +205,20 @@ namespace GPInterfaceNET
                 // done.
                 if (buildMode == BuildMode.OneMultipageImage_to_onePageCollageImage)
                 {
-                    AddPage(ref index, true);
+                    retc = AddPage(ref index, true);
+                    if (retc != 0)
+                    {
+                        return retc;
+                    }
                 }
             }
 
             // Writes a partly filled last page. It does nothing when index is 0.
-            AddPage(ref index, true);
+            retc = AddPage(ref index, true);
+            if (retc != 0)
+            {
+                return retc;
+            }
 
             // Build fails only when no file placed any cell.
             if (goodProcessedCells <= 0)
@@ -267,16 +275,21 @@ namespace GPInterfaceNET
         private ERetcode AddCell(string filepath, ref int index)
         {
             // A page left full by the previous file is written before placing more cells.
-            AddPage(ref index, false);
+            ERetcode retc = AddPage(ref index, false);
+            if (retc != 0)
+            {
+                return retc;
+            }
             
-            ERetcode retc = (ERetcode)1430614642u;
+            retc = (ERetcode)1430614642u;
 
             // One pinned buffer at a time. The previous one is freed before the next is pinned,
             // and the last one is freed in finally.
             GCHandle? gch = null;
+            GPImageWrapper gpimgWrap = null;
             try
             {
-                GPImageWrapper gpimgWrap = new GPImageWrapper();
+                gpimgWrap = new GPImageWrapper();
                 retc = gpimgWrap.Create();
                 if (retc != 0)
                 {
@@ -359,7 +372,11 @@ namespace GPInterfaceNET
                     }
                     // AddPage saves and clears the page as soon as this cell fills the grid.
                     index++;
-                    AddPage(ref index, false);
+                    retc = AddPage(ref index, false);
+                    if (retc != 0)
+                    {
+                        return retc;
+                    }
                 }
                 return (ERetcode)0u;
             }
@@ -368,6 +385,7 @@ namespace GPInterfaceNET
             }
             finally
             {
+                (gpimgWrap as IDisposable)?.Dispose();
                 if (gch?.IsAllocated == true)
                 {
                     gch?.Free();
