@@ -1047,7 +1047,7 @@ namespace GPInterfaceNET
                     int srcOffset = 0;
                     for (int y = 0; y < mpx.height; y++)
                     {
-                        fs.Write(dst, srcOffset, mpx.width * (int)((PixelType)mpx.pixelType).SamplesPerPixel());
+                        fs.Write(dst, srcOffset, mpx.width * (int)((PixelType)mpx.pixelType).SamplesPerPixel() * (((int)((PixelType)mpx.pixelType).BitsPerSample() + 7) / 8));
                         // Advancing by stride skips each row's padding, so the file holds only the
                         // leading bytes of every row.
                         srcOffset += mpx.stride;
