@@ -66,12 +66,12 @@ namespace Utils
 
             /// <summary>
             /// The order of checks matters. "false" has to be tested before the 'f' float prefix,
-            /// and "0x" before plain digits. The string must not be empty, because from[0] is read
-            /// first.
+            /// and "0x" before plain digits. An empty string, which GetToken yields for an empty
+            /// unquoted field, falls through to Unknown.
             /// </summary>
             public void FromString(string from)
             {
-                Char c0 = from[0];
+                Char c0 = from.Length > 0 ? from[0] : '\0';
                 if (from.StartsWith("\"") && from.EndsWith("\""))
                 {
                     type = Valuetype.String;
@@ -425,7 +425,7 @@ namespace Utils
                         {
                             // Entry ([Section]Name,Value-array)
                             Entry cent = new Entry();
-                            cent.name = val[0];
+                            cent.name = val[0].Trim();
                             cent.ValuesFromString(val[1]);
                             if (!cent.IsEmpty())
                             {
