@@ -719,6 +719,7 @@ namespace Utils {
 				// Callers overwrite its type and value.
 				entry.ValuesFromString("0");
 				sec.storage[name] = entry;
+				if (pos < 0) pos = 0;
 			}
 
 			// A negative index appends. An index past Count+1 returns null and the setters do
