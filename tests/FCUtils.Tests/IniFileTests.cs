@@ -36,5 +36,28 @@ namespace FCUtils.Tests
         File.Delete(path);
       }
     }
+
+    [Fact]
+    public void CopiedEntryKeepsQuotedStringAndBlob()
+    {
+      var src = new IniFile();
+      src.SetString("Query", "Text", "say \"hi\"\r\nbye");
+      src.SetBlob("Query", "PrinterRawDevmode", new byte[] { 1, 2, 3 });
+
+      var dst = new IniFile();
+      Assert.True(dst.CopyEntryFrom(src, "Query", "Text"));
+      Assert.True(dst.CopyEntryFrom(src, "Query", "PrinterRawDevmode"));
+      Assert.Equal("say \"hi\"\r\nbye", dst.GetString("Query", "Text"));
+      Assert.Equal(new byte[] { 1, 2, 3 }, dst.GetBlob("Query", "PrinterRawDevmode"));
+    }
+
+    [Fact]
+    public void LoadTakesSpacedKeyAndEmptyFirstField()
+    {
+      var ini = new IniFile();
+      Assert.True(ini.LoadFromString("[Query]\nCopies = 3\nPages=,5\n"));
+      Assert.Equal(3, ini.GetInt("Query", "Copies", 0));
+      Assert.Equal(5, ini.GetInt("Query", "Pages", 0));
+    }
   }
 }
