@@ -35,6 +35,27 @@ namespace FCUtils.Tests
         (back.enabled, back.horPagesOnTheSheet, back.verPagesOnTheSheet, back.horSpace, back.verSpace,
          back.drawFrameRect, back.frameRectColor, back.printTextWatermark.enabled, back.printTextWatermark.template));
     }
+
+    [Fact]
+    public void TiffCompressionSurvivesSaveAndReload()
+    {
+      var tiff = new Tiff_SaveSettings { Compression = TiffCompression.cmprsLZW };
+      var ini = new IniFile();
+      tiff.Save(ini, "Tiff", false);
+
+      var back = new Tiff_SaveSettings();
+      back.Load(Reload(ini), "Tiff");
+
+      Assert.Equal(TiffCompression.cmprsLZW, back.Compression);
+    }
+
+    [Fact]
+    public void CoverPageMacrosKeepAnUnclosedBracketAndWhatFollows()
+    {
+      var expander = new MacrosExpander { OnMacro = (name, args) => name == "copies" ? "2" : null };
+
+      Assert.Equal("2 copies {note", expander.Expand("{copies} copies {note"));
+    }
   }
 
   /// <summary>
