@@ -41,5 +41,24 @@ namespace FCUtils.Tests
         File.Delete(png);
       }
     }
+
+    [Fact]
+    public void XmlWithoutDeclaredEncodingConvertsToPlainText()
+    {
+      var xml = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+      var txt = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".txt");
+      try
+      {
+        File.WriteAllBytes(xml, Encoding.UTF8.GetBytes("<?xml version=\"1.0\"?>\n<order><item>Paper</item></order>\n"));
+
+        Assert.True(XmlHelpers.ConvertToPlainText(xml, txt, out string errorDetails, Encoding.UTF8), errorDetails);
+        Assert.Contains("Paper", File.ReadAllText(txt));
+      }
+      finally
+      {
+        File.Delete(xml);
+        File.Delete(txt);
+      }
+    }
   }
 }
