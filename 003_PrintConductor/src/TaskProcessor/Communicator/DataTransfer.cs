@@ -166,12 +166,12 @@ public Utils.ERetcode Execute(
     int timer = 0;
 
     var n = (int)Utils.NativeMethods.SendMessage(
-      clientWindow, 0x466,
+      clientWindow, Common.WM_HOW_ARE_YOU,
       hostWindow, IntPtr.Zero);
 
-    // The helper answers 0x466 with 2018 when it is idle. Any other reply gives it up to 2 s to
+    // The helper answers WM_HOW_ARE_YOU with HOW_ARE_YOU_REPLY when it is idle. Any other reply gives it up to 2 s to
     // become ready, or it is killed.
-    if (n != 2018)
+    if (n != Common.HOW_ARE_YOU_REPLY)
     {
       log?.Warning(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(89996));
 
@@ -397,12 +397,12 @@ void StopProcess()
     killOnExit = false; // disable dead process kill
 
     Utils.NativeMethods.SendMessage(
-      clientWindow, 0x467,
+      clientWindow, Common.WM_RELEASE_ALL,
       hostWindow, IntPtr.Zero);
 
     var timer = 0;
 
-    // The helper is given up to about 1000 ms to unload itself, typically by sending 0x465. After
+    // The helper is given up to about 1000 ms to unload itself, typically by sending WM_NOTIFY_OWNER_IAMCLOSING. After
     // that it is killed regardless.
     while (connected)
     {
@@ -562,7 +562,7 @@ IntPtr OnWindowMessage(
   {
       // This is the handshake: the helper sends its window handle in wParam and echoes our host
       // handle in lParam. StartProcess waits on clientWindow, which is set here.
-      if (msg == 0x464 && lParam == hostWindow)
+      if (msg == Common.WM_NOTIFY_OWNER_IAMREADY && lParam == hostWindow)
       {
         handled = true;
         clientWindow = wParam;
@@ -613,7 +613,7 @@ IntPtr OnWindowMessage(
           
           return (IntPtr)1;
           
-        case 0x465 /* process unloaded */:
+        case Common.WM_NOTIFY_OWNER_IAMCLOSING /* process unloaded */:
           ForceCloseProcess();
           
           break;
