@@ -52,16 +52,16 @@ namespace Utils.Bridges
 			}
 			return true;
 		}
-		void ResetCandidate(object asset, RoutedEventArgs b)
+		void ResetCandidate(object sender, RoutedEventArgs e)
 		{
 			// Ok yields DialogResult true, and any other sender yields
 			// false.
-			this.DialogResult = !ForgotCandidate(asset == Ok_btn);
+			this.DialogResult = !ForgotCandidate(sender == Ok_btn);
 			
 			this.Close();
 		}
 
-		private void IncludeCandidate(object init, RoutedEventArgs second)
+		private void IncludeCandidate(object sender, RoutedEventArgs e)
 		{
 			Popup_pop.IsOpen = false;
 			Right_pnl.Visibility = Visibility.Collapsed;
@@ -73,7 +73,7 @@ namespace Utils.Bridges
 		/// The panel is made visible before the popup opens, because the popup is placed relative
 		/// to it.
 		/// </summary>
-		private void ValidateCandidate(object value, RoutedEventArgs counter)
+		private void ValidateCandidate(object sender, RoutedEventArgs e)
 		{
 			Right_pnl.Visibility = Visibility.Visible;
 			Popup_pop.IsOpen = true;
