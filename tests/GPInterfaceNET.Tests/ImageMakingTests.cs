@@ -80,6 +80,24 @@ namespace GPInterfaceNET.Tests
     }
 
     [Fact]
+    public void CollageMakerBuildFailsWhenThePageCannotBeSaved()
+    {
+      string a = NewPath("a.tif"), outFile = Path.Combine(Path.GetDirectoryName(a), "missing", "out.tif");
+      WriteTiff(a, Color.Red, Color.Lime);
+      var ini = new IniFile();
+      ini.SetString("Collage", "F_0", a);
+      ini.SetInt("Collage", "Columns", 2);
+      ini.SetInt("Collage", "Rows", 1);
+      ini.SetInt("Collage", "CollageWidth", 200);
+      ini.SetInt("Collage", "CollageHeight", 100);
+      ini.SetString("Collage", "OutFile", outFile);
+
+      using (var collage = new CollageMaker())
+        Assert.NotEqual(ERetcode.rc_Ok, collage.Build(ini));
+      Assert.False(File.Exists(outFile));
+    }
+
+    [Fact]
     public void StrippedImageSavesItsStripesOneUnderAnother()
     {
       string outFile = NewPath("stripes.tif");
