@@ -90,11 +90,15 @@ namespace Utils.Controls
 			// read back only on OK.
 			this.RotationAngle_edt.Value = this.RotationAngle;
 
+			// Loaded runs again after the control is unloaded and loaded, so the lists are refilled,
+			// not extended.
+			this.AlignX_cbx.Items.Clear();
 			LocalizedEnums.GetNamesOf_HorizontalPosition().ForEach(position => { this.AlignX_cbx.Items.Add(new ComboBoxItem() { Content = position.Item1, Tag = position.Item2 }); });
 			// SelectedValuePath is Tag, so the selection is matched against the Tag values added
 			// to the item list above.
 			this.AlignX_cbx.SelectedValue = (int)this.AlignX;
 
+			this.AlignY_cbx.Items.Clear();
 			LocalizedEnums.GetNamesOf_VerticalPosition().ForEach(position => { this.AlignY_cbx.Items.Add(new ComboBoxItem() { Content = position.Item1, Tag = position.Item2 }); });
 			this.AlignY_cbx.SelectedValue = (int)this.AlignY;
 		}
