@@ -102,7 +102,9 @@ namespace Utils.Controls
 			// The button is square-ish: height is the control height minus top and bottom icon
 			// padding, width is that times IconXYRatio. For Height 26, padding 3 and ratio 1: 20 x
 			// 20, text right padding 23. The names bw and bh are swapped against their use.
-			double bw = Height - 2 * IconVertPadding;
+			double bw = System.Math.Max(0, (double.IsNaN(Height) ? ActualHeight : Height) - 2 * IconVertPadding);
+			SizeChanged -= PasswordEdit_SizeChanged;
+			SizeChanged += PasswordEdit_SizeChanged;
 			double bh = bw * IconXYRatio;
 			double rpad = 3 + bh;
 			Resources["ButtonWidth"] = bh;
@@ -114,6 +116,19 @@ namespace Utils.Controls
 
 			Loaded += OnLoaded;
 			_passwordBox.PasswordChanged += OnPasswordChanged;
+		}
+
+		private void PasswordEdit_SizeChanged(object sender, SizeChangedEventArgs e)
+		{
+			// An unset Height (NaN) sizes the button from the rendered height instead.
+			if (_changeVisualStateButton == null || !double.IsNaN(Height)) return;
+			double bw = System.Math.Max(0, ActualHeight - 2 * IconVertPadding);
+			double bh = bw * IconXYRatio;
+			Resources["ButtonWidth"] = bh;
+			Resources["ButtonHeight"] = bw;
+			_changeVisualStateButton.Width = bh;
+			_changeVisualStateButton.Height = bw;
+			Resources["TextBoxPadding"] = new Thickness(TextLeftPadding, 0, 3 + bh, 0);
 		}
 
 		private void OnChangeVisualStateClick(object sender, RoutedEventArgs e)
