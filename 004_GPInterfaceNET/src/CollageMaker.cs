@@ -46,7 +46,7 @@ namespace GPInterfaceNET
             var inputFilelist = ini.GetStringEntriesList("Collage", "F_");
             if (inputFilelist.IsNullOrEmpty())
             {
-                return (ERetcode)1231976016u;
+                return ERetcode.rc_InvalidParameter;
             }
 
             int totalInputPages = 0;
@@ -65,7 +65,7 @@ namespace GPInterfaceNET
             }
             if (totalInputPages == 0)
             {
-                return (ERetcode)1179404613u;
+                return ERetcode.rc_FileListIsEmpty;
             }
 
             // ------------------ parameters -------------------
@@ -113,7 +113,7 @@ namespace GPInterfaceNET
             }
             if (collageWidth < 0 || collageHeight < 0)
             {
-                return (ERetcode)1231976016u;
+                return ERetcode.rc_InvalidParameter;
             }
             // Orientation 2 swaps the sides after the paper lookup, so it also applies to paper
             // sizes.
@@ -132,7 +132,7 @@ namespace GPInterfaceNET
                 columns = (int)(Math.Sqrt(totalInputPages) + 0.5);
                 if (columns == 0)
                 {
-                    return (ERetcode)1231976016u;
+                    return ERetcode.rc_InvalidParameter;
                 }
                 rows = totalInputPages / columns + (totalInputPages % columns == 0 ? 0 : 1);
             }
@@ -147,12 +147,12 @@ namespace GPInterfaceNET
                 cellWidth = (collageWidth - padding[0] - padding[2]) / columns - gapX;
                 if (cellWidth < 1)
                 {
-                    return (ERetcode)1231976016u;
+                    return ERetcode.rc_InvalidParameter;
                 }
                 cellHeight = (collageHeight - padding[1] - padding[3]) / rows - gapY;
                 if (cellHeight < 1)
                 {
-                    return (ERetcode)1231976016u;
+                    return ERetcode.rc_InvalidParameter;
                 }
             }
 
@@ -184,8 +184,8 @@ namespace GPInterfaceNET
 
             int index = 0;
             int goodProcessedCells = 0;
-            // index counts cells on the current page and carries over between files. Code 4097
-            // stops the loop, and other failures skip the file.
+            // index counts cells on the current page and carries over between files.
+            // rc_NoErr_NothingToDo stops the loop, and other failures skip the file.
             foreach (var inpfile in inputFilelist)
             {
                 retc = AddCell(inpfile, ref index);
@@ -196,7 +196,7 @@ namespace GPInterfaceNET
                 }
                 else
                 {
-                    if (retc == (ERetcode)4097u)
+                    if (retc == ERetcode.rc_NoErr_NothingToDo)
                     {
                         break;
                     }
@@ -223,10 +223,10 @@ namespace GPInterfaceNET
             // Build fails only when no file placed any cell.
             if (goodProcessedCells <= 0)
             {
-                return (ERetcode)1178814049u;
+                return ERetcode.rc_FileConvertingFailed;
             }
 
-            return (ERetcode)0u;
+            return ERetcode.rc_Ok;
         }
 
         /// <summary>
@@ -237,7 +237,7 @@ namespace GPInterfaceNET
         {
             if (outFile.IsNullOrEmpty())
             {
-                return (ERetcode)4097u;
+                return ERetcode.rc_NoErr_NothingToDo;
             }
             IniFile ini = new IniFile();
 
@@ -269,7 +269,7 @@ namespace GPInterfaceNET
                 }
                 index = 0;
             }
-            return (ERetcode)0u;
+            return ERetcode.rc_Ok;
         }
         
         private ERetcode AddCell(string filepath, ref int index)
@@ -281,7 +281,7 @@ namespace GPInterfaceNET
                 return retc;
             }
             
-            retc = (ERetcode)1430614642u;
+            retc = ERetcode.rc_UndefinedError;
 
             // One pinned buffer at a time. The previous one is freed before the next is pinned,
             // and the last one is freed in finally.
@@ -378,14 +378,14 @@ namespace GPInterfaceNET
                         return retc;
                     }
                 }
-                return (ERetcode)0u;
+                return ERetcode.rc_Ok;
             }
             catch
             {
             }
             finally
             {
-                (gpimgWrap as IDisposable)?.Dispose();
+                gpimgWrap?.Dispose();
                 if (gch?.IsAllocated == true)
                 {
                     gch?.Free();

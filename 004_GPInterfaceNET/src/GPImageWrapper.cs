@@ -215,7 +215,7 @@ namespace GPInterfaceNET
             IntPtr MemoryPointer = IntPtr.Zero;
             // This code is returned if anything throws before the save task returns, because the
             // catch swallows all exceptions.
-            ERetcode retval = (ERetcode)1430614642u;
+            ERetcode retval = ERetcode.rc_UndefinedError;
             try
             {
                 var p = new GPInterface.Data_SaveToFile(ini.GetString("Image", "OutFilepath"))

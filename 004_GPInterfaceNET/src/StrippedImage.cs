@@ -32,12 +32,12 @@ namespace GPInterfaceNET
             // An index past the last stripe is rejected before the bitmap is locked.
             if (stripeIndex >= n_Stripes)
             {
-                return (ERetcode)1231976016u;
+                return ERetcode.rc_InvalidParameter;
             }
 
             bool isLastStripe = stripeIndex == n_Stripes - 1;
 
-            ERetcode retcode = (ERetcode)1430614642u;
+            ERetcode retcode = ERetcode.rc_UndefinedError;
 
             BitmapData stripeBd = null;
             try
