@@ -133,7 +133,7 @@ namespace Utils.Controls
         }
 
         // ==============================================================================
-        bool hasReverted = false;
+        bool isAccepted = false;
         /// <summary>
         /// Snapshot of the margins taken when the drop-down opens; popup_Closed writes these values
         /// back.
@@ -148,7 +148,7 @@ namespace Utils.Controls
         {
             // The flag and the snapshot are reset on every open, so each open starts from the
             // values shown at that moment.
-            hasReverted = false;
+            isAccepted = false;
             revertLeft = Left;
             revertTop = Top;
             revertRight = Right;
@@ -158,7 +158,7 @@ namespace Utils.Controls
         // ==============================================================================
         void popup_Closed(object sender, EventArgs e)
         {
-            if (!hasReverted)
+            if (!isAccepted)
             {
                 Left = revertLeft;
                 Top = revertTop;
@@ -173,7 +173,7 @@ namespace Utils.Controls
         // ==============================================================================
         private void OnCancel(object sender, RoutedEventArgs e)
         {
-            hasReverted = false;
+            isAccepted = false;
             // Setting the flag before closing matters: popup_Closed runs during this assignment
             // and reads the flag.
             MarginPickerCombo.IsDropDownOpen = false; // This will trigger popup_Closed
@@ -184,7 +184,7 @@ namespace Utils.Controls
         {
             // Closing goes through IsDropDownOpen, which the popup's IsOpen is bound to, so
             // popup_Closed runs here as well.
-            hasReverted = true;
+            isAccepted = true;
             MarginPickerCombo.IsDropDownOpen = false; // This will trigger popup_Closed
         }
     }
