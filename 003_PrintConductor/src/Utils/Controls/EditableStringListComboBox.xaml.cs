@@ -60,9 +60,9 @@ namespace Utils.Controls
         private TextBox m_EditBox;
         private ComboBoxPickerHelper m_PickerHelper;
         /// <summary>
-        /// Despite the name, true means OK was pressed and the edits are kept.
+        /// True means OK was pressed and the edits are kept.
         /// </summary>
-        private bool m_CancelFlag;
+        private bool m_AcceptFlag;
         /// <summary>
         /// Snapshot of Text taken when the dropdown opens, used to restore it on cancel.
         /// </summary>
@@ -147,7 +147,7 @@ namespace Utils.Controls
         private void DropDown_Opened(object sender, System.EventArgs e)
         {
             // Reset on every opening so an earlier OK does not make the next close keep edits.
-            this.m_CancelFlag = false;
+            this.m_AcceptFlag = false;
             this.m_Text = Text;
         }
 
@@ -158,7 +158,7 @@ namespace Utils.Controls
         private void DropDown_Closed(object sender, System.EventArgs e)
         {
             //## If the dropdown was closed using OK, don't change the Text content.
-            if (!m_CancelFlag)
+            if (!m_AcceptFlag)
                 Text = m_Text ?? "";
         }
 
@@ -169,7 +169,7 @@ namespace Utils.Controls
         private void OnDropDownOKButtonClick(object sender, RoutedEventArgs e)
         {
             //## Flag that the changes are accepted
-            this.m_CancelFlag = true;
+            this.m_AcceptFlag = true;
             //## Close the dropdown; updates processed by Dropdown_Closed
             this.EditableStringListCombo.IsDropDownOpen = false;
         }

@@ -60,7 +60,7 @@ namespace Utils.Controls
         /// </summary>
         private Popup m_DropDown;
         private ComboBoxPickerHelper m_PickerHelper;
-        private bool m_CancelFlag;
+        private bool m_AcceptFlag;
         private string m_Text;
 
         #endregion //Private data
@@ -155,10 +155,10 @@ namespace Utils.Controls
         /// </summary>
         private void DropDown_Closed(object sender, System.EventArgs e)
         {
-            // m_CancelFlag is reset here, so only a close caused by OK keeps the edits.
-            if (!m_CancelFlag)
+            // m_AcceptFlag is reset here, so only a close caused by OK keeps the edits.
+            if (!m_AcceptFlag)
                 Text = m_Text ?? "";
-            m_CancelFlag = false;
+            m_AcceptFlag = false;
             m_DropDown.Opened -= new System.EventHandler(DropDown_Opened);
             m_DropDown.Opened += new System.EventHandler(DropDown_Opened);
         }
@@ -169,7 +169,7 @@ namespace Utils.Controls
         private void OnDropDownOKButtonClick(object sender, RoutedEventArgs e)
         {
             //## Flag that the changes are accepted
-            this.m_CancelFlag = true;
+            this.m_AcceptFlag = true;
             //## Close the dropdown; updates processed by Dropdown_Closed
             this.FolderStringListCombo.IsDropDownOpen = false;
         }
