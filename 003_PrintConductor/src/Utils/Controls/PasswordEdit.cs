@@ -101,18 +101,18 @@ namespace Utils.Controls
 
 			// The button is square-ish: height is the control height minus top and bottom icon
 			// padding, width is that times IconXYRatio. For Height 26, padding 3 and ratio 1: 20 x
-			// 20, text right padding 23. The names bw and bh are swapped against their use.
-			double bw = System.Math.Max(0, (double.IsNaN(Height) ? ActualHeight : Height) - 2 * IconVertPadding);
+			// 20, text right padding 23.
+			double buttonHeight = System.Math.Max(0, (double.IsNaN(Height) ? ActualHeight : Height) - 2 * IconVertPadding);
 			SizeChanged -= PasswordEdit_SizeChanged;
 			SizeChanged += PasswordEdit_SizeChanged;
-			double bh = bw * IconXYRatio;
-			double rpad = 3 + bh;
-			Resources["ButtonWidth"] = bh;
-			Resources["ButtonHeight"] = bw;
+			double buttonWidth = buttonHeight * IconXYRatio;
+			double textRightPadding = 3 + buttonWidth;
+			Resources["ButtonWidth"] = buttonWidth;
+			Resources["ButtonHeight"] = buttonHeight;
 			Resources["ButtonPadding"] = new Thickness(0, 0, IconRightPadding, 0);
-			_changeVisualStateButton.Width = bh;
-			_changeVisualStateButton.Height = bw;
-			Resources["TextBoxPadding"] = new Thickness(TextLeftPadding, 0, rpad, 0);
+			_changeVisualStateButton.Width = buttonWidth;
+			_changeVisualStateButton.Height = buttonHeight;
+			Resources["TextBoxPadding"] = new Thickness(TextLeftPadding, 0, textRightPadding, 0);
 
 			Loaded += OnLoaded;
 			_passwordBox.PasswordChanged += OnPasswordChanged;
@@ -122,13 +122,13 @@ namespace Utils.Controls
 		{
 			// An unset Height (NaN) sizes the button from the rendered height instead.
 			if (_changeVisualStateButton == null || !double.IsNaN(Height)) return;
-			double bw = System.Math.Max(0, ActualHeight - 2 * IconVertPadding);
-			double bh = bw * IconXYRatio;
-			Resources["ButtonWidth"] = bh;
-			Resources["ButtonHeight"] = bw;
-			_changeVisualStateButton.Width = bh;
-			_changeVisualStateButton.Height = bw;
-			Resources["TextBoxPadding"] = new Thickness(TextLeftPadding, 0, 3 + bh, 0);
+			double buttonHeight = System.Math.Max(0, ActualHeight - 2 * IconVertPadding);
+			double buttonWidth = buttonHeight * IconXYRatio;
+			Resources["ButtonWidth"] = buttonWidth;
+			Resources["ButtonHeight"] = buttonHeight;
+			_changeVisualStateButton.Width = buttonWidth;
+			_changeVisualStateButton.Height = buttonHeight;
+			Resources["TextBoxPadding"] = new Thickness(TextLeftPadding, 0, 3 + buttonWidth, 0);
 		}
 
 		private void OnChangeVisualStateClick(object sender, RoutedEventArgs e)
