@@ -67,21 +67,21 @@ namespace Utils.Controls
             // 30 with IconVertPadding 3 gives 24, and with IconXYRatio 1 the width is also 24.
             // Height must be set explicitly, because WPF leaves an unset Height as NaN and every
             // size derived here would then be NaN.
-            double num = base.Height - 2.0 * this.IconVertPadding;
-            double num2 = num * this.IconXYRatio;
+            double iconHeight = base.Height - 2.0 * this.IconVertPadding;
+            double iconWidth = iconHeight * this.IconXYRatio;
             // Right text margin is the icon width plus a 3-unit gap, so typed text stops short of
             // the icon. With the example above, this is 27.
-            double num3 = 3.0 + num2;
-            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85132)] = num2;
-            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85154)] = num;
+            double textRightMargin = 3.0 + iconWidth;
+            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85132)] = iconWidth;
+            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85154)] = iconHeight;
             base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85178)] = new Thickness(0.0, 0.0, this.IconRightPadding, 0.0);
             // The button is sized directly as well as through the resources above.
             if (this.iconButton != null)
             {
-                this.iconButton.Width = num2;
-                this.iconButton.Height = num;
+                this.iconButton.Width = iconWidth;
+                this.iconButton.Height = iconHeight;
             }
-            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85212)] = new Thickness(this.TextLeftPadding, 0.0, num3, 0.0);
+            base.Resources[qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(85212)] = new Thickness(this.TextLeftPadding, 0.0, textRightMargin, 0.0);
         }
         public static readonly DependencyProperty IconFillProperty;
         public static readonly DependencyProperty IconFillHotProperty;
