@@ -103,20 +103,20 @@ namespace Utils.Controls
 				UIElement element = toggleButton;
 				// Sums the Y offsets of the button and every visual ancestor to get its vertical
 				// offset from the root.
-				double num = VisualTreeHelper.GetOffset(element).Y;
+				double buttonOffsetY = VisualTreeHelper.GetOffset(element).Y;
 				while (element != null)
 				{
 					element = (VisualTreeHelper.GetParent(element) as UIElement);
 					if (element != null)
 					{
-						num += VisualTreeHelper.GetOffset(element).Y;
+						buttonOffsetY += VisualTreeHelper.GetOffset(element).Y;
 					}
 				}
-				double num2 = this.mouseDownPosition.Value.Y - e.GetPosition(null).Y;
-				double num3 = Math.Abs(num2) - (double)SystemParameters.MouseHoverHeight;
+				double pressDistanceY = this.mouseDownPosition.Value.Y - e.GetPosition(null).Y;
+				double distanceBeyondHover = Math.Abs(pressDistanceY) - SystemParameters.MouseHoverHeight;
 				// Reopens the drop-down when the vertical distance between the two presses exceeds
 				// that offset plus the hover height.
-				if (num2 > num + (double)SystemParameters.MouseHoverHeight || -num3 > num + (double)SystemParameters.MouseHoverHeight)
+				if (pressDistanceY > buttonOffsetY + SystemParameters.MouseHoverHeight || -distanceBeyondHover > buttonOffsetY + SystemParameters.MouseHoverHeight)
 				{
 					toggleButton.IsChecked = new bool?(true);
 					e.Handled = true;
