@@ -198,12 +198,12 @@ namespace Utils.Controls
           new PropertyMetadata(new LinearGradientBrush(Func.ToColor(0xFFF0F0F0), Func.ToColor(0xFFE5E5E5), new Point(0, 1), new Point(0, 0))));
         #endregion
 
-        bool wasSeletionChanged;
+        bool wasEntryRemoved;
         string textBeforeOpening;
         private void OnPopUp_Opened (object sender, EventArgs e)
         {
             textBeforeOpening = Text;
-            wasSeletionChanged = false;
+            wasEntryRemoved = false;
 
             // Opening with no entries switches straight to editable mode so the user can type the
             // first entry.
@@ -214,7 +214,7 @@ namespace Utils.Controls
         {
             // If the drop-down closed without a removal, edits made while it was open are
             // discarded and the text reverts to its value at opening.
-            if (!wasSeletionChanged) Text = textBeforeOpening ?? "";
+            if (!wasEntryRemoved) Text = textBeforeOpening ?? "";
             
             // Closing always returns the control to hidden mode.
             if (!HiddenMode) OnHiddenButton ();
@@ -224,7 +224,7 @@ namespace Utils.Controls
         {
             // Marks the change as deliberate so the close handler keeps the new text instead of
             // reverting it.
-            wasSeletionChanged = true;
+            wasEntryRemoved = true;
             RootCombobox_cbx.IsDropDownOpen = false;
         }
 
