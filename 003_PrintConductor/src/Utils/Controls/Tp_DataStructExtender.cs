@@ -11,14 +11,14 @@ namespace Utils.Controls
 	public static class Tp_DataStructExtender
 	{
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		public static List<Tuple<string, int>> ToTupleList(Dictionary<int, string> a, int? b)
+		public static List<Tuple<string, int>> ToTupleList(Dictionary<int, string> namesByKey, int? excludedKey)
 		{
 			List<Tuple<string, int>> v = new List<Tuple<string, int>>();
 
-			foreach (KeyValuePair<int, string> pair in a)
+			foreach (KeyValuePair<int, string> pair in namesByKey)
 			{
-				// The key given in b is left out of the list. A null b keeps every entry.
-				if (b.HasValue && pair.Key == b.Value)
+				// The key given in excludedKey is left out of the list. A null one keeps every entry.
+				if (excludedKey.HasValue && pair.Key == excludedKey.Value)
 					continue;
 				v.Add(new Tuple<string, int>(pair.Value, pair.Key));
 			}
@@ -27,18 +27,18 @@ namespace Utils.Controls
 			// order.
 			v = v.OrderBy(x => x, new SpecialFirstComparer()).ToList();
 
-			var t = false;
+			var afterNegativeKey = false;
 			for (int i = 0; i < v.Count; i++)
 			{
 				// The separator with key -666 goes only at the first switch from a negative key to
 				// a non-negative one. The break keeps it to one insert. If the list holds no
 				// negative keys, or only negative keys, nothing is inserted.
-				if (t && v[i].Item2 >= 0)
+				if (afterNegativeKey && v[i].Item2 >= 0)
 				{
 					v.Insert(i, new Tuple<string, int>("-", -666));
 					break;
 				}
-				t = v[i].Item2 < 0;
+				afterNegativeKey = v[i].Item2 < 0;
 			}
 
 			return v;
