@@ -140,8 +140,7 @@ namespace PrintConductor.Dictionaries {
             }
 
             /// <summary>
-            /// Only the index is compared, not the owning visitor. Two slot references with the
-            /// same index on different owners count as equal.
+            /// Two slot references are equal when their indexes and owning visitors match.
             /// </summary>
             internal override bool SetupCollection (CollectionContainerMessage init) {
                 if (!init.OrderCollection ()) {
@@ -153,7 +152,7 @@ namespace PrintConductor.Dictionaries {
                 }
 
                 var w = (MockIssuer)init;
-                return w.exporterIssuer == exporterIssuer;
+                return w.exporterIssuer == exporterIssuer && w.queueIssuer == queueIssuer;
             }
 
             /// <summary>
@@ -170,7 +169,7 @@ namespace PrintConductor.Dictionaries {
                 }
 
                 var w = (MockIssuer)i;
-                return w.exporterIssuer != exporterIssuer;
+                return w.exporterIssuer != exporterIssuer || w.queueIssuer != queueIssuer;
             }
 
             internal override bool ResetCollection() {
