@@ -15,7 +15,7 @@ namespace PrintConductor
 	/* ------------------------------------------------------ */
 	public partial class ItemSeparateSettings_Dialog : Window
 	{
-		PropertyItemList def;
+		PropertyItemList defaults;
 		private FileEntry item;
 		private MainWindow window;
 
@@ -41,33 +41,33 @@ namespace PrintConductor
 				// ToTupleList and AddListBox as they stand.
 				List<Tuple<string, int>> traysList = Tp_DataStructExtender.ToTupleList(window.app.printerInfo.GetTrayListWithNames(), -3);
 				List<Tuple<string, int>> paperSizesList = Tp_DataStructExtender.ToTupleList(window.app.printerInfo.GetPaperListWithNames(), null);
-				// def holds the application-wide print settings, while def2 holds this item's own
-				// values; the Reset button reloads def into the grid.
-				def = new PropertyItemList();
+				// defaults holds the application-wide print settings, while itemValues holds this item's own
+				// values; the Reset button reloads defaults into the grid.
+				defaults = new PropertyItemList();
 				string cat = "Weźźź";
 				// Copies range from 1 to int.MaxValue, so the value read back always fits the int
 				// returned by GetInt.
-				def.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copyCount, null, 1L, 2147483647L, 1L);
-				def.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.printProcessor.settings.duplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
-				def.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.printProcessor.settings.pageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
-				def.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.printProcessor.pageRange);
-				def.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.printProcessor.settings.firstPageSourceTrayId, -2, traysList);
-				def.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.printProcessor.settings.paperSizeId, -1, paperSizesList);
-				def.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.printProcessor.settings.colorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
-				def.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), "");
+				defaults.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copyCount, null, 1L, 2147483647L, 1L);
+				defaults.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.printProcessor.settings.duplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+				defaults.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.printProcessor.settings.pageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+				defaults.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.printProcessor.pageRange);
+				defaults.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)window.printProcessor.settings.firstPageSourceTrayId, -2, traysList);
+				defaults.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)window.printProcessor.settings.paperSizeId, -1, paperSizesList);
+				defaults.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)window.printProcessor.settings.colorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				defaults.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), "");
 
 				// Both lists must use the same section and keys, since Ok_btn_Click reads the grid
 				// back by those keys.
-				PropertyItemList def2 = new PropertyItemList();
-				def2.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, null, 1L, 2147483647L, 1L);
-				def2.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)item.ItemDuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
-				def2.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)item.ItemOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
-				def2.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), item.ItemPageRange);
-				def2.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)item.ItemSourceTrayId, -2, traysList);
-				def2.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)item.ItemPaperSizeId, -1, paperSizesList);
-				def2.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)item.ItemColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
-				def2.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), item.ItemCustomText);
-				Pg_pg.FromList(def2);
+				PropertyItemList itemValues = new PropertyItemList();
+				itemValues.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, null, 1L, 2147483647L, 1L);
+				itemValues.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)item.ItemDuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
+				itemValues.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)item.ItemOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
+				itemValues.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), item.ItemPageRange);
+				itemValues.AddListBox(cat, "Weźźź4", "Weźźź3", T._("try_module", ""), (int)item.ItemSourceTrayId, -2, traysList);
+				itemValues.AddListBox(cat, "Weźźź4", "ljjjjj98", T._("source description", ""), (int)item.ItemPaperSizeId, -1, paperSizesList);
+				itemValues.AddListBox(cat, "Weźźź4", "Weźźź1", T._("Weźźź10", ""), (int)item.ItemColorMode, -1, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
+				itemValues.AddString(cat, "Weźźź4", "Ñzz6", T._("Ñzz7", ""), item.ItemCustomText);
+				Pg_pg.FromList(itemValues);
 			}
 			catch {}
 		}
@@ -114,7 +114,7 @@ namespace PrintConductor
 			{
 				// Only the grid is reset; the item itself changes only if OK is pressed
 				// afterwards.
-				Pg_pg.FromList(def);
+				Pg_pg.FromList(defaults);
 			}
 		}
 	}
