@@ -47,7 +47,7 @@ namespace PrintConductor
 				string cat = "Weźźź";
 				// Copies range from 1 to int.MaxValue, so the value read back always fits the int
 				// returned by GetInt.
-				defaults.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copyCount, null, 1L, 2147483647L, 1L);
+				defaults.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), window.printProcessor.settings.copyCount, null, 1L, int.MaxValue, 1L);
 				defaults.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)window.printProcessor.settings.duplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
 				defaults.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)window.printProcessor.settings.pageOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
 				defaults.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), window.printProcessor.pageRange);
@@ -59,7 +59,7 @@ namespace PrintConductor
 				// Both lists must use the same section and keys, since Ok_btn_Click reads the grid
 				// back by those keys.
 				PropertyItemList itemValues = new PropertyItemList();
-				itemValues.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, null, 1L, 2147483647L, 1L);
+				itemValues.AddLongUpDown(cat, "Weźźź4", "Weźźź2", T._("Weźźź2", ""), item.ItemCopies, null, 1L, int.MaxValue, 1L);
 				itemValues.AddListBox(cat, "Weźźź4", "Weźźź5", T._("Weźźź6", ""), (int)item.ItemDuplexMode, -1, LocalizedEnums.NamesOf<DuplexMode>(LocalizedEnums.GetNameOf_DuplexMode));
 				itemValues.AddListBox(cat, "Weźźź4", "Weźźź7", T._("Weźźź8", ""), (int)item.ItemOrientation, 3, LocalizedEnums.NamesOf<PageOrientation>(LocalizedEnums.GetNameOf_PageOrientation));
 				itemValues.AddPageRangePicker(cat, "Weźźź4", "Weźźź9", T._("lael", ""), item.ItemPageRange);
