@@ -16,19 +16,19 @@ namespace PrintConductor.Common
 	public partial class ExpressionStrategy : Window
 	{
 		/// <summary>
-		/// Log viewer dialog. When overrideattr is true the toolbar row is collapsed and the viewer
+		/// Log viewer dialog. When viewOnly is true the toolbar row is collapsed and the viewer
 		/// header hidden, leaving a read-only view of the given log.
 		/// </summary>
-		public ExpressionStrategy(string task, bool overrideattr)
+		public ExpressionStrategy(string title, bool viewOnly)
 		{
 			(Application.Current as IssuerStatusSchema).ManageValue(this, Utils.Styles.WindowChrome_Style.WindowKind.Dialog);
 			InitializeComponent();
 
-			Title  = task;
-			Width  = attributeStrategy._InvocationStrategy._StatusImporter;
-			Height = attributeStrategy._InvocationStrategy.methodImporter;
+			Title  = title;
+			Width  = app._InvocationStrategy._StatusImporter;
+			Height = app._InvocationStrategy.methodImporter;
 
-			if (overrideattr)
+			if (viewOnly)
 			{
 				UpperToolbar_row.Height = new GridLength(0);
 				LogViewer_Control.ShowHeader = false;
@@ -57,33 +57,33 @@ namespace PrintConductor.Common
 		}
 
 		//----------------------------------------------------------------------
-		public bool? CountInstance(string init)
+		public bool? CountInstance(string path)
 		{
 			// Modal variant: loads the given file and blocks until the dialog closes, returning
 			// its DialogResult.
-			loadedPath = init;
-			LogViewer_Control.LoadFromFile(init);
+			loadedPath = path;
+			LogViewer_Control.LoadFromFile(path);
 			return this.ShowDialog();
 		}
 
 		//----------------------------------------------------------------------
-		public void FindInstance(string last)
+		public void FindInstance(string path)
 		{
 			// check state of singleton
-			if (errorStrategy == true) return;
+			if (isOpen == true) return;
 
 			// The flag is static, so only one modeless instance is shown at a time; AssetValue
 			// clears it on close so another can open.
-			errorStrategy = true;
-			loadedPath = last;
-			LogViewer_Control.LoadFromFile(last);
+			isOpen = true;
+			loadedPath = path;
+			LogViewer_Control.LoadFromFile(path);
 			this.Show();
 		}
 
 		//----------------------------------------------------------------------
 		private void RevertInstance()
 		{
-			LogViewer_Control.LoadFromFile(loadedPath ?? (attributeStrategy._QueueStrategy as FileLogger).Path);
+			LogViewer_Control.LoadFromFile(loadedPath ?? (app._QueueStrategy as FileLogger).Path);
 		}
 
 		//----------------------------------------------------------------------
@@ -123,12 +123,12 @@ namespace PrintConductor.Common
 		{
 			// Clears the log through the queue logger, then reloads from the logger's path so the
 			// view shows the emptied file.
-			attributeStrategy._QueueStrategy.IncludeInstance();
+			app._QueueStrategy.IncludeInstance();
 
 			string path1;
 			string path2;
-			attributeStrategy._QueueStrategy.ResetInstance(attributeStrategy.MainWindow as Advisor, out path1, out path2);
-			LogViewer_Control.LoadFromFile((attributeStrategy._QueueStrategy as FileLogger).Path);
+			app._QueueStrategy.ResetInstance(app.MainWindow as Advisor, out path1, out path2);
+			LogViewer_Control.LoadFromFile((app._QueueStrategy as FileLogger).Path);
 		}
 
 		//----------------------------------------------------------------------
@@ -137,7 +137,7 @@ namespace PrintConductor.Common
 			RuleWrapperStructBuilder form = new RuleWrapperStructBuilder();
 			form.Owner = Application.Current.MainWindow;
 			if (form.ShowDialog() == true)
-				attributeStrategy._QueueStrategy.AwakeInstance("\"Export log files\" button clicked", false);
+				app._QueueStrategy.AwakeInstance("\"Export log files\" button clicked", false);
 		}
 
 		//----------------------------------------------------------------------
@@ -152,17 +152,17 @@ namespace PrintConductor.Common
 		{
 			// Reset here rather than in a handler of the modeless path, because Closed fires for
 			// both the modal and the modeless windows.
-			errorStrategy = false;
+			isOpen = false;
 			if (this.DialogResult == null) // Alt+F4 pressed
 				Application.Current.MainWindow.Focus();
 
 			// Size is stored back so the next dialog opens with the same width and height it was
 			// given in the constructor.
-			attributeStrategy._InvocationStrategy._StatusImporter = Width;
-			attributeStrategy._InvocationStrategy.methodImporter = Height;
+			app._InvocationStrategy._StatusImporter = Width;
+			app._InvocationStrategy.methodImporter = Height;
 		}
 
-		private static bool errorStrategy;
+		private static bool isOpen;
 
 		#region Private methods
 		//----------------------------------------------------------------------
@@ -173,7 +173,7 @@ namespace PrintConductor.Common
 		#endregion
 
 		#region Private members
-		private IssuerStatusSchema attributeStrategy = Application.Current as IssuerStatusSchema;
+		private IssuerStatusSchema app = Application.Current as IssuerStatusSchema;
 		private string loadedPath;
 		#endregion
 	}
