@@ -16,38 +16,38 @@ namespace PrintConductor.Consumers
     /// <summary>
     /// This static flag allows only one modeless viewer at a time across all instances.
     /// </summary>
-    private static bool initializerComparator;
-    private RequestModelVisitor _AttrComparator = (Application.Current as RequestModelVisitor);
-    private bool _ModalComparator;
+    private static bool isOpen;
+    private RequestModelVisitor _app = (Application.Current as RequestModelVisitor);
+    private bool _isModal;
 
-    public ParameterComparator(string v)
+    public ParameterComparator(string title)
     {
       (Application.Current as RequestModelVisitor).CancelUtils(this, WindowChrome_Style.WindowKind.Dialog);
 
       InitializeComponent();
 
-      Title = v;
+      Title = title;
       // The size is restored from the saved setting and written back when the window closes.
-      this.Width = _AttrComparator.m_RoleComparator._WriterComparator;
-      this.Height = _AttrComparator.m_RoleComparator.tagComparator;
+      this.Width = _app.m_RoleComparator._WriterComparator;
+      this.Height = _app.m_RoleComparator.tagComparator;
     }
 
-    public bool? SetupProperty(string res)
+    public bool? SetupProperty(string path)
     {
-      LogViewer.LoadFromFile(res);
+      LogViewer.LoadFromFile(path);
 
-      _ModalComparator = true;
+      _isModal = true;
       return ShowDialog();
     }
 
-    public void ManageProperty(string asset)
+    public void ManageProperty(string path)
     {
-      if (initializerComparator)
+      if (isOpen)
         return;
       // The flag is set before showing, so a repeated call returns early.
-      initializerComparator = true;
+      isOpen = true;
 
-      LogViewer.LoadFromFile(asset);
+      LogViewer.LoadFromFile(path);
       Show();
     }
 
@@ -55,7 +55,7 @@ namespace PrintConductor.Consumers
     {
       // DialogResult may be set only in modal use. Setting it while the window is modeless
       // throws, so it is skipped then.
-      if (_ModalComparator)
+      if (_isModal)
         DialogResult = true;
 
       Close();
@@ -63,26 +63,26 @@ namespace PrintConductor.Consumers
 
     private void InterruptProperty(object sender, RoutedEventArgs e)
     {
-      var app = Application.Current.MainWindow as TaskMessage;
+      var mainWindow = Application.Current.MainWindow as TaskMessage;
       // The current log is closed and a new log is opened. The view is then reloaded from the new
       // path.
-      app.config.ConnectProperty();
-      string selection, tag;
-      app.config.LogoutProperty(app, out selection, out tag);
+      mainWindow.config.ConnectProperty();
+      string path1, path2;
+      mainWindow.config.LogoutProperty(mainWindow, out path1, out path2);
 
-      LogViewer.LoadFromFile(app.config.Path);
+      LogViewer.LoadFromFile(mainWindow.config.Path);
     }
 
     private void DestroyProperty(object sender, EventArgs e)
     {
       // Resetting the flag lets ManageProperty open a viewer again.
-      initializerComparator = false;
+      isOpen = false;
 
       // Show owner (else when close by X remains in background)
       if (DialogResult == null) Application.Current.MainWindow.Focus();
 
-      _AttrComparator.m_RoleComparator._WriterComparator = this.Width;
-      _AttrComparator.m_RoleComparator.tagComparator = this.Height;
+      _app.m_RoleComparator._WriterComparator = this.Width;
+      _app.m_RoleComparator.tagComparator = this.Height;
     }
   }
 }
