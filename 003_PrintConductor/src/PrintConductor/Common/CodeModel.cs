@@ -15,21 +15,21 @@ namespace PrintConductor.Common
         [System.Runtime.CompilerServices.SpecialName]
         public bool RunSingleton()
         {
-            return _ImporterModel;
+            return _modalOk;
         }
         [System.Runtime.CompilerServices.SpecialName]
-        public void ViewSingleton(bool compareinit)
+        public void ViewSingleton(bool value)
         {
-            _ImporterModel = compareinit;
+            _modalOk = value;
         }
         #endregion
         /// <summary>
         /// Path of the settings file; read on load and overwritten on OK.
         /// </summary>
-        string _DescriptorModel;
-        public CodeModel(string instance)
+        string _filename;
+        public CodeModel(string filename)
         {
-            _DescriptorModel = instance;
+            _filename = filename;
             // At construction the window is not shown yet, so this only matches if it was already
             // assigned as the main window; then it sets its own font since no owner supplies one.
             if (this == Application.Current.MainWindow)
@@ -53,7 +53,7 @@ namespace PrintConductor.Common
             try
             {
                 // A missing or unreadable file is ignored and the editor opens empty.
-                buffer = File.ReadAllText(_DescriptorModel);
+                buffer = File.ReadAllText(_filename);
             }
             catch
             {
@@ -83,7 +83,7 @@ namespace PrintConductor.Common
 
         }
 
-        bool _ImporterModel;
+        bool _modalOk;
         void ConnectSingleton(object sender, RoutedEventArgs e)
         {
             try
@@ -91,7 +91,7 @@ namespace PrintConductor.Common
                 // TextRange.Text flattens the rich text to plain text, so formatting is not saved.
                 string val = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
                 // A failed write is reported and the dialog stays open.
-                File.WriteAllText(_DescriptorModel,val, Encoding.UTF8);
+                File.WriteAllText(_filename,val, Encoding.UTF8);
             }
             catch (Exception ex)
             {
