@@ -20,7 +20,7 @@ namespace PrintConductor.Common
 	{
 		public bool m_ItemComparator;
 
-		private TaskMessage poolComparator;
+		private TaskMessage mainWindow;
 
 		internal bool paramComparator;
 
@@ -32,7 +32,7 @@ namespace PrintConductor.Common
 		{
 			// The main window is captured before base setup so the overrides below can use it. It
 			// is null if the main window is not a TaskMessage.
-			poolComparator = (Application.Current.MainWindow as TaskMessage);
+			mainWindow = (Application.Current.MainWindow as TaskMessage);
 
 			if (!base.Setup(spec, col, out consumer, iscol2))
 			{
@@ -47,7 +47,7 @@ namespace PrintConductor.Common
 		protected override bool IsCancelling()
 		{
 			// A run stops when either the base cancel flag is set or the window reports a cancel.
-			return base.Cancel || poolComparator.CalcContainer();
+			return base.Cancel || mainWindow.CalcContainer();
 		}
 
 		protected override void OnWaitForTL()
@@ -57,24 +57,24 @@ namespace PrintConductor.Common
 			Func.DoEvents();
 		}
 
-		protected override void OnAbnormalExit(RC info, string pred)
+		protected override void OnAbnormalExit(RC rc, string details)
 		{
 			// This one return code gets a "contact support" message. Every other code asks for a
 			// reinstall and also hands the detail text to the window.
-			if ((int)info == 0x43434C46)
-				RichMsgBox.Show("Error (TaskLauncher failed).\nPlease, contact support for instructions\n\n" + pred, Utils.Localization.T._("Alert"), default(RichMsgBox.ButtonKind), MessageBoxImage.Hand);
+			if ((int)rc == 0x43434C46)
+				RichMsgBox.Show("Error (TaskLauncher failed).\nPlease, contact support for instructions\n\n" + details, Utils.Localization.T._("Alert"), default(RichMsgBox.ButtonKind), MessageBoxImage.Hand);
 			else
 			{
-				RichMsgBox.Show("Severe error (TaskLauncher failed).\nPlease, reinstall Print Conductor\n\n" + pred, Utils.Localization.T._("Alert"), default(RichMsgBox.ButtonKind), MessageBoxImage.Hand);
-				poolComparator.WriteContainer(pred);
+				RichMsgBox.Show("Severe error (TaskLauncher failed).\nPlease, reinstall Print Conductor\n\n" + details, Utils.Localization.T._("Alert"), default(RichMsgBox.ButtonKind), MessageBoxImage.Hand);
+				mainWindow.WriteContainer(details);
 			}
 		}
 
 		public override RC PrintFile(FileSource first, PrintFileParam b = null)
 		{
-			if (poolComparator.m_Facade._StatusComparator.enabled)
+			if (mainWindow.m_Facade._StatusComparator.enabled)
 			{
-				poolComparator.ConnectContainer();
+				mainWindow.ConnectContainer();
 			}
 
 			// Restores the default devmode once, when _MessageComparator is set and
@@ -91,7 +91,7 @@ namespace PrintConductor.Common
 				_MessageComparator = false;
 			}
 
-			RC ex = base.PrintFile(first, b);
+			RC rc = base.PrintFile(first, b);
 
 			// m_RepositoryComparator only suppresses the restore for the file that was just
 			// printed.
@@ -101,14 +101,14 @@ namespace PrintConductor.Common
 			// them.
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
 
-			return ex;
+			return rc;
 		}
 
 
-		protected override void OnCallback(string instance)
+		protected override void OnCallback(string callback)
 		{
 			// Callbacks are dropped while paramComparator is set or when they come off the UI
 			// thread, because the code below touches controls.
@@ -119,103 +119,103 @@ namespace PrintConductor.Common
 
 			IniFile iniFile = new IniFile();
 
-			if (!iniFile.LoadFromString(instance))
+			if (!iniFile.LoadFromString(callback))
 			{
 				return;
 			}
 
 			if (iniFile.EntryExists("Callback", "BeginDoc"))
 			{
-				poolComparator.LoginContainer(turn_off: true);
+				mainWindow.LoginContainer(turn_off: true);
 				return;
 			}
 
 			if (iniFile.EntryExists("Callback", "EndDoc"))
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 				return;
 			}
 
 			// Any callback that is not BeginDoc or EndDoc is treated as a progress report.
-			poolComparator.LoginContainer(turn_off: true);
+			mainWindow.LoginContainer(turn_off: true);
 
 			// Pos is a fraction from 0 to 1. When it is missing it reads as -1, and the bar
 			// switches to indeterminate with no text.
-			decimal ano = iniFile.GetFloat("Callback", "Pos", decimal.MinusOne);
-			if (ano < 0)
+			decimal pos = iniFile.GetFloat("Callback", "Pos", decimal.MinusOne);
+			if (pos < 0)
 			{
-				poolComparator.ItemProgress_prg.IsIndeterminate = true;
-				poolComparator.ItemProgress_txt.Text = "";
+				mainWindow.ItemProgress_prg.IsIndeterminate = true;
+				mainWindow.ItemProgress_txt.Text = "";
 				return;
 			}
 
-			poolComparator.ItemProgress_prg.IsIndeterminate = false;
+			mainWindow.ItemProgress_prg.IsIndeterminate = false;
 			// For example, Pos 0.375 gives a bar value of 37.5.
-			poolComparator.ItemProgress_prg.Value = (double)ano * 100;
+			mainWindow.ItemProgress_prg.Value = (double)pos * 100;
 
-			int year = 1 + iniFile.GetInt("Callback", "Grain", 1);
-			int year2 = iniFile.GetInt("Callback", "Grain", 1, 1);
+			int stage = 1 + iniFile.GetInt("Callback", "Grain", 1);
+			int stageCount = iniFile.GetInt("Callback", "Grain", 1, 1);
 
 			// Fractional part of the percentage decides the precision. 0.375 gives 37.5 % 1 = 0.5,
 			// shown as P1 ("37.5 %"). 0.37 gives 0, shown as P0 ("37 %").
-			decimal decimalmm = ano * 100 % 1;
+			decimal fraction = pos * 100 % 1;
 
-			string bool_con = $"Stage {year} of {year2}, " + ((decimalmm >= 0.1M) ? $"{ano:P1}" : $"{ano:P0}");
+			string text = $"Stage {stage} of {stageCount}, " + ((fraction >= 0.1M) ? $"{pos:P1}" : $"{pos:P0}");
 
 			ProcId processing = (ProcId)iniFile.GetInt("Callback", "Pid", -1);
-			bool_con = bool_con + " " + Func.GetDescription_Ing(processing).CapitalizeFirstLetter() + "...";
+			text = text + " " + Func.GetDescription_Ing(processing).CapitalizeFirstLetter() + "...";
 
-			poolComparator.ItemProgress_txt.Text = bool_con;
+			mainWindow.ItemProgress_txt.Text = text;
 		}
 
 		public override RC GetFileMetadata(string var1, in List<string> srcPwd, string dic, out Dictionary<string, string> cfg2, bool cancounter3)
 		{
-			RC ex = base.GetFileMetadata(var1, in srcPwd, dic, out cfg2, cancounter3);
+			RC rc = base.GetFileMetadata(var1, in srcPwd, dic, out cfg2, cancounter3);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
-			return ex;
+			return rc;
 		}
 
 		public override RC GetAttachments(string first, string map, out List<Utils.Archive.Entry> serv, in List<string> srcPwd)
 		{
-			RC ex = base.GetAttachments(first, map, out serv, in srcPwd);
+			RC rc = base.GetAttachments(first, map, out serv, in srcPwd);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
-			return ex;
+			return rc;
 		}
 
 		public override RC GetAttachmentCount(string info, string col, out int filter, in List<string> srcPwd)
 		{
-			RC ex = base.GetAttachmentCount(info, col, out filter, in srcPwd);
+			RC rc = base.GetAttachmentCount(info, col, out filter, in srcPwd);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
-			return ex;
+			return rc;
 		}
 
 		public override RC GetPagesCount(string first, string connection, out int filter, bool ist2, bool isreference3, List<string> info4)
 		{
-			RC ex = base.GetPagesCount(first, connection, out filter, ist2, isreference3, info4);
+			RC rc = base.GetPagesCount(first, connection, out filter, ist2, isreference3, info4);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
-			return ex;
+			return rc;
 		}
 
 		public override RC GetColorBWPagesCount(string var1, string cfg, out int template, out int x2, out int setup3, bool containsord4, List<string> init5)
 		{
-			RC ex = base.GetColorBWPagesCount(var1, cfg, out template, out x2, out setup3, containsord4, init5);
+			RC rc = base.GetColorBWPagesCount(var1, cfg, out template, out x2, out setup3, containsord4, init5);
 			if (Application.Current.Dispatcher.CheckAccess())
 			{
-				poolComparator.LoginContainer(turn_off: false);
+				mainWindow.LoginContainer(turn_off: false);
 			}
-			return ex;
+			return rc;
 		}
 
 		protected override void OnFillLoadingSettings(IniFile item)
