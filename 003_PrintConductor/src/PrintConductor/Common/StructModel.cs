@@ -14,23 +14,23 @@ namespace PrintConductor.Common
         /// Appends one multipart field opened by the AaB03x boundary, which must match the boundary
         /// in the Content-Type header.
         /// </summary>
-        private static void VerifyAuthentication(ref string value, string pol, string serv)
+        private static void VerifyAuthentication(ref string data, string name, string value)
         {
-            value += "--AaB03x\r\n" +
-            "Content-Disposition: form-data; name=\"frmparam[" + pol + "]\"\r\n" +
-            "\r\n" + serv + "\r\n";
+            data += "--AaB03x\r\n" +
+            "Content-Disposition: form-data; name=\"frmparam[" + name + "]\"\r\n" +
+            "\r\n" + value + "\r\n";
         }
 
         /// <summary>
-        /// Zips the file at info and base64-encodes it into the Message field, then posts the form
-        /// to the address in pol. Version example: flagsparam2 2 and no__pol3 7 give "2.7". A send
+        /// Zips the file at path and base64-encodes it into the Message field, then posts the form
+        /// to the address in url. Version example: major 2 and minor 7 give "2.7". A send
         /// error or an empty response returns RC.ByteSubstitutionFailed.
         /// </summary>
-        public static RC UpdateAuthentication(string info, string pol, string dir, int flagsparam2, int no__pol3)
+        public static RC UpdateAuthentication(string path, string url, string product, int major, int minor)
         {
-            string strB64Fileto = "";
+            string attachment = "";
 
-            RC rc = InitAuthentication(info, ref strB64Fileto);
+            RC rc = InitAuthentication(path, ref attachment);
 
             if (rc != RC.OK) return rc;
 
@@ -41,23 +41,23 @@ namespace PrintConductor.Common
                     client.Headers[HttpRequestHeader.ContentType] = "multipart/form-data; boundary=AaB03x";
 
 
-                    string user = ""; VerifyAuthentication(ref user, "Name", "Sample User");
-                    VerifyAuthentication(ref user, "Email", "reporter@mail.example");
+                    string data = ""; VerifyAuthentication(ref data, "Name", "Sample User");
+                    VerifyAuthentication(ref data, "Email", "reporter@mail.example");
                     var now = DateTime.Now;
-                    // Subject is "[dir] " plus local time as zero-padded yyyyMMddHHmmss.
-                    string h = String.Format("[{0}] {1:0000}{2:00}{3:00}{4:00}{5:00}{6:00}", dir, now.Year, now.Month, now.Day, now.Hour, now.Minute, now.Second);
-                    VerifyAuthentication(ref user, "Subject", h);
-                    VerifyAuthentication(ref user, "Message", strB64Fileto ?? "");
-                    VerifyAuthentication(ref user, "Version", String.Format("{0}.{1}", flagsparam2, no__pol3));
-                    VerifyAuthentication(ref user, "OS", OSVersionInfo.Name ?? "");
-                    VerifyAuthentication(ref user, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
-                    VerifyAuthentication(ref user, "Category", "general");
-                    user += "--AaB03x--\r\n";
+                    // Subject is "[product] " plus local time as zero-padded yyyyMMddHHmmss.
+                    string subject = String.Format("[{0}] {1:0000}{2:00}{3:00}{4:00}{5:00}{6:00}", product, now.Year, now.Month, now.Day, now.Hour, now.Minute, now.Second);
+                    VerifyAuthentication(ref data, "Subject", subject);
+                    VerifyAuthentication(ref data, "Message", attachment ?? "");
+                    VerifyAuthentication(ref data, "Version", String.Format("{0}.{1}", major, minor));
+                    VerifyAuthentication(ref data, "OS", OSVersionInfo.Name ?? "");
+                    VerifyAuthentication(ref data, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
+                    VerifyAuthentication(ref data, "Category", "general");
+                    data += "--AaB03x--\r\n";
                     
                     // ASCII encoding turns any non-ASCII field text into '?'. The base64 text is
                     // always ASCII.
-                    byte[] view = client.UploadData(pol, "POST", System.Text.Encoding.ASCII.GetBytes(user));
-                    if (view.Length == 0) throw new Exception("null");
+                    byte[] response = client.UploadData(url, "POST", System.Text.Encoding.ASCII.GetBytes(data));
+                    if (response.Length == 0) throw new Exception("null");
                          }
             }
             catch { return RC.ByteSubstitutionFailed; }
@@ -65,39 +65,39 @@ namespace PrintConductor.Common
         }
 
         /// <summary>
-        /// Builds the zipped file as a MIME attachment block in visitor. A missing file, an empty
-        /// archive or any other failure returns RC.FILE_EXISTS and leaves visitor unchanged.
+        /// Builds the zipped file as a MIME attachment block in attachment. A missing file, an empty
+        /// archive or any other failure returns RC.FILE_EXISTS and leaves attachment unchanged.
         /// </summary>
-        private static RC InitAuthentication(string def, ref string visitor)
+        private static RC InitAuthentication(string path, ref string attachment)
         {
             try
             {
-                byte[] dir = null;
+                byte[] zip = null;
 
-           using (var a = ZipArchive.Create())
+           using (var archive = ZipArchive.Create())
                 {
-                    a.AddEntry(Path.GetFileName(def), new FileInfo(def));
+                    archive.AddEntry(Path.GetFileName(path), new FileInfo(path));
                     using (Stream stream = new MemoryStream())
                     {
-                        a.SaveTo(stream);
+                        archive.SaveTo(stream);
                         if (stream.Length > 0)
                         {
-                            dir = new byte[stream.Length];
+                            zip = new byte[stream.Length];
                             // SaveTo leaves the stream at its end, so it is rewound before
                             // reading.
                             stream.Position = 0;
-                  stream.Read(dir, 0, (int)stream.Length);
+                  stream.Read(zip, 0, (int)stream.Length);
                       }
                     }
                 }
-                if (dir == null) return RC.FILE_EXISTS;
+                if (zip == null) return RC.FILE_EXISTS;
                     // InsertLineBreaks wraps the base64 text at 76 characters per line.
-                    visitor =
+                    attachment =
                "MIME-Version: 1.0\r\n" +
                 "Content-Type: application/octet-stream; name=\"Bug_Report.zip\"\r\n" +
                 "Content-Transfer-Encoding: base64\r\n" +
                 "Content-Disposition: attachment; filename=\"Bug_Report.zip\"\r\n" +
-                "\r\n" + Convert.ToBase64String(dir, Base64FormattingOptions.InsertLineBreaks);
+                "\r\n" + Convert.ToBase64String(zip, Base64FormattingOptions.InsertLineBreaks);
             }
             catch { return RC.FILE_EXISTS; }
             return RC.OK;
