@@ -16,7 +16,7 @@ namespace PrintConductor.Common
     /// </summary>
     public partial class PauseDialog : Window
     {
-        private TaskMessage _MainMessage;
+        private TaskMessage _mainWindow;
         internal List<StatisticPrnItem> m_Prns;
         internal List<StatisticPrnItem> collection;
 
@@ -25,7 +25,7 @@ namespace PrintConductor.Common
             (Application.Current as RequestModelVisitor).CancelUtils(this, Utils.Styles.WindowChrome_Style.WindowKind.WindowFormCloseOnly);
 
             InitializeComponent();
-            _MainMessage = Application.Current.MainWindow as TaskMessage;
+            _mainWindow = Application.Current.MainWindow as TaskMessage;
         }
 
         /// <summary>
