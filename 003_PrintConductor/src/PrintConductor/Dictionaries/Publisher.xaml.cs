@@ -50,8 +50,8 @@ namespace PrintConductor.Dictionaries
             }
 
             // The cast gives null if the main window is not a TaskMessage, and later calls through
-            // exporter would then throw.
-            exporter = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
+            // mainWindow would then throw.
+            mainWindow = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
 
             // Window chrome styling is applied only when the reported OS version number is 12 or
             // higher.
@@ -69,7 +69,7 @@ namespace PrintConductor.Dictionaries
         }
 
         /// <summary>
-        /// The browser is created on Loaded, after m_Parser was filled by ReadWatcher, and any
+        /// The browser is created on Loaded, after m_Html was filled by ReadWatcher, and any
         /// failure is logged instead of crashing the dialog.
         /// </summary>
         void StartWatcher(object sender, RoutedEventArgs e)
@@ -83,46 +83,46 @@ namespace PrintConductor.Dictionaries
 
                 // Loads the HTML straight from memory, so no file is written just to preview the
                 // report.
-                WebBrowser.NavigateToString(m_Parser);
+                WebBrowser.NavigateToString(m_Html);
             }
             catch(Exception error)
             {
-                exporter.config.Error($"Exception: {error}");
+                mainWindow.config.Error($"Exception: {error}");
             }
         }
 
-        string m_Parser;
-        PrintConductor.Messages.TaskMessage exporter;
+        string m_Html;
+        PrintConductor.Messages.TaskMessage mainWindow;
         WebBrowser WebBrowser;
 
         /// <summary>
         /// Picks the builder for the report kind chosen in the facade; a kind not listed leaves
-        /// execLiteral false, and the call logs a failure.
+        /// built false, and the call logs a failure.
         /// </summary>
         public bool ReadWatcher()
         {
-            exporter = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
+            mainWindow = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
 
-            bool execLiteral = false;
+            bool built = false;
 
-            switch (exporter.m_Facade.algoModel)
+            switch (mainWindow.m_Facade.algoModel)
             {
                 case PsFieldStatusEnum.Summary:
-                    execLiteral = RevertWatcher(out m_Parser);
+                    built = RevertWatcher(out m_Html);
                     break;
 
                 case PsFieldStatusEnum.SummaryWithoutPages:
-                    execLiteral = ValidateBase(out m_Parser);
+                    built = ValidateBase(out m_Html);
                     break;
 
                 case PsFieldStatusEnum.PerFolder:
-                    execLiteral = TestBase(out m_Parser);
+                    built = TestBase(out m_Html);
                     break;
             }
 
-            if (!execLiteral)
+            if (!built)
             {
-                exporter.config.MoveProperty($"Calculate report \"{exporter.m_Facade.algoModel}\" failed");
+                mainWindow.config.MoveProperty($"Calculate report \"{mainWindow.m_Facade.algoModel}\" failed");
                 return false;
             }
 
@@ -135,18 +135,18 @@ namespace PrintConductor.Dictionaries
         /// </summary>
         internal RC ComputeWatcher(string folder)
         {
-            exporter = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
+            mainWindow = Application.Current.MainWindow as PrintConductor.Messages.TaskMessage;
 
             // An empty folder is rejected before any report is built and returns its own code.
             if (folder.IsNullOrEmpty())
             {
                 string msg = "Please, set the folder for detailed report";
-                exporter.config.MoveProperty(msg);
+                mainWindow.config.MoveProperty(msg);
                 RichMsgBox.Show(msg, "Alert");
                 return RC.CalcReportFolderIsEmpty;
             }
 
-            RC verbose = RC.Fail;
+            RC rc = RC.Fail;
 
             try
             {
@@ -155,16 +155,16 @@ namespace PrintConductor.Dictionaries
                 // The file name comes from the current time, so two saves within the same second
                 // share a name; ConvertFile runs in overwrite mode, so the later one replaces the
                 // earlier.
-                verbose = FlushWatcher(ConcatBase(), folder);
+                rc = FlushWatcher(ConcatBase(), folder);
 
-                if (verbose == RC.Ok)
+                if (rc == RC.Ok)
                 {
-                    exporter.config.ExcludeProperty("Detailed report successfully saved to \"" + folder + "\"");
-                    return verbose;
+                    mainWindow.config.ExcludeProperty("Detailed report successfully saved to \"" + folder + "\"");
+                    return rc;
                 }
 
-                string msg1 = "Save detailed report as PDF failed: " + verbose.GetDescription();
-                exporter.config.MoveProperty(msg1);
+                string msg1 = "Save detailed report as PDF failed: " + rc.GetDescription();
+                mainWindow.config.MoveProperty(msg1);
                 RichMsgBox.Show(msg1, "Alert");
             }
             finally
@@ -172,7 +172,7 @@ namespace PrintConductor.Dictionaries
                 IncludeWatcher();
             }
 
-            return verbose;
+            return rc;
         }
 
         void IncludeWatcher()
@@ -203,7 +203,7 @@ namespace PrintConductor.Dictionaries
 
             if (dialog.ShowDialog().GetValueOrDefault())
             {
-                exporter.config.ExcludeProperty("Save report as PDF");
+                mainWindow.config.ExcludeProperty("Save report as PDF");
                 // Only the name without extension and the folder are passed on, and the converter
                 // adds ".pdf"; the message below rebuilds that same path to show to the user.
                 RC rc = FlushWatcher(Path.GetFileNameWithoutExtension(dialog.FileName), Path.GetDirectoryName(dialog.FileName));
@@ -211,55 +211,55 @@ namespace PrintConductor.Dictionaries
                 if (rc == RC.Ok)
                 {
                     string msg1 = Path.GetDirectoryName(dialog.FileName) + "\\" + Path.GetFileNameWithoutExtension(dialog.FileName) + ".pdf";
-                    exporter.config.ExcludeProperty("Successfully saved to \"" + msg1 + "\"");
+                    mainWindow.config.ExcludeProperty("Successfully saved to \"" + msg1 + "\"");
                     RichMsgBox.Show("Successfully saved to \"" + msg1 + "\"", "Information", icon: MessageBoxImage.Information);
                     return;
                 }
 
-                exporter.config.MoveProperty("Save as PDF error: " + rc.GetDescription());
+                mainWindow.config.MoveProperty("Save as PDF error: " + rc.GetDescription());
                 RichMsgBox.Show("Save as PDF error: " + rc.GetDescription(), "Alert");
             }
         }
 
         /// <summary>
-        /// Writes m_Parser as a UTF-8 HTML file in a unique temp subfolder and converts it to PDF
-        /// in folder ord; returns RC.Fail if an exception is thrown.
+        /// Writes m_Html as a UTF-8 HTML file in a unique temp subfolder and converts it to PDF
+        /// in folder; returns RC.Fail if an exception is thrown.
         /// </summary>
-        RC FlushWatcher(string task, string ord)
+        RC FlushWatcher(string name, string folder)
         {
-            RC verbose = RC.Fail;
+            RC rc = RC.Fail;
 
             try
             {
                 // The unique "2pdf" subfolder keeps this temp HTML apart from other files in the
                 // temp folder.
-                string text = exporter.m_Object.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + Path.GetFileNameWithoutExtension(task) + ".html";
-                LongFile.WriteAllText(text, m_Parser, Encoding.UTF8);
+                string htmlPath = mainWindow.m_Object.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + Path.GetFileNameWithoutExtension(name) + ".html";
+                LongFile.WriteAllText(htmlPath, m_Html, Encoding.UTF8);
 
                 // Saves the shared converter settings so the report can be forced to overwrite and
                 // to use no edit settings, then puts them back.
-                ExistingFileMode modeLiteral = exporter.m_Object.existingFileActions;
-                IniFile litmap = exporter.m_Object.EditOperSettings;
-                exporter.m_Object.existingFileActions = ExistingFileMode.Overwrite;
-                exporter.m_Object.EditOperSettings = null;
+                ExistingFileMode savedMode = mainWindow.m_Object.existingFileActions;
+                IniFile savedEditSettings = mainWindow.m_Object.EditOperSettings;
+                mainWindow.m_Object.existingFileActions = ExistingFileMode.Overwrite;
+                mainWindow.m_Object.EditOperSettings = null;
                 try
                 {
-                    verbose = exporter.m_Object.ConvertFile(new FileSource(text, null), ord, FileType.Pdf, out _, null);
+                    rc = mainWindow.m_Object.ConvertFile(new FileSource(htmlPath, null), folder, FileType.Pdf, out _, null);
                 }
                 finally
                 {
                     // This restore also runs when ConvertFile throws, so the overwrite mode and null
                     // settings never stay in place.
-                    exporter.m_Object.existingFileActions = modeLiteral;
-                    exporter.m_Object.EditOperSettings = litmap;
+                    mainWindow.m_Object.existingFileActions = savedMode;
+                    mainWindow.m_Object.EditOperSettings = savedEditSettings;
                 }
             }
             catch (Exception e)
             {
-                exporter.config.Error(e.ToString());
+                mainWindow.config.Error(e.ToString());
             }
 
-            return verbose;
+            return rc;
         }
         #region Format to html
 
@@ -289,7 +289,7 @@ namespace PrintConductor.Dictionaries
 
                     // Files under the temp folder are shown by file name only; other paths are
                     // shown in full.
-                    if (item.filepath.StartsWith(exporter.m_Object.TempFolderPath))
+                    if (item.filepath.StartsWith(mainWindow.m_Object.TempFolderPath))
                     {
                         name = LongPath.GetFileName(item.filepath);
                     }
@@ -305,7 +305,7 @@ namespace PrintConductor.Dictionaries
 
                     // Adds this item to the per-type counts in documentTypes, which feed the
                     // second table.
-                    exporter.ReadThread(item.srcf, item.srcFilepath, item.printedPages, documentTypes);
+                    mainWindow.ReadThread(item.srcf, item.srcFilepath, item.printedPages, documentTypes);
                     totalPages += item.printedPages;
                 }
 
@@ -321,7 +321,7 @@ namespace PrintConductor.Dictionaries
                 {
                     html +=
                         "<tr>\r\n"
-                        + "<td>" + w.CloneException(exporter.m_Object.fileInfo) + $"</td>\r\n<td>{w.itemContainer}</td>\r\n</tr>\r\n";
+                        + "<td>" + w.CloneException(mainWindow.m_Object.fileInfo) + $"</td>\r\n<td>{w.itemContainer}</td>\r\n</tr>\r\n";
                     totalDocuments += w.itemContainer;
                 }
 
@@ -349,7 +349,7 @@ namespace PrintConductor.Dictionaries
             }
             catch (Exception e)
             {
-                exporter.config.MoveProperty(e.ToString());
+                mainWindow.config.MoveProperty(e.ToString());
             }
 
             return false;
@@ -378,7 +378,7 @@ namespace PrintConductor.Dictionaries
                 {
                     string name;
 
-                    if (item.filepath.StartsWith(exporter.m_Object.TempFolderPath))
+                    if (item.filepath.StartsWith(mainWindow.m_Object.TempFolderPath))
                     {
                         name = LongPath.GetFileName(item.filepath);
                     }
@@ -391,7 +391,7 @@ namespace PrintConductor.Dictionaries
                         "<tr>\r\n"
                         + "<td>" + System.Net.WebUtility.HtmlEncode(name) + "</td>\r\n";
 
-                    exporter.ReadThread(item.srcf, item.srcFilepath, item.printedPages, documentTypes);
+                    mainWindow.ReadThread(item.srcf, item.srcFilepath, item.printedPages, documentTypes);
                 }
 
                 v += "</tbody>\r\n</table>\r\n<p>&nbsp;</p>\r\n<table align=\"center\" border=\"1\" cellpadding=\"10\" cellspacing=\"0\" style=\"width:100%\">\r\n    <tbody>\r\n"
@@ -401,7 +401,7 @@ namespace PrintConductor.Dictionaries
                 {
                     v +=
                         "<tr>\r\n"
-                        + "<td>" + w.CloneException(exporter.m_Object.fileInfo) + $"</td>\r\n<td>{w.itemContainer}</td>\r\n</tr>\r\n";
+                        + "<td>" + w.CloneException(mainWindow.m_Object.fileInfo) + $"</td>\r\n<td>{w.itemContainer}</td>\r\n</tr>\r\n";
                     totalDocuments += w.itemContainer;
                 }
 
@@ -429,7 +429,7 @@ namespace PrintConductor.Dictionaries
             }
             catch (Exception e)
             {
-                exporter.config.MoveProperty(e.ToString());
+                mainWindow.config.MoveProperty(e.ToString());
             }
 
             return false;
@@ -482,7 +482,7 @@ namespace PrintConductor.Dictionaries
             }
             catch (Exception e)
             {
-                exporter.config.MoveProperty(e.ToString());
+                mainWindow.config.MoveProperty(e.ToString());
             }
 
             return false;
