@@ -15,22 +15,22 @@ namespace PrintConductor.Adapter
     /// </summary>
     public partial class AdapterReaderAdapter
     {
-        private PropertyItemList _Attr;
-        private readonly Consumers.RegistryStubConsumer m_Schema;
-        private readonly Rules.Reponse _Proc;
+        private PropertyItemList _items;
+        private readonly Consumers.RegistryStubConsumer _consumer;
+        private readonly Rules.Reponse _rules;
         private string eventStub;
 
         /// <summary>
-        /// When injectpol is true, _Proc is null. RateReader and CalcReader read _Proc, so they
-        /// need a false flag. The deep clone keeps edits apart from last.Rules.
+        /// When withoutRules is true, _rules is null. RateReader and CalcReader read _rules, so they
+        /// need a false flag. The deep clone keeps edits apart from consumer.Rules.
         /// </summary>
-        public AdapterReaderAdapter(Consumers.RegistryStubConsumer last, bool injectpol)
+        public AdapterReaderAdapter(Consumers.RegistryStubConsumer consumer, bool withoutRules)
         {
             InitializeComponent();
-            m_Schema = last;
-            _Proc = injectpol
+            _consumer = consumer;
+            _rules = withoutRules
                 ? null
-                : Utils.DeepClone(last.Rules);
+                : Utils.DeepClone(consumer.Rules);
 
             Loaded += VisitReader;
             ResetToDefault_btn.Click += ViewReader;
@@ -88,18 +88,18 @@ namespace PrintConductor.Adapter
 
             // The existing schema is reused only when it belongs to the current mapper. Otherwise
             // a new one is built for cont.Mapper.
-            if ((asset._Proc.Schema == null) || (asset._Proc.Schema.MapperName != cont.Mapper))
+            if ((asset._rules.Schema == null) || (asset._rules.Schema.MapperName != cont.Mapper))
                 mapperSchema = new PrintConductor.Rules.Schema(cont.Mapper);
             else
-                mapperSchema = asset._Proc.Schema;
+                mapperSchema = asset._rules.Schema;
 
             PrintConductor.Rules.Settings mapperSettings;
 
             // Settings with a blank Driver count as unset and are replaced by defaults.
-            if ((asset._Proc.Settings == null) || (string.IsNullOrWhiteSpace(asset._Proc.Settings.Driver) == true))
+            if ((asset._rules.Settings == null) || (string.IsNullOrWhiteSpace(asset._rules.Settings.Driver) == true))
                 mapperSettings = new PrintConductor.Rules.Settings();
             else
-                mapperSettings = asset._Proc.Settings;
+                mapperSettings = asset._rules.Settings;
 
             PropertyItemList list0;
 
@@ -172,12 +172,12 @@ namespace PrintConductor.Adapter
         {
             PrintConductor.Rules.Settings mapperSettings;
 
-            if ((_Proc.Settings == null) || (string.IsNullOrWhiteSpace(_Proc.Settings.Driver) == true))
+            if ((_rules.Settings == null) || (string.IsNullOrWhiteSpace(_rules.Settings.Driver) == true))
                 mapperSettings = new PrintConductor.Rules.Settings();
             else
-                mapperSettings = _Proc.Settings;
+                mapperSettings = _rules.Settings;
 
-            return PrintConductor.Rules.Reponse.GetPropertyItemsImpl(mapperSettings, _Proc.Schema, nameof(PrintConductor.Rules.Schema));
+            return PrintConductor.Rules.Reponse.GetPropertyItemsImpl(mapperSettings, _rules.Schema, nameof(PrintConductor.Rules.Schema));
         }
 
         private static void PostReader(AdapterReaderAdapter asset, TaskProcessor.Communicator.Tp_PrinterProfile reg, string state, PropertyItemList asset2)
@@ -195,12 +195,12 @@ namespace PrintConductor.Adapter
 
         private void ViewReader(object first, RoutedEventArgs selection)
         {
-            if (_Proc == null)
+            if (_rules == null)
                 return;
 
             // Any mapper other than text or Excel falls back to the "Generic" profile.
-            var mappername = (((m_Schema.Mapper == Utils.TextFileMapper) || ((m_Schema.Mapper == Utils.ExcelFileMapper))) ? m_Schema.Mapper : "Generic");
-            var tcm = TaskConfigurationMapper.GetTcmPath(m_Schema.Repository, mappername);
+            var mappername = (((_consumer.Mapper == Utils.TextFileMapper) || ((_consumer.Mapper == Utils.ExcelFileMapper))) ? _consumer.Mapper : "Generic");
+            var tcm = TaskConfigurationMapper.GetTcmPath(_consumer.Repository, mappername);
             var reg = TaskProcessor.Communicator.Tp_PrinterProfile.DeSerializeObject(tcm);
             var state = TaskProcessor.Communicator.Tp_PrinterProfile.SerializeObject(reg);
             var asset2 = CalcReader(mappername, state);
@@ -265,7 +265,7 @@ namespace PrintConductor.Adapter
         {
             // OK hands back the grid's items. Cancel only sets false, so its edits stay in the
             // cloned objects.
-            _Attr = Pg_pg.PropertyItems;
+            _items = Pg_pg.PropertyItems;
             DialogResult = true;
         }
 
