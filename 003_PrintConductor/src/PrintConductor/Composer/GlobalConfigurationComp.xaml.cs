@@ -10,34 +10,34 @@ namespace PrintConductor.Composer
 {
     public partial class GlobalConfigurationComp
     {
-        private Rules.Reponse expression;
-        private string broadcaster;
-        private ThreadPredicate composer;
+        private Rules.Reponse _rules;
+        private string _path;
+        private ThreadPredicate _action;
 
         public enum ThreadPredicate
         {
             Skip,
             Close,
         }
-        public string ForgotReader() => broadcaster;
-        public void SetReader(string ident)
+        public string ForgotReader() => _path;
+        public void SetReader(string path)
         {
             // An unchanged value returns early, so nothing is logged and the text is not touched.
-            if (broadcaster == ident) return;
-            Logger.Debug($"Setting global value: {ident}");
-            broadcaster = ident;
-            Text_txt.Text = ident;
+            if (_path == path) return;
+            Logger.Debug($"Setting global value: {path}");
+            _path = path;
+            Text_txt.Text = path;
         }
-        public ThreadPredicate MapReader() => composer;
+        public ThreadPredicate MapReader() => _action;
         /// <summary>
         /// Keeps the checkbox in step with the stored choice. Only Skip checks it.
         /// </summary>
-        private void DeleteReader(ThreadPredicate instance)
+        private void DeleteReader(ThreadPredicate action)
         {
-            Logger.Debug($"Setting global value: {instance}");
-            composer = instance;
+            Logger.Debug($"Setting global value: {action}");
+            _action = action;
 
-            switch (instance)
+            switch (action)
             {
                 case ThreadPredicate.Skip:
                     SkipMissingFiles_cbx.IsChecked = true;
@@ -105,7 +105,7 @@ namespace PrintConductor.Composer
             // skipped.
             try
             {
-                expression = Common.Serialization<Rules.Reponse>.DeserializeEncryptedFormat(ForgotReader());
+                _rules = Common.Serialization<Rules.Reponse>.DeserializeEncryptedFormat(ForgotReader());
             }
             catch (Exception exc)
             {
