@@ -829,7 +829,8 @@ namespace PrintConductor.Messages
 						{
 							foreach (var index in customTextIdx)
 							{
-								row += string.Format("{0}{1}", tr.InsertException(index), csvSep);
+								string text = tr.InsertException(index);
+								row += string.Format("{0}{1}", (text != null && text.IndexOf(csvSep) >= 0) ? "\"" + text + "\"" : text, csvSep);
 							}
 						}
 
