@@ -24,10 +24,10 @@ namespace PrintConductor.Exporters
 		private ObjectProxyExpression _TokenizerResolver;
 		private int decoratorResolver;
 		private bool m_RegResolver;
-		private PropertyItemList m_ErrorResolver;
+		private PropertyItemList m_SettingsList;
 		private readonly PrintConductor.Readers.Info codeResolver;
 		private readonly MapSerializerBridge issuerResolver;
-		private string m_ExporterResolver;
+		private string m_ProfilePath;
 
 		public StructResolver(ObjectProxyExpression res, bool extractconnection)
 		{
@@ -66,12 +66,12 @@ namespace PrintConductor.Exporters
 			// The flags are captured after the reset, so the grid is rebuilt from the defaults.
 			PostProxy(_TokenizerResolver, out controlFlag, out MetaControlFlag);
 
-			Pg_pg.ContinueCandidate = m_ErrorResolver = LogoutProxy(this, _TokenizerResolver, utilsResolver, controlFlag, MetaControlFlag);
+			Pg_pg.ContinueCandidate = m_SettingsList = LogoutProxy(this, _TokenizerResolver, utilsResolver, controlFlag, MetaControlFlag);
 
 			// Only the first reset records the file path; later resets keep the path already
 			// stored.
-			if (m_ExporterResolver == null) 
-				m_ExporterResolver = _TokenizerResolver.FilePath;
+			if (m_ProfilePath == null) 
+				m_ProfilePath = _TokenizerResolver.FilePath;
 		}
 
 		/// <summary>
@@ -134,13 +134,13 @@ namespace PrintConductor.Exporters
 			Pg_pg.IsEnabled = false;
 			// The settings list is created only once. Later calls re-derive utilsResolver from the
 			// existing list instead of reloading from the path.
-			if (m_ErrorResolver == null)
+			if (m_SettingsList == null)
 			{
-				Pg_pg.ContinueCandidate = m_ErrorResolver = EnableProxy(instance, m_ExporterResolver);
+				Pg_pg.ContinueCandidate = m_SettingsList = EnableProxy(instance, m_ProfilePath);
 			}
 			else
 			{
-				SmartSchemaSortItem.WidgetReferenceInstance.classimpl.utilsResolver = RelationProfile.instanceHelper.ListingHelper(m_ErrorResolver);
+				SmartSchemaSortItem.WidgetReferenceInstance.classimpl.utilsResolver = RelationProfile.instanceHelper.ListingHelper(m_SettingsList);
 			}
 			Pg_pg.IsEnabled = true;
 		}
@@ -158,7 +158,7 @@ namespace PrintConductor.Exporters
 		}
 		private static void ConcatProxy(StructResolver value, Tp_PrinterProfile result, string serv, PropertyItemList first2)
 		{
-			RelationProfile.instanceHelper.UpdateProxy(value.m_ExporterResolver, first2);
+			RelationProfile.instanceHelper.UpdateProxy(value.m_ProfilePath, first2);
 			result.Name = serv;
 		}
 		
@@ -168,10 +168,10 @@ namespace PrintConductor.Exporters
 			// path is locked. The dialog result is set last, so a throw in any step keeps the
 			// dialog open.
 			BootstrapCreatorHost.structImpl.QueueProperty(_TokenizerResolver.m_DeclarationHelper);
-			if (m_ExporterResolver == null)
-				m_ExporterResolver = _TokenizerResolver.FilePath;
-			ConcatProxy(this, _TokenizerResolver, m_ExporterResolver, m_ErrorResolver);
-			CatalogSortModel.instanceHelper.AssignLocked(m_ExporterResolver);
+			if (m_ProfilePath == null)
+				m_ProfilePath = _TokenizerResolver.FilePath;
+			ConcatProxy(this, _TokenizerResolver, m_ProfilePath, m_SettingsList);
+			CatalogSortModel.instanceHelper.AssignLocked(m_ProfilePath);
 			DialogResult = true;
 			Close();
 		}
