@@ -649,11 +649,11 @@ namespace PrintConductor.Messages
 			var userGroup = from k in UpdateThread() where k._Container == Common.Thread.Type.CustomText orderby k.m_Watcher descending select k;
 			foreach (var userItem in userGroup)
 			{
-				if (int.TryParse(userItem.m_Watcher.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out var path))
+				if (int.TryParse(userItem.m_Watcher.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out var number))
 				{
 					lookup.Items.Insert(0, new MenuItem()
 					{
-						Header = $"Custom text {path} ({userItem.@base})",
+						Header = $"Custom text {number} ({userItem.@base})",
 						Tag = userItem,
 						StaysOpenOnClick = true,
 						IsCheckable = true,
