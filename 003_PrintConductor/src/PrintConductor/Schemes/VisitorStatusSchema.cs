@@ -10,21 +10,21 @@ namespace PrintConductor
 {
     public static class ZenbeZoReport
     {
-        private static void ForgotAdvisor(ref string asset, string ord, string field)
+        private static void AddFormField(ref string form, string name, string value)
         {
 
             // Each part must start with the boundary named in the Content-Type header, or the
             // server cannot split the fields.
-            asset += "--AaB03x\r\nContent-Disposition: form-data; name=\"frmparam[" + ord + "]\"" + "\r\n\r\n" + field + "\r\n";
+            form += "--AaB03x\r\nContent-Disposition: form-data; name=\"frmparam[" + name + "]\"" + "\r\n\r\n" + value + "\r\n";
         }
 
-        public static ERetcode PostToHTTP(string init, string cust, string dir, int sum_pol2,  int insert_CALLER3At)
+        public static ERetcode PostToHTTP(string logPath, string url, string subjectTag, int verMajor,  int verMinor)
         {
-            string reg = "";
+            string attachment = "";
              
             // The attachment is built before any network call, so an unreadable or missing file
             // returns early without sending a request.
-            ERetcode rc = ComputeAdvisor(init, out reg);
+            ERetcode rc = ZipAsAttachment(logPath, out attachment);
 
             if (rc != ERetcode.rc_Ok) return rc;
 
@@ -34,22 +34,22 @@ namespace PrintConductor
                 {
                     http.Headers[HttpRequestHeader.ContentType] = "multipart/form-data; boundary=AaB03x";
                     string data = "";
-                    ForgotAdvisor(ref data, "Name", "Jonh Due");
-                    ForgotAdvisor(ref data, "Email", "reporter@mail.example");
+                    AddFormField(ref data, "Name", "Jonh Due");
+                    AddFormField(ref data, "Email", "reporter@mail.example");
                     DateTime now = DateTime.Now;
                     // The timestamp is fourteen zero-padded digits in local time, e.g. hour 9 and
                     // minute 5 become "0905".
-                    var subject = $"[{dir}] {now.Year:0000}{now.Month:00}{now.Day:00}{now.Hour:00}{now.Minute:00}{now.Second:00}";
-                    ForgotAdvisor(ref data, "Subject", subject);
-                    ForgotAdvisor(ref data, "Message", reg == null ? "" : reg);
+                    var subject = $"[{subjectTag}] {now.Year:0000}{now.Month:00}{now.Day:00}{now.Hour:00}{now.Minute:00}{now.Second:00}";
+                    AddFormField(ref data, "Subject", subject);
+                    AddFormField(ref data, "Message", attachment == null ? "" : attachment);
                     // This gives major.minor, e.g. 3 and 12 become "3.12".
-                    ForgotAdvisor(ref data, "Version", string.Format("{0}.{1}", sum_pol2, insert_CALLER3At));
-                    ForgotAdvisor(ref data, "OS", Utils.OSVersionInfo.Name == null ? "" : Utils.OSVersionInfo.Name);
-                    ForgotAdvisor(ref data, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
-                    ForgotAdvisor(ref data, "Category", "general");
+                    AddFormField(ref data, "Version", string.Format("{0}.{1}", verMajor, verMinor));
+                    AddFormField(ref data, "OS", Utils.OSVersionInfo.Name == null ? "" : Utils.OSVersionInfo.Name);
+                    AddFormField(ref data, "bit", Environment.Is64BitOperatingSystem ? "64" : "32");
+                    AddFormField(ref data, "Category", "general");
                     data += "--AaB03x--\r\n";
                     // ASCII encoding turns any non-ASCII character in a field into '?'.
-                    byte[] response = http.UploadData(cust, "POST", Encoding.ASCII.GetBytes(data));
+                    byte[] response = http.UploadData(url, "POST", Encoding.ASCII.GetBytes(data));
                     // An empty reply counts as failure, and the catch below maps every exception
                     // to rc_HttpError.
                     if (response.Length == 0) throw new Exception("null");
@@ -64,17 +64,17 @@ namespace PrintConductor
         }
 
         /// <summary>
-        /// Zips the file at task in memory and returns it in reg as a base64 MIME attachment. Every
-        /// failure returns rc_UndefinedError with reg set to "".
+        /// Zips the file at filePath in memory and returns it in attachment as a base64 MIME
+        /// attachment. Every failure returns rc_UndefinedError with attachment set to "".
         /// </summary>
-        static ERetcode ComputeAdvisor(string task, out string reg)
+        static ERetcode ZipAsAttachment(string filePath, out string attachment)
         {
             try
             {
                 byte[] zip_buf = null;
                 using (var archive = ZipArchive.Create())
                 {
-                    archive.AddEntry(Path.GetFileName(task), new FileInfo(task));
+                    archive.AddEntry(Path.GetFileName(filePath), new FileInfo(filePath));
                     using (Stream stream = new MemoryStream())
                     {
                         archive.SaveTo(stream);
@@ -89,19 +89,19 @@ namespace PrintConductor
 
                 if (zip_buf == null)
                 {
-                    reg = "";
+                    attachment = "";
                     return ERetcode.rc_UndefinedError;
                 }
 
                 // InsertLineBreaks wraps the base64 text every 76 characters.
-                reg = "MIME-Version: 1.0\r\nContent-Type: application/octet-stream; " +
+                attachment = "MIME-Version: 1.0\r\nContent-Type: application/octet-stream; " +
                       "name=\"Bug_Report.zip\"\r\nContent-Transfer-Encoding: base64\r\nContent-Disposition: attachment; " +
                       "filename=\"Bug_Report.zip\"\r\n\r\n" +
                       Convert.ToBase64String(zip_buf, Base64FormattingOptions.InsertLineBreaks);
             }
             catch
             {
-                reg = "";
+                attachment = "";
                 return ERetcode.rc_UndefinedError;
             }
 
