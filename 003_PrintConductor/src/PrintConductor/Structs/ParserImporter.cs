@@ -13,7 +13,7 @@ namespace PrintConductor.Structs
 		private readonly int client_verMinor;
 
 
-		private Logger config;
+		private Logger log;
 		private string verXml;
 
 
@@ -38,12 +38,12 @@ namespace PrintConductor.Structs
 		}
 
 
-		public bool DownloadVersionXml(string noti, string userAgent, Logger config)
+		public bool DownloadVersionXml(string url, string userAgent, Logger log)
 		{
 			// Any previously downloaded XML is dropped first. A failed download then leaves
 			// VersionXmlLoaded false.
 			Clear();
-			this.config = config;
+			this.log = log;
 
 
 			try
@@ -51,19 +51,19 @@ namespace PrintConductor.Structs
 				WebClientEx wc = new WebClientEx {
 					timeout = 10000
 				};
-				if (!wc.GetFile(out verXml, noti, userAgent))
+				if (!wc.GetFile(out verXml, url, userAgent))
 				{
-					config.Error("Get version-XML failed: " + wc.errorMsg);
+					log.Error("Get version-XML failed: " + wc.errorMsg);
 					return false;
 				}
-				config.Ok("Check for updates: version-XML downloaded");
+				log.Ok("Check for updates: version-XML downloaded");
 
 
 				// An empty response counts as failure even when the request itself succeeded.
 				return !string.IsNullOrEmpty(verXml);
 			}
 			catch (Exception e) {
-				config.Error(e.ToString());
+				log.Error(e.ToString());
 			}
 			return false;
 		}
@@ -71,21 +71,21 @@ namespace PrintConductor.Structs
 		{
 			if (!VersionXmlLoaded)
 				return false;
-			string reperr = GetTagValue(verXml, "/Product/Version/Number");
-			if (string.IsNullOrEmpty(reperr))
+			string versionText = GetTagValue(verXml, "/Product/Version/Number");
+			if (string.IsNullOrEmpty(versionText))
 				return false;
 
 
 			// A comma decimal separator is normalised to a dot so invariant-culture parsing
 			// accepts "7,4" as 7.4.
-			reperr = reperr.Replace(',', '.');
-			if (!decimal.TryParse(reperr, NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+			versionText = versionText.Replace(',', '.');
+			if (!decimal.TryParse(versionText, NumberStyles.Any, CultureInfo.InvariantCulture, out var versionNumber))
 				return false;
 
 
 			// Client version is folded into one decimal as major plus minor/10. For example, 7 and
 			// 3 give 7.3, which is then compared with the parsed remote number.
-			return client_verMajor + (decimal)client_verMinor / 10 < verModified;
+			return client_verMajor + (decimal)client_verMinor / 10 < versionNumber;
 		}
 		public bool GetNewVersion(out string newVersionString, out decimal? newVersionNumber)
 		{
@@ -93,18 +93,18 @@ namespace PrintConductor.Structs
 			newVersionNumber = null;
 			if (!VersionXmlLoaded)
 				return false;
-			string reperr = GetTagValue(verXml, "/Product/Version/Number");
-			if (string.IsNullOrEmpty(reperr))
+			string versionText = GetTagValue(verXml, "/Product/Version/Number");
+			if (string.IsNullOrEmpty(versionText))
 				return false;
 
 
-			reperr = reperr.Replace(',', '.');
-			if (!decimal.TryParse(reperr, NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+			versionText = versionText.Replace(',', '.');
+			if (!decimal.TryParse(versionText, NumberStyles.Any, CultureInfo.InvariantCulture, out var versionNumber))
 				return false;
 
 
-			newVersionString = reperr;
-			newVersionNumber = verModified;
+			newVersionString = versionText;
+			newVersionNumber = versionNumber;
 			return true;
 		}
 
@@ -119,7 +119,7 @@ namespace PrintConductor.Structs
 			string result = GetRawTagValue(verXml, "/Product/Version/Language/en/ReleaseNotes");
 			if (string.IsNullOrEmpty(result))
 			{
-				config?.Error("Invalid version-XML format");
+				log?.Error("Invalid version-XML format");
 				return false;
 			}
 			// The ReleaseNotes element is inserted whole, tags included, inside the XHTML Body
@@ -146,7 +146,7 @@ namespace PrintConductor.Structs
 			}
 			catch (Exception e)
 			{
-				config?.Error("Get tag value failed: " + e.Message);
+				log?.Error("Get tag value failed: " + e.Message);
 			}
 			return null;
 		}
@@ -165,13 +165,13 @@ namespace PrintConductor.Structs
 			}
 			catch (Exception e)
 			{
-				config?.Error("Get tag raw value failed: " + e.Message);
+				log?.Error("Get tag raw value failed: " + e.Message);
 			}
 			return null;
 		}
 
 
-		public bool CheckVersionTxt(string noti, string userAgent, Logger config, out bool newPrereleaseAvailable, out string newVersionString)
+		public bool CheckVersionTxt(string url, string userAgent, Logger log, out bool newPrereleaseAvailable, out string newVersionString)
 		{
 			newPrereleaseAvailable = false;
 			newVersionString = null;
@@ -180,12 +180,12 @@ namespace PrintConductor.Structs
 				WebClientEx wc = new WebClientEx {
 					timeout = 10000
 				};
-				if (!wc.GetFile(out string verTxt, noti, userAgent))
+				if (!wc.GetFile(out string verTxt, url, userAgent))
 				{
-					config.Error("Get version-TXT failed: " + wc.errorMsg);
+					log.Error("Get version-TXT failed: " + wc.errorMsg);
 					return false;
 				}
-				config.Ok("Check for updates: version-TXT downloaded");
+				log.Ok("Check for updates: version-TXT downloaded");
 
 
 				// The text is split on any whitespace, with empty tokens dropped. The file must hold exactly
@@ -196,13 +196,13 @@ namespace PrintConductor.Structs
 
 
 				newVerTxt[0] = newVerTxt[0].Replace(',', '.');
-				if (!decimal.TryParse(newVerTxt[0], NumberStyles.Any, CultureInfo.InvariantCulture, out var verModified))
+				if (!decimal.TryParse(newVerTxt[0], NumberStyles.Any, CultureInfo.InvariantCulture, out var versionNumber))
 					return false;
 
 
 				// This uses the same major plus minor/10 folding as NewVersionAvailable. A text
 				// file "7.4 x" against client 7.3 sets the flag, while "7.3 x" does not.
-				if (client_verMajor + (decimal)client_verMinor / 10 < verModified)
+				if (client_verMajor + (decimal)client_verMinor / 10 < versionNumber)
 					newPrereleaseAvailable = true;
 
 
@@ -211,7 +211,7 @@ namespace PrintConductor.Structs
 			}
 			catch (Exception e)
 			{
-				config.Error(e.ToString());
+				log.Error(e.ToString());
 			}
 			return false;
 		}
