@@ -19,20 +19,20 @@ namespace PrintConductor.Records
     {
         public bool FillTag()
         {
-            return this.m_ListenerImporter;
+            return this.m_Saved;
         }
 
         public void PostTag(bool value)
         {
-            this.m_ListenerImporter = value;
+            this.m_Saved = value;
         }
 
         public ParamStrategySerializer m_FactoryImporter = new ParamStrategySerializer();
 
-        public InitializerImporter(string last)
+        public InitializerImporter(string filePath)
         {
             // Path of the file edited by this window; it is read on load and overwritten on OK.
-            _SerializerImporter = last;
+            _filePath = filePath;
             // This runs before InitializeComponent, so the font is set only when this window is
             // already the application's main window.
             if (this == Application.Current.MainWindow)
@@ -58,7 +58,7 @@ namespace PrintConductor.Records
             {
                 // A missing file opens an empty editor. Any other read failure is reported and the
                 // window closes, so OK cannot write an empty file over it.
-                text = File.ReadAllText(_SerializerImporter);
+                text = File.ReadAllText(_filePath);
             }
             catch (FileNotFoundException)
             {
@@ -97,7 +97,7 @@ namespace PrintConductor.Records
                 // The range covers the whole document, so the plain text ends with the paragraph
                 // break the RichTextBox adds.
                 string contents = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
-                File.WriteAllText(_SerializerImporter, contents, Encoding.UTF8);
+                File.WriteAllText(_filePath, contents, Encoding.UTF8);
             }
             catch (Exception ex)
             {
@@ -120,9 +120,9 @@ namespace PrintConductor.Records
             Close();
         }
 
-        bool m_ListenerImporter;
+        bool m_Saved;
 
-        string _SerializerImporter;
+        string _filePath;
 
         void TestTag(object sender, ExecutedRoutedEventArgs e)
         {
