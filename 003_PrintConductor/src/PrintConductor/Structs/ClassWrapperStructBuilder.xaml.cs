@@ -219,11 +219,16 @@ namespace PrintConductor.Structs
                 container.m_Event.existingFileActions = ExistingFileMode.ReplceWithoutSuffixes;
                 container.m_Event.EditOperSettings = null;
                 IniFile settings;
-                rC = container.m_Event.ConvertFile(new FileSource(tempFilepath, null), token, FileType.WHTMLToPDF, out settings);
-                // The restore is not in a finally block, so if ConvertFile throws, the replace
-                // mode and cleared edit settings stay in effect on m_Event.
-                container.m_Event.existingFileActions = existingFileActions;
-                container.m_Event.EditOperSettings = editOperSettings;
+                try
+                {
+                    rC = container.m_Event.ConvertFile(new FileSource(tempFilepath, null), token, FileType.WHTMLToPDF, out settings);
+                }
+                finally
+                {
+                    // The restore also runs when ConvertFile throws.
+                    container.m_Event.existingFileActions = existingFileActions;
+                    container.m_Event.EditOperSettings = editOperSettings;
+                }
             }
             catch (Exception ex)
             {
