@@ -200,7 +200,7 @@ namespace PrintConductor.Structs
             }
         }
 
-        private RC ChangeMethod(string v, string token)
+        private RC ChangeMethod(string reportName, string folder)
         {
             // Stays E_FAIL when writing the temp HTML or converting throws; the exception is only
             // logged.
@@ -209,7 +209,7 @@ namespace PrintConductor.Structs
             {
                 // The temp file takes the report name so the converted PDF comes out as that name
                 // plus ".pdf" in the target folder.
-                string tempFilepath = (container.m_Event.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + v) + ".html";
+                string tempFilepath = (container.m_Event.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + reportName) + ".html";
                 LongFile.WriteAllText(tempFilepath, m_Process, Encoding.UTF8);
                 ExistingFileMode existingFileActions = container.m_Event.existingFileActions;
                 IniFile editOperSettings = container.m_Event.EditOperSettings;
@@ -221,7 +221,7 @@ namespace PrintConductor.Structs
                 IniFile settings;
                 try
                 {
-                    rC = container.m_Event.ConvertFile(new FileSource(tempFilepath, null), token, FileType.WHTMLToPDF, out settings);
+                    rC = container.m_Event.ConvertFile(new FileSource(tempFilepath, null), folder, FileType.WHTMLToPDF, out settings);
                 }
                 finally
                 {
