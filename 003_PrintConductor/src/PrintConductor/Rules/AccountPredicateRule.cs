@@ -18,28 +18,28 @@ namespace PrintConductor.Rules
         public bool dic;
         public int @ref;
 
-        public static AccountPredicateRule DefineEvent(IniFile key, string token, string serv, int vis2_High)
+        public static AccountPredicateRule DefineEvent(IniFile ini, string section, string serv, int defaultVariable)
         {
             var item = new AccountPredicateRule();
-            item.MapEvent(key, token, vis2_High);
+            item.MapEvent(ini, section, defaultVariable);
 
-            item.RestartEvent(key, token, serv, vis2_High);
+            item.RestartEvent(ini, section, serv, defaultVariable);
 
             return item;
         }
 
-        public static AccountPredicateRule ForgotEvent(IniFile spec, string selection, int dir) // PJL variable
+        public static AccountPredicateRule ForgotEvent(IniFile ini, string section, int defaultVariable) // PJL variable
         {
             var item = new AccountPredicateRule();
             // Clear m_Attribute because we don't want this to be set
             // if everything else fails to set the variable
             item.m_Attribute = -1;
 
-            item.MapEvent(spec, selection, dir);
+            item.MapEvent(ini, section, defaultVariable);
 
             // Runs after MapEvent. It sets only the three search and file-name strings, so
             // m_Attribute from MapEvent is kept.
-            item.RestartEvent(spec, selection, "", -1);
+            item.RestartEvent(ini, section, "", -1);
 
             return item;
         }
@@ -54,25 +54,25 @@ namespace PrintConductor.Rules
             return true;
         }
 
-        bool RestartEvent(IniFile value, string vis, string role, int positionfirst2)
+        bool RestartEvent(IniFile ini, string section, string role, int positionfirst2)
         {
-            advisor = value.GetValue(vis, "PJL_Search_String");
-            m_Predicate = value.GetValue(vis, "PPD_Search_String");
-            _Reader = value.GetValue(vis, "Acct_File_Name");
+            advisor = ini.GetValue(section, "PJL_Search_String");
+            m_Predicate = ini.GetValue(section, "PPD_Search_String");
+            _Reader = ini.GetValue(section, "Acct_File_Name");
 
             return true;
         }
 
-        bool MapEvent(IniFile param, string caller, int third_Low)
+        bool MapEvent(IniFile ini, string section, int defaultVariable)
         {
             // The stored integer maps by position: 0 is Regular, 1 is CustomText, 2 is CustomInfo.
-            _Event = (Type)param.GetValue(caller, "Extra_Info_Type", 0);
-            _Stub = param.GetBool(caller, "Stub", false);
+            _Event = (Type)ini.GetValue(section, "Extra_Info_Type", 0);
+            _Stub = ini.GetBool(section, "Stub", false);
 
             // The caller's default applies when the key is absent. That default is what AssetEvent
             // then compares against -1.
-            m_Attribute = param.GetValue(caller, "PJL_Variable",
-                                             third_Low); // PJL variable
+            m_Attribute = ini.GetValue(section, "PJL_Variable",
+                                             defaultVariable); // PJL variable
 
             return true;
         }
@@ -85,38 +85,38 @@ namespace PrintConductor.Rules
         /// <summary>
         /// Always returns a new list. The list passed in is not read or changed.
         /// </summary>
-        public static List<AccountPredicateRule> CountEvent(IniFile spec, string b, string temp, List<AccountPredicateRule> pol2)
+        public static List<AccountPredicateRule> CountEvent(IniFile ini, string section, string temp, List<AccountPredicateRule> pol2)
         {
-            var result0 = new List<AccountPredicateRule>();
+            var rules = new List<AccountPredicateRule>();
 
-            AssetEvent(spec, b, temp, result0);
+            AssetEvent(ini, section, temp, rules);
 
-            return result0;
+            return rules;
         }
 
-        public static void AssetEvent(IniFile item, string counter, string state, List<AccountPredicateRule> cont2)
+        public static void AssetEvent(IniFile ini, string section, string state, List<AccountPredicateRule> rules)
         {
             {
                 // The unnumbered section comes first. If it lacks PJL_Variable, it keeps -1 and is skipped.
-                var buildfile = ForgotEvent(item, counter, -1); // PJL variable
+                var unnumbered = ForgotEvent(ini, section, -1); // PJL variable
                 
                 // Only add the struct if _something_ is set
-                if (buildfile.m_Attribute != -1)
-                    cont2.Add(buildfile);
+                if (unnumbered.m_Attribute != -1)
+                    rules.Add(unnumbered);
             }
-            // Numbered sections run from counter_1 to counter_39, so a section named counter_40 or
+            // Numbered sections run from section_1 to section_39, so a section named section_40 or
             // higher is never read. They are added after the unnumbered section, keeping file
             // order.
             for (var level = 1; level < 40; level++)
             {
-                var name = string.Format("{0}_{1}", counter, level);
+                var name = string.Format("{0}_{1}", section, level);
                 // The default passed for PJL_Variable is the section number, e.g. section "Acct_3"
                 // defaults to 3.
-                var data = DefineEvent(item, name, state, level);
+                var numbered = DefineEvent(ini, name, state, level);
                 
                 // Only add the struct if _something_ is set
-                if (data.m_Attribute != -1)
-                    cont2.Add(data);
+                if (numbered.m_Attribute != -1)
+                    rules.Add(numbered);
             }
         }
 
