@@ -23,33 +23,33 @@ namespace PrintConductor.Serialization
             /// Copies both fields from another instance, which must be a MessageStatusSchema or the
             /// cast throws InvalidCastException. _InterceptorInterpreter is left unchanged.
             /// </summary>
-            internal override void EnableRecord(MapMethodClass first)
+            internal override void EnableRecord(MapMethodClass source)
             {
-                connectionInterpreter = ((MessageStatusSchema)first).connectionInterpreter;
-                repositoryInterpreter = ((MessageStatusSchema)first).repositoryInterpreter;
+                connectionInterpreter = ((MessageStatusSchema)source).connectionInterpreter;
+                repositoryInterpreter = ((MessageStatusSchema)source).repositoryInterpreter;
             }
 
-            internal override void SetupRecord(MapMethodClass last)
+            internal override void SetupRecord(MapMethodClass source)
             {
-                EnableRecord(last);
+                EnableRecord(source);
             }
 
-            public MessageStatusSchema(double last)
+            public MessageStatusSchema(double value)
             {
                 // Every constructor except the copy constructor sets this same
                 // _InterceptorInterpreter value.
                 _InterceptorInterpreter = MethodSignatureFields.m_PurchasedInterpreter;
                 repositoryInterpreter = CommentsValues.m_XInterpreter;
-                connectionInterpreter = last;
+                connectionInterpreter = value;
             }
 
-            public MessageStatusSchema(MessageStatusSchema setup)
+            public MessageStatusSchema(MessageStatusSchema source)
             {
                 // The copy constructor also copies _InterceptorInterpreter, so a copy made by
                 // DefineConfiguration keeps whatever the source holds rather than resetting it.
-                _InterceptorInterpreter = setup._InterceptorInterpreter;
-                repositoryInterpreter = setup.repositoryInterpreter;
-                connectionInterpreter = setup.connectionInterpreter;
+                _InterceptorInterpreter = source._InterceptorInterpreter;
+                repositoryInterpreter = source.repositoryInterpreter;
+                connectionInterpreter = source.connectionInterpreter;
             }
 
             public override ParamInterpreter DefineConfiguration()
@@ -57,25 +57,25 @@ namespace PrintConductor.Serialization
                 return new MessageStatusSchema(this);
             }
 
-            public MessageStatusSchema(double ident, CommentsValues pol)
+            public MessageStatusSchema(double value, CommentsValues tag)
             {
                 _InterceptorInterpreter = MethodSignatureFields.m_PurchasedInterpreter;
-                connectionInterpreter = ident;
-                repositoryInterpreter = pol;
+                connectionInterpreter = value;
+                repositoryInterpreter = tag;
             }
 
-            public MessageStatusSchema(float res)
+            public MessageStatusSchema(float value)
             {
                 _InterceptorInterpreter = MethodSignatureFields.m_PurchasedInterpreter;
-                connectionInterpreter = res;
+                connectionInterpreter = value;
                 repositoryInterpreter = CommentsValues.m_UInterpreter;
             }
 
-            public MessageStatusSchema(float task, CommentsValues second)
+            public MessageStatusSchema(float value, CommentsValues tag)
             {
                 _InterceptorInterpreter = MethodSignatureFields.m_PurchasedInterpreter;
-                connectionInterpreter = task;
-                repositoryInterpreter = second;
+                connectionInterpreter = value;
+                repositoryInterpreter = tag;
             }
 
             /// <summary>
