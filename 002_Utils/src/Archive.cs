@@ -141,10 +141,12 @@ namespace Utils
         rc = _ExtractFilesByMaskTo2 (arcFilepath, outFolder, resultFiles, param, "");
       } else {
         foreach (var p in param.srcPwd) {
-          // Files extracted by a failed password attempt stay in resultFiles, and the next attempt
-          // adds its own files as well.
+          // Files added by a failed password attempt are removed from resultFiles before the next
+          // attempt adds its own.
+          var countBefore = resultFiles.Count;
           rc = _ExtractFilesByMaskTo2 (arcFilepath, outFolder, resultFiles, param, p);
           if (rc == ERetcode.rc_Ok) break;
+          resultFiles.RemoveRange (countBefore, resultFiles.Count - countBefore);
         }
       }
       return rc;
@@ -161,7 +163,7 @@ namespace Utils
         archive = ArchiveFactory.Open (arcFilepath, readerOptions);
         reader = archive.ExtractAllEntries ();
         while (reader.MoveToNextEntry()) {
-          if (!reader.Entry.IsDirectory && IsRelativeEntryKey(reader.Entry.Key) && Func.IsMatchTextWithWildCardsList(LongPath.GetFileName(reader.Entry.Key), param.extractIncludeMask, false)) {
+          if (!reader.Entry.IsDirectory && IsRelativeEntryKey(reader.Entry.Key) && Func.IsMatchTextWithWildCardsList(LongPath.GetFileName(reader.Entry.Key), param.extractIncludeMask, false) && !Func.IsMatchTextWithWildCardsList(LongPath.GetFileName(reader.Entry.Key), param.extractExcludeMask, false)) {
             // The full entry key is appended, keeping its subfolders, which is why
             // IsRelativeEntryKey must have passed first.
             var outFile = Func.AppendTrailingSlash(outFolder) + reader.Entry.Key;
