@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -35,6 +36,31 @@ namespace FCUtils.Tests
         Assert.Equal(ERetcode.rc_Ok, Archive.ExtractFileTo(zip, "DOCS/B.TXT", outFolder, out string extracted));
         Assert.Equal("second file", File.ReadAllText(extracted));
         Assert.Equal(ERetcode.rc_FileNotFound, Archive.ExtractFileTo(zip, "c.txt", outFolder, out _));
+      }
+      finally
+      {
+        Directory.Delete(folder, true);
+      }
+    }
+
+    [Fact]
+    public void ExtractByMaskFindsNothingWhenEveryFileIsExcluded()
+    {
+      var folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+      Directory.CreateDirectory(folder);
+      var zip = Path.Combine(folder, "pack.zip");
+      try
+      {
+        using (var archive = ZipArchive.Create())
+        {
+          archive.AddEntry("b.log", new MemoryStream(Encoding.ASCII.GetBytes("second")), true);
+          using (var fs = File.Create(zip))
+            archive.SaveTo(fs, new SharpCompress.Writers.WriterOptions(CompressionType.Deflate));
+        }
+
+        var param = new Archive.ExtractFilesParam { extractExcludeMask = new List<string> { "*.log" } };
+        Assert.Equal(ERetcode.rc_FilesNotFound, Archive.ExtractFilesByMaskTo(zip, Path.Combine(folder, "out"), out var files, param));
+        Assert.Empty(files);
       }
       finally
       {
