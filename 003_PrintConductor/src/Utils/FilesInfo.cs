@@ -296,12 +296,12 @@ namespace Utils
 			}
 			catch (Exception)
 			{
-				// ignored
+				return ERetcode.rc_FileAccessDenied;
 			}
 
-			// Reached both when no signature matched and when opening or reading threw, so callers
-			// see access denied in either case.
-			return ERetcode.rc_FileAccessDenied;
+			// Reached when no signature matched; like the byte-array overload, this is
+			// rc_UnsupportedFileType.
+			return ERetcode.rc_UnsupportedFileType;
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
