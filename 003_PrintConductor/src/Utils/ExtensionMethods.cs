@@ -221,7 +221,9 @@ namespace Utils
             // the stream.
             var size = Marshal.SizeOf(typeof(T));
             var btab = new byte[size];
-            _ = stream.Read(btab, 0, size);
+            int read = 0, n;
+            while (read < size && (n = stream.Read(btab, read, size - read)) > 0) read += n;
+            if (read < size) return default;
 
             var result = new T();
             var pinnedButab = GCHandle.Alloc(btab, GCHandleType.Pinned);
