@@ -56,11 +56,17 @@ namespace Utils
             string word = "";
             try
             {
-                // If the file is missing or unreadable, the editor starts empty and no error is
-                // shown.
+                // A missing file opens an empty editor. Any other read failure is reported and the
+                // window closes, so OK cannot write an empty file over it.
                 word = File.ReadAllText(_filename);
             }
-            catch { }
+            catch (FileNotFoundException) { }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, this.Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                this.Close();
+                return;
+            }
             Text_edt.AppendText(word);
         }
 
