@@ -13,6 +13,7 @@ namespace PrintConductor {
     /// open; ShowDialog neither checks nor sets it.
     /// </summary>
     static bool isOpen = false;
+    bool isModal;
 
     public ViewLog(string title) {
       // The custom chrome is applied only from Vista onward; older systems keep the default frame.
@@ -23,6 +24,7 @@ namespace PrintConductor {
 
     new public bool? ShowDialog(string fileHtml) {
       WebBrowser.Navigate(new Uri(string.Format("{0}#top", fileHtml)));
+      isModal = true;
       return base.ShowDialog();
     }
     new public void Show(string fileHtml) {
@@ -32,9 +34,8 @@ namespace PrintConductor {
       base.Show();
     }
     private void OK_btn_Click(object sender, RoutedEventArgs e) {
-      // DialogResult has a value only for a modal window that has already set one; a modeless
-      // window just closes.
-      if (DialogResult.HasValue) {
+      // DialogResult may be set only for a modal window; a modeless window just closes.
+      if (isModal) {
         DialogResult = true;
       }
       Close();
