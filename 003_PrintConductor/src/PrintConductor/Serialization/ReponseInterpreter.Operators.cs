@@ -726,9 +726,8 @@ namespace PrintConductor.Serialization
 			}
 
 			/// <summary>
-			/// Two slot references are equal only when the slot indices match.
-			/// m_ProducerInterpreter is not compared. A non-reference or a different reference kind
-			/// is never equal.
+			/// Two slot references are equal only when the slot indices and m_ProducerInterpreter
+			/// match. A non-reference or a different reference kind is never equal.
 			/// </summary>
 			internal override bool QueryRecord(MapMethodClass instance)
 			{
@@ -737,7 +736,7 @@ namespace PrintConductor.Serialization
 					if (instance is PoolInterpreter)
 					{
 						PoolInterpreter poolInterpreter = (PoolInterpreter)instance;
-						if (poolInterpreter.m_AccountInterpreter == m_AccountInterpreter)
+						if (poolInterpreter.m_AccountInterpreter == m_AccountInterpreter && poolInterpreter.m_ProducerInterpreter == m_ProducerInterpreter)
 						{
 							return true;
 						}
@@ -750,7 +749,7 @@ namespace PrintConductor.Serialization
 
 			/// <summary>
 			/// Exact negation of QueryRecord: anything other than a PoolInterpreter with the same
-			/// index counts as different.
+			/// index and owner counts as different.
 			/// </summary>
 			internal override bool ReflectRecord(MapMethodClass param)
 			{
@@ -759,7 +758,7 @@ namespace PrintConductor.Serialization
 					if (param is PoolInterpreter)
 					{
 						PoolInterpreter poolInterpreter = (PoolInterpreter)param;
-						if (poolInterpreter.m_AccountInterpreter != m_AccountInterpreter)
+						if (poolInterpreter.m_AccountInterpreter != m_AccountInterpreter || poolInterpreter.m_ProducerInterpreter != m_ProducerInterpreter)
 						{
 							return true;
 						}
