@@ -873,11 +873,10 @@ namespace PrintConductor.Serialization
 
             internal override bool ReflectRecord(MapMethodClass asset)
             {
-                // Unlike QueryRecord, a CheckModel operand is not consulted here; the result is
-                // false at once.
+                // As in QueryRecord, a CheckModel operand is asked to compare itself against this.
                 if (asset.CheckModel())
                 {
-                    return false;
+                    return ((CandidateInterpreter)asset).ReflectRecord(this);
                 }
 
                 if (asset.PopRecord())
