@@ -233,7 +233,7 @@ namespace PrintConductor.Dictionaries
             {
                 // The unique "2pdf" subfolder keeps this temp HTML apart from other files in the
                 // temp folder.
-                string htmlPath = mainWindow.m_Object.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + Path.GetFileNameWithoutExtension(name) + ".html";
+                string htmlPath = mainWindow.m_Object.TempFolderPath.GetUniqueFolder("2pdf", true) + "\\" + name + ".html";
                 LongFile.WriteAllText(htmlPath, m_Html, Encoding.UTF8);
 
                 // Saves the shared converter settings so the report can be forced to overwrite and
