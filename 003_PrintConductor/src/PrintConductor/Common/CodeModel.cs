@@ -52,12 +52,19 @@ namespace PrintConductor.Common
             string buffer = "";
             try
             {
-                // A missing or unreadable file is ignored and the editor opens empty.
+                // A missing file opens an empty editor. Any other read failure is reported and the
+                // window closes, so OK cannot write an empty file over it.
                 buffer = File.ReadAllText(_filename);
             }
-            catch
+            catch (FileNotFoundException)
             {
 
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message);
+                Close();
+                return;
             }
             Text_edt.AppendText(buffer);
         }
