@@ -139,6 +139,7 @@ namespace PrintConductor.Structs
                 this.@record = 0;
                 this.m_Configuration = 1;
                 DataObject dataObject = new DataObject("dndFormat", list);
+                this.system = false;
                 DragDrop.DoDragDrop(this.FileList_view, dataObject, DragDropEffects.Move);
                 this.FileList_view.PreviewDragOver -= new DragEventHandler(this.ViewMapping);
                 this.FileList_view.DragLeave -= new DragEventHandler(this.LogoutMapping);
