@@ -17,7 +17,7 @@ namespace PrintConductor
 		private IniFile _install;
 
 		private IniFile _settings;
-		private static AbortableBackgroundWorker _worker = new AbortableBackgroundWorker();
+		private AbortableBackgroundWorker _worker = new AbortableBackgroundWorker();
 
 		public event PropertyChangedEventHandler PropertyChanged;
 
@@ -552,9 +552,9 @@ namespace PrintConductor
 
 		private void Window_Loaded(object sender, RoutedEventArgs e)
 		{
-			// _worker is static and shared by every instance of this dialog. The handler is
-			// attached here and detached in Window_Closing, so a reopened dialog does not also run
-			// the handler of an earlier instance.
+			// Each instance of this dialog has its own _worker, so a reopened dialog can start while
+			// an earlier instance's work still runs. The handler is attached here and detached in
+			// Window_Closing.
 			_worker.DoWork += OnWorker_DoWork;
 			_worker.RunWorkerAsync();
 		}
@@ -606,8 +606,7 @@ namespace PrintConductor
 
 		private void Window_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			// Detaching must stay paired with the += in Window_Loaded. Otherwise each later
-			// opening adds one more DoWork handler to the shared worker.
+			// Detaching stays paired with the += in Window_Loaded.
 			_worker.DoWork -= OnWorker_DoWork;
 			// load_to_controls leaves localization off when it returns, so it is turned back on
 			// before the dialog goes away.
