@@ -59,17 +59,19 @@ namespace Utils
 
             public Value(Value rhs)
             {
-                FromString(rhs.ToString());
+                type = rhs.type;
+                format = rhs.format;
+                value = (rhs.value is byte[] b) ? b.Clone() : rhs.value;
             }
 
             /// <summary>
             /// The order of checks matters. "false" has to be tested before the 'f' float prefix,
-            /// and "0x" before plain digits. The string must not be empty, because from[0] is read
-            /// first.
+            /// and "0x" before plain digits. An empty string, which GetToken yields for an empty
+            /// unquoted field, falls through to Unknown.
             /// </summary>
             public void FromString(string from)
             {
-                Char c0 = from[0];
+                Char c0 = from.Length > 0 ? from[0] : '\0';
                 if (from.StartsWith("\"") && from.EndsWith("\""))
                 {
                     type = Valuetype.String;
@@ -423,7 +425,7 @@ namespace Utils
                         {
                             // Entry ([Section]Name,Value-array)
                             Entry cent = new Entry();
-                            cent.name = val[0];
+                            cent.name = val[0].Trim();
                             cent.ValuesFromString(val[1]);
                             if (!cent.IsEmpty())
                             {
@@ -943,6 +945,8 @@ namespace Utils
                 // that value for the caller to overwrite.
                 ent.ValuesFromString("-1");
                 sect.entries[name] = ent;
+                if (index < 0)
+                    index = 0;
             }
             // Update or Append value
             if (index < 0) // allow new appending

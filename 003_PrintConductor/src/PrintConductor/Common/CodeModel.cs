@@ -15,21 +15,21 @@ namespace PrintConductor.Common
         [System.Runtime.CompilerServices.SpecialName]
         public bool RunSingleton()
         {
-            return _ImporterModel;
+            return _modalOk;
         }
         [System.Runtime.CompilerServices.SpecialName]
-        public void ViewSingleton(bool compareinit)
+        public void ViewSingleton(bool value)
         {
-            _ImporterModel = compareinit;
+            _modalOk = value;
         }
         #endregion
         /// <summary>
         /// Path of the settings file; read on load and overwritten on OK.
         /// </summary>
-        string _DescriptorModel;
-        public CodeModel(string instance)
+        string _filename;
+        public CodeModel(string filename)
         {
-            _DescriptorModel = instance;
+            _filename = filename;
             // At construction the window is not shown yet, so this only matches if it was already
             // assigned as the main window; then it sets its own font since no owner supplies one.
             if (this == Application.Current.MainWindow)
@@ -52,12 +52,19 @@ namespace PrintConductor.Common
             string buffer = "";
             try
             {
-                // A missing or unreadable file is ignored and the editor opens empty.
-                buffer = File.ReadAllText(_DescriptorModel);
+                // A missing file opens an empty editor. Any other read failure is reported and the
+                // window closes, so OK cannot write an empty file over it.
+                buffer = File.ReadAllText(_filename);
             }
-            catch
+            catch (FileNotFoundException)
             {
 
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message);
+                Close();
+                return;
             }
             Text_edt.AppendText(buffer);
         }
@@ -83,18 +90,20 @@ namespace PrintConductor.Common
 
         }
 
-        bool _ImporterModel;
+        bool _modalOk;
         void ConnectSingleton(object sender, RoutedEventArgs e)
         {
             try
             {
                 // TextRange.Text flattens the rich text to plain text, so formatting is not saved.
                 string val = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
-                // A failed write is swallowed; the dialog still closes and reports success.
-                File.WriteAllText(_DescriptorModel,val, Encoding.UTF8);
+                // A failed write is reported and the dialog stays open.
+                File.WriteAllText(_filename,val, Encoding.UTF8);
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(this, ex.Message);
+                return;
             }
             if (this != Application.Current.MainWindow)
             {

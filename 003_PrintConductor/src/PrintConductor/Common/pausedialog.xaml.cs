@@ -16,7 +16,7 @@ namespace PrintConductor.Common
     /// </summary>
     public partial class PauseDialog : Window
     {
-        private TaskMessage _MainMessage;
+        private TaskMessage _mainWindow;
         internal List<StatisticPrnItem> m_Prns;
         internal List<StatisticPrnItem> collection;
 
@@ -25,7 +25,7 @@ namespace PrintConductor.Common
             (Application.Current as RequestModelVisitor).CancelUtils(this, Utils.Styles.WindowChrome_Style.WindowKind.WindowFormCloseOnly);
 
             InitializeComponent();
-            _MainMessage = Application.Current.MainWindow as TaskMessage;
+            _mainWindow = Application.Current.MainWindow as TaskMessage;
         }
 
         /// <summary>
@@ -37,7 +37,7 @@ namespace PrintConductor.Common
             if (!collection.IsNullOrEmpty()) collection = collection.Where(x => x.rc != Utils.RC.REMOVED_SUCCESSFULLY).ToList();
             // The failed-count sentence appears only when at least one entry is left after that
             // filtering.
-            if (collection.Count > 0)
+            if (!collection.IsNullOrEmpty())
             {
                 Text1_txt.Text = string.Format(T._("Job is paused.\n{0} documents printed successfully.\n{1} documents failed to print."), m_Prns.Count, collection.Count);
             }

@@ -205,9 +205,9 @@ namespace PrintConductor.Messages
 			catch (Exception e)
 			{
 				config.Error("Error loading Cover page\n" + e.Message + "\n");
+				context = RC.Fail(RC.CANT_EXEC_SCRIPT);
 			}
-			// If reading throws, context is still the OK result from above, so the caller gets OK
-			// with whatever cont held before the failure.
+			// If reading throws, the caller gets a failure result.
 			return context;
 		}
 
@@ -649,11 +649,11 @@ namespace PrintConductor.Messages
 			var userGroup = from k in UpdateThread() where k._Container == Common.Thread.Type.CustomText orderby k.m_Watcher descending select k;
 			foreach (var userItem in userGroup)
 			{
-				if (int.TryParse(userItem.m_Watcher.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out var path))
+				if (int.TryParse(userItem.m_Watcher.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out var number))
 				{
 					lookup.Items.Insert(0, new MenuItem()
 					{
-						Header = $"Custom text {path} ({userItem.@base})",
+						Header = $"Custom text {number} ({userItem.@base})",
 						Tag = userItem,
 						StaysOpenOnClick = true,
 						IsCheckable = true,
@@ -779,7 +779,7 @@ namespace PrintConductor.Messages
 					if (item.IsCheckable  &&  !item.IsChecked)
 					{
 						string header = item.Header as string;
-						if (header != null  &&  header.StartsWith("Custom text ")  &&  int.TryParse(header.TrimStart("Custom text ", true, StringComparison.OrdinalIgnoreCase), out int cn))
+						if (header != null  &&  header.StartsWith("Custom text ")  &&  int.TryParse(header.TrimStart("Custom text ", true, StringComparison.OrdinalIgnoreCase).Split(' ')[0], out int cn))
 						{
 							DefineThread(cn);
 						}

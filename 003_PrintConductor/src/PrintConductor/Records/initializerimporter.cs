@@ -19,20 +19,20 @@ namespace PrintConductor.Records
     {
         public bool FillTag()
         {
-            return this.m_ListenerImporter;
+            return this.m_Saved;
         }
 
         public void PostTag(bool value)
         {
-            this.m_ListenerImporter = value;
+            this.m_Saved = value;
         }
 
         public ParamStrategySerializer m_FactoryImporter = new ParamStrategySerializer();
 
-        public InitializerImporter(string last)
+        public InitializerImporter(string filePath)
         {
             // Path of the file edited by this window; it is read on load and overwritten on OK.
-            _SerializerImporter = last;
+            _filePath = filePath;
             // This runs before InitializeComponent, so the font is set only when this window is
             // already the application's main window.
             if (this == Application.Current.MainWindow)
@@ -56,12 +56,18 @@ namespace PrintConductor.Records
             string text = "";
             try
             {
-                // Any read failure leaves the editor empty and the dialog stays open, so OK writes
-                // an empty file back.
-                text = File.ReadAllText(_SerializerImporter);
+                // A missing file opens an empty editor. Any other read failure is reported and the
+                // window closes, so OK cannot write an empty file over it.
+                text = File.ReadAllText(_filePath);
             }
-            catch
+            catch (FileNotFoundException)
             {
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                Close();
+                return;
             }
             Text_edt.AppendText(text);
         }
@@ -91,10 +97,12 @@ namespace PrintConductor.Records
                 // The range covers the whole document, so the plain text ends with the paragraph
                 // break the RichTextBox adds.
                 string contents = new TextRange(Text_edt.Document.ContentStart, Text_edt.Document.ContentEnd).Text;
-                File.WriteAllText(_SerializerImporter, contents, Encoding.UTF8);
+                File.WriteAllText(_filePath, contents, Encoding.UTF8);
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(this, ex.Message, Title, MessageBoxButton.OK, MessageBoxImage.Error);
+                return;
             }
 
             // DialogResult may only be set on a window shown with ShowDialog; the main window is
@@ -102,7 +110,7 @@ namespace PrintConductor.Records
             if (this != Application.Current.MainWindow)
                 DialogResult = true;
 
-            // FillTag reports true only after OK, even when the write failed.
+            // FillTag reports true only after OK, once the write has succeeded.
             PostTag(true);
             Close();
         }
@@ -112,9 +120,9 @@ namespace PrintConductor.Records
             Close();
         }
 
-        bool m_ListenerImporter;
+        bool m_Saved;
 
-        string _SerializerImporter;
+        string _filePath;
 
         void TestTag(object sender, ExecutedRoutedEventArgs e)
         {

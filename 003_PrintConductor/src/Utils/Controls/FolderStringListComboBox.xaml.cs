@@ -60,7 +60,7 @@ namespace Utils.Controls
         /// </summary>
         private Popup m_DropDown;
         private ComboBoxPickerHelper m_PickerHelper;
-        private bool m_CancelFlag;
+        private bool m_AcceptFlag;
         private string m_Text;
 
         #endregion //Private data
@@ -137,12 +137,12 @@ namespace Utils.Controls
         #region Event handling methods
 
         /// <summary>
-        /// Grab the current string list that can be edited, once, and stop listening for further openings.
+        /// Grab the current string list that can be edited, and stop listening until the dropdown closes.
         /// </summary>
         private void DropDown_Opened(object sender, System.EventArgs e)
         {
-            // Only the first opening takes a snapshot, so a cancel always restores the text from
-            // that first opening.
+            // Each opening except the folder button's reopening takes a snapshot, so a cancel
+            // restores the text from that opening.
             this.m_Text = Text;
             // Unsubscribes because the picker button reopens the dropdown, which would otherwise
             // overwrite the snapshot with partly edited text.
@@ -155,10 +155,12 @@ namespace Utils.Controls
         /// </summary>
         private void DropDown_Closed(object sender, System.EventArgs e)
         {
-            // Unlike the other control, m_CancelFlag is never reset here, so after one OK every
-            // later close keeps the edits.
-            if (!m_CancelFlag)
+            // m_AcceptFlag is reset here, so only a close caused by OK keeps the edits.
+            if (!m_AcceptFlag)
                 Text = m_Text ?? "";
+            m_AcceptFlag = false;
+            m_DropDown.Opened -= new System.EventHandler(DropDown_Opened);
+            m_DropDown.Opened += new System.EventHandler(DropDown_Opened);
         }
 
         /// <summary>
@@ -167,7 +169,7 @@ namespace Utils.Controls
         private void OnDropDownOKButtonClick(object sender, RoutedEventArgs e)
         {
             //## Flag that the changes are accepted
-            this.m_CancelFlag = true;
+            this.m_AcceptFlag = true;
             //## Close the dropdown; updates processed by Dropdown_Closed
             this.FolderStringListCombo.IsDropDownOpen = false;
         }
@@ -200,6 +202,7 @@ namespace Utils.Controls
                         this.Text += Constants.CR + Constants.LF;
                     this.Text += sFolder;
                 }
+            m_DropDown.Opened -= new System.EventHandler(DropDown_Opened);
             //## Remove the popanim
             m_DropDown.PopupAnimation = PopupAnimation.None;
             this.FolderStringListCombo.IsDropDownOpen = true;

@@ -140,8 +140,7 @@ namespace PrintConductor.Dictionaries {
             }
 
             /// <summary>
-            /// Only the index is compared, not the owning visitor. Two slot references with the
-            /// same index on different owners count as equal.
+            /// Two slot references are equal when their indexes and owning visitors match.
             /// </summary>
             internal override bool SetupCollection (CollectionContainerMessage init) {
                 if (!init.OrderCollection ()) {
@@ -153,7 +152,7 @@ namespace PrintConductor.Dictionaries {
                 }
 
                 var w = (MockIssuer)init;
-                return w.exporterIssuer == exporterIssuer;
+                return w.exporterIssuer == exporterIssuer && w.queueIssuer == queueIssuer;
             }
 
             /// <summary>
@@ -170,7 +169,7 @@ namespace PrintConductor.Dictionaries {
                 }
 
                 var w = (MockIssuer)i;
-                return w.exporterIssuer != exporterIssuer;
+                return w.exporterIssuer != exporterIssuer || w.queueIssuer != queueIssuer;
             }
 
             internal override bool ResetCollection() {
@@ -218,7 +217,7 @@ namespace PrintConductor.Dictionaries {
 
             internal override object ListCollection (Type item) {
                 if (m_SerializerIssuer == null) {
-                    return new GetterIssuer ((object)null);
+                    return null;
                 }
 
                 // A null request or a request for object falls back to the stored type, so the
@@ -265,6 +264,10 @@ namespace PrintConductor.Dictionaries {
                     return s.m_SerializerIssuer == null ? true : false;
                 }
 
+                if (s.m_SerializerIssuer == null) {
+                    return false;
+                }
+
                 return m_SerializerIssuer.SetupCollection (s.m_SerializerIssuer);
             }
 
@@ -289,6 +292,10 @@ namespace PrintConductor.Dictionaries {
 
                 if (m_SerializerIssuer == null) {
                     return s.m_SerializerIssuer == null ? false : true;
+                }
+
+                if (s.m_SerializerIssuer == null) {
+                    return true;
                 }
 
                 return m_SerializerIssuer.ManageCollection (s.m_SerializerIssuer);
