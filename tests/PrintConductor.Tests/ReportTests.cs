@@ -52,6 +52,7 @@ namespace PrintConductor.Tests
         Assert.Equal("POST /PerformanceReport multipart/form-data; boundary=AaB03x", received.Result.Item1);
         string body2 = received.Result.Item2;
         Assert.Contains("name=\"frmparam[Version]\"\r\n\r\n7.0\r\n", body2);
+        Assert.EndsWith("name=\"frmparam[Category]\"\r\n\r\ngeneral\r\n--AaB03x--\r\n", body2);
         const string field = "name=\"frmparam[Message]\"\r\n\r\n";
         string message = body2.Substring(body2.IndexOf(field) + field.Length);
         message = message.Substring(0, message.IndexOf("\r\n--AaB03x"));
@@ -72,34 +73,6 @@ namespace PrintConductor.Tests
     {
       string log = Path.GetTempFileName();
       Assert.Equal(ERetcode.rc_HttpError, ZenbeZoReport.PostToHTTP(log, Address("localhost:" + FreePort()), "/PerformanceReport", 7, 0));
-      File.Delete(log);
-    }
-
-    [Fact]
-    public void SendReportEndsTheFormWithTheClosingBoundary()
-    {
-      string log = Path.GetTempFileName();
-      File.WriteAllText(log, "Printed 1 ok");
-      int port = FreePort();
-      using (var server = new HttpListener())
-      {
-        server.Prefixes.Add("http://localhost:" + port + "/");
-        server.Start();
-        var received = Task.Run(() =>
-        {
-          var ctx = server.GetContext();
-          string body;
-          using (var r = new StreamReader(ctx.Request.InputStream, Encoding.ASCII)) body = r.ReadToEnd();
-          byte[] ok = Encoding.ASCII.GetBytes("ok");
-          ctx.Response.OutputStream.Write(ok, 0, ok.Length);
-          ctx.Response.Close();
-          return body;
-        });
-
-        Assert.Equal(ERetcode.rc_Ok, ZenbeZoReport.PostToHTTP(log, Address("localhost:" + port), "/PerformanceReport", 7, 0));
-
-        Assert.EndsWith("name=\"frmparam[Category]\"\r\n\r\ngeneral\r\n--AaB03x--\r\n", received.Result);
-      }
       File.Delete(log);
     }
   }

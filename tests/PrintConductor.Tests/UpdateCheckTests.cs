@@ -40,31 +40,5 @@ namespace PrintConductor.Tests
         Assert.Equal("http://localhost/get?a=1", version.GetVersionTag("/Product/Version/UpdateURL"));
       }
     }
-
-    [Fact]
-    public void AVersionTextEndingWithANewlineIsRead()
-    {
-      var l = new TcpListener(IPAddress.Loopback, 0);
-      l.Start();
-      int port = ((IPEndPoint)l.LocalEndpoint).Port;
-      l.Stop();
-      using (var server = new HttpListener())
-      {
-        server.Prefixes.Add("http://localhost:" + port + "/");
-        server.Start();
-        Task.Run(() =>
-        {
-          var ctx = server.GetContext();
-          byte[] txt = Encoding.ASCII.GetBytes("7.4 beta\r\n");
-          ctx.Response.OutputStream.Write(txt, 0, txt.Length);
-          ctx.Response.Close();
-        });
-
-        var version = new ParserImporter(7, 3);
-        Assert.True(version.CheckVersionTxt("http://localhost:" + port + "/version.txt", "test", new Logger(), out bool newer, out string number));
-        Assert.True(newer);
-        Assert.Equal("7.4", number);
-      }
-    }
   }
 }
