@@ -95,9 +95,9 @@ namespace Utils.Templates
     	{
     	}
 
-        private class ReponseProxyAttribute
+        private class NativeMethods
         {
-            static ReponseProxyAttribute()
+            static NativeMethods()
             {
                 TestThreadConsumer.ConnectImporter();
             }
@@ -107,24 +107,24 @@ namespace Utils.Templates
             /// for a native struct. Reordering the two ints changes what native code reads.
             /// </summary>
             [StructLayout(LayoutKind.Sequential)]
-            public sealed class ProductResolverState
+            public sealed class POINTL
             {
                 public int m_RulesTokenizer;
                 public int m_DicTokenizer;
 
-                static ProductResolverState()
+                static POINTL()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
             }
 
             [StructLayout(LayoutKind.Sequential)]
-            public sealed class ValueTokenizer
+            public sealed class SIZEL
             {
                 public int resolverTokenizer;
                 public int m_AttributeTokenizer;
 
-                static ValueTokenizer()
+                static SIZEL()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
@@ -138,12 +138,12 @@ namespace Utils.Templates
             private static extern IntPtr StopConnection(IntPtr last);
 
             [StructLayout(LayoutKind.Sequential)]
-            public sealed class TestsAuthenticationRecord
+            public sealed class FILEGROUPDESCRIPTORA
             {
                 public uint authenticationTokenizer;
-                public ReponseProxyAttribute.ManagerTagTemplate[] _ContextTokenizer;
+                public NativeMethods.FILEDESCRIPTORA[] _ContextTokenizer;
 
-                static TestsAuthenticationRecord()
+                static FILEGROUPDESCRIPTORA()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
@@ -156,19 +156,19 @@ namespace Utils.Templates
             /// block.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "CreateILockBytesOnHGlobal", PreserveSig = false)]
-            public static extern ReponseProxyAttribute.TokenizerTokenizer StartConnection(IntPtr info, bool excludeselection);
+            public static extern NativeMethods.ILockBytes StartConnection(IntPtr info, bool excludeselection);
 
             /// <summary>
             /// Layout must match the native element record field for field. The three FILETIME
             /// values are 100-nanosecond counts since 1601-01-01 UTC.
             /// </summary>
             [StructLayout(LayoutKind.Sequential)]
-            public sealed class ManagerTagTemplate
+            public sealed class FILEDESCRIPTORA
             {
                 public uint _InitializerTokenizer;
                 public Guid _ConnectionTokenizer;
-                public ReponseProxyAttribute.ValueTokenizer importerTokenizer;
-                public ReponseProxyAttribute.ProductResolverState _ParameterTokenizer;
+                public NativeMethods.SIZEL importerTokenizer;
+                public NativeMethods.POINTL _ParameterTokenizer;
                 public uint m_RequestTokenizer;
                 public System.Runtime.InteropServices.ComTypes.FILETIME m_PolicyTokenizer;
                 public System.Runtime.InteropServices.ComTypes.FILETIME m_MappingTokenizer;
@@ -183,7 +183,7 @@ namespace Utils.Templates
                 [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
                 public string m_AccountTokenizer;
 
-                static ManagerTagTemplate()
+                static FILEDESCRIPTORA()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
@@ -194,38 +194,38 @@ namespace Utils.Templates
             /// that object is alive would leave the object with a dangling handle.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "GetHGlobalFromILockBytes", CharSet = CharSet.Auto, PreserveSig = false)]
-            public static extern IntPtr CalculateConnection(ReponseProxyAttribute.TokenizerTokenizer item);
+            public static extern IntPtr CalculateConnection(NativeMethods.ILockBytes item);
 
             /// <summary>
             /// Builds a compound-file storage on top of the lock-bytes object. flags_reg carries
             /// the STGM access and creation flags, and the last argument is reserved and must be 0.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "StgCreateDocfileOnILockBytes", CharSet = CharSet.Unicode, PreserveSig = false)]
-            public static extern ReponseProxyAttribute.MessageResolverState PatchConnection(ReponseProxyAttribute.TokenizerTokenizer config, uint flags_reg, uint consumer_ID);
+            public static extern NativeMethods.IStorage PatchConnection(NativeMethods.ILockBytes config, uint flags_reg, uint consumer_ID);
 
             /// <summary>
             /// Unicode CharSet makes the inline 260-character name marshal as UTF-16, which is 520
             /// bytes.
             /// </summary>
             [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
-            public sealed class SchemaThreadConsumer
+            public sealed class FILEGROUPDESCRIPTORW
             {
                 public uint _QueueTokenizer;
-                public ReponseProxyAttribute.InterpreterTokenizer[] m_GetterTokenizer;
+                public NativeMethods.FILEDESCRIPTORW[] m_GetterTokenizer;
 
-                static SchemaThreadConsumer()
+                static FILEGROUPDESCRIPTORW()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
             }
 
             [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
-            public sealed class InterpreterTokenizer
+            public sealed class FILEDESCRIPTORW
             {
                 public uint testsTokenizer;
                 public Guid m_FieldTokenizer;
-                public ReponseProxyAttribute.ValueTokenizer taskTokenizer;
-                public ReponseProxyAttribute.ProductResolverState stubTokenizer;
+                public NativeMethods.SIZEL taskTokenizer;
+                public NativeMethods.POINTL stubTokenizer;
                 public uint singletonTokenizer;
                 public System.Runtime.InteropServices.ComTypes.FILETIME _IdentifierTokenizer;
                 public System.Runtime.InteropServices.ComTypes.FILETIME writerTokenizer;
@@ -235,7 +235,7 @@ namespace Utils.Templates
                 [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
                 public string m_ServerTokenizer;
 
-                static InterpreterTokenizer()
+                static FILEDESCRIPTORW()
                 {
                     TestThreadConsumer.ConnectImporter();
                 }
@@ -249,7 +249,7 @@ namespace Utils.Templates
             [Guid("0000000B-0000-0000-C000-000000000046")]
             [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
             [ComImport]
-            public interface MessageResolverState
+            public interface IStorage
             {
                 /// <summary>
                 /// The strings are BStr, and the U4 arguments are mode and reserved values that the
@@ -262,17 +262,17 @@ namespace Utils.Templates
                 IStream OrderMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr pred, [In][MarshalAs(UnmanagedType.U4)] int indexOftemp, [In][MarshalAs(UnmanagedType.U4)] int mean_connection2);
 
                 [return: MarshalAs(UnmanagedType.Interface)]
-                ReponseProxyAttribute.MessageResolverState ComputeMapping([In][MarshalAs(UnmanagedType.BStr)] string ident, [In][MarshalAs(UnmanagedType.U4)] int resultmin, [In][MarshalAs(UnmanagedType.U4)] int temp_Z, [In][MarshalAs(UnmanagedType.U4)] int cont2_min);
+                NativeMethods.IStorage ComputeMapping([In][MarshalAs(UnmanagedType.BStr)] string ident, [In][MarshalAs(UnmanagedType.U4)] int resultmin, [In][MarshalAs(UnmanagedType.U4)] int temp_Z, [In][MarshalAs(UnmanagedType.U4)] int cont2_min);
 
                 /// <summary>
                 /// IntPtr parameters let callers pass IntPtr.Zero where the native call accepts a
                 /// null pointer.
                 /// </summary>
                 [return: MarshalAs(UnmanagedType.Interface)]
-                ReponseProxyAttribute.MessageResolverState RestartMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr vis, [In][MarshalAs(UnmanagedType.U4)] int indexOf_tag, IntPtr selection2, [In][MarshalAs(UnmanagedType.U4)] int sumcounter3);
+                NativeMethods.IStorage RestartMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr vis, [In][MarshalAs(UnmanagedType.U4)] int indexOf_tag, IntPtr selection2, [In][MarshalAs(UnmanagedType.U4)] int sumcounter3);
 
-                void CopyTo(int task, [In][MarshalAs(UnmanagedType.LPArray)] Guid[] pol, IntPtr field, [In][MarshalAs(UnmanagedType.Interface)] ReponseProxyAttribute.MessageResolverState spec2);
-                void FindMapping([In][MarshalAs(UnmanagedType.BStr)] string instance, [In][MarshalAs(UnmanagedType.Interface)] ReponseProxyAttribute.MessageResolverState result, [In][MarshalAs(UnmanagedType.BStr)] string helper, [In][MarshalAs(UnmanagedType.U4)] int min_visitor2);
+                void CopyTo(int task, [In][MarshalAs(UnmanagedType.LPArray)] Guid[] pol, IntPtr field, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage spec2);
+                void FindMapping([In][MarshalAs(UnmanagedType.BStr)] string instance, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage result, [In][MarshalAs(UnmanagedType.BStr)] string helper, [In][MarshalAs(UnmanagedType.U4)] int min_visitor2);
                 void SearchMapping(int offset_spec);
                 void Revert();
                 void CreateMapping([In][MarshalAs(UnmanagedType.U4)] int end_key, IntPtr cfg, [In][MarshalAs(UnmanagedType.U4)] int state_offset, [MarshalAs(UnmanagedType.Interface)] out object ivk2);
@@ -290,7 +290,7 @@ namespace Utils.Templates
             [Guid("0000000A-0000-0000-C000-000000000046")]
             [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
             [ComImport]
-            public interface TokenizerTokenizer
+            public interface ILockBytes
             {
                 /// <summary>
                 /// SizeParamIndex = 1 tells the marshaller that the buffer's length comes from the
