@@ -135,7 +135,7 @@ namespace Utils.Templates
             /// valid until the matching GlobalUnlock.
             /// </summary>
             [DllImport("kernel32.dll", EntryPoint = "GlobalLock")]
-            private static extern IntPtr StopConnection(IntPtr last);
+            private static extern IntPtr GlobalLock(IntPtr hMem);
 
             [StructLayout(LayoutKind.Sequential)]
             public sealed class FILEGROUPDESCRIPTORA
@@ -156,7 +156,7 @@ namespace Utils.Templates
             /// block.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "CreateILockBytesOnHGlobal", PreserveSig = false)]
-            public static extern NativeMethods.ILockBytes StartConnection(IntPtr info, bool excludeselection);
+            public static extern NativeMethods.ILockBytes CreateILockBytesOnHGlobal(IntPtr hGlobal, bool fDeleteOnRelease);
 
             /// <summary>
             /// Layout must match the native element record field for field. The three FILETIME
@@ -194,14 +194,14 @@ namespace Utils.Templates
             /// that object is alive would leave the object with a dangling handle.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "GetHGlobalFromILockBytes", CharSet = CharSet.Auto, PreserveSig = false)]
-            public static extern IntPtr CalculateConnection(NativeMethods.ILockBytes item);
+            public static extern IntPtr GetHGlobalFromILockBytes(NativeMethods.ILockBytes pLockBytes);
 
             /// <summary>
-            /// Builds a compound-file storage on top of the lock-bytes object. flags_reg carries
+            /// Builds a compound-file storage on top of the lock-bytes object. grfMode carries
             /// the STGM access and creation flags, and the last argument is reserved and must be 0.
             /// </summary>
             [DllImport("ole32.dll", EntryPoint = "StgCreateDocfileOnILockBytes", CharSet = CharSet.Unicode, PreserveSig = false)]
-            public static extern NativeMethods.IStorage PatchConnection(NativeMethods.ILockBytes config, uint flags_reg, uint consumer_ID);
+            public static extern NativeMethods.IStorage StgCreateDocfileOnILockBytes(NativeMethods.ILockBytes plkbyt, uint grfMode, uint reserved);
 
             /// <summary>
             /// Unicode CharSet makes the inline 260-character name marshal as UTF-16, which is 520
