@@ -109,8 +109,8 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential)]
             public sealed class POINTL
             {
-                public int m_RulesTokenizer;
-                public int m_DicTokenizer;
+                public int x;
+                public int y;
 
                 static POINTL()
                 {
@@ -121,8 +121,8 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential)]
             public sealed class SIZEL
             {
-                public int resolverTokenizer;
-                public int m_AttributeTokenizer;
+                public int cx;
+                public int cy;
 
                 static SIZEL()
                 {
@@ -140,8 +140,8 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential)]
             public sealed class FILEGROUPDESCRIPTORA
             {
-                public uint authenticationTokenizer;
-                public NativeMethods.FILEDESCRIPTORA[] _ContextTokenizer;
+                public uint cItems;
+                public NativeMethods.FILEDESCRIPTORA[] fgd;
 
                 static FILEGROUPDESCRIPTORA()
                 {
@@ -165,23 +165,23 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential)]
             public sealed class FILEDESCRIPTORA
             {
-                public uint _InitializerTokenizer;
-                public Guid _ConnectionTokenizer;
-                public NativeMethods.SIZEL importerTokenizer;
-                public NativeMethods.POINTL _ParameterTokenizer;
-                public uint m_RequestTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME m_PolicyTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME m_MappingTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME _DecoratorTokenizer;
-                public uint m_EventTokenizer;
-                public uint m_StatusTokenizer;
+                public uint dwFlags;
+                public Guid clsid;
+                public NativeMethods.SIZEL sizel;
+                public NativeMethods.POINTL pointl;
+                public uint dwFileAttributes;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftCreationTime;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftLastAccessTime;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftLastWriteTime;
+                public uint nFileSizeHigh;
+                public uint nFileSizeLow;
                 /// <summary>
                 /// ByValTStr with SizeConst 260 inlines a fixed buffer of 260 characters, and
                 /// longer strings are truncated when marshalled. Changing the size shifts every
                 /// later field.
                 /// </summary>
                 [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
-                public string m_AccountTokenizer;
+                public string cFileName;
 
                 static FILEDESCRIPTORA()
                 {
@@ -210,8 +210,8 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
             public sealed class FILEGROUPDESCRIPTORW
             {
-                public uint _QueueTokenizer;
-                public NativeMethods.FILEDESCRIPTORW[] m_GetterTokenizer;
+                public uint cItems;
+                public NativeMethods.FILEDESCRIPTORW[] fgd;
 
                 static FILEGROUPDESCRIPTORW()
                 {
@@ -222,18 +222,18 @@ namespace Utils.Templates
             [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
             public sealed class FILEDESCRIPTORW
             {
-                public uint testsTokenizer;
-                public Guid m_FieldTokenizer;
-                public NativeMethods.SIZEL taskTokenizer;
-                public NativeMethods.POINTL stubTokenizer;
-                public uint singletonTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME _IdentifierTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME writerTokenizer;
-                public System.Runtime.InteropServices.ComTypes.FILETIME m_ErrorTokenizer;
-                public uint m_BaseTokenizer;
-                public uint _WatcherTokenizer;
+                public uint dwFlags;
+                public Guid clsid;
+                public NativeMethods.SIZEL sizel;
+                public NativeMethods.POINTL pointl;
+                public uint dwFileAttributes;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftCreationTime;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftLastAccessTime;
+                public System.Runtime.InteropServices.ComTypes.FILETIME ftLastWriteTime;
+                public uint nFileSizeHigh;
+                public uint nFileSizeLow;
                 [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
-                public string m_ServerTokenizer;
+                public string cFileName;
 
                 static FILEDESCRIPTORW()
                 {
