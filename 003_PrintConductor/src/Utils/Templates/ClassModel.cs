@@ -256,31 +256,31 @@ namespace Utils.Templates
                 /// native side reads as unsigned 32-bit.
                 /// </summary>
                 [return: MarshalAs(UnmanagedType.Interface)]
-                IStream QueryMapping([In][MarshalAs(UnmanagedType.BStr)] string item, [In][MarshalAs(UnmanagedType.U4)] int map_ID, [In][MarshalAs(UnmanagedType.U4)] int state_end, [In][MarshalAs(UnmanagedType.U4)] int item2_length);
+                IStream CreateStream([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, [In][MarshalAs(UnmanagedType.U4)] int grfMode, [In][MarshalAs(UnmanagedType.U4)] int reserved1, [In][MarshalAs(UnmanagedType.U4)] int reserved2);
 
                 [return: MarshalAs(UnmanagedType.Interface)]
-                IStream OrderMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr pred, [In][MarshalAs(UnmanagedType.U4)] int indexOftemp, [In][MarshalAs(UnmanagedType.U4)] int mean_connection2);
+                IStream OpenStream([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, IntPtr reserved1, [In][MarshalAs(UnmanagedType.U4)] int grfMode, [In][MarshalAs(UnmanagedType.U4)] int reserved2);
 
                 [return: MarshalAs(UnmanagedType.Interface)]
-                NativeMethods.IStorage ComputeMapping([In][MarshalAs(UnmanagedType.BStr)] string ident, [In][MarshalAs(UnmanagedType.U4)] int resultmin, [In][MarshalAs(UnmanagedType.U4)] int temp_Z, [In][MarshalAs(UnmanagedType.U4)] int cont2_min);
+                NativeMethods.IStorage CreateStorage([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, [In][MarshalAs(UnmanagedType.U4)] int grfMode, [In][MarshalAs(UnmanagedType.U4)] int reserved1, [In][MarshalAs(UnmanagedType.U4)] int reserved2);
 
                 /// <summary>
                 /// IntPtr parameters let callers pass IntPtr.Zero where the native call accepts a
                 /// null pointer.
                 /// </summary>
                 [return: MarshalAs(UnmanagedType.Interface)]
-                NativeMethods.IStorage RestartMapping([In][MarshalAs(UnmanagedType.BStr)] string def, IntPtr vis, [In][MarshalAs(UnmanagedType.U4)] int indexOf_tag, IntPtr selection2, [In][MarshalAs(UnmanagedType.U4)] int sumcounter3);
+                NativeMethods.IStorage OpenStorage([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, IntPtr pstgPriority, [In][MarshalAs(UnmanagedType.U4)] int grfMode, IntPtr snbExclude, [In][MarshalAs(UnmanagedType.U4)] int reserved);
 
-                void CopyTo(int task, [In][MarshalAs(UnmanagedType.LPArray)] Guid[] pol, IntPtr field, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage spec2);
-                void FindMapping([In][MarshalAs(UnmanagedType.BStr)] string instance, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage result, [In][MarshalAs(UnmanagedType.BStr)] string helper, [In][MarshalAs(UnmanagedType.U4)] int min_visitor2);
-                void SearchMapping(int offset_spec);
+                void CopyTo(int ciidExclude, [In][MarshalAs(UnmanagedType.LPArray)] Guid[] pIIDExclude, IntPtr snbExclude, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage stgDest);
+                void MoveElementTo([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, [In][MarshalAs(UnmanagedType.Interface)] NativeMethods.IStorage stgDest, [In][MarshalAs(UnmanagedType.BStr)] string pwcsNewName, [In][MarshalAs(UnmanagedType.U4)] int grfFlags);
+                void Commit(int grfCommitFlags);
                 void Revert();
-                void CreateMapping([In][MarshalAs(UnmanagedType.U4)] int end_key, IntPtr cfg, [In][MarshalAs(UnmanagedType.U4)] int state_offset, [MarshalAs(UnmanagedType.Interface)] out object ivk2);
-                void InstantiateMapping([In][MarshalAs(UnmanagedType.BStr)] string i);
-                void TestMapping([In][MarshalAs(UnmanagedType.BStr)] string info, [In][MarshalAs(UnmanagedType.BStr)] string attr);
-                void RateMapping([In][MarshalAs(UnmanagedType.BStr)] string spec, [In] System.Runtime.InteropServices.ComTypes.FILETIME token, [In] System.Runtime.InteropServices.ComTypes.FILETIME consumer, [In] System.Runtime.InteropServices.ComTypes.FILETIME ord2);
-                void SelectMapping([In] ref Guid item);
-                void DeleteMapping(int sum_param, int idxsecond);
+                void EnumElements([In][MarshalAs(UnmanagedType.U4)] int reserved1, IntPtr reserved2, [In][MarshalAs(UnmanagedType.U4)] int reserved3, [MarshalAs(UnmanagedType.Interface)] out object ppVal);
+                void DestroyElement([In][MarshalAs(UnmanagedType.BStr)] string pwcsName);
+                void RenameElement([In][MarshalAs(UnmanagedType.BStr)] string pwcsOldName, [In][MarshalAs(UnmanagedType.BStr)] string pwcsNewName);
+                void SetElementTimes([In][MarshalAs(UnmanagedType.BStr)] string pwcsName, [In] System.Runtime.InteropServices.ComTypes.FILETIME pctime, [In] System.Runtime.InteropServices.ComTypes.FILETIME patime, [In] System.Runtime.InteropServices.ComTypes.FILETIME pmtime);
+                void SetClass([In] ref Guid clsid);
+                void SetStateBits(int grfStateBits, int grfMask);
             }
 
             /// <summary>
@@ -296,12 +296,12 @@ namespace Utils.Templates
                 /// SizeParamIndex = 1 tells the marshaller that the buffer's length comes from the
                 /// second parameter. The U8 offsets are 64-bit, so files over 4 GB are addressable.
                 /// </summary>
-                void ReadMapping([In][MarshalAs(UnmanagedType.U8)] long spec_Low, [Out][MarshalAs(UnmanagedType.LPArray, SizeParamIndex = 1)] byte[] result, [In][MarshalAs(UnmanagedType.U4)] int res_Z, [Out][MarshalAs(UnmanagedType.LPArray)] int[] t2);
-                void RunMapping([In][MarshalAs(UnmanagedType.U8)] long infomin, IntPtr result, [In][MarshalAs(UnmanagedType.U4)] int indexOf_role, [Out][MarshalAs(UnmanagedType.LPArray)] int[] value2);
-                void MapMapping();
-                void PushMapping([In][MarshalAs(UnmanagedType.U8)] long asset_length);
-                void MoveMapping([In][MarshalAs(UnmanagedType.U8)] long ID_param, [In][MarshalAs(UnmanagedType.U8)] long end_selection, [In][MarshalAs(UnmanagedType.U4)] int index_c);
-                void CallMapping([In][MarshalAs(UnmanagedType.U8)] long meanlast, [In][MarshalAs(UnmanagedType.U8)] long maxcounter, [In][MarshalAs(UnmanagedType.U4)] int indexserv);
+                void ReadAt([In][MarshalAs(UnmanagedType.U8)] long ulOffset, [Out][MarshalAs(UnmanagedType.LPArray, SizeParamIndex = 1)] byte[] pv, [In][MarshalAs(UnmanagedType.U4)] int cb, [Out][MarshalAs(UnmanagedType.LPArray)] int[] pcbRead);
+                void WriteAt([In][MarshalAs(UnmanagedType.U8)] long ulOffset, IntPtr pv, [In][MarshalAs(UnmanagedType.U4)] int cb, [Out][MarshalAs(UnmanagedType.LPArray)] int[] pcbWritten);
+                void Flush();
+                void SetSize([In][MarshalAs(UnmanagedType.U8)] long cb);
+                void LockRegion([In][MarshalAs(UnmanagedType.U8)] long libOffset, [In][MarshalAs(UnmanagedType.U8)] long cb, [In][MarshalAs(UnmanagedType.U4)] int dwLockType);
+                void UnlockRegion([In][MarshalAs(UnmanagedType.U8)] long libOffset, [In][MarshalAs(UnmanagedType.U8)] long cb, [In][MarshalAs(UnmanagedType.U4)] int dwLockType);
             }
         }
     }
