@@ -17,12 +17,12 @@ namespace Utils.Templates
     public class ClassModel : System.Windows.IDataObject
     {
         /// <summary>
-        /// poolModel and m_ItemModel use the WPF data-object interface; instanceModel uses the COM
-        /// one, so native calls need no extra wrapping.
+        /// underlyingDataObject and oleUnderlyingDataObject use the WPF data-object interface;
+        /// comUnderlyingDataObject uses the COM one, so native calls need no extra wrapping.
         /// </summary>
-        private System.Windows.IDataObject poolModel;
-        private System.Runtime.InteropServices.ComTypes.IDataObject instanceModel;
-        private System.Windows.IDataObject m_ItemModel;
+        private System.Windows.IDataObject underlyingDataObject;
+        private System.Runtime.InteropServices.ComTypes.IDataObject comUnderlyingDataObject;
+        private System.Windows.IDataObject oleUnderlyingDataObject;
         private System.Reflection.MethodInfo _PublisherModel;
 
         static ClassModel()
@@ -30,41 +30,41 @@ namespace Utils.Templates
             TestThreadConsumer.ConnectImporter();
         }
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public ClassModel(System.Windows.IDataObject v)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public ClassModel(System.Windows.IDataObject underlyingDataObject)
     	{
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(Type asset)
-    	{
-    		return default(object);
-    	}
-
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string v)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(Type format)
     	{
     		return default(object);
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string instance, bool isivk)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string format)
     	{
     		return default(object);
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public MemoryStream ResetAuthentication(string last, int rowmap)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public object GetData(string format, bool autoConvert)
+    	{
+    		return default(object);
+    	}
+
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public MemoryStream ResetAuthentication(string format, int index)
     	{
     		return default(MemoryStream);
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(Type task)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(Type format)
     	{
     		return true;
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string info)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string format)
     	{
     		return true;
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string init, bool createcaller)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public bool GetDataPresent(string format, bool autoConvert)
     	{
     		return true;
     	}
@@ -74,24 +74,24 @@ namespace Utils.Templates
     		return default(string[]);
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public string[] GetFormats(bool isdef)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public string[] GetFormats(bool autoConvert)
     	{
     		return default(string[]);
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(object def)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(object data)
     	{
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(Type ident, object cfg)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(Type format, object data)
     	{
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string res, object caller)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string format, object data)
     	{
     	}
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string v, object cont, bool overridetemplate)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public void SetData(string format, object data, bool autoConvert)
     	{
     	}
 
