@@ -34,21 +34,20 @@ namespace Utils.Controls
 				}
 				if ((bool)values[2])
 				{
-					string text;
-					if ((text = (values[4] as string)) != null)
+					string widthText;
+					if ((widthText = (values[4] as string)) != null)
 					{
-						string text2;
-						if ((text2 = (values[5] as string)) != null)
+						string heightText;
+						if ((heightText = (values[5] as string)) != null)
 						{
-							string text3 = values[6] as string;
-							string source = text3;
-							Measurement.Unit result;
+							string unitText = values[6] as string;
+							Measurement.Unit unit;
 							// The unit is matched case-insensitively but shown as typed.
-							if (text3 != null && Enum.TryParse<Measurement.Unit>(source, true, out result))
+							if (unitText != null && Enum.TryParse<Measurement.Unit>(unitText, true, out unit))
 							{
-								decimal num = PaperSizePickerComboBox.TextToDecimal(text);
-								decimal num2 = PaperSizePickerComboBox.TextToDecimal(text2);
-								return num.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59972) + num2.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(13992) + source;
+								decimal width = PaperSizePickerComboBox.TextToDecimal(widthText);
+								decimal height = PaperSizePickerComboBox.TextToDecimal(heightText);
+								return width.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59972) + height.ToString(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(59960)) + qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(13992) + unitText;
 							}
 						}
 					}
