@@ -54,13 +54,13 @@ namespace Utils.Controls
             // Localization is switched globally only while the XAML is built, so Localize must be
             // set before construction; the previous global state is then restored for other
             // controls.
-            bool a = T.Enabled;
+            bool wasEnabled = T.Enabled;
 
             T.Enabled = Localize;
 
             InitializeComponent();
 
-            T.Enabled = a;
+            T.Enabled = wasEnabled;
         }
 
         string SearchText_ = "";
