@@ -11,65 +11,65 @@ namespace PrintConductor.Classes
 {
     public partial class PropertyStrategy
     {
-        private readonly ParserImporter algoStrategy;
-        private readonly App m_ItemStrategy = Application.Current as App;
-        private readonly MainWindow m_FacadeStrategy = Application.Current.MainWindow as MainWindow;
-        private string watcherStrategy;
+        private readonly ParserImporter updateInfo;
+        private readonly App app = Application.Current as App;
+        private readonly MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
+        private string newVersion;
 
-        public PropertyStrategy(ParserImporter task)
+        public PropertyStrategy(ParserImporter info)
         {
             // Without a supplied update descriptor, a fresh one for version 7.0 is used.
-            algoStrategy = task ?? new ParserImporter(7, 0);
+            updateInfo = info ?? new ParserImporter(7, 0);
             (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
         }
 
         private void ManageInstance(object sender, RoutedEventArgs e)
         {
-            MoveInstance();
+            ShowVersionText();
             WhatsNew_txt.Text = "What's new:".@_();
             // Loading the release notes is deferred to ContextIdle so the window renders first and
             // the busy indicator is visible.
-            Dispatcher.BeginInvoke(new Action(CompareInstance), DispatcherPriority.ContextIdle);
+            Dispatcher.BeginInvoke(new Action(LoadReleaseNotes), DispatcherPriority.ContextIdle);
         }
 
-        private void MoveInstance()
+        private void ShowVersionText()
         {
             // Only fills the banner once update data is present; before that the text stays empty.
-            if (algoStrategy.VersionXmlLoaded)
+            if (updateInfo.VersionXmlLoaded)
             {
-                if (!algoStrategy.GetNewVersion(out watcherStrategy, out _))
-                    m_FacadeStrategy.log.Error("Can not read product version");
+                if (!updateInfo.GetNewVersion(out newVersion, out _))
+                    mainWindow.log.Error("Can not read product version");
                 Text_txt.Text = String.Format("{0} version {1} is now available! You are currently using version {2}.{3}".@_("Means: New version was released!"),
                                               "Print Conductor",
-                                              watcherStrategy,
+                                              newVersion,
                                               7,
                                               0);
             }
         }
 
-        private bool MapInstance()
+        private bool TryLoadReleaseNotes()
         {
             try
             {
                 BusyIndicator_prg.Show();
                 // Fetches update information only if it is not already loaded, so a passed-in
                 // descriptor avoids a second request.
-                if (!algoStrategy.VersionXmlLoaded)
-                    if (!algoStrategy.DownloadVersionXml(m_ItemStrategy.GetVersionInfoXmlLink(""), m_FacadeStrategy.GetUserAgent(), m_FacadeStrategy.log))
+                if (!updateInfo.VersionXmlLoaded)
+                    if (!updateInfo.DownloadVersionXml(app.GetVersionInfoXmlLink(""), mainWindow.GetUserAgent(), mainWindow.log))
                         return false;
-                MoveInstance();
-                if (!algoStrategy.DecodeVersionXML())
+                ShowVersionText();
+                if (!updateInfo.DecodeVersionXML())
                     return false;
                 // The browser stays hidden until the notes finish loading, then the handler shows
                 // it.
-                News_brw.LoadCompleted += DisableInstance;
-                News_brw.NavigateToString(algoStrategy.Schema);
+                News_brw.LoadCompleted += News_brw_LoadCompleted;
+                News_brw.NavigateToString(updateInfo.Schema);
                 return true;
             }
             catch (Exception err)
             {
-                m_FacadeStrategy.log.Error(err.ToString());
+                mainWindow.log.Error(err.ToString());
             }
             finally
             {
@@ -82,7 +82,7 @@ namespace PrintConductor.Classes
 
         private void CalculateInstance(object sender, RoutedEventArgs e)
         {
-            Win32.ShellExecute(m_ItemStrategy.GetGeneralLink());
+            Win32.ShellExecute(app.GetGeneralLink());
             DialogResult = true;
             Close();
         }
@@ -90,23 +90,23 @@ namespace PrintConductor.Classes
         private void CallInstance(object sender, RoutedEventArgs e)
         {
             // Without an update URL the dialog stays open and only logs the error.
-            string s = algoStrategy.GetVersionTag("/Product/Version/UpdateURL");
+            string s = updateInfo.GetVersionTag("/Product/Version/UpdateURL");
             if (s.IsNullOrEmpty())
             {
-                m_FacadeStrategy.log.Error("Can not read tag: \"/Product/Version/UpdateURL\"");
+                mainWindow.log.Error("Can not read tag: \"/Product/Version/UpdateURL\"");
                 return;
             }
-            Win32.ShellExecute(m_ItemStrategy.GetNewVersionLink(watcherStrategy, s));
+            Win32.ShellExecute(app.GetNewVersionLink(newVersion, s));
             DialogResult = true;
             Close();
         }
 
-        private void CompareInstance()
+        private void LoadReleaseNotes()
         {
-            MapInstance();
+            TryLoadReleaseNotes();
         }
 
-        private void DisableInstance(object sender, System.Windows.Navigation.NavigationEventArgs e)
+        private void News_brw_LoadCompleted(object sender, System.Windows.Navigation.NavigationEventArgs e)
         {
             News_brw.Visibility = Visibility.Visible;
         }
