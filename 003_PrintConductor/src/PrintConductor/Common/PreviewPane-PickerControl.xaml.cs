@@ -40,13 +40,13 @@ namespace PrintConductor.Common
 
         public event PropertyChangedEventHandler PropertyChanged;
 
-        protected virtual void OnPropertyChanged(string asset)
+        protected virtual void OnPropertyChanged(string propertyName)
         {
             // The local copy stops a handler removed after the null check from causing a null
             // call.
             PropertyChangedEventHandler handler = PropertyChanged;
             if (handler != null)
-                handler(this, new PropertyChangedEventArgs(asset));
+                handler(this, new PropertyChangedEventArgs(propertyName));
         }
 
 
@@ -86,21 +86,21 @@ namespace PrintConductor.Common
             this.InitializeComponent();
         }
 
-        public override void Get(IniFile instance, string cont, string comp)
+        public override void Get(IniFile ini, string section, string entryNamePrefix)
         {
             // Only managerImporter is read from and written to the settings file; messageImporter
             // serves the cancel restore.
-            managerImporter.Get(instance, cont, comp);
+            managerImporter.Get(ini, section, entryNamePrefix);
         }
 
-        public override void Set(IniFile instance, string ivk, string rule)
+        public override void Set(IniFile ini, string section, string entryNamePrefix)
         {
-            managerImporter.Set(instance, ivk, rule);
+            managerImporter.Set(ini, section, entryNamePrefix);
         }
 
-        public override void UpdateData(ActualData spec)
+        public override void UpdateData(ActualData data)
         {
-            switch (spec)
+            switch (data)
             {
                 // On open, messageImporter takes the current values from managerImporter and keeps
                 // them for a later cancel.
