@@ -29,23 +29,23 @@ namespace PrintConductor.Structs
         /// <summary>
         /// A missing key reads as false.
         /// </summary>
-        public override void Get(Utils.IniFile info, string section, string _ = null)
+        public override void Get(Utils.IniFile ini, string section, string entryNamePrefix = null)
 		{
-			this.m_AdapterImporter = info.GetBool("Interface", "ShowPreviewPane", false);
-			this.collectionImporter = info.GetBool("Interface", "PP_ShowPageNumber", false);
-			this.m_DatabaseImporter = info.GetBool("Interface", "PP_ShowPageSize", false);
-			this._GlobalImporter = info.GetBool("Interface", "PP_ShowAttachmentList", false);
+			this.m_AdapterImporter = ini.GetBool("Interface", "ShowPreviewPane", false);
+			this.collectionImporter = ini.GetBool("Interface", "PP_ShowPageNumber", false);
+			this.m_DatabaseImporter = ini.GetBool("Interface", "PP_ShowPageSize", false);
+			this._GlobalImporter = ini.GetBool("Interface", "PP_ShowAttachmentList", false);
 		}
 
         /// <summary>
         /// Writes all four flags every time, so the file holds every key after the first save.
         /// </summary>
-        public override void Set(Utils.IniFile config, string section, string __ = null)
+        public override void Set(Utils.IniFile ini, string section, string entryNamePrefix = null)
 		{
-			config.SetBool("Interface", "ShowPreviewPane", this.m_AdapterImporter);
-			config.SetBool("Interface", "PP_ShowPageNumber", this.collectionImporter);
-			config.SetBool("Interface", "PP_ShowPageSize", this.m_DatabaseImporter);
-			config.SetBool("Interface", "PP_ShowAttachmentList", this._GlobalImporter);
+			ini.SetBool("Interface", "ShowPreviewPane", this.m_AdapterImporter);
+			ini.SetBool("Interface", "PP_ShowPageNumber", this.collectionImporter);
+			ini.SetBool("Interface", "PP_ShowPageSize", this.m_DatabaseImporter);
+			ini.SetBool("Interface", "PP_ShowAttachmentList", this._GlobalImporter);
 		}
 	}
 }
