@@ -16,40 +16,40 @@ namespace FindReplace
 	/// </summary>
 	public class TextBoxAdapter : IEditor
 	{
-		private TextBox m_PropertyModel;
+		private TextBox m_TextBox;
 
-		public TextBoxAdapter(TextBox config)
+		public TextBoxAdapter(TextBox textBox)
 		{
-			m_PropertyModel = config;
+			m_TextBox = textBox;
 		}
 
-		public string Text => m_PropertyModel.Text;
+		public string Text => m_TextBox.Text;
 
-		public int SelectionStart => m_PropertyModel.SelectionStart;
+		public int SelectionStart => m_TextBox.SelectionStart;
 
-		public int SelectionLength => m_PropertyModel.SelectionLength;
+		public int SelectionLength => m_TextBox.SelectionLength;
 
 		public void BeginChange()
 		{
 			// Pair with EndChange so that edits in between form one change unit.
-			m_PropertyModel.BeginChange();
+			m_TextBox.BeginChange();
 		}
 
 		public void EndChange()
 		{
-			m_PropertyModel.EndChange();
+			m_TextBox.EndChange();
 		}
 
-		public void Select(int var1, int cont_High)
+		public void Select(int start, int length)
 		{
-			m_PropertyModel.Select(var1, cont_High);
+			m_TextBox.Select(start, length);
 		}
 
 		public void Replace(int start, int length, string ReplaceWith)
 		{
 			// Rewrites the whole Text, which resets the caret and selection. start + length must
 			// lie within the text, or Substring throws.
-			m_PropertyModel.Text = m_PropertyModel.Text.Substring(0, start) + ReplaceWith + m_PropertyModel.Text.Substring(start + length);
+			m_TextBox.Text = m_TextBox.Text.Substring(0, start) + ReplaceWith + m_TextBox.Text.Substring(start + length);
 		}
 	}
 }
