@@ -6,13 +6,13 @@ namespace PrintConductor.Common
 {
     public class ConfigModel : IValueConverter
     {
-        object IValueConverter.Convert(object config, Type cont, object temp, System.Globalization.CultureInfo t2)
+        object IValueConverter.Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
             // Maps true to 1 and false to 0. A null or non-bool value throws on the cast.
-            if ((bool)config)
+            if ((bool)value)
                 return 1; return 0;         
         }
-        object IValueConverter.ConvertBack(object init, Type second, object consumer, System.Globalization.CultureInfo pred2)
+        object IValueConverter.ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
             throw new NotSupportedException(); 
         }
