@@ -56,7 +56,7 @@ namespace PrintConductor
 
         #region Window load event handler
 
-        private void Window_Loaded(object a, RoutedEventArgs b)
+        private void Window_Loaded(object sender, RoutedEventArgs e)
         {
             // With no checkbox text, the spacer row and the checkbox row both collapse to zero
             // height so no gap is left above the buttons.
@@ -83,16 +83,16 @@ namespace PrintConductor
         public static Result Show(string text, string title = "",
                                 ButtonKind buttons = ButtonKind.OK, MessageBoxImage image = MessageBoxImage.Asterisk)
         {
-            StyledMessageBox d = new StyledMessageBox();
-            return(d.ShowDialogInternal(text, title, buttons, image));
+            StyledMessageBox box = new StyledMessageBox();
+            return(box.ShowDialogInternal(text, title, buttons, image));
         }
         public static Result Show(string text, string customButtonText, string title, ButtonKind buttons, MessageBoxImage image = MessageBoxImage.Asterisk)
         {
-            StyledMessageBox d = new StyledMessageBox()
+            StyledMessageBox box = new StyledMessageBox()
             {
                 customButtonText = customButtonText
             };
-            return(d.ShowDialogInternal(text, title, buttons, image));
+            return(box.ShowDialogInternal(text, title, buttons, image));
         }
         /// <summary>
         /// The checkbox state goes in by ref and the value shown when the dialog closes is written
@@ -101,43 +101,43 @@ namespace PrintConductor
         public static Result Show(string checkBoxText, ref bool isCheckBoxChecked, string text, string title,
                                         ButtonKind buttons, MessageBoxImage image = MessageBoxImage.Asterisk)
         {
-            StyledMessageBox d = new StyledMessageBox()
+            StyledMessageBox box = new StyledMessageBox()
             {
                 CheckBoxText = checkBoxText,
                 CheckBoxChecked = isCheckBoxChecked
             };
-            Result r = d.ShowDialogInternal(text, title, buttons, image);
-            isCheckBoxChecked = d.CheckBoxChecked;
-            return(r);
+            Result boxResult = box.ShowDialogInternal(text, title, buttons, image);
+            isCheckBoxChecked = box.CheckBoxChecked;
+            return(boxResult);
         }
 
-        private void SetText(string a)
+        private void SetText(string text)
         {
             // Line breaks, spaces and tabs should be retained. Else they will be automatically deleted.
             try
             {
                 // The text is placed inside XAML markup, so callers may pass inline tags such as
                 // Bold or LineBreak; text that does not parse as XAML falls through to the catch.
-                string b = "<FlowDocument xmlns=\"http://schemas.microsoft.com/winfx/2006/xaml/presentation\">" +
+                string xaml = "<FlowDocument xmlns=\"http://schemas.microsoft.com/winfx/2006/xaml/presentation\">" +
                             "<Paragraph xml:space=\"preserve\">" +
-                            a +
+                            text +
                             "</Paragraph></FlowDocument>";
 
-                using(MemoryStream c = new MemoryStream(Encoding.Unicode.GetBytes(b)))
+                using(MemoryStream stream = new MemoryStream(Encoding.Unicode.GetBytes(xaml)))
                 {
                     // Rewinds the stream for the reader, since the stream is built straight from
                     // the byte array.
-                    c.Position = 0;
-                    if(XamlReader.Load(c) is FlowDocument f)
+                    stream.Position = 0;
+                    if(XamlReader.Load(stream) is FlowDocument document)
                     {
-                        Text_txt.Document = f;
+                        Text_txt.Document = document;
                     }
                 }
             }
             catch
             {
                 // Falls back to a single plain paragraph that shows the raw text, markup included.
-                Text_txt.Document.Blocks.Add(new Paragraph(new Run(a)));
+                Text_txt.Document.Blocks.Add(new Paragraph(new Run(text)));
             }
 
             // Set the text background to the window background
@@ -148,12 +148,12 @@ namespace PrintConductor
         /// Sets only the right margin, which keeps the spacing between buttons: 10 between
         /// neighbours and 20 after the last visible button.
         /// </summary>
-        static void SetupButton(Button x, string text, double margin)
+        static void SetupButton(Button button, string text, double margin)
         {
-            x.Content = text;
-            Thickness a = x.Margin;
-            a.Right = margin;
-            x.Margin = a;
+            button.Content = text;
+            Thickness thickness = button.Margin;
+            thickness.Right = margin;
+            button.Margin = thickness;
         }
 
         Result ShowDialogInternal(string text, string title, ButtonKind buttons, MessageBoxImage image)
@@ -271,7 +271,7 @@ namespace PrintConductor
         /// B1 is always the first visible button; the result it returns depends on the button kind
         /// chosen in ShowDialogInternal.
         /// </summary>
-        void B1_btn_Click(object a, RoutedEventArgs b)
+        void B1_btn_Click(object sender, RoutedEventArgs e)
         {
             switch(buttonKind)
             {
@@ -290,7 +290,7 @@ namespace PrintConductor
         /// For CustomButtonClose, the second button returns Close rather than Cancel, so callers
         /// can tell the two custom layouts apart.
         /// </summary>
-        void B2_btn_Click(object a, RoutedEventArgs b)
+        void B2_btn_Click(object sender, RoutedEventArgs e)
         {
             switch(buttonKind)
             {
@@ -308,7 +308,7 @@ namespace PrintConductor
         /// <summary>
         /// B3 is only visible in YesNoCancel, where it is the Cancel button.
         /// </summary>
-        void B3_btn_Click(object a, RoutedEventArgs b)
+        void B3_btn_Click(object sender, RoutedEventArgs e)
         {
             result = Result.Cancel;
             Close();
