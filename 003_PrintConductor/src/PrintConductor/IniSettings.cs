@@ -125,10 +125,10 @@ namespace PrintConductor
             // Whether a run starts with the print estimation report; no control sets it, only the INI.
             _window.l6feFsWHA0                  = GetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, false);
 
-            var v                 = GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask);
+            var skipMasks         = GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask);
 
-            if (!v.IsNullOrEmpty())
-                _window.skipFilesMask           = v as List<string>;
+            if (!skipMasks.IsNullOrEmpty())
+                _window.skipFilesMask           = skipMasks as List<string>;
             else
             {
                 // An empty stored list clears existing masks; the built-in masks are added only
@@ -149,7 +149,7 @@ namespace PrintConductor
         /// then reloads this instance from a snapshot of its own text so the window ends up showing
         /// what it showed before the call.
         /// </summary>
-        public IniSettings GetInstallTimeDefaultIni(MainWindow p_mw = null)
+        public IniSettings GetInstallTimeDefaultIni(MainWindow window = null)
         {
             // Writes the window state into this INI first so the ToString() snapshot below
             // reflects the current UI, not whatever was last loaded.
@@ -160,7 +160,7 @@ namespace PrintConductor
             // The defaults target all users unless the app runs from temp directories, in which
             // case they go to the per-user folder. Setting _window here is required because
             // LoadImpl on the new instance would otherwise take the app's main window.
-            var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = p_mw};
+            var res                         = new IniSettings((Application.Current as App).installHelper.IsRunningFromTempDirs() == false) {_window = window};
 
             res.SetString(PrintCommon.Constants.Sections.Printer, Constants.DefaultPrinter, _window.printProcessor.settings.PrinterName);
             if (_window.printProcessor.settings.PrinterDevmode != null)
@@ -282,10 +282,10 @@ namespace PrintConductor
             list.AddBool(null, PrintCommon.Constants.Sections.General, PrintCommon.Constants.Communicator, _("Show communicator messages in the log"), true);
             // Relies on the previous AddBool having appended the last item; inserting another item
             // in between would disable and indent the wrong row.
-            if (list.Last() is BoolItem boolem)
+            if (list.Last() is BoolItem boolItem)
             {
-                boolem.Enabled              = false;
-                boolem.Text                 = "    " + boolem.Text;
+                boolItem.Enabled            = false;
+                boolItem.Text               = "    " + boolItem.Text;
             }
 
             list.AddListBox(null, PrintCommon.Constants.Sections.General, Constants.Actions, _("[localization:Actions] that may be launched when... Optional. Value format is: password|arguments|file|hidden yes no|foldersToWatch,to,read|default yes no|workDir [, ...]"), from.GetString(PrintCommon.Constants.Sections.General, Constants.Actions, Constants.DefaultActions), _window.printProcessor.GetAppTaskNames()?.ToList());
