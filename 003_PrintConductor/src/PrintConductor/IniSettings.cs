@@ -128,7 +128,7 @@ namespace PrintConductor
             var skipMasks         = GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask);
 
             if (!skipMasks.IsNullOrEmpty())
-                _window.skipFilesMask           = skipMasks as List<string>;
+                _window.skipFilesMask           = skipMasks;
             else
             {
                 // An empty stored list clears existing masks; the built-in masks are added only
