@@ -15,20 +15,20 @@ namespace PrintConductor.Pools
     /// </summary>
     public class RecordModel<T> where T : class
     {
-        private readonly ListView parserModel;
+        private readonly ListView m_ListView;
         /// <summary>
         /// Maps an item to the text that typed input is compared against.
         /// </summary>
-        private readonly Func<T, string> m_DefinitionModel;
-        private readonly DispatcherTimer specificationModel;
-        private string m_ProcModel;
+        private readonly Func<T, string> m_ItemText;
+        private readonly DispatcherTimer m_Timer;
+        private string m_Prefix;
 
         static RecordModel()
         {
             TestThreadConsumer.ConnectImporter();
         }
 
-    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public RecordModel(ListView info, Func<T, string> caller)
+    	[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]public RecordModel(ListView listView, Func<T, string> itemText)
     	{
     	}
 
