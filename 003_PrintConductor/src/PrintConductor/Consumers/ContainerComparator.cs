@@ -8,9 +8,9 @@ namespace PrintConductor.Consumers
 		public string m_ComparatorComparator;
 		public bool modelComparator;
 		
-		public ContainerComparator (string init)
+		public ContainerComparator (string path)
 		{
-			m_ComparatorComparator = init;
+			m_ComparatorComparator = path;
 		}
 	}
 }
