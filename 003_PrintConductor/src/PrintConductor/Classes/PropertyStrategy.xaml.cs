@@ -90,13 +90,13 @@ namespace PrintConductor.Classes
         private void CallInstance(object sender, RoutedEventArgs e)
         {
             // Without an update URL the dialog stays open and only logs the error.
-            string s = updateInfo.GetVersionTag("/Product/Version/UpdateURL");
-            if (s.IsNullOrEmpty())
+            string updateUrl = updateInfo.GetVersionTag("/Product/Version/UpdateURL");
+            if (updateUrl.IsNullOrEmpty())
             {
                 mainWindow.log.Error("Can not read tag: \"/Product/Version/UpdateURL\"");
                 return;
             }
-            Win32.ShellExecute(app.GetNewVersionLink(newVersion, s));
+            Win32.ShellExecute(app.GetNewVersionLink(newVersion, updateUrl));
             DialogResult = true;
             Close();
         }
