@@ -30,14 +30,14 @@ namespace PrintConductor
 
 		public event PropertyChangedEventHandler PropertyChanged
 		{
-			add { ah += value; }
-			remove { ah -= value; }
+			add { propertyChangedHandler += value; }
+			remove { propertyChangedHandler -= value; }
 		}
 
 		protected virtual void OnPropertyChanged(string propertyName)
 		{
-			if (ah != null)
-				ah(this, new PropertyChangedEventArgs(propertyName));
+			if (propertyChangedHandler != null)
+				propertyChangedHandler(this, new PropertyChangedEventArgs(propertyName));
 		}
 
 		#endregion

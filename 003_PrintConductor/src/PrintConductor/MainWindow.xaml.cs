@@ -80,7 +80,7 @@ namespace PrintConductor
         private int selectedIndex;
 
         // State the other pieces use under the names they were written with.
-        private PropertyChangedEventHandler ah;
+        private PropertyChangedEventHandler propertyChangedHandler;
         private int xZkeRXE4ZM;                 // item being printed; -1 done, -2 done with errors, -3 cancelled
         private int GTTev96njq;                 // GlobalCounterOk
         private DateTime uHyer991WX;            // CheckNewVerDate
