@@ -753,12 +753,12 @@ namespace PrintConductor
             [MethodImpl(MethodImplOptions.NoInlining)]
             get
             {
-                return uHyer991WX;
+                return checkNewVerDate;
             }
             [MethodImpl(MethodImplOptions.NoInlining)]
             set
             {
-                uHyer991WX = value;
+                checkNewVerDate = value;
             }
         }
 

@@ -807,8 +807,8 @@ namespace PrintConductor
 
 		public int GlobalCounterOk
 		{
-			get { return GTTev96njq; }
-			set { GTTev96njq = value; }
+			get { return globalCounterOk; }
+			set { globalCounterOk = value; }
 		}
 
 		#endregion Properties

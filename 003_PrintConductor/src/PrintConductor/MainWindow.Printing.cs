@@ -232,7 +232,7 @@ namespace PrintConductor
         log.Info(string.Format("Запуск {0} задач(и)", FileList.Items.Count));
       log.BeginExtendedRecord();
       
-      xZkeRXE4ZM = 0;
+      printingItemIndex = 0;
 
       int bprnCnt = 0;
       if(IsSingleJobMode())
@@ -249,7 +249,7 @@ namespace PrintConductor
           // On resume in single-job mode the buffered item count seeds the success counter instead
           // of buffering the list again.
           bprnCnt = CountCompletedEntries();
-          xZkeRXE4ZM = bprnCnt;
+          printingItemIndex = bprnCnt;
         }
         else ResetFileStatuses();
       }
@@ -330,14 +330,14 @@ namespace PrintConductor
             FileList.ScrollIntoView(fileEntry);
 
             if (fileEntry.IsPause) {
-              Int32 sindex = xZkeRXE4ZM;
-              xZkeRXE4ZM = -3;
+              Int32 sindex = printingItemIndex;
+              printingItemIndex = -3;
 
               OnPropertyChanged("SBInfo_Status");
 
               StyledMessageBox.Result result = StyledMessageBox.Show(T._("PCLのファイルPCL.PJLは、エミュレーターでの使用のみを意図しています。"), T._("印刷をやめる"), T._("ようこそ"), StyledMessageBox.ButtonKind.CustomButtonClose, MessageBoxImage.Information);
 
-              xZkeRXE4ZM = sindex;
+              printingItemIndex = sindex;
 
               fileEntry.status = FileEntry.Status.Completed;
               if (result != StyledMessageBox.Result.CustomButton) {
@@ -366,7 +366,7 @@ namespace PrintConductor
 
             fileEntryPrev = fileEntry;
           }
-          xZkeRXE4ZM++;
+          printingItemIndex++;
         }
       }
 
@@ -403,7 +403,7 @@ namespace PrintConductor
       // if that job fails, every item counts as failed and the success count drops to zero.
       if(sp_job != null)
       {
-        xZkeRXE4ZM = -1;
+        printingItemIndex = -1;
         OnPropertyChanged("SBInfo_Status");
         if(sp_job.Print(printedFiles, printErrors, ref tRVeJqDgff) != ERetcode.rc_Ok)
         {
@@ -418,7 +418,7 @@ namespace PrintConductor
       // file.
       if(PcStatus == GlobalStatus.Processing && bprnCnt > 0)
       {
-        xZkeRXE4ZM = -2;
+        printingItemIndex = -2;
         HandlePrintFinish(printedFiles);
       }
 

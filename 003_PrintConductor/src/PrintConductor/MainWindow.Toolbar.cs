@@ -350,19 +350,19 @@ namespace PrintConductor
                     case GlobalStatus.Processing:
                         // An index inside the list means a run is in progress; it is shown
                         // one-based, so index 0 reads as item 1 of the document count.
-                        if (xZkeRXE4ZM >= 0 && xZkeRXE4ZM < FileList.Items.Count)
+                        if (printingItemIndex >= 0 && printingItemIndex < FileList.Items.Count)
                         {
                             int count = CountDocuments();
                             if (printProcessor.settings.singleJob)
-                                return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9174)), (xZkeRXE4ZM + 1), count);
+                                return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9174)), (printingItemIndex + 1), count);
                             else
-                                return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9236)), (xZkeRXE4ZM + 1), count);
+                                return string.Format(T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(9236)), (printingItemIndex + 1), count);
                         }
-                        else if (xZkeRXE4ZM == -1)
+                        else if (printingItemIndex == -1)
                             return T._("Status - Done");
-                        else if (xZkeRXE4ZM == -2)
+                        else if (printingItemIndex == -2)
                             return T._("Status - Done!!! (with errors)");
-                        else if (xZkeRXE4ZM == -3)
+                        else if (printingItemIndex == -3)
                             return T._("Status - Done!!! (manually cancelled)    ");
                         else
                             return "";

@@ -81,9 +81,9 @@ namespace PrintConductor
 
         // State the other pieces use under the names they were written with.
         private PropertyChangedEventHandler propertyChangedHandler;
-        private int xZkeRXE4ZM;                 // item being printed; -1 done, -2 done with errors, -3 cancelled
-        private int GTTev96njq;                 // GlobalCounterOk
-        private DateTime uHyer991WX;            // CheckNewVerDate
+        private int printingItemIndex;                 // item being printed; -1 done, -2 done with errors, -3 cancelled
+        private int globalCounterOk;                 // GlobalCounterOk
+        private DateTime checkNewVerDate;            // CheckNewVerDate
         private string QJ3eQyrkL7, Uj6eKkjNMb, oU5eoKtbQX, XBxeLmfApu, oUpeifRx29, qd3enwfBQS;
         private bool GZSej9IMLB = true;         // remember the list for the next start
         private bool MfYe9YxuoY = true;         // ask about it on close
