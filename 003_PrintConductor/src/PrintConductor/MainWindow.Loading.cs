@@ -787,13 +787,13 @@ namespace PrintConductor
 			return PcStatus == GlobalStatus.Cancelling || PcStatus == GlobalStatus.Terminating;
 		}
 
-		public string CustomFileTypesFilter { get { return QJ3eQyrkL7; } set { QJ3eQyrkL7 = value; } }
+		public string CustomFileTypesFilter { get { return customFileTypesFilter; } set { customFileTypesFilter = value; } }
 
-		public string StartStopBtnProperty { get { return Uj6eKkjNMb; } set { Uj6eKkjNMb = value; } }
-		public string AddDocuments_Folder { get { return oU5eoKtbQX; } set { oU5eoKtbQX = value; } }
-		public string AddFolders_Folder { get { return XBxeLmfApu; } set { XBxeLmfApu = value; } }
-		public string LoadFileList_Folder { get { return oUpeifRx29; } set { oUpeifRx29 = value; } }
-		public string SaveFileList_Folder { get { return qd3enwfBQS; } set { qd3enwfBQS = value; } }
+		public string StartStopBtnProperty { get { return startStopBtnProperty; } set { startStopBtnProperty = value; } }
+		public string AddDocuments_Folder { get { return addDocumentsFolder; } set { addDocumentsFolder = value; } }
+		public string AddFolders_Folder { get { return addFoldersFolder; } set { addFoldersFolder = value; } }
+		public string LoadFileList_Folder { get { return loadFileListFolder; } set { loadFileListFolder = value; } }
+		public string SaveFileList_Folder { get { return saveFileListFolder; } set { saveFileListFolder = value; } }
 
 		internal enum LogSummary { Summary, SummaryWithoutPages, PerFolder }
 

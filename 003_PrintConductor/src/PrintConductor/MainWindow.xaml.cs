@@ -84,7 +84,7 @@ namespace PrintConductor
         private int printingItemIndex;                 // item being printed; -1 done, -2 done with errors, -3 cancelled
         private int globalCounterOk;                 // GlobalCounterOk
         private DateTime checkNewVerDate;            // CheckNewVerDate
-        private string QJ3eQyrkL7, Uj6eKkjNMb, oU5eoKtbQX, XBxeLmfApu, oUpeifRx29, qd3enwfBQS;
+        private string customFileTypesFilter, startStopBtnProperty, addDocumentsFolder, addFoldersFolder, loadFileListFolder, saveFileListFolder;
         private bool GZSej9IMLB = true;         // remember the list for the next start
         private bool MfYe9YxuoY = true;         // ask about it on close
         private int kNJedppPub = -1;            // view: -1 unknown, 0 full, 1 short
