@@ -424,7 +424,7 @@ namespace PrintConductor
 		/// </summary>
 		bool CreateSessionOnStartup()
 		{
-			return GZSej9IMLB && !files.IsEmpty();
+			return rememberFileList && !files.IsEmpty();
 		}
 
 		void SaveList()
@@ -597,7 +597,7 @@ namespace PrintConductor
 		void MainWindow_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			// A close finished by the timer after a run (status Terminating) was asked already.
-			if (MfYe9YxuoY && !files.IsEmpty() && PcStatus != GlobalStatus.Terminating)
+			if (askToRememberFileList && !files.IsEmpty() && PcStatus != GlobalStatus.Terminating)
 			{
 				var suppressFutureMsg = false;
 
@@ -610,15 +610,15 @@ namespace PrintConductor
 					MessageBoxImage.Question))
 				{
 					case StyledMessageBox.Result.Yes:
-						GZSej9IMLB = true;
+						rememberFileList = true;
 						// Ticking the suppress box keeps this answer and skips the question for
 						// the rest of this run.
-						MfYe9YxuoY = !suppressFutureMsg;    // use these parameters to avoid further questions in this application run
+						askToRememberFileList = !suppressFutureMsg;    // use these parameters to avoid further questions in this application run
 						break;
 
 					case StyledMessageBox.Result.No:
-						GZSej9IMLB = false;
-						MfYe9YxuoY = !suppressFutureMsg;    // use these parameters to avoid further questions in this application run
+						rememberFileList = false;
+						askToRememberFileList = !suppressFutureMsg;    // use these parameters to avoid further questions in this application run
 						break;
 
 					case StyledMessageBox.Result.Cancel:
@@ -667,7 +667,7 @@ namespace PrintConductor
 
 			// The saved list is deleted only when the user chose not to remember it and the list
 			// is not empty.
-			if (!GZSej9IMLB && !files.IsEmpty())
+			if (!rememberFileList && !files.IsEmpty())
 				DeleteSavedList();
 
 			// The log is cleaned up last so that errors from the steps above can still be written.

@@ -41,7 +41,7 @@ namespace PrintConductor
 		}
 
 		public bool IsShortView 
-		{ get { return kNJedppPub == 1; }}
+		{ get { return currentView == 1; }}
 
 		/// <summary>
 		/// Returns -1 before a width is assigned (Width is NaN), 0 for the full layout and 1 for
@@ -71,9 +71,9 @@ namespace PrintConductor
 			// The layout is rebuilt only when the view kind changes, not on every resize step. The
 			// first valid size always differs from the initial value, so it triggers a rebuild.
 			var v = CalcCurrentView();
-			if ( kNJedppPub != v )
+			if ( currentView != v )
 			{
-				kNJedppPub = v;
+				currentView = v;
 				UpdateResponsibleLayout();
 			}
 		}
@@ -266,7 +266,7 @@ namespace PrintConductor
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		public void LoadSettings2()
 		{
-			if (GZSej9IMLB)
+			if (rememberFileList)
 			{
                 var path = settings.FolderPath + "\\" + last_session_list_name;
 				if(Func.FileExists(path))
@@ -288,7 +288,7 @@ namespace PrintConductor
 			Properties.Settings.Default.WindowHeight           = this.Height;
 			Properties.Settings.Default.Save();
 
-			if (GZSej9IMLB)
+			if (rememberFileList)
 			{
 				var path = settings.FolderPath + "\\" + last_session_list_name;
 				// With an empty list the last-session file is deleted, so the next start does not

@@ -85,9 +85,9 @@ namespace PrintConductor
         private int globalCounterOk;                 // GlobalCounterOk
         private DateTime checkNewVerDate;            // CheckNewVerDate
         private string customFileTypesFilter, startStopBtnProperty, addDocumentsFolder, addFoldersFolder, loadFileListFolder, saveFileListFolder;
-        private bool GZSej9IMLB = true;         // remember the list for the next start
-        private bool MfYe9YxuoY = true;         // ask about it on close
-        private int kNJedppPub = -1;            // view: -1 unknown, 0 full, 1 short
+        private bool rememberFileList = true;         // remember the list for the next start
+        private bool askToRememberFileList = true;         // ask about it on close
+        private int currentView = -1;            // view: -1 unknown, 0 full, 1 short
         private string a86e2hXAl7;              // open-file filter, built once
         private List<MainWindow.g7hblAR7lYRbALcRnO> LllyN5JjSu;
         private int YW9yzkjcco;                 // featured product shown
