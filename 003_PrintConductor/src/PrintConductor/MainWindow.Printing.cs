@@ -21,9 +21,9 @@ namespace PrintConductor
     /// "name (exts)|exts|" pair, and all extensions are joined into a leading "supported formats"
     /// entry.
     /// </summary>
-    private string GetNull()
+    private string GetOpenFileFilter()
     {
-      if(!string.IsNullOrEmpty(a86e2hXAl7)) return a86e2hXAl7;
+      if(!string.IsNullOrEmpty(openFileFilter)) return openFileFilter;
       printProcessor.SetLanguage();
       try
       {
@@ -64,7 +64,7 @@ namespace PrintConductor
         
         if(!string.IsNullOrEmpty(f_arr))
         {
-          a86e2hXAl7 = T._("Поддерживаемые форматы", "") + " ("+f_arr+")|" + f_arr + "|"+s_arr;
+          openFileFilter = T._("Поддерживаемые форматы", "") + " ("+f_arr+")|" + f_arr + "|"+s_arr;
         }
       }
       catch(Exception e)
@@ -73,11 +73,11 @@ namespace PrintConductor
       }
       // If building failed or gave nothing, a catch-all filter is used so the dialog always gets a
       // non-empty filter.
-      if(string.IsNullOrEmpty(a86e2hXAl7))
+      if(string.IsNullOrEmpty(openFileFilter))
       {
-        a86e2hXAl7 = T._("Файлы печати", "") + " (*)|*";
+        openFileFilter = T._("Файлы печати", "") + " (*)|*";
       }
-      return a86e2hXAl7;
+      return openFileFilter;
     }
 
     private ERetcode LoadPrinterList(string sel_pcf)

@@ -220,7 +220,7 @@ namespace PrintConductor
 		/// </summary>
 		internal void FinalizeIni()
 		{
-			a86e2hXAl7 = null;
+			openFileFilter = null;
 			LoadPrinterList(printProcessor.settings.PrinterName);
 			FileList.Items.Refresh();
 			NotifyAllPropertiesChanged();

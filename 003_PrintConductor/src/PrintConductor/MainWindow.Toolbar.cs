@@ -72,7 +72,7 @@ namespace PrintConductor
             {
                 Multiselect = true,
                 Title = T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7030), qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7060)),
-                Filter = GetNull(),
+                Filter = GetOpenFileFilter(),
                 CheckFileExists = false
             };
             if (!AddDocuments_Folder.IsNullOrEmpty())
@@ -99,7 +99,7 @@ namespace PrintConductor
         {
             string filter = CustomFileTypesFilter;
             string folder;
-            if (Win32.BrowseForFolderDialog(this.GetWindowHandle(), out folder, GetNull(), ref filter,
+            if (Win32.BrowseForFolderDialog(this.GetWindowHandle(), out folder, GetOpenFileFilter(), ref filter,
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7246)), AddFolders_Folder,
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7286)),
                 T._(qd23nVa2ECv42aGH5RM.WxUMarak6ii3JK1icmJ.jF2CPSJuwa(7310))))

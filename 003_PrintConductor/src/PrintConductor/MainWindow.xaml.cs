@@ -88,7 +88,7 @@ namespace PrintConductor
         private bool rememberFileList = true;         // remember the list for the next start
         private bool askToRememberFileList = true;         // ask about it on close
         private int currentView = -1;            // view: -1 unknown, 0 full, 1 short
-        private string a86e2hXAl7;              // open-file filter, built once
+        private string openFileFilter;              // open-file filter, built once
         private List<MainWindow.g7hblAR7lYRbALcRnO> LllyN5JjSu;
         private int YW9yzkjcco;                 // featured product shown
         private bool NDHeyOJ9NQ;                // loading panel requested
