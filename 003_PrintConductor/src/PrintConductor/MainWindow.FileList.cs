@@ -153,7 +153,7 @@ namespace PrintConductor
                 // Records that a press landed on a row and where it happened. PreviewMouseMove
                 // starts a drag only while this state holds and the pointer has moved beyond the
                 // system drag distance.
-                VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k;
+                dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k;
                 dragStartPoint = e.GetPosition(null);
                 // Pressing an already selected row while several are selected switches to Multiple
                 // mode. This keeps the click from collapsing the selection to one row, so the
@@ -176,13 +176,13 @@ namespace PrintConductor
         {
             // Any cancel event drops the pending drag, so a later mouse move with the button held
             // cannot start one.
-            VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+            dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FileList_PreviewMouseMove(object sender, MouseEventArgs e)
         {
-            if (VqGycaL604 != MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k)
+            if (dragState != MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k)
             {
                 return;
             }
@@ -237,7 +237,7 @@ namespace PrintConductor
             FileList.DragLeave += new DragEventHandler(FileList_DragLeave);
             FileList.DragEnter += new DragEventHandler(FileList_DragEnter);
             FileList.QueryContinueDrag += new QueryContinueDragEventHandler(FileList_QueryContinueDrag);
-            m0xyww8iCj = false;
+            dragLeftList = false;
             DataObject data = new DataObject("outersource.fileentry.list", list);
             System.Windows.DragDrop.DoDragDrop(FileList, data, DragDropEffects.Move);
             FileList.PreviewDragOver -= new DragEventHandler(FileList_PreviewDragOver);
@@ -253,7 +253,7 @@ namespace PrintConductor
                 dragAdorners[i] = null;
             }
             dragAdorners.Clear();
-            VqGycaL604 = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+            dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -270,7 +270,7 @@ namespace PrintConductor
                     OutlookDataObject outlookDataObject = new OutlookDataObject(e.Data);
                     string[] array = (string[])outlookDataObject.GetData("FileGroupDescriptorW");
                     MemoryStream[] array2 = (MemoryStream[])outlookDataObject.GetData("FileContents");
-                    string text = Macro(sRCeZyreW5);
+                    string text = Macro(attachmentsFolder);
                     if (!Func.CreateFolder(text))
                     {
                         return;
@@ -450,7 +450,7 @@ namespace PrintConductor
         {
             // Once the pointer has left the list, QueryContinueDrag cancels the drag on its next
             // poll.
-            if (m0xyww8iCj)
+            if (dragLeftList)
             {
                 e.Action = DragAction.Cancel;
                 e.Handled = true;
@@ -469,7 +469,7 @@ namespace PrintConductor
                 Point point = e.GetPosition(FileList);
                 if (!VisualTreeHelper.GetContentBounds(FileList).Contains(point))
                 {
-                    m0xyww8iCj = true;
+                    dragLeftList = true;
                     e.Handled = true;
                 }
             }
@@ -529,14 +529,14 @@ namespace PrintConductor
                 // Products whose flag is set are left out. If none remain, the panel is hidden.
                 if (!item.zWVxwasxLi)
                 {
-                    if (LllyN5JjSu == null)
+                    if (featuredProducts == null)
                     {
-                        LllyN5JjSu = new List<MainWindow.g7hblAR7lYRbALcRnO>();
+                        featuredProducts = new List<MainWindow.g7hblAR7lYRbALcRnO>();
                     }
-                    LllyN5JjSu.Add(item);
+                    featuredProducts.Add(item);
                 }
             }
-            if (LllyN5JjSu == null)
+            if (featuredProducts == null)
             {
                 FeaturedProductPanel.Visibility = Visibility.Collapsed;
                 return;
@@ -545,7 +545,7 @@ namespace PrintConductor
             {
                 string keyName = Registry.CurrentUser + "\\Software\\PrintConductor";
                 // A missing or unreadable value keeps the current index.
-                this.YW9yzkjcco = (int)Registry.GetValue(keyName, "JgzLIS", 0);
+                this.featuredProductIndex = (int)Registry.GetValue(keyName, "JgzLIS", 0);
             }
             catch
             {
@@ -553,29 +553,29 @@ namespace PrintConductor
             // The stored index rotates the product shown on each launch. A value past the end
             // wraps to 0. The next index is then stored. With 3 products, a stored 3 shows product
             // 0 and stores 1.
-            if (this.YW9yzkjcco > LllyN5JjSu.Count - 1)
+            if (this.featuredProductIndex > featuredProducts.Count - 1)
             {
-                this.YW9yzkjcco = 0;
+                this.featuredProductIndex = 0;
             }
             try
             {
                 string keyName2 = Registry.CurrentUser + "\\Software\\PrintConductor";
-                Registry.SetValue(keyName2, "JgzLIS", this.YW9yzkjcco + 1);
+                Registry.SetValue(keyName2, "JgzLIS", this.featuredProductIndex + 1);
             }
             catch
             {
             }
-            this.FeaturedProductLogo_img.Content = (FeaturedProductPanel.Resources[LllyN5JjSu[this.YW9yzkjcco].mw7x1OyYiX] as Viewbox);
-            this.FeaturedProduct_txt.Text = LllyN5JjSu[this.YW9yzkjcco].h80xmBaflR;
+            this.FeaturedProductLogo_img.Content = (FeaturedProductPanel.Resources[featuredProducts[this.featuredProductIndex].mw7x1OyYiX] as Viewbox);
+            this.FeaturedProduct_txt.Text = featuredProducts[this.featuredProductIndex].h80xmBaflR;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FeaturedProduct_MouseLeftButtonUp(object sender, MouseButtonEventArgs e)
         {
             // The bounds check guards the click against a missing list or an index past its end.
-            if (LllyN5JjSu != null && YW9yzkjcco < LllyN5JjSu.Count)
+            if (featuredProducts != null && featuredProductIndex < featuredProducts.Count)
             {
-                Process.Start(app.GetFeaturedProductLink(LllyN5JjSu[YW9yzkjcco].Link));
+                Process.Start(app.GetFeaturedProductLink(featuredProducts[featuredProductIndex].Link));
             }
         }
 
@@ -619,7 +619,7 @@ namespace PrintConductor
             {
                 foreach (FileEntry item in list)
                 {
-                    if (eaSeg0v9Ec)
+                    if (deleteRemovedFiles)
                     {
                         Func.DeleteFile(item.Fullpath);
                     }

@@ -33,13 +33,13 @@ namespace PrintConductor
 		{ 
 			get 
 			{ 
-				return NDHeyOJ9NQ && PcStatus==GlobalStatus.LoadingFiles ? Visibility.Visible : Visibility.Collapsed;
+				return loadingPanelRequested && PcStatus==GlobalStatus.LoadingFiles ? Visibility.Visible : Visibility.Collapsed;
 			}//get 
 			set 
 			{
 				// The setter only records the flag; the getter also requires the loading state, so
 				// setting Visible while not loading still yields Collapsed.
-				NDHeyOJ9NQ=value==Visibility.Visible;
+				loadingPanelRequested=value==Visibility.Visible;
 				OnPropertyChanged("LoadFilesPanelVisible");
 			}//set 
 		}//LoadFilesPanelVisible

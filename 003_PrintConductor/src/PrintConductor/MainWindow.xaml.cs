@@ -89,13 +89,13 @@ namespace PrintConductor
         private bool askToRememberFileList = true;         // ask about it on close
         private int currentView = -1;            // view: -1 unknown, 0 full, 1 short
         private string openFileFilter;              // open-file filter, built once
-        private List<MainWindow.g7hblAR7lYRbALcRnO> LllyN5JjSu;
-        private int YW9yzkjcco;                 // featured product shown
-        private bool NDHeyOJ9NQ;                // loading panel requested
-        private bool eaSeg0v9Ec;                // delete the files of removed entries
-        private string sRCeZyreW5 = @"%TEMP%\/\Attachments";   // dropped mail attachments
-        private bool m0xyww8iCj;                // drag left the list
-        private MainWindow.zy5Z6q4XJDxq7ndnDn VqGycaL604;
+        private List<MainWindow.g7hblAR7lYRbALcRnO> featuredProducts;
+        private int featuredProductIndex;                 // featured product shown
+        private bool loadingPanelRequested;                // loading panel requested
+        private bool deleteRemovedFiles;                // delete the files of removed entries
+        private string attachmentsFolder = @"%TEMP%\/\Attachments";   // dropped mail attachments
+        private bool dragLeftList;                // drag left the list
+        private MainWindow.zy5Z6q4XJDxq7ndnDn dragState;
         private bool tRVeJqDgff;                // first file of a run: ignore the eml lock
         private List<string> KbIeaBHh2l = new List<string>();
         private string htyeErY3Sa;              // configuration chosen in BuildConfsLst
