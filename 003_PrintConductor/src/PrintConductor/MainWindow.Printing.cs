@@ -260,7 +260,7 @@ namespace PrintConductor
 
       if(l6feFsWHA0)
       {
-        if(!new PrintEstimationDialog() { Owner = this, si_sep = Msne3EeFo6 }.ShowModal()) return;
+        if(!new PrintEstimationDialog() { Owner = this, si_sep = separateColorCounts }.ShowModal()) return;
       }
 
       double deltaProgress;
@@ -294,7 +294,7 @@ namespace PrintConductor
       }
       // This flag is consumed by the first non-single-job print, so the eml lock override goes
       // only to the first file of the run.
-      tRVeJqDgff = true;
+      ignoreEmlLock = true;
 
       void PrintAndCount(FileEntry fecs)
       {
@@ -405,7 +405,7 @@ namespace PrintConductor
       {
         printingItemIndex = -1;
         OnPropertyChanged("SBInfo_Status");
-        if(sp_job.Print(printedFiles, printErrors, ref tRVeJqDgff) != ERetcode.rc_Ok)
+        if(sp_job.Print(printedFiles, printErrors, ref ignoreEmlLock) != ERetcode.rc_Ok)
         {
           bprnCnt = 0;
           cnt_failed = files.Count;
@@ -442,7 +442,7 @@ namespace PrintConductor
         bool? dlgr = new StatisticError() { Owner = this, printedOk = bprnCnt, printedErr = cnt_failed, printedFiles = printedFiles, printErrors = printErrors }.ShowDialog();
         do_next = (!dlgr.HasValue) ? false : dlgr.Value;
       }
-      else if(k0desoNTw8)
+      else if(showStatisticsAfterRun)
       {
         bool? dlgr = new StatistisSuccess() { Owner = this, printedOk = bprnCnt, timeSpent = DateTime.Now - job_start, printedFiles = printedFiles, printErrors = printErrors }.ShowDialog();
         do_next = (!dlgr.HasValue) ? false : dlgr.Value;
@@ -480,8 +480,8 @@ namespace PrintConductor
 
     private void BuildConfsLst()
     {
-      KbIeaBHh2l.Clear();
-      htyeErY3Sa = "";
+      confsList.Clear();
+      chosenConf = "";
       List<string> sect_all = settings.EnumSections("confs");
       
       if(!sect_all.IsNullOrEmpty())
@@ -495,7 +495,7 @@ namespace PrintConductor
           string ccs = all_s.Substring(pInd);
           if(ccs == "si.si")
           {
-            htyeErY3Sa = ccs;
+            chosenConf = ccs;
             return;
           }
         }
@@ -537,10 +537,10 @@ namespace PrintConductor
               if(printProcessor.PrintCoverPage && !string.IsNullOrEmpty(coverPage))
                 ini_sett.SetBlob("params", "prn_cover_page", coverPage.ToUtf16ByteArray());
 
-              if(tRVeJqDgff)
+              if(ignoreEmlLock)
               {
                 ini_sett.SetBool("params", "ignore_eml_lock", true, 0);
-                tRVeJqDgff = false;
+                ignoreEmlLock = false;
               }
               PrintFileParam pfp = new PrintFileParam() { additionalIni = ini_sett };
               fecs.rc = printProcessor.PrintFile(fecs.Fullpath, fecs.Archive, pfp);

@@ -96,12 +96,12 @@ namespace PrintConductor
         private string attachmentsFolder = @"%TEMP%\/\Attachments";   // dropped mail attachments
         private bool dragLeftList;                // drag left the list
         private MainWindow.zy5Z6q4XJDxq7ndnDn dragState;
-        private bool tRVeJqDgff;                // first file of a run: ignore the eml lock
-        private List<string> KbIeaBHh2l = new List<string>();
-        private string htyeErY3Sa;              // configuration chosen in BuildConfsLst
+        private bool ignoreEmlLock;                // first file of a run: ignore the eml lock
+        private List<string> confsList = new List<string>();
+        private string chosenConf;              // configuration chosen in BuildConfsLst
         internal bool l6feFsWHA0;               // show the estimation before a run (IniSettings: [Interface] ShowPrintEstimationDialog)
-        private bool k0desoNTw8 = true;         // show the statistics after a good run
-        private bool Msne3EeFo6;
+        private bool showStatisticsAfterRun = true;         // show the statistics after a good run
+        private bool separateColorCounts;
         internal bool checkForNewVersions, SkipMissingFiles, SkipPasswordProtectedFiles;
         internal bool newestPrinter, safePrintModeEnabled, privacyMode, enableProxy, restartOnError, restartFaultlessSession, forceWatchDirs;
         internal StartWhen toggleStartOnSystemBootState;
