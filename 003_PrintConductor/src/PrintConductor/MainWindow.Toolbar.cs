@@ -277,13 +277,13 @@ namespace PrintConductor
 
         private void InvokeCommand_Executed(object sender, ExecutedRoutedEventArgs e)
         {
-            RvQ5rP8n8();
+            PasteFiles();
         }
 
         /// <summary>
         /// Adds the files and folders on the clipboard (Ctrl+V, Shift+Ins).
         /// </summary>
-        private void RvQ5rP8n8()
+        private void PasteFiles()
         {
             if (!Clipboard.ContainsFileDropList())
                 return;
