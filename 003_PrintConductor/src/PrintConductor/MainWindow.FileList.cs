@@ -259,7 +259,7 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FileList_Drop(object sender, DragEventArgs e)
         {
-            List<FileEntry> list;
+            List<FileEntry> movedEntries;
             ListViewItem listViewItem;
             // Mail attachments arrive as parallel arrays: names from FileGroupDescriptorW and
             // contents from FileContents, matched by index.
@@ -268,47 +268,47 @@ namespace PrintConductor
                 try
                 {
                     OutlookDataObject outlookDataObject = new OutlookDataObject(e.Data);
-                    string[] array = (string[])outlookDataObject.GetData("FileGroupDescriptorW");
-                    MemoryStream[] array2 = (MemoryStream[])outlookDataObject.GetData("FileContents");
-                    string text = Macro(attachmentsFolder);
-                    if (!Func.CreateFolder(text))
+                    string[] attachmentNames = (string[])outlookDataObject.GetData("FileGroupDescriptorW");
+                    MemoryStream[] attachmentContents = (MemoryStream[])outlookDataObject.GetData("FileContents");
+                    string attachmentsDir = Macro(attachmentsFolder);
+                    if (!Func.CreateFolder(attachmentsDir))
                     {
                         return;
                     }
-                    List<FileEntry_Exchange> list2 = new List<FileEntry_Exchange>();
-                    for (int i = 0; i < array.Length; i++)
+                    List<FileEntry_Exchange> attachments = new List<FileEntry_Exchange>();
+                    for (int i = 0; i < attachmentNames.Length; i++)
                     {
                         // Attachments whose names reduce to nothing are skipped. Their contents
                         // are not written.
-                        string filename = GetAttachmentFileName(array[i]);
+                        string filename = GetAttachmentFileName(attachmentNames[i]);
                         if (filename == null)
                         {
                             continue;
                         }
-                        MemoryStream memoryStream = array2[i];
+                        MemoryStream memoryStream = attachmentContents[i];
                         // An existing file at the target path is not overwritten; a unique name is
                         // made instead.
-                        string text2 = Func.MakeFilenameUnique(LongPath.Combine(text, filename));
-                        FileStream fileStream = File.Create(text2);
+                        string attachmentPath = Func.MakeFilenameUnique(LongPath.Combine(attachmentsDir, filename));
+                        FileStream fileStream = File.Create(attachmentPath);
                         memoryStream.WriteTo(fileStream);
                         fileStream.Close();
                         FileEntry_Exchange item = new FileEntry_Exchange
                         {
-                            path = text2,
+                            path = attachmentPath,
                             isTemporaryInCurrentSession = true
                         };
-                        list2.Add(item);
+                        attachments.Add(item);
                     }
                     // Nothing is queued if no attachment produced a file.
-                    if (list2.IsEmpty<FileEntry_Exchange>())
+                    if (attachments.IsEmpty<FileEntry_Exchange>())
                     {
                         return;
                     }
-                    int num = this.LoadFilesOrFolders<FileEntry_Exchange>(MainWindow.FilesOrFoldersToLoad.Auto, list2, null, 0);
-                    if (num > 0)
+                    int addedAttachments = this.LoadFilesOrFolders<FileEntry_Exchange>(MainWindow.FilesOrFoldersToLoad.Auto, attachments, null, 0);
+                    if (addedAttachments > 0)
                     {
                         ShowFileList();
-                        log.Log(string.Format("Added {0} drag-added attachments", num));
+                        log.Log(string.Format("Added {0} drag-added attachments", addedAttachments));
                     }
                 }
                 catch
@@ -318,33 +318,33 @@ namespace PrintConductor
             }
             if (e.Data.GetDataPresent(DataFormats.FileDrop))
             {
-                string[] array3 = (string[])e.Data.GetData(DataFormats.FileDrop);
-                List<string> list3 = new List<string>();
-                foreach (string text3 in array3)
+                string[] droppedPaths = (string[])e.Data.GetData(DataFormats.FileDrop);
+                List<string> paths = new List<string>();
+                foreach (string droppedPath in droppedPaths)
                 {
                     // Dropped paths are converted to their long form before being queued.
-                    list3.Add(Win32.GetLongPathName(text3));
+                    paths.Add(Win32.GetLongPathName(droppedPath));
                 }
-                if (list3.IsEmpty<string>())
+                if (paths.IsEmpty<string>())
                 {
                     return;
                 }
                 log.Details("添加文件中");
-                int num2 = 0;
+                int parentDirLength = 0;
                 // The parent directory length of the first dropped path is passed along. If it
                 // cannot be computed, 0 is used.
                 try
                 {
-                    num2 = LongPath.GetDirectoryName(list3[0]).Length;
+                    parentDirLength = LongPath.GetDirectoryName(paths[0]).Length;
                 }
                 catch
                 {
                 }
-                int num3 = this.LoadFilesOrFolders<string>(MainWindow.FilesOrFoldersToLoad.Auto, list3, null, num2);
-                if (num3 > 0)
+                int addedPaths = this.LoadFilesOrFolders<string>(MainWindow.FilesOrFoldersToLoad.Auto, paths, null, parentDirLength);
+                if (addedPaths > 0)
                 {
                     ShowFileList();
-                    log.Log(string.Format("Added {0} drag-added files and folder", num3));
+                    log.Log(string.Format("Added {0} drag-added files and folder", addedPaths));
                 }
                 return;
             }
@@ -357,31 +357,31 @@ namespace PrintConductor
                 // Reordering within the list. With a row under the pointer, each moved entry is
                 // removed and reinserted at that row's current index. Without a row, entries go to
                 // the end of the list in dragged order.
-                list = (e.Data.GetData("outersource.fileentry.list") as List<FileEntry>);
+                movedEntries = (e.Data.GetData("outersource.fileentry.list") as List<FileEntry>);
                 listViewItem = MainWindow.FindAncestor<ListViewItem>((DependencyObject)e.OriginalSource);
-                foreach (FileEntry item2 in list)
+                foreach (FileEntry movedEntry in movedEntries)
                 {
                     if (listViewItem != null)
                     {
-                        object obj = FileList.ItemContainerGenerator.ItemFromContainer(listViewItem);
-                        int num4 = FileList.Items.IndexOf(obj);
-                        if (num4 >= 0)
+                        object targetItem = FileList.ItemContainerGenerator.ItemFromContainer(listViewItem);
+                        int targetIndex = FileList.Items.IndexOf(targetItem);
+                        if (targetIndex >= 0)
                         {
-                            files.Remove(item2);
-                            files.Insert(num4, item2);
+                            files.Remove(movedEntry);
+                            files.Insert(targetIndex, movedEntry);
                         }
                     }
                     else
                     {
-                        files.Remove(item2);
-                        files.Add(item2);
+                        files.Remove(movedEntry);
+                        files.Add(movedEntry);
                     }
                 }
                 // After the move, the moved entries are selected again.
                 FileList.SelectedItems.Clear();
-                foreach (FileEntry item3 in list)
+                foreach (FileEntry movedEntry in movedEntries)
                 {
-                    FileList.SelectedItems.Add(item3);
+                    FileList.SelectedItems.Add(movedEntry);
                 }
                 FileList.Items.Refresh();
                 return;
