@@ -110,8 +110,8 @@ namespace TaskLauncher {
             }
             //4) try print attachments at end of the job...
             if(printAttachs == PrintAttachments.AfterMainDocument) {
-                int eatc;
-                rc = TryPrintAttachments(ini, stat, ref errorDetails, out eatc);
+                int endAttCount;
+                rc = TryPrintAttachments(ini, stat, ref errorDetails, out endAttCount);
                 if(rc != 0) {
                     return rc;
                 }
@@ -492,7 +492,7 @@ namespace TaskLauncher {
                 return (ERetcode)0x46464E53; //"Can't find external helper for this type of file"
             }
             result = new List<HelperID>();
-            List<HelperID> postponned = new List<HelperID>();
+            List<HelperID> postponed = new List<HelperID>();
             foreach(var hid in FormatsAndHelpers[fileType]) {
                 // Convert2Pdf is accepted without feature checks, since the printing itself is
                 // done later by the PDF chain.
@@ -507,21 +507,21 @@ namespace TaskLauncher {
                 // System.Drawing.Printing.Duplex.
                 if(duplex != ITaskProc.EDuplexMode.AsInPrinter && printerSettings.Duplex != (Duplex)duplex) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintDuplex, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: Duplex\n", hid, suffix));
                         continue;
                     }
                 }
                 if(ini.GetBool("Query", "PrintAsImage", false)) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintAsImage, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintAsImage\n", hid, suffix));
                         continue;
                     }
                 }
                 if(ini.GetInt("Query", "PaperSizeID", -1) != -1) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintPaperSizeID, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PaperSizeID\n", hid, suffix));
                         continue;
                     }
@@ -529,20 +529,20 @@ namespace TaskLauncher {
                 int tray = ini.GetInt("Query", "SourceTrayID", (int)Utils.SourceTrayId.PageSizeBased);
                 if(tray == (int)Utils.SourceTrayId.PageSizeBased) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintSelectSrcTrayByPaperSize, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: SelectSrcTrayByPaperSize\n", hid, suffix));
                         continue;
                     }
                 } else if(tray != (int)Utils.SourceTrayId.AsInPrinter && tray != printerSettings.DefaultPageSettings.PaperSource.RawKind) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintSelectSrcTray, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: SelectSrcTray\n", hid, suffix));
                         continue;
                     }
                 }
                 if(ini.GetInt("Query", "ColorMode", (int)CaldaZa.ITaskProc.EPrinterColorMode.AsInPrinter) == (int)CaldaZa.ITaskProc.EPrinterColorMode.Grayscale) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintInGrayscale, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PrintInGrayscale\n", hid, suffix));
                         continue;
                     }
@@ -550,7 +550,7 @@ namespace TaskLauncher {
                 TaskProcessor.Communicator.Tp_PagesCollage pc = TaskProcessor.Communicator.Tp_PagesCollage.FromIni(ini, "PagesCollage", "");
                 if(pc.enabled) {
                     if(!HasFeatureForFormat(hid, ITaskProc.EProcID.PrintPagesCollage, fileType)) {
-                        postponned.Add(hid);
+                        postponed.Add(hid);
                         log.Warning(String.Format("PrintHelper{1} \"{0}\" postponed due to: PagesCollage\n", hid, suffix));
                         continue;
                     }
@@ -560,7 +560,7 @@ namespace TaskLauncher {
             }
             // Helpers missing a requested feature are not dropped. They go after all fully capable
             // helpers and keep their relative order.
-            result.AddRange(postponned);
+            result.AddRange(postponed);
             log.Info("Helpers" + suffix + " chain: ");
             foreach(var i in result) {
                 log.Info(String.Format("\"{0}\" ", i));
