@@ -273,10 +273,10 @@ namespace TaskLauncher
             // Metadata is loaded only when the option is set and both the source and destination
             // types can carry metadata.
             if (ini.GetBool("Query", "SaveMetadata", false) && FilesInfo.CanHasMetadata(srcf) && FilesInfo.CanHasMetadata(dstf)) {
-                List<FileMetadataBase> ml2;
-                rc = mw.GetFileMetadata(ini, out ml2, ref errorDetails);
-                if (rc == ERetcode.rc_Ok && !ml2.IsNullOrEmpty()) {
-                    metadataList = ml2;
+                List<FileMetadataBase> loadedMetadata;
+                rc = mw.GetFileMetadata(ini, out loadedMetadata, ref errorDetails);
+                if (rc == ERetcode.rc_Ok && !loadedMetadata.IsNullOrEmpty()) {
+                    metadataList = loadedMetadata;
                     rc = mw.OnLoadMetadata_Handler(metadataList, ref errorDetails);
                     if (rc != ERetcode.rc_Ok)
                         return rc;
@@ -1352,13 +1352,13 @@ namespace TaskLauncher
                 // dst when recursion already added the first steps.
                 var pair = new Tuple<FileType, FileType>(clist[0].srcf, clist[0].dstf);
                 if (userPreferences.ContainsKey(pair)) {
-                    var lst1 = userPreferences[pair];
+                    var preferredHelpers = userPreferences[pair];
                     int cnt = 0;
                     // Preferred helpers move to the front in the listed order. If at least one of
                     // them is present, all non-preferred helpers are dropped. For example, with
                     // the preference [OpenOffice] and the list [MSWord, OpenOffice,
                     // PrinterDriver], only [OpenOffice] remains.
-                    foreach (EHelperID h in lst1) {
+                    foreach (EHelperID h in preferredHelpers) {
                         var codec = clist.Find((x) => { return x.helperId == h; });
                         if (codec != null) {
                             clist.Remove(codec);
@@ -1405,8 +1405,8 @@ namespace TaskLauncher
                 foreach (var helper in hids)
                     AddCodec(list, helper, src1, dst1);
                 if(!list.IsNullOrEmpty()) {
-                    var list1 = new List<List<Codec>>() { list };
-                    chainList.Add(list1);
+                    var chain = new List<List<Codec>>() { list };
+                    chainList.Add(chain);
                 }
             }
         }
