@@ -169,16 +169,16 @@ namespace PrintConductor
 			}//if
 
 			//Формирование списка печати;
-			int num=printFilelist.GetInt("PrnList","Files",0,0);
+			int fileCount=printFilelist.GetInt("PrnList","Files",0,0);
 			// A missing or zero "Files" count is treated as an empty list, and the out list then
 			// stays null.
-			if(num==0)//Если список пуст;
+			if(fileCount==0)//Если список пуст;
 				return 0;
 
-			list=new List<FileEntry_Exchange>(num);
+			list=new List<FileEntry_Exchange>(fileCount);
 			// Sections are numbered from 1, "File1" to "FileN"; a section whose Type is neither
 			// "Separator" nor "File" is skipped, so the returned count can be less than N.
-			for(int i=0;i<num;i++){
+			for(int i=0;i<fileCount;i++){
 				string section=string.Format("File{0}",i+1);
 				string type=printFilelist.GetString(section,"Type","",0);
 				if(type=="Separator"){
@@ -421,15 +421,15 @@ namespace PrintConductor
 			}//if
 
 			//Формирование списка печати;
-			int num=printFilelist.GetInt("PrnList","Files",0,0);
-			if(num==0){
+			int fileCount=printFilelist.GetInt("PrnList","Files",0,0);
+			if(fileCount==0){
 				return ERetcode.rc_FileListIsEmpty;
 			}//if
 
 			Utils.IniFile iniPrintFilelist=new Utils.IniFile();
-			iniPrintFilelist.SetInt("PrnList","Files",num,0);
+			iniPrintFilelist.SetInt("PrnList","Files",fileCount,0);
 
-			for(int i=0;i<num;i++){
+			for(int i=0;i<fileCount;i++){
 				string section=string.Format("File{0}",i+1);
 				iniPrintFilelist.SetString(section,"Type","File",0);
 				// Every converted section becomes a "File" item; an empty Fname still produces an
