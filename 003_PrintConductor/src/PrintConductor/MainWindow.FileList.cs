@@ -74,11 +74,11 @@ namespace PrintConductor
             if ((entry = FileList.SelectedItem as FileEntry) != null)
             {
                 // The pause is inserted before the selected entry and takes its index.
-                int num = files.IndexOf(entry);
-                if (num != -1)
+                int index = files.IndexOf(entry);
+                if (index != -1)
                 {
                     ApplySortList();
-                    files.Insert(num, FileEntry.GetPause());
+                    files.Insert(index, FileEntry.GetPause());
                     FileList.Items.Refresh();
                     NotifyAllPropertiesChanged();
                 }
@@ -702,15 +702,15 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private int CountCompletedEntries()
         {
-            int num = 0;
+            int count = 0;
             foreach (FileEntry item in files)
             {
                 if (item.status == FileEntry.Status.Completed)
                 {
-                    num++;
+                    count++;
                 }
             }
-            return num;
+            return count;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
