@@ -78,8 +78,8 @@ namespace PrintConductor
 			Int32 size = IsShortView ? 112 : 144;
 			btn.Width   = size;
 			btn.Height  = size;
-			btn.IconLocation   = (IconButton.Location)(IsShortView ? 4 : 2);
-			btn.VerticalIconAlignment   = (VerticalAlignment)(IsShortView ? 1 : 0);
+			btn.IconLocation   = IsShortView ? IconButton.Location.Free : IconButton.Location.Top;
+			btn.VerticalIconAlignment   = IsShortView ? VerticalAlignment.Center : VerticalAlignment.Top;
 			if (btn.Tag == null) {
 				btn.Tag   = btn.IconMargin;
 			}
