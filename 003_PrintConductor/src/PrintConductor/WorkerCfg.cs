@@ -217,31 +217,31 @@ namespace PrintConductor
 		/// </summary>
 		internal void Load(IniFile ini, string section)
 		{
-			autoRotation = (AutoRotation)ini.GetInt(section, "AutoRotation", 1);
-			collationMode = (CollationMode)ini.GetInt(section, "Collate", 1);
-			printAttachments = (PrintAttachments)ini.GetInt(section, "PrintAttachments", 1);
+			autoRotation = (AutoRotation)ini.GetInt(section, "AutoRotation", (int)AutoRotation.Clockwise);
+			collationMode = (CollationMode)ini.GetInt(section, "Collate", (int)CollationMode.ByDocuments);
+			printAttachments = (PrintAttachments)ini.GetInt(section, "PrintAttachments", (int)PrintAttachments.AfterMainDocument);
 			copyCount = ini.GetInt(section, "Copies", 1);
 			singleJob = ini.GetBool(section, "SingleJob", false);
 			CoverSheetCopies = ini.GetInt(section, "CoverSheetCopies", 0);
-			duplexMode = (DuplexMode)ini.GetInt(section, "Duplex", -1);
-			colorMode = (PrinterColorMode)ini.GetInt(section, "PrinterColor", -1);
+			duplexMode = (DuplexMode)ini.GetInt(section, "Duplex", (int)DuplexMode.AsInPrinter);
+			colorMode = (PrinterColorMode)ini.GetInt(section, "PrinterColor", (int)PrinterColorMode.AsInPrinter);
 			printAreaMargins = ini.GetBool(section, "PrintAreaMargins30InMM", false);
 			pageRangeSelection = (PageRangeSelection)ini.GetInt(section, "PageRangeSelection", (int)PageRangeSelection.All);
 			pageOrientation = (PageOrientation)ini.GetInt(section, "PageOrientation", (int)PageOrientation.AsInDocument);
-			paperSizeId = (PaperSizeId)ini.GetInt(section, "PaperSizeId", -1);
+			paperSizeId = (PaperSizeId)ini.GetInt(section, "PaperSizeId", (int)PaperSizeId.AsInPrinter);
 			scaleToFitPage = ini.GetBool(section, "ScaleToFitPage", false);
 			keepSpecialLayoutOnScaling = ini.GetBool(section, "KeepSpecialLayoutOnScaling", false);
 			reversePrintOrderMode = (ReversePrintOrderMode)ini.GetInt(section, "ReversePrintOrderMode", (int)ReversePrintOrderMode.Direct);
-			printerResolution = (PrinterResolution)ini.GetInt(section, "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode());
-			zoomScaleMode = (ScaleMode)ini.GetInt(section, "ScaleMode", 0);
+			printerResolution = (PrinterResolution)ini.GetInt(section, "PrinterResolution", (int)PrinterResolution.AsInPrinter);
+			zoomScaleMode = (ScaleMode)ini.GetInt(section, "ScaleMode", (int)ScaleMode.Shrink);
 			coverPageMode = (CoverPageMode)ini.GetInt(section, "CoverPageMode", (int)CoverPageMode.CoverForEachCopy);
 			firstPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased);
 			interPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument);
 			lastPageSourceTrayId = (SourceTrayId)ini.GetInt(section, "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument);
 			バックカバーの用紙トレイ = (SourceTrayId)ini.GetInt(section, "バックカバーの用紙トレイ", (int)SourceTrayId.AsInDocument);
 			bolderHumanFriendlyOutput = ini.GetBool(section, "Watermark関連の重要注釈を出力に含める", false);
-			horizontalPosition = (Position)ini.GetInt(section, "水平位置", 0);
-			verticalPosition = (Position)ini.GetInt(section, "垂直位置", 0);
+			horizontalPosition = (Position)ini.GetInt(section, "水平位置", (int)Position.center);
+			verticalPosition = (Position)ini.GetInt(section, "垂直位置", (int)Position.center);
 			marginLeft = ini.GetInt(section, "左余白値", 0);
 			marginTop = ini.GetInt(section, "上余白値", 0);
 			customPaper.GetFromIni(ini, section, mainSfx, paramHvSfx);
@@ -321,8 +321,8 @@ namespace PrintConductor
 			poses.Get(ini, "PagesCollage", "");
 			wm.Get(ini, "TextWatermark", "");
 			// Read from the fixed "WebOption" section whatever section is passed, so all
-			// configurations share this value; 2 is the default when absent.
-			webPageScaleMode = (ScaleMode)ini.GetInt("WebOption", "ScaleMode", 2);
+			// configurations share this value; AsIs is the default when absent.
+			webPageScaleMode = (ScaleMode)ini.GetInt("WebOption", "ScaleMode", (int)ScaleMode.AsIs);
 		}
 
 		/// <summary>
