@@ -90,17 +90,17 @@ namespace PrintConductor
 				{
 					// Negative keys are the printer-independent choices; keys of zero or more are
 					// the driver's raw kinds, so the two never collide.
-					nameOf_SourceTrayIdOrPaperSourceRawKind[-1] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.AsInPrinter);
-					nameOf_SourceTrayIdOrPaperSourceRawKind[-2] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.PageSizeBased);
-					nameOf_SourceTrayIdOrPaperSourceRawKind[-3] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.AsInDocument);
+					nameOf_SourceTrayIdOrPaperSourceRawKind[(int)SourceTrayId.AsInPrinter] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.AsInPrinter);
+					nameOf_SourceTrayIdOrPaperSourceRawKind[(int)SourceTrayId.PageSizeBased] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.PageSizeBased);
+					nameOf_SourceTrayIdOrPaperSourceRawKind[(int)SourceTrayId.AsInDocument] = LocalizedEnums.GetNameOf_NL_SourceTrayId(SourceTrayId.AsInDocument);
 					foreach (PaperSource ps in printerSettings.PaperSources)
 						nameOf_SourceTrayIdOrPaperSourceRawKind[ps.RawKind] = ps.SourceName;
 				}
 
 				if (nameOf_PaperSizeIdOrPaperKind.IsEmpty() == true)
 				{
-					nameOf_PaperSizeIdOrPaperKind[-1] = LocalizedEnums.GetNameOf_NL_PaperSizeId(PaperSizeId.AsInPrinter);
-					nameOf_PaperSizeIdOrPaperKind[-2] = LocalizedEnums.GetNameOf_NL_PaperSizeId(PaperSizeId.PageSizeBased);
+					nameOf_PaperSizeIdOrPaperKind[(int)PaperSizeId.AsInPrinter] = LocalizedEnums.GetNameOf_NL_PaperSizeId(PaperSizeId.AsInPrinter);
+					nameOf_PaperSizeIdOrPaperKind[(int)PaperSizeId.PageSizeBased] = LocalizedEnums.GetNameOf_NL_PaperSizeId(PaperSizeId.PageSizeBased);
 					foreach (PaperSize ps in printerSettings.PaperSizes)
 						nameOf_PaperSizeIdOrPaperKind[ps.RawKind] = ps.PaperName;
 				}
