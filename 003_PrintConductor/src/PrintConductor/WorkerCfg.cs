@@ -413,20 +413,20 @@ namespace PrintConductor
 
 			pl.AddEnum(null, section, "AutoRotation", T._("自動回転スキャン"), (AutoRotation)from.GetInt(section, "AutoRotation", (int)AutoRotation.Clockwise), AutoRotation.Clockwise);
 			pl.AddListBox(null, section, "PrinterColor", T._("印刷ステータスのカラー印刷"), from.GetInt(section, "PrinterColor", (int)PrinterColorMode.AsInPrinter), (int)PrinterColorMode.AsInPrinter, LocalizedEnums.NamesOf<PrinterColorMode>(LocalizedEnums.GetNameOf_PrinterColorMode));
-			pl.AddListBox(null, section, "PrinterResolution", T._("印刷ステータスの解像度"), from.GetInt(section, "PrinterResolution", PrinterResolution.AsInPrinter.GetHashCode()), PrinterResolution.AsInPrinter.GetHashCode(), LocalizedEnums.NamesOf<PrinterResolution>(LocalizedEnums.GetNameOf_PrinterResolution));
-			pl.AddListBox(null, section, "ScaleMode", T._("拡大縮小"), from.GetInt(section, "ScaleMode", 0), 0, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
+			pl.AddListBox(null, section, "PrinterResolution", T._("印刷ステータスの解像度"), from.GetInt(section, "PrinterResolution", (int)PrinterResolution.AsInPrinter), (int)PrinterResolution.AsInPrinter, LocalizedEnums.NamesOf<PrinterResolution>(LocalizedEnums.GetNameOf_PrinterResolution));
+			pl.AddListBox(null, section, "ScaleMode", T._("拡大縮小"), from.GetInt(section, "ScaleMode", (int)ScaleMode.Shrink), (int)ScaleMode.Shrink, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
 			pl.AddListBox(null, section, "CoverPageMode", T._("区切りページモード"), from.GetInt(section, "CoverPageMode", (int)CoverPageMode.CoverForEachCopy), (int)CoverPageMode.CoverForEachCopy, LocalizedEnums.NamesOf<CoverPageMode>(LocalizedEnums.GetNameOf_CoverPageMode));
 			pl.AddBool(null, section, "ScaleToFitPage", T._("印刷時にページサイズに合わせて縮小"), from.GetBool(section, "ScaleToFitPage", false));
 			pl.AddBool(null, section, "KeepSpecialLayoutOnScaling", T._("段組を保持したままページサイズに合わせて調整"), from.GetBool(section, "KeepSpecialLayoutOnScaling", false));
 			pl.AddBool(null, section, "Watermark関連の重要注釈を出力に含める", T._("Watermark関連の注釈"), from.GetBool(section, "Watermark関連の重要注釈を出力に含める", false));
-			pl.AddListBox(null, section, "水平位置", T._("ビューアーの水平位置"), from.GetInt(section, "水平位置", 0), 0, LocalizedEnums.GetNamesOf_HorizontalPosition());
-			pl.AddListBox(null, section, "垂直位置", T._("ビューアーの垂直位置"), from.GetInt(section, "垂直位置", 0), 0, LocalizedEnums.GetNamesOf_VerticalPosition());
+			pl.AddListBox(null, section, "水平位置", T._("ビューアーの水平位置"), from.GetInt(section, "水平位置", (int)Position.center), (int)Position.center, LocalizedEnums.GetNamesOf_HorizontalPosition());
+			pl.AddListBox(null, section, "垂直位置", T._("ビューアーの垂直位置"), from.GetInt(section, "垂直位置", (int)Position.center), (int)Position.center, LocalizedEnums.GetNamesOf_VerticalPosition());
 			pl.AddInt(null, section, "左余白値", T._("左余白値"), from.GetInt(section, "左余白値", 0));
 			pl.AddInt(null, section, "上余白値", T._("上余白値"), from.GetInt(section, "上余白値", 0));
 			pl.AddBool(null, section, "ジョブログに記録", T._("ジョブログに記録"), from.GetBool(section, "ジョブログに記録", false));
 			pl.AddBool(null, section, "ジョブログに記録: 詳しく", T._("ジョブログに記録: 詳しく"), from.GetBool(section, "ジョブログに記録: 詳しく", true));
 
-			pl.AddListBox(null, section, "PrintAttachments", T._("印刷対象"), from.GetInt(section, "PrintAttachments", 1), 1, LocalizedEnums.NamesOf<PrintAttachments>(LocalizedEnums.GetNameOf_PrintAttachments));
+			pl.AddListBox(null, section, "PrintAttachments", T._("印刷対象"), from.GetInt(section, "PrintAttachments", (int)PrintAttachments.AfterMainDocument), (int)PrintAttachments.AfterMainDocument, LocalizedEnums.NamesOf<PrintAttachments>(LocalizedEnums.GetNameOf_PrintAttachments));
 
 			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), null);
 			// The first page list is built with an argument taken from AsInDocument, so it can
@@ -505,7 +505,7 @@ namespace PrintConductor
 				return v;
 			});
 
-            pl.AddListBox(null, "WebOption", "ScaleMode", T._("拡大縮小"), from.GetInt("WebOption", "ScaleMode", 2), 2, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
+            pl.AddListBox(null, "WebOption", "ScaleMode", T._("拡大縮小"), from.GetInt("WebOption", "ScaleMode", (int)ScaleMode.AsIs), (int)ScaleMode.AsIs, LocalizedEnums.NamesOf<ScaleMode>(LocalizedEnums.GetNameOf_ScaleMode));
 			Tp_DataStructExtender.Set(Tp_PagesCollage.FromIni(from, "PagesCollage", ""), pl, "PagesCollage", "PagesCollage", "");
 			Tp_DataStructExtender.Set(Tp_PrintTextWatermark.FromIni(from, "TextWatermark", ""), pl, "TextWatermark", "TextWatermark", "");
 		}
