@@ -431,8 +431,8 @@ namespace PrintConductor
 			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), null);
 			// The first page list is built with an argument taken from AsInDocument, so it can
 			// differ from the list for the other pages.
-			List<Tuple<string, int>> idOfNames_SourceTrayIdOrPaperSourceRawKind2 = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), (int)SourceTrayId.AsInDocument);
-			pl.AddListBox(null, section, "1頁目の用紙トレイ", T._("先頭ページの用紙トレイ"), from.GetInt(section, "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased), (int)SourceTrayId.PageSizeBased, idOfNames_SourceTrayIdOrPaperSourceRawKind2);
+			List<Tuple<string, int>> idOfNames_FirstPageSourceTrayIdOrPaperSourceRawKind = Tp_DataStructExtender.ToTupleList(NameOf_SourceTrayIdOrPaperSourceRawKind(), (int)SourceTrayId.AsInDocument);
+			pl.AddListBox(null, section, "1頁目の用紙トレイ", T._("先頭ページの用紙トレイ"), from.GetInt(section, "1頁目の用紙トレイ", (int)SourceTrayId.PageSizeBased), (int)SourceTrayId.PageSizeBased, idOfNames_FirstPageSourceTrayIdOrPaperSourceRawKind);
 			pl.AddListBox(null, section, "2頁以降の用紙トレイ", T._("二ページ目以後の用紙トレイ"), from.GetInt(section, "2頁以降の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
 			pl.AddListBox(null, section, "最終頁の用紙トレイ", T._("最終ページの用紙トレイ"), from.GetInt(section, "最終頁の用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
 			pl.AddListBox(null, section, "バックカバーの用紙トレイ", T._("バックカバーの用紙トレイ"), from.GetInt(section, "バックカバーの用紙トレイ", (int)SourceTrayId.AsInDocument), (int)SourceTrayId.AsInDocument, idOfNames_SourceTrayIdOrPaperSourceRawKind);
