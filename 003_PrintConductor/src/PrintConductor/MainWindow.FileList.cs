@@ -559,8 +559,8 @@ namespace PrintConductor
             }
             try
             {
-                string keyName2 = Registry.CurrentUser + "\\Software\\PrintConductor";
-                Registry.SetValue(keyName2, "JgzLIS", this.featuredProductIndex + 1);
+                string keyName = Registry.CurrentUser + "\\Software\\PrintConductor";
+                Registry.SetValue(keyName, "JgzLIS", this.featuredProductIndex + 1);
             }
             catch
             {
