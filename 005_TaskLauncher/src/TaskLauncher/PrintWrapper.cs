@@ -56,7 +56,7 @@ namespace TaskLauncher {
             int attCount = 0;
             // This initial value is returned only if neither branch below assigns rc. That cannot
             // happen in the modes handled here.
-            ERetcode rc = (ERetcode)0x55457272;
+            ERetcode rc = ERetcode.rc_UndefinedError;
             if((printAttachs == PrintAttachments.BeforeMainDocument) || (printAttachs == PrintAttachments.PrintOnlyAttachments)) {
                 rc = TryPrintAttachments(ini, stat, ref errorDetails, out attCount);
                 if(rc != 0) {
@@ -269,7 +269,7 @@ namespace TaskLauncher {
 
         private ERetcode PrintFile1(Utils.IniFile ini, List<Tuple<string, Utils.FileType, int>> stat, ref string errorDetails) {
             DateTime dt1 = DateTime.Now;
-            ERetcode rc = (ERetcode)0x55457272;
+            ERetcode rc = ERetcode.rc_UndefinedError;
             List<string> tempFolders = new List<string>();
             try {
                 string filepath = ini.GetString("Query", "Filepath", "");
