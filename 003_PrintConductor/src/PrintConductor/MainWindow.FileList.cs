@@ -153,7 +153,7 @@ namespace PrintConductor
                 // Records that a press landed on a row and where it happened. PreviewMouseMove
                 // starts a drag only while this state holds and the pointer has moved beyond the
                 // system drag distance.
-                dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k;
+                dragState = MainWindow.DragState.Pressed;
                 dragStartPoint = e.GetPosition(null);
                 // Pressing an already selected row while several are selected switches to Multiple
                 // mode. This keeps the click from collapsing the selection to one row, so the
@@ -176,13 +176,13 @@ namespace PrintConductor
         {
             // Any cancel event drops the pending drag, so a later mouse move with the button held
             // cannot start one.
-            dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+            dragState = MainWindow.DragState.None;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void FileList_PreviewMouseMove(object sender, MouseEventArgs e)
         {
-            if (dragState != MainWindow.zy5Z6q4XJDxq7ndnDn.IR0xCRLC9k)
+            if (dragState != MainWindow.DragState.Pressed)
             {
                 return;
             }
@@ -253,7 +253,7 @@ namespace PrintConductor
                 dragAdorners[i] = null;
             }
             dragAdorners.Clear();
-            dragState = MainWindow.zy5Z6q4XJDxq7ndnDn.VsRxCkXA2x;
+            dragState = MainWindow.DragState.None;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -73,7 +73,7 @@ namespace PrintConductor {
 		internal enum FilesOrFoldersToLoad { Auto, Files, Folder, FileList, Dummy1 }
 
 		/// <summary>Drag state of the file list: none, or a press on a row that may become a drag.</summary>
-		internal enum zy5Z6q4XJDxq7ndnDn { VsRxCkXA2x, IR0xCRLC9k }
+		internal enum DragState { None, Pressed }
 
 		public enum StartWhen { Auto, StartAtLoginOnce, RemoveFromAutostart }
 

@@ -95,7 +95,7 @@ namespace PrintConductor
         private bool deleteRemovedFiles;                // delete the files of removed entries
         private string attachmentsFolder = @"%TEMP%\/\Attachments";   // dropped mail attachments
         private bool dragLeftList;                // drag left the list
-        private MainWindow.zy5Z6q4XJDxq7ndnDn dragState;
+        private MainWindow.DragState dragState;
         private bool ignoreEmlLock;                // first file of a run: ignore the eml lock
         private List<string> confsList = new List<string>();
         private string chosenConf;              // configuration chosen in BuildConfsLst
