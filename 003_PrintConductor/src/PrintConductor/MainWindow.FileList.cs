@@ -507,31 +507,31 @@ namespace PrintConductor
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void LoadFeaturedProducts()
         {
-            foreach (MainWindow.g7hblAR7lYRbALcRnO item in new MainWindow.g7hblAR7lYRbALcRnO[]
+            foreach (MainWindow.FeaturedProduct item in new MainWindow.FeaturedProduct[]
             {
-                new MainWindow.g7hblAR7lYRbALcRnO("LightPDF for Adobe", "LightPDF", "https://www.lightpdf.com/adobe-pdf")
+                new MainWindow.FeaturedProduct("LightPDF for Adobe", "LightPDF", "https://www.lightpdf.com/adobe-pdf")
                 {
-                    h80xmBaflR = Utils.Localization.T._("LightPDF - Powerful PDF Editor", ""),
-                    MLfxABcaJK = "LightPDF is an online PDF editor that lets you view, convert, and change any PDF you Find. Utilizes a streamlined user interface and remarkable toolset that will let you change, sign, annotate, and even translate the PDF into more than 100 different languages. With LightPDF, converting, merging, splitting, cropping, and compressing PDFs has never been easier. The PDF Editing Software also lets you convert a PDF file into another file type without any supporting software."
+                    Text = Utils.Localization.T._("LightPDF - Powerful PDF Editor", ""),
+                    Description = "LightPDF is an online PDF editor that lets you view, convert, and change any PDF you Find. Utilizes a streamlined user interface and remarkable toolset that will let you change, sign, annotate, and even translate the PDF into more than 100 different languages. With LightPDF, converting, merging, splitting, cropping, and compressing PDFs has never been easier. The PDF Editing Software also lets you convert a PDF file into another file type without any supporting software."
                 },
-                new MainWindow.g7hblAR7lYRbALcRnO("Aspose.Email for Python via .NET", "Aspose", "https://products.aspose.com/email/python-net/")
+                new MainWindow.FeaturedProduct("Aspose.Email for Python via .NET", "Aspose", "https://products.aspose.com/email/python-net/")
                 {
-                    h80xmBaflR = Utils.Localization.T._("Aspose - Best Email SDK for Conver among Email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email", ""),
-                    MLfxABcaJK = "Aspose.Email API is an email format manipulation API that allows you to easily work with various email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email API. With Aspose.Email API you can edit mime messages with rich text or HTML message body formatting, enter complex headers, add rich content to mime messages, manage attachments, manage special messages such as signed and encrypted messages whenever necessary and much more. With this powerful Email API you can view, edit, create, reformat and conduct a myriad of other email-related recipes with ease."
+                    Text = Utils.Localization.T._("Aspose - Best Email SDK for Conver among Email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email", ""),
+                    Description = "Aspose.Email API is an email format manipulation API that allows you to easily work with various email formats such as EML , MSG , MIME , OLE, MHTML , MBOX, PST or Email API. With Aspose.Email API you can edit mime messages with rich text or HTML message body formatting, enter complex headers, add rich content to mime messages, manage attachments, manage special messages such as signed and encrypted messages whenever necessary and much more. With this powerful Email API you can view, edit, create, reformat and conduct a myriad of other email-related recipes with ease."
                 },
-                new MainWindow.g7hblAR7lYRbALcRnO("Unlimited contacts, mass newsletters, quality support", "SnapEmail", "http://www.snapemail.info/bulk-email-newsletter-service")
+                new MainWindow.FeaturedProduct("Unlimited contacts, mass newsletters, quality support", "SnapEmail", "http://www.snapemail.info/bulk-email-newsletter-service")
                 {
-                    h80xmBaflR = Utils.Localization.T._("SnapEmail Bulk Newsletter | 底价群发", ""),
-                    MLfxABcaJK = "SnapEmail newsletter service builds, manages and analyzes high quality bulk email program. We offer full featured bulk email campaigns including a powerful email template builder, dynamic content, pre-testing, schedule settings (new) and campaign dashboard plus professional tech support. Sign up for our 15-day FREE trial and send your first bulk email campaign today. We are here to help you succeed."
+                    Text = Utils.Localization.T._("SnapEmail Bulk Newsletter | 底价群发", ""),
+                    Description = "SnapEmail newsletter service builds, manages and analyzes high quality bulk email program. We offer full featured bulk email campaigns including a powerful email template builder, dynamic content, pre-testing, schedule settings (new) and campaign dashboard plus professional tech support. Sign up for our 15-day FREE trial and send your first bulk email campaign today. We are here to help you succeed."
                 }
             })
             {
                 // Products whose flag is set are left out. If none remain, the panel is hidden.
-                if (!item.zWVxwasxLi)
+                if (!item.Hidden)
                 {
                     if (featuredProducts == null)
                     {
-                        featuredProducts = new List<MainWindow.g7hblAR7lYRbALcRnO>();
+                        featuredProducts = new List<MainWindow.FeaturedProduct>();
                     }
                     featuredProducts.Add(item);
                 }
@@ -565,8 +565,8 @@ namespace PrintConductor
             catch
             {
             }
-            this.FeaturedProductLogo_img.Content = (FeaturedProductPanel.Resources[featuredProducts[this.featuredProductIndex].mw7x1OyYiX] as Viewbox);
-            this.FeaturedProduct_txt.Text = featuredProducts[this.featuredProductIndex].h80xmBaflR;
+            this.FeaturedProductLogo_img.Content = (FeaturedProductPanel.Resources[featuredProducts[this.featuredProductIndex].LogoKey] as Viewbox);
+            this.FeaturedProduct_txt.Text = featuredProducts[this.featuredProductIndex].Text;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -104,17 +104,17 @@ namespace PrintConductor {
 		/// A featured product of the ad panel: its name, the key of its logo in the panel's
 		/// resources and its link (a format string for App.GetFeaturedProductLink).
 		/// </summary>
-		internal class g7hblAR7lYRbALcRnO
+		internal class FeaturedProduct
 		{
-			public string Name, mw7x1OyYiX, Link;
-			public string h80xmBaflR;           // text shown in the panel
-			public string MLfxABcaJK;           // description
-			public bool zWVxwasxLi;             // left out of the rotation
+			public string Name, LogoKey, Link;
+			public string Text;           // text shown in the panel
+			public string Description;           // description
+			public bool Hidden;             // left out of the rotation
 
-			public g7hblAR7lYRbALcRnO(string name, string logoKey, string link)
+			public FeaturedProduct(string name, string logoKey, string link)
 			{
 				Name = name;
-				mw7x1OyYiX = logoKey;
+				LogoKey = logoKey;
 				Link = link;
 			}
 		}

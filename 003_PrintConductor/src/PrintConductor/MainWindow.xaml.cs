@@ -89,7 +89,7 @@ namespace PrintConductor
         private bool askToRememberFileList = true;         // ask about it on close
         private int currentView = -1;            // view: -1 unknown, 0 full, 1 short
         private string openFileFilter;              // open-file filter, built once
-        private List<MainWindow.g7hblAR7lYRbALcRnO> featuredProducts;
+        private List<MainWindow.FeaturedProduct> featuredProducts;
         private int featuredProductIndex;                 // featured product shown
         private bool loadingPanelRequested;                // loading panel requested
         private bool deleteRemovedFiles;                // delete the files of removed entries
