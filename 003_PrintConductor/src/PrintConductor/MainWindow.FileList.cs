@@ -480,8 +480,8 @@ namespace PrintConductor
         {
             foreach (DragAdorner adorner in dragAdorners)
             {
-                adorner.sCqbkgwNKN(e.GetPosition(FileList).X);
-                adorner.DshbaPnXvp(e.GetPosition(this).Y - dragStartPoint.Y + adorner.AdornedElement.RenderSize.Height * 1.3);
+                adorner.SetLeft(e.GetPosition(FileList).X);
+                adorner.SetTop(e.GetPosition(this).Y - dragStartPoint.Y + adorner.AdornedElement.RenderSize.Height * 1.3);
             }
         }
 

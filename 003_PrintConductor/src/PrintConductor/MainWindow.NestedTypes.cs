@@ -135,10 +135,10 @@ namespace PrintConductor {
 			}
 
 			/// <summary>Horizontal offset.</summary>
-			public void sCqbkgwNKN(double value) { left = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
+			public void SetLeft(double value) { left = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
 
 			/// <summary>Vertical offset.</summary>
-			public void DshbaPnXvp(double value) { top = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
+			public void SetTop(double value) { top = value; (Parent as AdornerLayer)?.Update(AdornedElement); }
 
 			protected override Size MeasureOverride(Size constraint) { child.Measure(constraint); return child.DesiredSize; }
 
