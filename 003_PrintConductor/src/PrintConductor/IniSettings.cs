@@ -123,7 +123,7 @@ namespace PrintConductor
             _window.reportServer                = GetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, Constants.DefaultHTTPServer);
 
             // Whether a run starts with the print estimation report; no control sets it, only the INI.
-            _window.l6feFsWHA0                  = GetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, false);
+            _window.showPrintEstimationDialog                  = GetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, false);
 
             var skipMasks         = GetStringList(PrintCommon.Constants.Sections.General, Constants.SkipFilesMask);
 
@@ -224,7 +224,7 @@ namespace PrintConductor
             SetInt(PrintCommon.Constants.Sections.General, PrintCommon.Constants.VerboseLevel, (int)_window.log.VerbosityLevel);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.Language, _app.language);
             SetString(PrintCommon.Constants.Sections.General, PrintCommon.Constants.ReportServer, _window.reportServer);
-            SetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, _window.l6feFsWHA0);
+            SetBool(PrintCommon.Constants.Sections.Interface, Constants.ShowPrintEstimationDialog, _window.showPrintEstimationDialog);
 
             _window.printProcessor.SaveAdditionalSettings(this);
 

@@ -258,7 +258,7 @@ namespace PrintConductor
       else if(PcStatus == GlobalStatus.Idle)
         ResetFileStatuses();
 
-      if(l6feFsWHA0)
+      if(showPrintEstimationDialog)
       {
         if(!new PrintEstimationDialog() { Owner = this, si_sep = separateColorCounts }.ShowModal()) return;
       }

@@ -99,7 +99,7 @@ namespace PrintConductor
         private bool ignoreEmlLock;                // first file of a run: ignore the eml lock
         private List<string> confsList = new List<string>();
         private string chosenConf;              // configuration chosen in BuildConfsLst
-        internal bool l6feFsWHA0;               // show the estimation before a run (IniSettings: [Interface] ShowPrintEstimationDialog)
+        internal bool showPrintEstimationDialog;               // show the estimation before a run (IniSettings: [Interface] ShowPrintEstimationDialog)
         private bool showStatisticsAfterRun = true;         // show the statistics after a good run
         private bool separateColorCounts;
         internal bool checkForNewVersions, SkipMissingFiles, SkipPasswordProtectedFiles;
