@@ -78,8 +78,8 @@ namespace PrintConductor.Common
             set { managerImporter._GlobalImporter = value; }
         }
 
-        public ComposerImporter managerImporter = new ComposerImporter();
-        public ComposerImporter messageImporter = new ComposerImporter();
+        public PreviewPaneOptions managerImporter = new PreviewPaneOptions();
+        public PreviewPaneOptions messageImporter = new PreviewPaneOptions();
 
         public TestsImporter()
         {

@@ -106,7 +106,7 @@ namespace PrintConductor.Definitions
         internal int m_MessageStrategy = -1;
 
 
-        internal PrintConductor.Structs.ComposerImporter _MapperStrategy = new PrintConductor.Structs.ComposerImporter();
+        internal PrintConductor.Structs.PreviewPaneOptions _MapperStrategy = new PrintConductor.Structs.PreviewPaneOptions();
         internal List<string> m_ParamsStrategy = new List<string>();
         internal RequestTrigger _IndexerStrategy = RequestTrigger.None;
         /// <summary>

@@ -4,21 +4,21 @@ namespace PrintConductor.Structs
 	/// Preview pane display options. They are always stored in the "Interface" section, whatever
 	/// section or key is passed in.
 	/// </summary>
-	public class ComposerImporter : TaskProcessor.Communicator.Tp_Base
+	public class PreviewPaneOptions : TaskProcessor.Communicator.Tp_Base
     {
         public bool m_AdapterImporter = false;
 		public bool collectionImporter = false;
 		public bool m_DatabaseImporter = false;
 		public bool _GlobalImporter = false;
 
-		public static ComposerImporter CountTag(Utils.IniFile ini, string section, string key = null)
+		public static PreviewPaneOptions CountTag(Utils.IniFile ini, string section, string key = null)
 		{
-			var obj = new ComposerImporter();
+			var obj = new PreviewPaneOptions();
 			obj.Get(ini, section, key);
 			return obj;
 		}
 
-		public void FindTag(ComposerImporter value)
+		public void FindTag(PreviewPaneOptions value)
 		{
 			this.m_AdapterImporter = value.m_AdapterImporter;
 			this.collectionImporter = value.collectionImporter;
