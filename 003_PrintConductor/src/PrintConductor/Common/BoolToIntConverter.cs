@@ -4,7 +4,7 @@ using System.Windows.Data;
 
 namespace PrintConductor.Common
 {
-    public class ConfigModel : IValueConverter
+    public class BoolToIntConverter : IValueConverter
     {
         object IValueConverter.Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
