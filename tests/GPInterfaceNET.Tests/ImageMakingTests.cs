@@ -40,20 +40,27 @@ namespace GPInterfaceNET.Tests
       }
     }
 
+    // A 200x100 collage of two 100x100 cells a page, of the files given.
+    static IniFile CollageOfTwoColumns(string outFile, params string[] files)
+    {
+      var ini = new IniFile();
+      for (int i = 0; i < files.Length; i++)
+        ini.SetString("Collage", "F_" + i, files[i]);
+      ini.SetInt("Collage", "Columns", 2);
+      ini.SetInt("Collage", "Rows", 1);
+      ini.SetInt("Collage", "CollageWidth", 200);
+      ini.SetInt("Collage", "CollageHeight", 100);
+      ini.SetString("Collage", "OutFile", outFile);
+      return ini;
+    }
+
     [Fact]
     public void CollageMakerPlacesEachPageInItsCellAndWritesAPageForEachFullGrid()
     {
       string a = NewPath("a.tif"), b = NewPath("b.tif"), outFile = NewPath("out.tif");
       WriteTiff(a, Color.Red, Color.Lime);
       WriteTiff(b, Color.Blue);
-      var ini = new IniFile();
-      ini.SetString("Collage", "F_0", a);
-      ini.SetString("Collage", "F_1", b);
-      ini.SetInt("Collage", "Columns", 2);
-      ini.SetInt("Collage", "Rows", 1);
-      ini.SetInt("Collage", "CollageWidth", 200);
-      ini.SetInt("Collage", "CollageHeight", 100);
-      ini.SetString("Collage", "OutFile", outFile);
+      var ini = CollageOfTwoColumns(outFile, a, b);
 
       using (var collage = new CollageMaker())
         Assert.Equal(ERetcode.rc_Ok, collage.Build(ini));
@@ -84,13 +91,7 @@ namespace GPInterfaceNET.Tests
     {
       string a = NewPath("a.tif"), outFile = Path.Combine(Path.GetDirectoryName(a), "missing", "out.tif");
       WriteTiff(a, Color.Red, Color.Lime);
-      var ini = new IniFile();
-      ini.SetString("Collage", "F_0", a);
-      ini.SetInt("Collage", "Columns", 2);
-      ini.SetInt("Collage", "Rows", 1);
-      ini.SetInt("Collage", "CollageWidth", 200);
-      ini.SetInt("Collage", "CollageHeight", 100);
-      ini.SetString("Collage", "OutFile", outFile);
+      var ini = CollageOfTwoColumns(outFile, a);
 
       using (var collage = new CollageMaker())
         Assert.NotEqual(ERetcode.rc_Ok, collage.Build(ini));
