@@ -86,9 +86,11 @@ Inherits CPrintingBase
             Select Case ex.Message.ToLower
                 Case "pdf password is incorrect."
                     CLogging.ErrorMsgToLog(m_sLogFilePath, "CABCHelper::LoadDoc('" & sFile & "') throws an exception: '" & ex.Message & "'")
+                    abcDoc.Dispose()
                     Return ERetCode.rc_IncorrectPassword
                 Case "application did not respond within timeout."
                     CLogging.ErrorMsgToLog(m_sLogFilePath, "CABCHelper::LoadDoc('" & sFile & "') throws an exception: '" & ex.Message & "'")
+                    abcDoc.Dispose()
                     Return ERetCode.rc_PluginTimeout
                 Case Else
                     If Not xr.ExtraChecks Then
@@ -459,7 +461,7 @@ Inherits CPrintingBase
                         Next
                     Catch ex As System.Exception
                         CLogging.ErrorMsgToLog(m_sLogFilePath, "CABCHelper::ConvertFileInternal('" & dataExchange.sFile & "') throws an exception: '" & ex.Message & "'")
-                        retCode = ERetCode.rc_FileConvertingFailed
+                        Return ERetCode.rc_FileConvertingFailed
                     End Try
                 End If
         End Select
@@ -966,12 +968,16 @@ Inherits CPrintingBase
         End If
 
         If m_PrintSettings.bDisplayPrintArea Then
-            gfx.DrawRectangle(New Pen(Color.Blue), rcMargins.X, rcMargins.Y, rcMargins.Width, rcMargins.Height)
-            gfx.DrawRectangle(New Pen(Color.Red), rectNominal.X, rectNominal.Y, rectNominal.Width, rectNominal.Height)
+            Using penBlue As New Pen(Color.Blue), penRed As New Pen(Color.Red)
+                gfx.DrawRectangle(penBlue, rcMargins.X, rcMargins.Y, rcMargins.Width, rcMargins.Height)
+                gfx.DrawRectangle(penRed, rectNominal.X, rectNominal.Y, rectNominal.Width, rectNominal.Height)
+            End Using
         End If
 
         If m_PrintSettings.bPrintCutMarks Then
-            DrawCutMarks(gfx, New Pen(Color.Black), rcMargins)
+            Using penBlack As New Pen(Color.Black)
+                DrawCutMarks(gfx, penBlack, rcMargins)
+            End Using
         End If
 
         If Not IsNothing(oldGeom) Then
@@ -1050,6 +1056,7 @@ Inherits CPrintingBase
             For y As Integer = 0 To dataExchange.PrintSettings.PagesCollage.nVerPagesOnTheSheet - 1
                 For x As Integer = 0 To dataExchange.PrintSettings.PagesCollage.nHorPagesOnTheSheet - 1
                     If Not StartPageCallback(m_Callback, m_cbData, newDocPageNumber) Then
+                        resultDoc.Dispose()
                         Return ERetCode.rc_UserAbort
                     End If
 
@@ -1175,7 +1182,10 @@ Inherits CPrintingBase
 
             ' Runs before the print state is set up, because it may replace both abcDoc and
             ' m_PRNpagesList.
-            ABCDocumentToCollage(abcDoc, dataExchange)
+            Dim collageRetCode As ERetCode = ABCDocumentToCollage(abcDoc, dataExchange)
+            If collageRetCode <> ERetCode.rc_Ok Then
+                Return collageRetCode
+            End If
             m_PRN_nActualPagesListPos = 0
             m_PRN_nProcessedPagesCounter = 0
             dataExchange.nPrintedPages = 0
