@@ -23,7 +23,7 @@ Friend Class CCommon
         Dim r_page As CRange
         Dim R As CRange
         Dim rc As New CRangesCollection
-        Dim c_src As New CRange(1, nTotalPages)
+        Dim c_src As CRange = If(nFirstDocPageNo = 0, New CRange(0, nTotalPages - 1), New CRange(1, nTotalPages))
         ' An empty range means every page, the same as "all".
         If String.IsNullOrEmpty(sPageRange) Then
             sPageRange = "all"
@@ -107,7 +107,7 @@ Friend Class CCommon
         End If
         lstPages = New List(Of Integer)
         ' build list
-        c_src = New CRange(1, nTotalPages)
+        c_src = If(nFirstDocPageNo = 0, New CRange(0, nTotalPages - 1), New CRange(1, nTotalPages))
         For i As Integer = 0 To nItems - 1
             ' A copy is taken so the -1 fixups below do not change the item held in the
             ' collection.
@@ -791,20 +791,25 @@ Friend Class CCommon
                 If IsNothing(nativeProcess) Then
                     Return (Nothing)
                 End If
-                ' WaitForInputIdle throws for a process without a message loop. The catch then
-                ' returns 0 without waiting for exit.
-                nativeProcess.WaitForInputIdle(nTimeoutInMilliseconds)
+                ' WaitForInputIdle throws for a process without a message loop. That is ignored
+                ' so the wait for exit below still happens.
+                Try
+                    nativeProcess.WaitForInputIdle(nTimeoutInMilliseconds)
+                Catch exIdle As InvalidOperationException
+                    ' no message loop, e.g. a console process
+                End Try
                 If bWaitForExit Then
                     nativeProcess.WaitForExit(nTimeoutInMilliseconds)
                     ' If the timeout elapses before exit, reading ExitCode throws, and the result
-                    ' is also 0.
+                    ' is -1.
                     Return (CType(nativeProcess.ExitCode, Integer))
                 End If
             End Using
         Catch ex As Exception
+            Return (-1)
         End Try
-        ' Nothing converts to 0 in an Integer function, so failure, not waiting and a real exit
-        ' code of 0 all look the same to callers.
+        ' Nothing converts to 0 in an Integer function, so not waiting and a real exit code of 0
+        ' look the same to callers.
         Return (Nothing)
 
     End Function    ' CallExecutable()
@@ -877,20 +882,21 @@ Friend Class CCommon
                     Dim ver As Version = New Version
                     ' find sub key that contains sAppNamePart into key's name
                     For Each sk As String In subKeyNames
-                        If sk.IndexOf(sAppNamePart, 0, StringComparison.CurrentCultureIgnoreCase) > -1 Then
+                        Dim nPos As Integer = sk.IndexOf(sAppNamePart, 0, StringComparison.CurrentCultureIgnoreCase)
+                        If nPos > -1 Then
                             ' sAppNamePart comprised in name of subkey
                             ' therefore extract from subkey's name - version of application
-                            Dim v As String = sk.Substring(sAppNamePart.Length)
-                            ' The key matches on the name part anywhere, but the version is taken
-                            ' from what follows its length. For example, part "App" in key "App
+                            Dim v As String = sk.Substring(nPos + sAppNamePart.Length)
+                            ' The key matches on the name part anywhere, and the version is taken
+                            ' from what follows it. For example, part "App" in key "App
                             ' 2.5" gives "2.5".
                             v = v.Trim(New Char() {" "c})
-                            ' New Version throws unless the suffix has at least major.minor. The
-                            ' catch then ends the whole scan and returns the path found so far.
-                            Dim appVer As Version = New Version(v)
+                            ' A suffix without at least major.minor does not parse, and that key
+                            ' is skipped.
+                            Dim appVer As Version = Nothing
                             ' ver starts at 0.0, so the UninstallString of the highest parsed
                             ' version wins.
-                            If appVer > ver Then
+                            If Version.TryParse(v, appVer) AndAlso appVer > ver Then
                                 ' set max version
                                 ver = appVer
                                 Using hklmPath As RegistryKey = hklm.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" & sk, False)
@@ -948,9 +954,9 @@ Friend Class CCommon
         Dim sOut As String
         Dim n As Integer
 
-        ' A zero maximum yields an empty result. GetAdoptedPageRange passes 0 when a one-page
-        ' document is numbered from 0.
-        If String.IsNullOrEmpty(sRange) Or (nMaxDocPageNo = 0) Then
+        ' A zero maximum yields an empty result unless numbering starts at 0. GetAdoptedPageRange
+        ' passes 0 when a one-page document is numbered from 0.
+        If String.IsNullOrEmpty(sRange) Or (nMaxDocPageNo = 0 And nFirstDocPageNo <> 0) Then
             Return ("")
         End If
         sOut = ""
@@ -978,9 +984,10 @@ Friend Class CCommon
                     nCnt = sPostPart.Length
                 End If
                 ' "last" followed directly by digits NN becomes max - NN. For example, with max 20
-                ' the text "last3-last" gives "17" and then "17-20". The offset text must be
-                ' numeric, or Convert.ToInt32 throws.
-                Dim nLastOffset As Integer = Convert.ToInt32(sPostPart.Substring(0, nCnt))
+                ' the text "last3-last" gives "17" and then "17-20". Empty or blank offset text
+                ' counts as 0; other offset text must be numeric, or Convert.ToInt32 throws.
+                Dim sOffset As String = sPostPart.Substring(0, nCnt).Trim()
+                Dim nLastOffset As Integer = If(sOffset.Any, Convert.ToInt32(sOffset), 0)
                 ' A large offset is clamped at the first page number, so with max 20 and first
                 ' page 1, "last30" gives 1.
                 Dim nRangeCalculated As Integer = Math.Max(nMaxDocPageNo - nLastOffset, nFirstDocPageNo)
