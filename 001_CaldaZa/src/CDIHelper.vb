@@ -419,7 +419,7 @@ Friend Class CDIHelper
                     rc = outlookHlp.CalculateColorPagesQuantity(dataExchange, ls)
 
                 Case ".pdf"
-                    rc = abcHlp.CalculateColorPagesQuantity(dataExchange, ls)
+                    If Not IsNothing(abcHlp) Then rc = abcHlp.CalculateColorPagesQuantity(dataExchange, ls)
 
                 Case ".xps", ".oxps", ".psd", ".eps", ".swf",
                      ".ps", ".pdb", ".doc", ".dot", ".docx",
@@ -481,9 +481,10 @@ Friend Class CDIHelper
                     rc = p7mHlp.GetEmbeddedFilesList(dataExchange, ls)
             End Select
         Catch ex As System.Exception
-            ' The exception is logged but rc keeps rc_UnsupportedFileType, unlike the forecast
-            ' methods, which return rc_FileLoadingFailed.
+            ' The exception is logged and rc becomes rc_FileLoadingFailed, as in the forecast
+            ' methods.
             CLogging.ErrorMsgToLog(m_sLogFilePath, "CDIHelper::GetAttachmentsQuantity() exception: " + ex.Message)
+            rc = ERetCode.rc_FileLoadingFailed
         End Try
 
         ClearHelperFolder()
