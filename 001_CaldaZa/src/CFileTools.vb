@@ -195,7 +195,7 @@ Class CFileTools
             sDuplicateIdentifier = " (" & nDuplicateIdentifier & ")"
             ' The room is recomputed so the suffix still fits. With " (1)" in C:\docs this is 218
             ' - (7 + 1 + 4 + 4) = 202.
-            nFileNameMaxLen = (m_nMaxPathLen - (sDir.Length + 1 + sDuplicateIdentifier.Length + sExt.Length))
+            nFileNameMaxLen = Math.Max(0, (m_nMaxPathLen - (sDir.Length + 1 + sDuplicateIdentifier.Length + sExt.Length)))
             sDstPath = CFileTools.CombinePath(sDir, (sFile.Substring(0, Math.Min(sFile.Length, nFileNameMaxLen)) + sDuplicateIdentifier + sExt))
             nDuplicateIdentifier = (nDuplicateIdentifier + 1)
         End While
@@ -277,7 +277,7 @@ Class CFileTools
     Public Shared Sub ClearFolder(ByVal sPath As String)
         Dim fsEntries As IEnumerable(Of String)
 
-        If Not CFileTools.IsFileExists(sPath) Then Exit Sub
+        If Not Directory.Exists(sPath) Then Exit Sub
 
         fsEntries = Directory.EnumerateFileSystemEntries(sPath)
         For Each fsEntry In fsEntries
