@@ -126,6 +126,7 @@ Friend Class COpenOfficeHelper
         Try
             Dim args(1) As Object
             args(0) = MakePropertyValue("Overwrite", True, m_ServiceManager)
+            args(1) = MakePropertyValue("FilterName", "Rich Text Format", m_ServiceManager)
             ooDoc.storeToURL(uri.AbsoluteUri, args)
             Return ERetCode.rc_Ok
         Catch ex As Exception
@@ -200,6 +201,7 @@ Friend Class COpenOfficeHelper
                     Return ERetCode.rc_Ok
             End Select
         Catch ex As Exception
+            CLogging.ErrorMsgToLog(m_sLogFilePath, "COpenOfficeHelper::ExportToTXT() throws an exception: '" & ex.Message & "'")
         End Try
         Return ERetCode.rc_FileConvertingFailed
     End Function
@@ -280,7 +282,7 @@ Friend Class COpenOfficeHelper
             CLogging.ErrorMsgToLog(m_sLogFilePath, "COpenOfficeHelper::ConvertFile('" & dataExchange.sFile & "') throws an exception: '" & ex.Message & "'")
             RetCode = ERetCode.rc_FileConvertingFailed
         End Try
-        If RetCode = ERetCode.rc_Ok Then
+        If RetCode = ERetCode.rc_Ok AndAlso dataExchange.SaveSettings.GetType IsNot GetType(ITaskProc.CTEXTSaveSettings) Then
             dataExchange.saOutFilesList.Add(New ITaskProc.CFileData(sOF, CFileTools.GetFileLength(sOF), #12:00:00 AM#, dataExchange.mw.Clone(), 0, #12:00:00 AM#))
         End If
         Return RetCode

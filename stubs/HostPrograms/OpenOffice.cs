@@ -1,8 +1,8 @@
 // Plain stand-in for OpenOffice/LibreOffice's UNO automation bridge reached by
 // CreateObject("com.sun.star.ServiceManager"): the suite's COM bridge can't be had here. It hands out
 // the Desktop service and UNO PropertyValue structs; the Desktop opens a file as HostDocument does,
-// and its component stores PDF (a *_pdf_Export filter) or RTF and prints (no view cursor: the
-// helper counts pages through the PDF).
+// and its component stores PDF (a *_pdf_Export filter) or RTF (the "Rich Text Format" filter) and
+// prints (no view cursor: the helper counts pages through the PDF).
 using System;
 using System.Linq;
 using HostPrograms;
@@ -52,7 +52,7 @@ namespace com.sun.star
             string path = new Uri(url).LocalPath, filter = Value(arguments, "FilterName") as string ?? "";
             if (filter.EndsWith("_pdf_Export"))
                 ExportPdf(path);
-            else if (filter.Length == 0 && path.EndsWith(".rtf", StringComparison.OrdinalIgnoreCase))
+            else if (filter == "Rich Text Format")
                 SaveText(path, true);
             else
                 throw new System.Runtime.InteropServices.COMException("No filter for '" + url + "'.", E_CantOpen);
