@@ -20,6 +20,15 @@ Imports System.Globalization
 
 Friend Class CPDFiumCommon
 
+    ' Holds each GDI+ image for as long as the PdfBitmap built on its pixel memory is reachable.
+    Private Shared ReadOnly _pixelOwners As New System.Runtime.CompilerServices.ConditionalWeakTable(Of PdfBitmap, Bitmap)
+
+    Private Shared Sub KeepPixelOwner(pdfBmp As PdfBitmap, owner As Bitmap)
+        If pdfBmp IsNot Nothing Then
+            _pixelOwners.Add(pdfBmp, owner)
+        End If
+    End Sub
+
     Public Shared Function GetMaxImageHeight(w As Integer, h As Integer, fmt As BitmapFormats) As Integer
         If w <= 0 Or h <= 0 Then
             Return 0
@@ -173,13 +182,15 @@ Friend Class CPDFiumCommon
         ' again. A failed conversion returns Nothing.
         If (pdfFormat = BitmapFormats.FXDIB_Invalid) Then
             Dim rc As ERetCode = ERetCode.rc_UndefinedError
-            Using bmp As Bitmap = GPInterfaceNET.GPInterface.ConvertColorspaceViaGP(gdiImg, rc, PixelFormat.Format24bppRgb)
-                If (rc <> ERetCode.rc_Ok) Then
-                    Return Nothing
-                End If
-                GetPdfFormat(bmp, pdfFormat, palette)
-                Return GDIBitmap2PDFBitmap(bmp, pdfFormat, palette)
-            End Using
+            Dim bmp As Bitmap = GPInterfaceNET.GPInterface.ConvertColorspaceViaGP(gdiImg, rc, PixelFormat.Format24bppRgb)
+            If (rc <> ERetCode.rc_Ok) Then
+                bmp?.Dispose()
+                Return Nothing
+            End If
+            GetPdfFormat(bmp, pdfFormat, palette)
+            Dim convBmp As PdfBitmap = GDIBitmap2PDFBitmap(bmp, pdfFormat, palette)
+            KeepPixelOwner(convBmp, bmp)
+            Return convBmp
         End If
         Return GDIBitmap2PDFBitmap(gdiImg, pdfFormat, palette)
     End Function
@@ -341,7 +352,7 @@ Friend Class CPDFiumCommon
         ' Passes no matrix, so the bounds come back in the object's own coordinates in left,
         ' bottom, right, top order.
         Pdfium.FPDFPageObj_GetBBox(pageObject.Handle, Nothing, left, bottom, right, top)
-        Return New FS_RECTF(left, bottom, right, top)
+        Return New FS_RECTF(left, top, right, bottom)
     End Function
 
     ''' <summary>
@@ -404,7 +415,7 @@ Friend Class CPDFiumCommon
         strm.Dictionary("Subtype") = PdfTypeName.Create("Form")
         strm.Dictionary("FormType") = PdfTypeNumber.Create(1)
         strm.Dictionary("Matrix") = MatrixToArray(mx)
-        widget("Rectangle") = RectToArray(rect)
+        widget("Rect") = RectToArray(rect)
     End Sub
 
     Public Shared Function CreateEmptyAppearance(mode As AppearanceStreamModes, widget As PdfTypeDictionary, list As PdfIndirectList) As PdfTypeStream
@@ -611,6 +622,9 @@ Friend Class CPDFiumCommon
             ' the resolution.
             gdiImg.SetResolution(nResolution, nResolution)
             pdfImg = CreateBitmap(gdiImg)
+            KeepPixelOwner(pdfImg, gdiImg)
+        Else
+            gdiImg.Dispose()
         End If
 
         Return pdfImg
