@@ -14,7 +14,7 @@ Friend Class CPrinterInfo
     End Function
     <DllImport("winspool.drv", EntryPoint:="ClosePrinter", ExactSpelling:=True, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)>
     Private Shared Function ClosePrinter(
-        ByVal hPrinter As Integer) As Boolean
+        ByVal hPrinter As IntPtr) As Boolean
     End Function
     Public Declare Function winspool_SetDefaultPrinter Lib "winspool.drv" Alias "SetDefaultPrinterA" (
             ByVal pszPrinter As String) As Boolean
@@ -83,7 +83,7 @@ Friend Class CPrinterInfo
 
     Private Function GetPrinterInfo(ByRef sPrinterName As String) As PRINTER_INFO_2
 
-        Dim hdlPrinter As Int32
+        Dim hdlPrinter As IntPtr
         Dim pPrinterInformation As IntPtr
         Dim ReturnCode As Boolean
         Dim BytesNeeded As Int32
@@ -98,7 +98,10 @@ Friend Class CPrinterInfo
         GetPrinter(hdlPrinter, 2, IntPtr.Zero, 0, BytesNeeded)
         pPrinterInformation = Marshal.AllocHGlobal(BytesNeeded)
         If GetPrinter(hdlPrinter, 2, pPrinterInformation, BytesNeeded, BytesNeeded) = 0 Then
-            Throw New Win32Exception(Marshal.GetLastWin32Error)
+            Dim iError As Integer = Marshal.GetLastWin32Error
+            Marshal.FreeHGlobal(pPrinterInformation)
+            ClosePrinter(hdlPrinter)
+            Throw New Win32Exception(iError)
         End If
         ' PtrToStructure copies the string fields into managed strings, so the buffer can be freed
         ' right after.
