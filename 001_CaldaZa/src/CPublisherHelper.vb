@@ -15,6 +15,9 @@ Partial Friend                   Class CPublisherHelper : Implements IDisposable
         If (IsNothing(m_COMSrv) = False) Then
             Try
                 m_COMSrv.Quit()
+            Catch ex As Exception
+            End Try
+            Try
                 CCOMHelper.ReleaseCOMServer(m_COMSrv)
             Catch ex As Exception
             End Try
