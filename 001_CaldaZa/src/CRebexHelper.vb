@@ -226,6 +226,7 @@ Friend Class CRebexHelper
 					sHeaderText = sHeaderText & "; "
 				End If
 			Next
+			If attcnt > 0 Then sHeaderText = sHeaderText & vbNewLine
 			' A non-empty header block always ends with an extra line break; an empty one
 			' stays "".
 			If sHeaderText.Length > 0 Then
