@@ -100,6 +100,7 @@ Class CSharpCompressHelper
     Private Function ExtractEmbeddedFilesInternal(ByRef zReader As Object, ByRef dataExchange As ITaskProc.Extract_DataExchange) As ERetCode
         ' Run code
         Dim nExtractEmbeddedFilesRetCode As ERetCode
+        Dim sSavingUniFilePath As String = Nothing
 
         Try
             ' Set position to first file
@@ -116,11 +117,12 @@ Class CSharpCompressHelper
                         End If
                         ' The file is written under a unique name, so existing files are not
                         ' overwritten. The recorded path is this unique name, not sSavingFilePath.
-                        Dim sSavingUniFilePath As String = CFileTools.CreateUnicueFileName(sSavingFilePath, False)
+                        sSavingUniFilePath = CFileTools.CreateUnicueFileName(sSavingFilePath, False)
                         Using fileStrm As FileStream = File.Create(sSavingUniFilePath)
                             zReader.WriteEntryTo(fileStrm)
                             dataExchange.saExtractedFilesList.Add(New ITaskProc.CFileData(sSavingUniFilePath, zReader.Entry.Size, Nothing, dataExchange.mw.Clone, 0, Nothing))
                         End Using
+                        sSavingUniFilePath = Nothing
                     End If
                 End If
             End While
@@ -134,6 +136,9 @@ Class CSharpCompressHelper
             ' the reader is opened.
             If excAny.GetType = GetType(SharpCompress.Common.CryptographicException) Then
                 nExtractEmbeddedFilesRetCode = ERetCode.rc_IncorrectPassword
+                ' The file begun with the wrong password is removed, so the next password writes
+                ' it under its own name.
+                If Not IsNothing(sSavingUniFilePath) Then File.Delete(sSavingUniFilePath)
             End If
             CLogging.ErrorMsgToLog(m_sLogFilePath, "CSharpCompressHelper::ExtractEmbeddedFilesInternal('" & dataExchange.sFile & "') throws an exception: '" & excAny.Message & "'")
             ' Files written before the failure stay on disk and stay in saExtractedFilesList.
@@ -172,11 +177,18 @@ Class CSharpCompressHelper
                 Dim zReader As Object = Nothing
                 If dataExchange.saPassword.Any Then
                     For Each sPassword As String In dataExchange.saPassword
+                        fStrm.Position = 0
                         nRetCode = OpenArcReader(fStrm, sPassword, zArchive, zReader)
-                        ' The loop moves to the next password only when the open reports
+                        If nRetCode = ERetCode.rc_Ok Then
+                            nRetCode = fpf(zReader, dataExchange)
+                            If Not IsNothing(zArchive) Then zArchive.Dispose()
+                            zReader.Dispose()
+                        End If
+                        ' The loop moves to the next password only when processing reports
                         ' rc_IncorrectPassword; any other result ends it.
                         If nRetCode <> ERetCode.rc_IncorrectPassword Then Exit For
                     Next
+                    Return nRetCode
                 Else
                     ' With no passwords supplied, the archive is opened with an empty password.
                     nRetCode = OpenArcReader(fStrm, "", zArchive, zReader)
