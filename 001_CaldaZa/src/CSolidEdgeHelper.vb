@@ -17,10 +17,9 @@ Class CSolidEdgeHelper : Implements IDisposable
     Public Sub Dispose() Implements IDisposable.Dispose
         ' Quit only when this helper launched the application. An instance that was already
         ' running is left open.
-        If Not m_bAutoCloseApp Then Return
         If IsNothing(m_COMSrv) Then Return
         Try
-            m_COMSrv.Quit()
+            If m_bAutoCloseApp Then m_COMSrv.Quit()
             CCOMHelper.ReleaseCOMServer(m_COMSrv)
         Catch ex As Exception
         End Try
