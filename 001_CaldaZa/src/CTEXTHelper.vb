@@ -130,6 +130,7 @@ Public Class CTEXTHelper
                 If (nLastSpaceIndex < 0) Then
                     'simple line break - no last space found
                     nLastSpaceIndex = ai.Length
+                    nIndex -= 1
                 End If
 
                 Dim nDelta As Integer = ai.Length - nLastSpaceIndex
@@ -192,15 +193,15 @@ Public Class CTEXTHelper
         ' between lines.
         Dim nLineSpacing As Decimal = CDec(ls.GetValue("TEXT.LineSpacing") * nFontSize)
         Dim lf As CLogFont = ls.GetValue("TEXT.LogFont")
-        Dim bItalic As Boolean = (64 = (lf.nFlags And 64))
-        ' Weights above 400 render bold; 400 and below render regular.
-        Dim bBold As Boolean = (lf.nWeight > 400)
-        Dim iCodepage As Integer = ls.GetValue("TEXT.CodePage")
         ' CreateFont below needs a face name.
         If ((IsNothing(lf)) OrElse (String.IsNullOrEmpty(lf.sFaceName))) Then
             CLogging.ErrorMsgToLog(m_sLogFilePath, "CTEXTHelper::ConvertFile() error: Invalid font data!")
             Return eRetCode.rc_BadData
         End If
+        Dim bItalic As Boolean = (64 = (lf.nFlags And 64))
+        ' Weights above 400 render bold; 400 and below render regular.
+        Dim bBold As Boolean = (lf.nWeight > 400)
+        Dim iCodepage As Integer = ls.GetValue("TEXT.CodePage")
 
         SetLicense()
 
