@@ -353,7 +353,7 @@ Partial Class CWordHelper
                 Dim sError As String = ""
                 If Not Utils.XmlHelpers.ConvertToUtf16(sFile, sRealFile, sError) Then
                     CLogging.ErrorMsgToLog(m_sLogFilePath, "Utils.XmlHelpers.ConvertToUtf16() failed: " & sError)
-                    Return ERetCode.rc_Ok
+                    Return ERetCode.rc_FileLoadingFailed
                 End If
         End Select
         Dim nRes As ERetCode = openFileFuncAddress(sRealFile, saPassword, wordDoc, nEncoding, bReadOnly)
