@@ -120,12 +120,15 @@ Class CZebraHelper
         Try
             ' Only WebException is caught here. A failure creating or writing the output file
             ' propagates to DownloadPDFFiles, which logs it.
-            Dim received As Stream = CType(request.GetResponse(), HttpWebResponse).GetResponseStream()
-            Dim outStream As IO.Stream = IO.File.Create(sOurFile)
-            received.CopyTo(outStream)
-            received.Close()
-            outStream.Close()
+            Using received As Stream = CType(request.GetResponse(), HttpWebResponse).GetResponseStream()
+                Using outStream As IO.Stream = IO.File.Create(sOurFile)
+                    received.CopyTo(outStream)
+                    received.Close()
+                    outStream.Close()
+                End Using
+            End Using
         Catch ex As WebException
+            CLogging.ErrorMsgToLog(m_sLogFilePath, "CZebraHelper::LabelsPackToPDF('" + sOurFile + "') throws an exception: '" + ex.Message + "'")
             Return False
         End Try
 
