@@ -31,14 +31,14 @@ Class CRange
     Public Function             IntersectionWith(r2 As CRange) As CRange
         Dim                     r As New CRange
         r.m_nFirst = Math.Max(r2.m_nFirst, m_nFirst)
-        Dim                     nSecondLast As Integer = If(r2.m_nLast < 0, nLAST, r2.m_nLast)
-        ' A negative end is resolved against r2's end as nSecondLast + 1 + m_nLast; e.g. with r2 =
+        Dim                     nSecondLast As Integer = r2.m_nLast
+        ' A negative end is resolved against a closed r2's end as nSecondLast + 1 + m_nLast; e.g. with r2 =
         ' 1-10, an end of -1 gives 10 and -2 gives 9.
-        Dim                     nFirstLast As Integer = If(m_nLast < 0, nSecondLast - (nLAST - m_nLast), m_nLast)
-        r.m_nLast = Math.Min(nSecondLast, nFirstLast)
+        Dim                     nFirstLast As Integer = If(m_nLast < 0 And nSecondLast >= 0, nSecondLast - (nLAST - m_nLast), m_nLast)
+        r.m_nLast = If(nSecondLast < 0 And nFirstLast >= 0, nFirstLast, Math.Min(nSecondLast, nFirstLast))
 
         ' Nothing means the two ranges do not overlap.
-        If (r.m_nFirst > r.m_nLast) Then
+        If ((nSecondLast >= 0 Or nFirstLast >= 0) And r.m_nFirst > r.m_nLast) Then
             Return Nothing
         End If
         Return                      r
