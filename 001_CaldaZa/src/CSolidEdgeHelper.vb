@@ -20,6 +20,9 @@ Class CSolidEdgeHelper : Implements IDisposable
         If IsNothing(m_COMSrv) Then Return
         Try
             If m_bAutoCloseApp Then m_COMSrv.Quit()
+        Catch ex As Exception
+        End Try
+        Try
             CCOMHelper.ReleaseCOMServer(m_COMSrv)
         Catch ex As Exception
         End Try
