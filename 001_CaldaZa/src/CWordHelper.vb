@@ -27,6 +27,9 @@ Partial Class CWordHelper
         If Not IsNothing(m_COMSrv) Then
             Try
                 m_COMSrv.Quit(0)
+            Catch ex As Exception
+            End Try
+            Try
                 CCOMHelper.ReleaseCOMServer(m_COMSrv)
             Catch ex As Exception
             End Try
