@@ -13,7 +13,9 @@ Partial Class CPowerPointHelper
     If Not IsNothing(m_COMSrv) Then
       Try
         m_COMSrv.Quit()
-
+      Catch ex As Exception
+      End Try
+      Try
         CCOMHelper.ReleaseCOMServer(m_COMSrv)
       Catch ex As Exception
       End Try
