@@ -19,6 +19,9 @@ Partial Friend Class CSolidWorksHelper
             Try
                 m_COMSrv.CloseAllDocuments(True)
                 m_COMSrv.ExitApp()
+            Catch ex As Exception
+            End Try
+            Try
                 CCOMHelper.ReleaseCOMServer(m_COMSrv)
             Catch ex As Exception
             End Try
