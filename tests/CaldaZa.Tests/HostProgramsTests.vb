@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The helpers that drive a host program, through CTaskProc on files made here, each reaching its
-''' program's stand-in by CreateObject: Word (Office), Outlook (mail), Visio (drawing).
+''' program's stand-in by CreateObject: Word (Office), Outlook (mail), Visio (drawing), OpenOffice.
 ''' </summary>
 Public Class HostProgramsTests
     Implements IDisposable
@@ -83,5 +83,17 @@ Public Class HostProgramsTests
         de.mw.srcFilepath = sVsdx
         Assert.Equal(ERetCode.rc_Ok, m_TaskProc.PrintFile(de))
         Assert.Equal(4, de.nPrintedPages)
+    End Sub
+
+    <Fact>
+    Public Sub OpenOfficeConvertsATextFileToRtf()
+        Dim sFile = IO.Path.Combine(m_sFolder, "notes.txt")
+        IO.File.WriteAllText(sFile, "First line" & vbLf & "Second line" & vbLf)
+        Dim de As New Convert_DataExchange With {.sFile = sFile, .helperID = EHelperID.OpenOffice, .SaveSettings = New CRTFSaveSettings With {.sOutFolder = IO.Path.Combine(m_sFolder, "out")}}
+        de.mw.srcFilepath = sFile
+        de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        ' The suite is told the RTF filter; with none it would store its own format.
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+        Assert.StartsWith("{\rtf1", IO.File.ReadAllText(Assert.Single(de.saOutFilesList).m_sFileName))
     End Sub
 End Class

@@ -52,6 +52,24 @@ Public Class OutsideLibrariesTests
     End Sub
 
     <Fact>
+    Public Sub EncryptedZipIsExtractedWithTheSecondPassword()
+        ' s.txt ("secret content" and a line feed), made by "zip -P right".
+        Dim sZip = InFolder("enc.zip")
+        IO.File.WriteAllBytes(sZip, Convert.FromBase64String(
+            "UEsDBAoACQAAAAEtkV0wYRUXGwAAAA8AAAAFABwAcy50eHRVVAkAA7J1I2uydSNrdXgLAAEEAAAAAAQAAAAAm3vcXVuXisyJgjOX/OnIQzKaVbdkNjeSV2UXUEsHCDBhFRcbAAAADwAAAFBLAQIeAwoACQAAAAEtkV0wYRUXGwAAAA8AAAAFABgAAAAAAAEAAACkgQAAAABzLnR4dFVUBQADsnUja3V4CwABBAAAAAAEAAAAAFBLBQYAAAAAAQABAEsAAABqAAAAAAA="))
+        Dim ex As New CaldaZa.ITaskProc.Extract_DataExchange() With {.sFile = sZip, .sOutFolder = InFolder("out"), .helperID = CaldaZa.ITaskProc.EHelperID.SharpCompress}
+        ex.saAttachmentFilesIncludeMasks.Add("*")
+        ex.saPassword.Add("wrong")
+        ex.saPassword.Add("right")
+        ex.mw.srcFilepath = sZip
+        ex.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        Assert.Equal(CaldaZa.ERetCode.rc_Ok, m_TaskProc.ExtractEmbeddedFiles(ex))
+        Assert.Equal("secret content" & vbLf, IO.File.ReadAllText(Assert.Single(ex.saExtractedFilesList).m_sFileName))
+        ' Nothing is left of the attempt with the wrong password.
+        Assert.Equal({"s.txt"}, IO.Directory.GetFiles(InFolder("out")).Select(Function(f) IO.Path.GetFileName(f.Replace("\"c, "/"c))))
+    End Sub
+
+    <Fact>
     Public Sub DamagedArchiveIsALoadingFailure()
         Dim sZip = InFolder("bad.zip")
         IO.File.WriteAllBytes(sZip, {&H50, &H4B, 3, 4, 9, 9, 9, 9, 0, 0})

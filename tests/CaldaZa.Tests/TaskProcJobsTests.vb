@@ -120,6 +120,35 @@ Public Class TaskProcJobsTests
     End Sub
 
     <Fact>
+    Public Sub LongWordKeepsAllItsCharactersWhenBroken()
+        Dim sWord = String.Concat(Enumerable.Repeat("abcdefghijklmnopqrstuvwxyz0123456789", 8))
+        Dim sText = InFolder("word.txt")
+        IO.File.WriteAllText(sText, sWord)
+        Dim de As New Convert_DataExchange With {.sFile = sText, .helperID = EHelperID.TEXT,
+                                                 .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out")}}
+        de.mw.srcFilepath = sText
+        de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        Assert.Equal(ERetCode.rc_Ok, m_TaskProc.ConvertFile(de))
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(Assert.Single(de.saOutFilesList).m_sFileName)
+            Dim saLines = doc.GetPage(1).GetWords().Select(Function(w) w.Text).ToArray()
+            Assert.True(saLines.Length > 1)
+            Assert.Equal(sWord, String.Concat(saLines))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailedTextToCurvesIsReportedAndWritesNoPdf()
+        ' The ABCpdf stand-in can't vectorize text, so each text-to-curves conversion fails.
+        Dim sPdf = MakePdf("curves.pdf", 1)
+        Dim de As New Convert_DataExchange With {.sFile = sPdf, .helperID = EHelperID.ABCPDF,
+            .SaveSettings = New CPDFSaveSettings With {.sOutFolder = InFolder("out"), .bText2Curves = True}}
+        de.mw.srcFilepath = sPdf
+        de.mw.outFileNameTemplate = "{*SrcFilename}.{*DstFileExt}"
+        Assert.Equal(ERetCode.rc_FileConvertingFailed, m_TaskProc.ConvertFile(de))
+        Assert.Empty(de.saOutFilesList)
+    End Sub
+
+    <Fact>
     Public Sub PdfAttachmentIsListedAndExtracted()
         Dim sPdf = InFolder("with-attachment.pdf")
         Using doc As New PdfSharp.Pdf.PdfDocument()
