@@ -71,7 +71,7 @@ namespace TaskLauncher {
             // returned zero.
             if(printAttachs == PrintAttachments.PrintOnlyAttachments) {
                 if(attCount == 0) {
-                    return (ERetcode)0x1001; //"No attachments..."
+                    return ERetcode.rc_NoErr_NothingToDo; //"No attachments..."
                 } else {
                     return rc;
                 }
@@ -135,7 +135,7 @@ namespace TaskLauncher {
                 ini.SetInt(key, "Pages", f.Item3);
             }
             result = ini.ToString();
-            return (ERetcode)0;
+            return ERetcode.rc_Ok;
         }
         int copies;
         Utils.CoverPageMode cpm;
@@ -143,11 +143,11 @@ namespace TaskLauncher {
         string coverPageTemplate;
         private ERetcode PrintCoverPage(string filepath, List<Tuple<string, Utils.FileType, int>> stat, ref string errorDetails) {
             if(!printCoverPage || coverPageTemplate.IsNullOrEmpty()) {
-                return (ERetcode)0;
+                return ERetcode.rc_Ok;
             }
             // Returned only when an exception is caught. The normal path returns the result of
             // PrintFile1.
-            ERetcode rc = (ERetcode)0x50726E45;
+            ERetcode rc = ERetcode.rc_PrintError;
             string tmpFilepath = null;
             try {
                 // The name is derived from the printed file. For example, report.docx gives
@@ -194,10 +194,10 @@ namespace TaskLauncher {
             SortAttachments sortAttachs = (SortAttachments)ini.GetInt("Query", "SortAttachments", (int)SortAttachments.Name);
             Utils.PrintAttachments printAttachs = (Utils.PrintAttachments)ini.GetInt("Query", "PrintAttachments", (int)Utils.PrintAttachments.AfterMainDocument);
             if(printAttachs == Utils.PrintAttachments.Ignore) {
-                return (ERetcode)0;
+                return ERetcode.rc_Ok;
             }
             string tempFolderForAnyPurpose = null;
-            ERetcode rc = (ERetcode)0;
+            ERetcode rc = ERetcode.rc_Ok;
             try {
                 string filepath = ini.GetString("Query", "Filepath", "");
                 if(FilesInfo.CanHasAttachments(filepath)) {
@@ -216,23 +216,23 @@ namespace TaskLauncher {
                                             );
                         // Extraction succeeding with an empty list returns zero, so the job counts
                         // as done with nothing printed.
-                        if(rc != (ERetcode)0 || fileList.IsNullOrEmpty()) { //nothing to print
+                        if(rc != ERetcode.rc_Ok || fileList.IsNullOrEmpty()) { //nothing to print
                             return rc;
                         }
                         //2) Try print attachments...
-                        foreach(Archive.Entry attczp in fileList) {
+                        foreach(Archive.Entry attachment in fileList) {
                             // This mirrors the double and single batch logic of PrintFile, but
                             // runs per attachment, with Filepath switched to the extracted entry.
                             if(printCoverPage && cpm == CoverPageMode.CoverForEachCopy) {
                                 ini.SetInt("Query", "Copies", 1);
                                 for(int copyId = 0; copyId < copies; ++copyId) {
-                                    rc = PrintCoverPage(attczp.path, stat, ref errorDetails);
+                                    rc = PrintCoverPage(attachment.path, stat, ref errorDetails);
                                     if(rc != 0) {
                                         return rc;
                                     }
-                                    ini.SetString("Query", "Filepath", attczp.path);
+                                    ini.SetString("Query", "Filepath", attachment.path);
                                     rc = PrintFile1(ini, stat, ref errorDetails);
-                                    if(rc != (ERetcode)0) {
+                                    if(rc != ERetcode.rc_Ok) {
                                         return rc;
                                     }
                                 }
@@ -240,14 +240,14 @@ namespace TaskLauncher {
                                 ini.SetInt("Query", "Copies", copies);
                             } else {
                                 if(printCoverPage) {
-                                    rc = PrintCoverPage(attczp.path, stat, ref errorDetails);
+                                    rc = PrintCoverPage(attachment.path, stat, ref errorDetails);
                                     if(rc != 0) {
                                         return rc;
                                     }
                                 }
-                                ini.SetString("Query", "Filepath", attczp.path);
+                                ini.SetString("Query", "Filepath", attachment.path);
                                 rc = PrintFile1(ini, stat, ref errorDetails);
-                                if(rc != (ERetcode)0) {
+                                if(rc != ERetcode.rc_Ok) {
                                     return rc;
                                 }
                             }
@@ -258,7 +258,7 @@ namespace TaskLauncher {
                 // Exceptions here go only to the log, not to errorDetails, and map to the generic
                 // print error code.
                 log.Error(ex.ToString() + "\n");
-                rc = (ERetcode)0x50726E45;
+                rc = ERetcode.rc_PrintError;
             } finally {
                 // The extraction folder is removed only after every attachment has been tried,
                 // because all entries live inside it.
@@ -274,7 +274,7 @@ namespace TaskLauncher {
             try {
                 string filepath = ini.GetString("Query", "Filepath", "");
                 if(filepath.IsNullOrEmpty()) {
-                    return (ERetcode)0x49457272;
+                    return ERetcode.rc_InternalError;
                 }
                 FileType srcf;
                 mw.fileInfo.GetFileType(filepath, out srcf, false);
@@ -285,7 +285,7 @@ namespace TaskLauncher {
                     return rc;
                 }
                 if(hlpList.IsNullOrEmpty()) {
-                    return (ERetcode)0x46464E53; //"Can't find external helper for this type of file"
+                    return ERetcode.rc_FileFormatNotSupported; //"Can't find external helper for this type of file"
                 }
                 // Only the first helper is logged. The ones actually tried are logged per attempt
                 // below.
@@ -305,7 +305,7 @@ namespace TaskLauncher {
                 pde.mw.copies = copies;
 
                 if(pde.PrintSettings.sPrinterName.IsNullOrEmpty()) {
-                    return (ERetcode)0x49504E61;
+                    return ERetcode.rc_InvalidPrinterName;
                 }
                 int n = 0;
                 // The chain is tried in order until one helper succeeds. Convert2Pdf is not passed
@@ -316,7 +316,7 @@ namespace TaskLauncher {
                     if(hid == HelperId.Cnv2Pdf) {//For Convert2Pdf special algorithm
                         log.Info(String.Format("({0})Try print using Cnv2PDF\n", n));
                         rc = PrintWithConvert2Pdf(filepath, pde, srcf, ini, ref stat, ref tempFolders);
-                        if(rc != (ERetcode)0) {
+                        if(rc != ERetcode.rc_Ok) {
                             continue;
                         } else {
                             break;
@@ -337,13 +337,13 @@ namespace TaskLauncher {
                     log.ClearTPLog();
                     rc = (ERetcode)mw.tpImpl.PrintFile(ref pde);
                     log.AppendTPLog(rc);
-                    if(rc == (ERetcode)0) {
+                    if(rc == ERetcode.rc_Ok) {
                         // The source path and type are recorded, not any converted file, so the
                         // report names what the caller asked for.
                         stat.Add(new Tuple<string, Utils.FileType, int>(filepath, srcf, pde.nPrintedPages));
                         break;
-                    } else if(rc == (ERetcode)0x49507377 ||
-                              rc == (ERetcode)0x4E507377 ||
+                    } else if(rc == ERetcode.rc_IncorrectPassword ||
+                              rc == ERetcode.rc_NeedsPassword ||
                               !pde.bCanTryAnotherHelper || //"Do not try altanate helpers" - in this case if error then correctness of result is unknown
                               hid == hlpList.Last()) {
                         break;
@@ -352,13 +352,13 @@ namespace TaskLauncher {
                 }
             } catch(Exception ex) {
                 errorDetails += "\n" + ex.Message;
-                return (ERetcode)0x504D4244;
+                return ERetcode.rc_PluginMayBeDamaged;
             } finally {
                 // Folders created by Convert2Pdf are kept until the whole chain finishes, then
                 // removed on every exit path, including early returns.
                 tempFolders.ForEach(x => Func.DeleteFolder(x));//from Convert2Pdf
             }
-            if(rc == (ERetcode)0) {
+            if(rc == ERetcode.rc_Ok) {
                 mw.con.Ok(" Ok \n");
                 log.Info(String.Format("TL.Time spent: {0:hh\\:mm\\:ss\\.fff}\n", DateTime.Now - dt1));
             } else {
@@ -373,7 +373,7 @@ namespace TaskLauncher {
             // On success pde.sFile is replaced with the intermediate PDF. If conversion fails,
             // sFile is left unchanged.
             ERetcode rc = Convert2Pdf(ref pde.sFile, ini, ref tempFolders);
-            if(rc != (ERetcode)0) {
+            if(rc != ERetcode.rc_Ok) {
                 return rc;
             }
             //
@@ -381,7 +381,7 @@ namespace TaskLauncher {
             // Suffix "2" marks the PDF chain in the log. A PDF never gets the watermark redirect,
             // so this cannot select Convert2Pdf again.
             rc = GetHelpersForPrint(ini, FileType.Pdf, out helpers, "2");
-            if(rc != (ERetcode)0) {
+            if(rc != ERetcode.rc_Ok) {
                 log.Warning("TL.\"" + LongPath.GetFileName(filepath) + "\" can't detect print engine-PDF\n");
                 return rc;
             }
@@ -390,7 +390,7 @@ namespace TaskLauncher {
                 log.ClearTPLog();
                 rc = (ERetcode)mw.tpImpl.PrintFile(ref pde);
                 log.AppendTPLog(rc);
-                if(rc == (ERetcode)0) {
+                if(rc == ERetcode.rc_Ok) {
                     stat.Add(new Tuple<string, FileType, int>(filepath, srcf, pde.nPrintedPages));
                     break;
                 }
@@ -444,16 +444,16 @@ namespace TaskLauncher {
             log.Log("Print-Convert2Pdf \"" + filepath + "\", out folder: \"" + resultFolderPath + "\"\n");
             List<Archive.Entry> multiFiles;
             ERetcode rc = mw.ConvertFile(cnvOpts, resultFiles, ref infoMessages, out multiFiles);
-            if(rc != (ERetcode)0) {
+            if(rc != ERetcode.rc_Ok) {
                 return rc;
             }
             //send result
             if(resultFiles.IsNullOrEmpty()) {
-                return (ERetcode)0x464C4945; //No file to print
+                return ERetcode.rc_FileListIsEmpty; //No file to print
             }
             // Only the first converted file is printed. Any further outputs are ignored.
             filepath = resultFiles[0];
-            return (ERetcode)0;
+            return ERetcode.rc_Ok;
         }
 
         private ERetcode GetHelpersForPrint(Utils.IniFile ini, Utils.FileType fileType, out List<HelperID> result, string suffix = "") {
@@ -462,7 +462,7 @@ namespace TaskLauncher {
             // alone, so the watermark is applied to the PDF.
             if(fileType != FileType.Pdf && ini.GetBool("PrintTextWatermark", "Enabled", false)) {
                 result = new List<HelperID> { HelperID.Cnv2Pdf };
-                return (ERetcode)0;
+                return ERetcode.rc_Ok;
             }
             HelperID preferred = HelperID.Unknown;
             List<string> helperKeys = ini.EnumNames("Query", "SetHelper_");
@@ -479,7 +479,7 @@ namespace TaskLauncher {
             ERetcode rc = GetPrintHelpersForFormat(ini, fileType, out result, suffix);
             // The preferred helper is moved to the front only if it is already in the chain.
             // Otherwise it is ignored.
-            if(rc == (ERetcode)0 && result.Contains(preferred)) {
+            if(rc == ERetcode.rc_Ok && result.Contains(preferred)) {
                 OrderByPriority(result, preferred);
             }
             return rc;
@@ -489,7 +489,7 @@ namespace TaskLauncher {
             result = null;
             // Formats with no print helper and no PDF conversion are missing from the map.
             if(!FormatsAndHelpers.ContainsKey(fileType)) {
-                return (ERetcode)0x46464E53; //"Can't find external helper for this type of file"
+                return ERetcode.rc_FileFormatNotSupported; //"Can't find external helper for this type of file"
             }
             result = new List<HelperID>();
             List<HelperID> postponed = new List<HelperID>();
@@ -713,7 +713,7 @@ namespace TaskLauncher {
                 }
                 try {
                     rc = (ERetcode)mw.tpImpl.GetHelperInfo(eh, ref eai);
-                    if(rc == (ERetcode)0) {
+                    if(rc == ERetcode.rc_Ok) {
                         foreach(AppId ai in eai.externalAppsIDs) {
                             allApps.Add(ai);
                         }
@@ -723,8 +723,8 @@ namespace TaskLauncher {
                 }
             }
             // An empty map means no format can be printed, which is reported as an error.
-            rc = !FormatsAndHelpers.IsEmpty() ? (ERetcode)0 : (ERetcode)0x49457272;
-            if(rc == (ERetcode)0) {
+            rc = !FormatsAndHelpers.IsEmpty() ? ERetcode.rc_Ok : ERetcode.rc_InternalError;
+            if(rc == ERetcode.rc_Ok) {
                 mw.con.Ok(" Ok \n");
                 //write result
                 ini.Clear(); //clear all for using
