@@ -108,7 +108,7 @@ namespace PrintConductor
 		/// rc_OK.
 		/// </summary>
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		ERetcode HandlePrintFinish(List<Tuple<string, FileType, int>> thinknshit)
+		ERetcode HandlePrintFinish(List<Tuple<string, FileType, int>> printedFiles)
 		{
 			OnPropertyChanged("NotifyPrint");
 			var doc_name   = "assets/print.html";
@@ -126,13 +126,13 @@ namespace PrintConductor
 				html_expander.PrintedDocumentsList = "";
 
 				var reportHtmlPath = LongPath.Combine(printProcessor.TempFolderPath, "print.html");
-				thinknshit.Add(new Tuple<string, FileType, int>(reportHtmlPath, FileType.Html, 1));
+				printedFiles.Add(new Tuple<string, FileType, int>(reportHtmlPath, FileType.Html, 1));
 
 
 				// Groups by file type into (file count, page sum). For example, two PDFs of 3 and
 				// 5 pages give (2, 8).
 				var dict = new Dictionary<FileType, Tuple<int, int>>();
-				foreach (Tuple<string, FileType, int> fi in thinknshit)
+				foreach (Tuple<string, FileType, int> fi in printedFiles)
 				{
 					var cntr = 1;
 					var pgcntr = fi.Item3;
@@ -196,7 +196,7 @@ namespace PrintConductor
 			// ret stays rc_UndefinedError after an exception, so the report entry added above is
 			// removed in that case too.
 			if (ret != ERetcode.rc_Ok)
-				thinknshit.RemoveAt(thinknshit.Count - 1);
+				printedFiles.RemoveAt(printedFiles.Count - 1);
 			return ret;
 		}
 
