@@ -30,7 +30,7 @@ namespace PrintConductor.Tests
           ctx.Response.Close();
         });
 
-        var version = new ParserImporter(7, 0);
+        var version = new UpdateInfo(7, 0);
         Assert.True(version.DownloadVersionXml("http://localhost:" + port + "/version.xml", "test", new Logger()));
         Assert.True(version.NewVersionAvailable());
         Assert.True(version.GetNewVersion(out string number, out _));

@@ -11,15 +11,15 @@ namespace PrintConductor.Classes
 {
     public partial class PropertyStrategy
     {
-        private readonly ParserImporter updateInfo;
+        private readonly UpdateInfo updateInfo;
         private readonly App app = Application.Current as App;
         private readonly MainWindow mainWindow = Application.Current.MainWindow as MainWindow;
         private string newVersion;
 
-        public PropertyStrategy(ParserImporter info)
+        public PropertyStrategy(UpdateInfo info)
         {
             // Without a supplied update descriptor, a fresh one for version 7.0 is used.
-            updateInfo = info ?? new ParserImporter(7, 0);
+            updateInfo = info ?? new UpdateInfo(7, 0);
             (Application.Current as App).SetWindowStyle(this, WindowChrome_Style.WindowKind.Dialog);
             InitializeComponent();
         }

@@ -602,7 +602,7 @@ namespace PrintConductor.Structs
                 ReponseImporterDef check = new ReponseImporterDef();
                 check.m_AttributeStatus = state;
                 Func.SafeRun(new Action(check.m_AttributeStatus.PrepareAuthentication));
-                check.m_ExpressionStatus = new ParserImporter(11, 0);
+                check.m_ExpressionStatus = new UpdateInfo(11, 0);
                 string userAgent = RestartWrapper();
                 // A false result here leads to the second query; the other branch handles what the
                 // first call reports.

@@ -7,7 +7,7 @@ using Utils;
 
 namespace PrintConductor.Structs
 {
-	public class ParserImporter
+	public class UpdateInfo
 	{
 		private readonly int client_verMajor;
 		private readonly int client_verMinor;
@@ -20,7 +20,7 @@ namespace PrintConductor.Structs
 		public string Schema;
 
 
-		public ParserImporter(
+		public UpdateInfo(
 			int client_verMajor,
 			int client_verMinor
 		)
