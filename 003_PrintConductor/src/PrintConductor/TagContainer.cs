@@ -290,7 +290,7 @@ namespace PrintConductor
                 defsetts.CopyEntryFrom(this.testsContainer.templateComparator.loadedIni, "Install", "Interface", "CollectUsageMetrics");
                 // The default PDF helper order is Ghostscript, then the x86 and x64 PDFtoPrinter
                 // helpers. ConcatProperty and the dialog's DefaultText repeat the same order.
-                defsetts.SetStringList("Convert", "SetHelper_Pdf_Pdf", new PageModelVisitor<string>(new string[] { Utils.HelperId.GhostscriptHelperId.ToString(), Utils.HelperId.PDFtoPrinterHelperIdx86.ToString(), Utils.HelperId.PDFtoPrinterHelperIdx64.ToString() }));
+                defsetts.SetStringList("Convert", "SetHelper_Pdf_Pdf", new ReadOnlyArray<string>(new string[] { Utils.HelperId.GhostscriptHelperId.ToString(), Utils.HelperId.PDFtoPrinterHelperIdx86.ToString(), Utils.HelperId.PDFtoPrinterHelperIdx64.ToString() }));
                 defsetts.SetStringList("General", "ExtractExcludeMask", new ProxyModel<string>("*.xml"));
                 // FlushAlgo(false) applies the defaults to the application. TestProperty then
                 // reads them back so defsetts holds a complete default set.
@@ -520,7 +520,7 @@ namespace PrintConductor
                     // GlobalCounterOk is copied from the installer file's Interface section, not
                     // from Install like the other entries.
                     base.CopyEntryFrom(this.testsContainer.templateComparator.loadedIni, "Interface", "Interface", "GlobalCounterOk");
-                    base.SetStringList("Convert", "SetHelper_Pdf_Pdf", new PageModelVisitor<string>(new string[]
+                    base.SetStringList("Convert", "SetHelper_Pdf_Pdf", new ReadOnlyArray<string>(new string[]
                     {
                     Utils.HelperId.GhostscriptHelperId.ToString(),
                     Utils.HelperId.PDFtoPrinterHelperIdx86.ToString(),

@@ -8,7 +8,7 @@ namespace PrintConductor.Visitors
 	/// A read-only wrapper over an array. It exposes the generic and non-generic list interfaces,
 	/// and every mutating member throws NotSupportedException.
 	/// </summary>
-	internal sealed class PageModelVisitor<T> : ICollection, IList, IEnumerable<T>, IReadOnlyCollection<T>, IReadOnlyList<T>, ICollection<T>, IList<T>
+	internal sealed class ReadOnlyArray<T> : ICollection, IList, IEnumerable<T>, IReadOnlyCollection<T>, IReadOnlyList<T>, ICollection<T>, IList<T>
 	{
 		private readonly T[] _FilterModel;
 
@@ -16,7 +16,7 @@ namespace PrintConductor.Visitors
 		/// The array is kept by reference, not copied, so later changes made through the caller's
 		/// reference show through this wrapper.
 		/// </summary>
-		public PageModelVisitor(T[] items) {
+		public ReadOnlyArray(T[] items) {
 			_FilterModel = items;
 		}
 
