@@ -20,7 +20,7 @@ namespace PrintConductor.Messages
     /// </summary>
     public partial class Filter : Window
     {
-        private List<IndexerContainerDic> m_System = new List<IndexerContainerDic>();
+        private List<ExportListItem> m_System = new List<ExportListItem>();
         /// <summary>
         /// When true, the settings file is saved and added to the export list next to the log
         /// files.
@@ -51,7 +51,7 @@ namespace PrintConductor.Messages
                 // here is ignored, and only the settings file may then be listed.
                 foreach (string testImpl in LongDirectory.GetFiles(LongPath.GetDirectoryName(m_Proxy.config.Path), "*.xml", SearchOption.TopDirectoryOnly))
                 {
-                    m_System.Add(new IndexerContainerDic(){LogFilePath = testImpl});
+                    m_System.Add(new ExportListItem(){LogFilePath = testImpl});
                 }
             }
             catch
@@ -63,7 +63,7 @@ namespace PrintConductor.Messages
                 // Saves first so the archive holds the current settings and not an older copy on
                 // disk.
                 m_Proxy.mapping.Save();
-                m_System.Add(new IndexerContainerDic(){LogFilePath = m_Proxy.mapping.FilePath});
+                m_System.Add(new ExportListItem(){LogFilePath = m_Proxy.mapping.FilePath});
             }
 
             if(m_System.IsNullOrEmpty())
@@ -112,7 +112,7 @@ namespace PrintConductor.Messages
             try
             {
                 LogContent_txt.Visibility = Visibility.Hidden;
-                string tempFilepath = ((sender as ListView).SelectedItem as IndexerContainerDic).LogFilePath;
+                string tempFilepath = ((sender as ListView).SelectedItem as ExportListItem).LogFilePath;
 
                 LogContent_hex.Visibility = Visibility.Visible;
                 LogContent_hex.Open(tempFilepath);

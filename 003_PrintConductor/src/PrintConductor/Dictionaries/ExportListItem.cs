@@ -3,7 +3,7 @@ namespace PrintConductor.Dictionaries
     /// <summary>
     /// One row in the export list, holding the path of one file to preview and archive.
     /// </summary>
-    public class IndexerContainerDic
+    public class ExportListItem
     {
         string m_Serializer;
 
