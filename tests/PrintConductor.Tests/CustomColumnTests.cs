@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using Utils;
 using Xunit;
-using Column = PrintConductor.Common.Thread;
+using Column = PrintConductor.Common.FileListColumn;
 
 namespace PrintConductor.Tests
 {

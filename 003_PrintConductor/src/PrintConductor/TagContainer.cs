@@ -211,16 +211,16 @@ namespace PrintConductor
                 // Column layout order: the stored layout is read first, with the built-in layout
                 // as fallback. A failed load forces the built-in layout. A non-empty custom layout
                 // wins only when LoadCustomColumnConfiguration is set.
-                this.testsContainer.m_RoleComparator.filterComparator = PrintConductor.Common.Thread.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
+                this.testsContainer.m_RoleComparator.filterComparator = PrintConductor.Common.FileListColumn.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
                 if (!isitem)
                 {
                     this.testsContainer.m_RoleComparator.filterComparator = this.testsContainer.m_RoleComparator._SerializerComparator;
                 }
                 this.testsContainer.m_RoleComparator.decoratorComparator = base.GetBool("Interface", "LoadCustomColumnConfiguration", false, 0);
-                this.testsContainer.m_RoleComparator.m_ProducerComparator = PrintConductor.Common.Thread.AddThread(this, "Interface", "CustomColumnConfiguration", null);
+                this.testsContainer.m_RoleComparator.m_ProducerComparator = PrintConductor.Common.FileListColumn.AddThread(this, "Interface", "CustomColumnConfiguration", null);
                 // An empty custom layout is ignored even when the flag is on, so the list never
                 // ends up with no columns.
-                if (this.testsContainer.m_RoleComparator.decoratorComparator && !this.testsContainer.m_RoleComparator.m_ProducerComparator.IsNullOrEmpty<PrintConductor.Common.Thread>())
+                if (this.testsContainer.m_RoleComparator.decoratorComparator && !this.testsContainer.m_RoleComparator.m_ProducerComparator.IsNullOrEmpty<PrintConductor.Common.FileListColumn>())
                 {
                     this.testsContainer.m_RoleComparator.filterComparator = this.testsContainer.m_RoleComparator.m_ProducerComparator;
                 }
@@ -320,12 +320,12 @@ namespace PrintConductor
                 // regular layout is used, with the built-in layout as fallback.
                 if (this.testsContainer.m_RoleComparator.decoratorComparator)
                 {
-                    this.testsContainer.m_RoleComparator.m_ProducerComparator = PrintConductor.Common.Thread.AddThread(this, "Interface", "CustomColumnConfiguration", null);
-                    this.testsContainer.m_RoleComparator.filterComparator = this.testsContainer.m_RoleComparator.m_ProducerComparator != null ? this.testsContainer.m_RoleComparator.m_ProducerComparator : PrintConductor.Common.Thread.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
+                    this.testsContainer.m_RoleComparator.m_ProducerComparator = PrintConductor.Common.FileListColumn.AddThread(this, "Interface", "CustomColumnConfiguration", null);
+                    this.testsContainer.m_RoleComparator.filterComparator = this.testsContainer.m_RoleComparator.m_ProducerComparator != null ? this.testsContainer.m_RoleComparator.m_ProducerComparator : PrintConductor.Common.FileListColumn.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
                 }
                 else
                 {
-                    this.testsContainer.m_RoleComparator.filterComparator = PrintConductor.Common.Thread.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
+                    this.testsContainer.m_RoleComparator.filterComparator = PrintConductor.Common.FileListColumn.AddThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator._SerializerComparator);
                 }
                 return;
             }
@@ -405,9 +405,9 @@ namespace PrintConductor
                 // adds an empty key.
                 if (this.testsContainer.m_RoleComparator.m_ProducerComparator != null)
                 {
-                    PrintConductor.Common.Thread.PrepareThread(this, "Interface", "CustomColumnConfiguration", this.testsContainer.m_RoleComparator.m_ProducerComparator);
+                    PrintConductor.Common.FileListColumn.PrepareThread(this, "Interface", "CustomColumnConfiguration", this.testsContainer.m_RoleComparator.m_ProducerComparator);
                 }
-                PrintConductor.Common.Thread.PrepareThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator.filterComparator);
+                PrintConductor.Common.FileListColumn.PrepareThread(this, "Interface", "ColumnConfiguration", this.testsContainer.m_RoleComparator.filterComparator);
                 base.SetBool("Interface", "CheckPrinterModelWhenChanging", this.testsContainer.m_RoleComparator.m_IdentifierComparator);
                 base.SetBool("Interface", "Fd_CaseSensitive", this.testsContainer.m_RoleComparator._DefinitionComparator);
                 base.SetBool("Interface", "Fd_UseWildcards", this.testsContainer.m_RoleComparator._CustomerComparator);

@@ -80,7 +80,7 @@ namespace PrintConductor.Common
         };
 #pragma warning restore 0162
 
-        private Thread info;
+        private FileListColumn info;
         private string header;
         private string text;
 
@@ -96,7 +96,7 @@ namespace PrintConductor.Common
             set { this.text = value; }
         }
 
-        public Decorator(Thread res)
+        public Decorator(FileListColumn res)
         {
             this.info = res;
             this.Header = res.@base;

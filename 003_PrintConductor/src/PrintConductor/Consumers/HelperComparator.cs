@@ -149,15 +149,15 @@ namespace PrintConductor.Consumers
 
 		internal bool _ExporterComparator;
 
-		internal List<Thread> _SerializerComparator;
+		internal List<FileListColumn> _SerializerComparator;
 
-		internal List<Thread> filterComparator;
+		internal List<FileListColumn> filterComparator;
 
 		internal List<string> _ProxyComparator;
 
 		internal List<AdditionalItemsOnCommonTab> _SystemComparator;
 
-		internal List<Thread> m_ProducerComparator;
+		internal List<FileListColumn> m_ProducerComparator;
 
 		internal IniFile m_ConsumerComparator;
 

@@ -128,7 +128,7 @@ namespace PrintConductor.Messages
             {
                 if (hdr.Tag is GridViewColumnTagData gridViewColumnTagData2)
                 {
-                    if (!(gridViewColumnTagData2.data is Thread cleanProvider))
+                    if (!(gridViewColumnTagData2.data is FileListColumn cleanProvider))
                     {
                         return;
                     }
@@ -175,7 +175,7 @@ namespace PrintConductor.Messages
             {
                 if (hdr.Tag is GridViewColumnTagData gridViewColumnTagData5)
                 {
-                    if (!(gridViewColumnTagData5.data is Thread cleanProvider))
+                    if (!(gridViewColumnTagData5.data is FileListColumn cleanProvider))
                     {
                         return;
                     }

@@ -599,9 +599,9 @@ namespace PrintConductor.Messages
 			public static Comparison<Tuple<GridViewColumnHeader, bool>> observerWatcher;
 			public static Func<string, bool> m_ConnectionWatcher;
 			public static Func<string, string[], string> _ProcessWatcher;
-			public static Func<Thread, bool> _BridgeWatcher;
-			public static Func<Thread, string> workerWatcher;
-			public static Func<Thread, bool> m_SpecificationWatcher;
+			public static Func<FileListColumn, bool> _BridgeWatcher;
+			public static Func<FileListColumn, string> workerWatcher;
+			public static Func<FileListColumn, bool> m_SpecificationWatcher;
 			public static Comparison<TagMessage> tokenizerWatcher;
 			public static Func<AccountContainer, bool> m_InterpreterWatcher;
 			public static Func<AccountContainer, bool> _RegistryWatcher;
@@ -644,19 +644,19 @@ namespace PrintConductor.Messages
 				}
 			}
 
-			internal bool CancelList(Thread x)
+			internal bool CancelList(FileListColumn x)
 			{
-				return x._Container == Thread.Type.CustomText;
+				return x._Container == FileListColumn.Type.CustomText;
 			}
 
-			internal string PostList(Thread x)
+			internal string PostList(FileListColumn x)
 			{
 				return x.m_Watcher;
 			}
 
-			internal bool SortList(Thread x)
+			internal bool SortList(FileListColumn x)
 			{
-				return x._Container == Thread.Type.CustomInfo;
+				return x._Container == FileListColumn.Type.CustomInfo;
 			}
 
 			internal int PatchList(TagMessage a, TagMessage b)

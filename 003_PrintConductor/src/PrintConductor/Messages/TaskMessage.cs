@@ -94,7 +94,7 @@ namespace PrintConductor.Messages
             }
             // The default layout is rebuilt from scratch on each first call, so it matches the
             // columns as first shown.
-            m_Facade._SerializerComparator = new List<Common.Thread>();
+            m_Facade._SerializerComparator = new List<Common.FileListColumn>();
             // make default configuration
             foreach (var gvCol in gv.Columns)
             {
@@ -112,7 +112,7 @@ namespace PrintConductor.Messages
                     continue;
                 }
 
-                m_Facade._SerializerComparator.Add(new PrintConductor.Common.Thread
+                m_Facade._SerializerComparator.Add(new PrintConductor.Common.FileListColumn
                 {
                     _Comparator = true,
                     m_Watcher = (string)info.Uid,
@@ -127,11 +127,11 @@ namespace PrintConductor.Messages
         /// Takes a snapshot of the current columns in display order. Columns whose header tag is
         /// not GridViewColumnTagData are skipped.
         /// </summary>
-        internal List<PrintConductor.Common.Thread> UpdateThread()
+        internal List<PrintConductor.Common.FileListColumn> UpdateThread()
         {
             var gv = FileList_view.View as GridView;
 
-            var newSettings = new List<PrintConductor.Common.Thread>();
+            var newSettings = new List<PrintConductor.Common.FileListColumn>();
             foreach (GridViewColumn gvCol in gv.Columns)
             {
                 var gvHeader = (GridViewColumnHeader)gvCol.Header;
@@ -141,9 +141,9 @@ namespace PrintConductor.Messages
                 }
                 var info = (GridViewColumnTagData)gvHeader.Tag;
 
-                var newCol = new PrintConductor.Common.Thread
+                var newCol = new PrintConductor.Common.FileListColumn
                 {
-                    _Container = PrintConductor.Common.Thread.Type.Regular,
+                    _Container = PrintConductor.Common.FileListColumn.Type.Regular,
                     _Comparator = true,
                     m_Watcher = (string)info.Uid,
                     _Exception = ChangeThread(gvCol, 100),
@@ -152,7 +152,7 @@ namespace PrintConductor.Messages
                 };
                 // Custom columns keep their kind, caption and extra text from the settings object
                 // they were built from. Regular columns keep the Regular kind set above.
-                if (info.data is PrintConductor.Common.Thread thread)
+                if (info.data is PrintConductor.Common.FileListColumn thread)
                 {
                     newCol._Container = thread._Container;
                     newCol.@base = thread.@base;
@@ -166,7 +166,7 @@ namespace PrintConductor.Messages
         /// <summary>
         /// Applies a saved layout. An empty or unusable layout falls back to the default one.
         /// </summary>
-        private void InitThread(in List<PrintConductor.Common.Thread> columns)
+        private void InitThread(in List<PrintConductor.Common.FileListColumn> columns)
         {
             var op = new ProductWatcher
             {
@@ -313,13 +313,13 @@ namespace PrintConductor.Messages
         /// Builds a custom text column and appends it. If ident is null, a default is made from the
         /// index: Uid "CustomText(2)", caption "Custom text 2", width 100.
         /// </summary>
-        private GridViewColumn CancelThread(PrintConductor.Common.Thread ident, int cfg_size)
+        private GridViewColumn CancelThread(PrintConductor.Common.FileListColumn ident, int cfg_size)
         {
             if (ident is null)
             {
-                ident = new PrintConductor.Common.Thread
+                ident = new PrintConductor.Common.FileListColumn
                 {
-                    _Container = PrintConductor.Common.Thread.Type.CustomText,
+                    _Container = PrintConductor.Common.FileListColumn.Type.CustomText,
                     m_Watcher = string.Format("CustomText({0})", cfg_size),
                     @base = string.Format("Custom text {0}", cfg_size),
                     _Comparator = true,
@@ -372,13 +372,13 @@ namespace PrintConductor.Messages
         /// Same as CancelThread, but for custom info columns. The default has width 80 and extra
         /// text "{printed}".
         /// </summary>
-        private GridViewColumn PostThread(PrintConductor.Common.Thread spec, int max_reg)
+        private GridViewColumn PostThread(PrintConductor.Common.FileListColumn spec, int max_reg)
         {
             if (spec is null)
             {
-                spec = new PrintConductor.Common.Thread
+                spec = new PrintConductor.Common.FileListColumn
                 {
-                    _Container = PrintConductor.Common.Thread.Type.CustomInfo,
+                    _Container = PrintConductor.Common.FileListColumn.Type.CustomInfo,
                     m_Watcher = string.Format("CustomInfo({0})", max_reg),
                     @base = string.Format("Custom info {0}", max_reg),
                     issuer = "{printed}",
@@ -430,14 +430,14 @@ namespace PrintConductor.Messages
         /// Renames the first column whose settings Uid matches config. Both the stored caption and
         /// the header are updated, so the next save keeps the new name.
         /// </summary>
-        private void SortThread(PrintConductor.Common.Thread config)
+        private void SortThread(PrintConductor.Common.FileListColumn config)
         {
             var col = (FileList_view.View as GridView).Columns;
             foreach (var c in col)
             {
                 if (!(c.Header is GridViewColumnHeader headerC) ||
                     !(headerC.Tag is GridViewColumnTagData gridC) ||
-                    !(gridC.data is PrintConductor.Common.Thread setting) ||
+                    !(gridC.data is PrintConductor.Common.FileListColumn setting) ||
                     setting.m_Watcher != config.m_Watcher)
                 {
                     continue;
@@ -528,9 +528,9 @@ namespace PrintConductor.Messages
         /// Only CustomInfo settings with a numeric index in their Uid remove a column; anything
         /// else is ignored.
         /// </summary>
-        private void CloneThread(PrintConductor.Common.Thread last)
+        private void CloneThread(PrintConductor.Common.FileListColumn last)
         {
-            if (last._Container != PrintConductor.Common.Thread.Type.CustomInfo)
+            if (last._Container != PrintConductor.Common.FileListColumn.Type.CustomInfo)
             {
                 return;
             }

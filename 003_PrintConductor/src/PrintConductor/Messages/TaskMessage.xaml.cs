@@ -27,11 +27,11 @@ namespace PrintConductor.Messages
 	{
 		private void MapThread(object sender, RoutedEventArgs e)
 		{
-			m_Facade.m_ProducerComparator = new List<Common.Thread>();
+			m_Facade.m_ProducerComparator = new List<Common.FileListColumn>();
 			foreach (var column in (FileList_view.View as GridView).Columns)
 			{
 				var tag = (GridViewColumnTagData)((GridViewColumnHeader)column.Header).Tag;
-				m_Facade.m_ProducerComparator.Add(new Common.Thread
+				m_Facade.m_ProducerComparator.Add(new Common.FileListColumn
 				{
 					_Comparator             = true,
 					m_Watcher  = tag.Uid,
@@ -50,7 +50,7 @@ namespace PrintConductor.Messages
 
 		private void GetThread(object sender, RoutedEventArgs e)
 		{
-			List<Common.Thread> initial = null;
+			List<Common.FileListColumn> initial = null;
 			InitThread(initial);
 		}
 
@@ -79,15 +79,15 @@ namespace PrintConductor.Messages
 			return columns;
 		}
 
-		internal Common.Thread ExcludeThread(int columnNumber)
+		internal Common.FileListColumn ExcludeThread(int columnNumber)
 		{
 			foreach (var column in (FileList_view.View as GridView).Columns)
 			{
 				var tag = ((GridViewColumnHeader)column.Header).Tag as GridViewColumnTagData;
 				// The first column whose uid parses to the requested number wins; a column whose
-				// tag data is not a Common.Thread yields null just like no match.
+				// tag data is not a Common.FileListColumn yields null just like no match.
 				if (tag != null  &&  tag.Uid.StartsWith("CustomText(")  &&  int.TryParse(tag.Uid.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out int cn)  &&  columnNumber == cn)
-					return tag.data as Common.Thread; 
+					return tag.data as Common.FileListColumn; 
 			}
 			return null;
 		}
@@ -537,9 +537,9 @@ namespace PrintConductor.Messages
 							PlacementTarget = header
 						};
 
-						if (tag.data is Common.Thread property)
+						if (tag.data is Common.FileListColumn property)
 						{
-							if (property._Container == Common.Thread.Type.CustomInfo)
+							if (property._Container == Common.FileListColumn.Type.CustomInfo)
 							{
 								var edit = new MenuItem
 								{
@@ -550,7 +550,7 @@ namespace PrintConductor.Messages
 								menu.Items.Add(edit);
 								menu.Items.Add(new Separator());
 							}
-							else if (property._Container == Common.Thread.Type.CustomText)
+							else if (property._Container == Common.FileListColumn.Type.CustomText)
 							{
 								var edit = new MenuItem
 								{
@@ -646,7 +646,7 @@ namespace PrintConductor.Messages
 			}
 			// The list is sorted by uid descending and each entry is inserted at index 0, so the
 			// menu ends up in ascending uid order.
-			var userGroup = from k in UpdateThread() where k._Container == Common.Thread.Type.CustomText orderby k.m_Watcher descending select k;
+			var userGroup = from k in UpdateThread() where k._Container == Common.FileListColumn.Type.CustomText orderby k.m_Watcher descending select k;
 			foreach (var userItem in userGroup)
 			{
 				if (int.TryParse(userItem.m_Watcher.TrimStart("CustomText(", true, StringComparison.OrdinalIgnoreCase).TrimEnd(")", true, StringComparison.OrdinalIgnoreCase), out var number))
@@ -675,7 +675,7 @@ namespace PrintConductor.Messages
 					}
 				}
 			}
-			var threadGroup = from k in UpdateThread() where k._Container == Common.Thread.Type.CustomInfo select k;
+			var threadGroup = from k in UpdateThread() where k._Container == Common.FileListColumn.Type.CustomInfo select k;
 			foreach (var thread in threadGroup)
 			{
 				CustomInfoColumns_mnu.Items.Insert(0, new MenuItem()
@@ -694,7 +694,7 @@ namespace PrintConductor.Messages
 			var item = sender as MenuItem;
 			if (item != null)
 			{
-				var thread = item.Tag as Common.Thread;
+				var thread = item.Tag as Common.FileListColumn;
 				if (thread != null)
 				{
 					var w = new Common.Decorator(thread)
@@ -715,7 +715,7 @@ namespace PrintConductor.Messages
 				var res = sender as MenuItem;
 				if (res != null)
 				{
-					var thread = res.Tag as Common.Thread;
+					var thread = res.Tag as Common.FileListColumn;
 					if (thread != null)
 					{
 						var w = new DicModelVisitor(thread)
@@ -792,7 +792,7 @@ namespace PrintConductor.Messages
 				{
 					if (item.IsCheckable  &&  !item.IsChecked)
 					{
-						if (item.Tag is Common.Thread thread)
+						if (item.Tag is Common.FileListColumn thread)
 						{
 							CloneThread(thread);
 						}

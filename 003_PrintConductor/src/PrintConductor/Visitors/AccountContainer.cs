@@ -1611,9 +1611,9 @@ namespace PrintConductor.Visitors
                 if (gvctd != null)
                 {
                     //its for showing custominfo enties
-                    PrintConductor.Common.Thread td = gvctd.data as PrintConductor.Common.Thread;
+                    PrintConductor.Common.FileListColumn td = gvctd.data as PrintConductor.Common.FileListColumn;
                     if (td != null)
-                        if (td._Container == PrintConductor.Common.Thread.Type.CustomInfo && td.m_Watcher == string.Format("CustomInfo({0})", rowkey))
+                        if (td._Container == PrintConductor.Common.FileListColumn.Type.CustomInfo && td.m_Watcher == string.Format("CustomInfo({0})", rowkey))
                         {
                             Utils.MacrosWrapper toanalyze = new Utils.MacrosWrapper();
                             toanalyze.srcFilepath = ConcatAlgo();

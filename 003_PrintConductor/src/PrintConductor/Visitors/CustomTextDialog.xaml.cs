@@ -10,7 +10,7 @@ namespace PrintConductor.Visitors
 
     public partial class DicModelVisitor : Window
     {
-        private PrintConductor.Common.Thread info;
+        private PrintConductor.Common.FileListColumn info;
 
         private String header;
         public String Header
@@ -19,7 +19,7 @@ namespace PrintConductor.Visitors
             set { header = value; }
         }
 
-        public DicModelVisitor(PrintConductor.Common.Thread first)
+        public DicModelVisitor(PrintConductor.Common.FileListColumn first)
         {
             info = first;
             this.Header = first.@base;

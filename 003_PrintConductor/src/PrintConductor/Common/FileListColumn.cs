@@ -4,7 +4,7 @@ using Utils;
 
 namespace PrintConductor.Common;
 
-public class Thread : ICloneable
+public class FileListColumn : ICloneable
 {
     public enum Type
     {
@@ -22,9 +22,9 @@ public class Thread : ICloneable
     public bool _Algo;
     public int utils;
 
-    public static Thread ValidateThread(IniFile ini, string section, string key, int index)
+    public static FileListColumn ValidateThread(IniFile ini, string section, string key, int index)
     {
-        var thread = new Thread();
+        var thread = new FileListColumn();
         if (!thread.LoadLegacy(ini, section, key, index))
         {
             return null;
@@ -33,15 +33,15 @@ public class Thread : ICloneable
         return thread;
     }
 
-    public static Thread TestThread(IniFile ini, string section, int index)
+    public static FileListColumn TestThread(IniFile ini, string section, int index)
     {
-        Thread thread = new();
+        FileListColumn thread = new();
         return (!thread.Load(ini, section, index)) ? null : thread;
     }
 
     public object Clone()
     {
-        return new Thread
+        return new FileListColumn
         {
             _Container = _Container,
             _Comparator = _Comparator,
@@ -57,7 +57,7 @@ public class Thread : ICloneable
     /// <summary>
     /// Field-by-field equality over every stored field.
     /// </summary>
-    public bool ConcatThread(Thread other)
+    public bool ConcatThread(FileListColumn other)
     {
         return other._Container == _Container && other._Comparator == _Comparator &&
                other.m_Watcher == m_Watcher && other.@base == @base && other.issuer == issuer &&
@@ -156,9 +156,9 @@ public class Thread : ICloneable
         }
     }
 
-    public static List<Thread> AddThread(IniFile ini, string section, string key, List<Thread> defaultColumns)
+    public static List<FileListColumn> AddThread(IniFile ini, string section, string key, List<FileListColumn> defaultColumns)
     {
-        var list = new List<Thread>();
+        var list = new List<FileListColumn>();
         var columnSection = section + "." + key;
         if (ini.SectionExists(columnSection))
         {
@@ -198,7 +198,7 @@ public class Thread : ICloneable
         return list.IsEmpty() ? defaultColumns : list;
     }
 
-    public static void PrepareThread(IniFile ini, string section, string key, List<Thread> columns)
+    public static void PrepareThread(IniFile ini, string section, string key, List<FileListColumn> columns)
     {
         if (columns == null)
         {
