@@ -286,7 +286,8 @@ namespace PrintConductor.Messages
 						// Each extra wildcard match gets its own section, cloned from the first
 						// match's section so that the type, the status and every per-file setting
 						// carry over, with only Path replaced. key_a is pre-incremented, so with
-						// three matches the sections come out as F_n, F_n+1 and F_n+2.
+						// three matches the sections come out as F_n, F_n+1 and F_n+2, and the
+						// outer ++key_a below starts the next entry at F_n+3.
 						string k = string.Format("F_{0}", ++key_a);
 						
 						var iniObj = IniFileEx.FromString(content4);
@@ -294,11 +295,6 @@ namespace PrintConductor.Messages
 						iniObj.SetString(k, "Path", f);
 						fl.Add(IniFile.FromString(iniObj.ToString()), true);
 					}
-
-					// The outer ++key_a below advances once more, so this step undoes the last
-					// pre-increment. For example, with three matches starting at F_4 the loop ends
-					// at key_a = 6, and the next entry then begins at F_7.
-					--key_a;
 				}
 				++key_a;
 			}

@@ -348,8 +348,6 @@ namespace PrintConductor.Structs
 
                         outIni.Add(IniFile.FromString(explodedIni.ToString()), true);
                     }
-
-                    --resNo;
                 }
             }
 
