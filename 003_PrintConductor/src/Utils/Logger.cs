@@ -215,8 +215,10 @@ namespace Utils
             {
                 switch (DupFilenameMode)
                 {
-                    // Nothing is done here; the existing file is handed to base.Open as it is.
+                    // Nothing is done here; the existing file is handed to base.Open as it is,
+                    // which writes on at its end.
                     case DuplicateFilenameMode.OverwriteExistingLog:
+                    case DuplicateFilenameMode.AppendToExistingLog:
                         break;
                     case DuplicateFilenameMode.RenameExistingLog:
                         // The old file is moved aside to a unique name, so the new log takes the
@@ -224,8 +226,7 @@ namespace Utils
                         string uniqFName = Func.MakeFilenameUnique(fname);
                         Func.RenameFile(fname, uniqFName);
                         break;
-                    // AppendToExistingLog lands here together with MakeNewLogUnique and gets a new
-                    // unique name.
+                    // MakeNewLogUnique gets a new unique name.
                     default:
                         fname = Func.MakeFilenameUnique(fname);
                         break;
