@@ -648,7 +648,7 @@ namespace Utils
 					// Bit 2 in DriverInfo8.dwPrinterDriverAttributes is set if the driver supports the driver datatype
 					// XPS_PASS (RAW), and is otherwise not set. If the driver does not support XPS_PASS, use XPS2GDI instead
 					// to spool the print job as a printer-ready GDI format.
-					return ((drvInfo8.dwPrinterDriverAttributes & 0x00000002) == 0 ? "XPS_PASS" : "RAW");
+					return ((drvInfo8.dwPrinterDriverAttributes & 0x00000002) != 0 ? "XPS_PASS" : "RAW");
 				}
 			}
 			catch { }
