@@ -316,7 +316,8 @@ namespace TaskLauncher
                 // Each chain is a list of groups run in order, and each group holds alternative
                 // codecs for one step. The first codec in a group that succeeds ends that group.
                 // If every codec in a group fails, the whole chain is marked failed. The outer
-                // loop stops after the first chain that either completes or fails.
+                // loop stops after the first chain that completes; a failed one leaves it to the
+                // next.
                 foreach (var chain in chainList) {
                     foreach (var group in chain) {  // processing of original src-file is completed in the last group.
                         bool lastGroup = (group == chain.Last());
@@ -417,10 +418,11 @@ namespace TaskLauncher
                         if (failed)
                             break;
                     }
-                    // rc is OK here only when every group of the chain succeeded. The next chain
-                    // is reached only when neither of these conditions holds.
-                    if (failed || rc == ERetcode.rc_Ok)
+                    // rc is OK here only when every group of the chain succeeded. A failed chain
+                    // hands on to the next one, the fallback route.
+                    if (rc == ERetcode.rc_Ok)
                         break;
+                    failed = false;
                 }
             }
             catch (Exception ex) {
