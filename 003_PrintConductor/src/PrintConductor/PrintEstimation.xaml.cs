@@ -334,6 +334,12 @@ namespace PrintConductor
                         }
                     }
 
+                    // Page counts are per copy until here; the cover sheets are added to all copies'
+                    // sheets. Example with 5 pages and 2 copies: CoverSheetCopies 0 gives 5 × 2 + 1 = 11
+                    // sheets, a cover for each copy 5 × 2 + 2 = 12.
+                    pbw *= CopyCount;
+                    pcolor *= CopyCount;
+                    pages *= CopyCount;
                     //add cover page counting if needed
                     if (_mwnd.printProcessor.PrintCoverPage)
                     {
@@ -346,14 +352,8 @@ namespace PrintConductor
                             pages += CopyCount; pbw += CopyCount;
                         }
                     }
-                    // Page counts are per copy until here, and the cover sheet has already been
-                    // added. Example with CoverSheetCopies 0 and 2 copies: 5 pages + 1 cover = 6,
-                    // then 6 × 2 = 12 sheets.
-                    pbw *= CopyCount;
                     pagesBW += pbw;
-                    pcolor *= CopyCount;
                     pagesColor += pcolor;
-                    pages *= CopyCount;
                     totalPages += pages;
 
                     retHtml = retHtml +
