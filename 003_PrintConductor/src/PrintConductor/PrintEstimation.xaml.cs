@@ -142,12 +142,14 @@ namespace PrintConductor
                 // earlier reports. It also lets the HTML carry the base name chosen for the PDF.
                 fnHtml = Func.GetUniqueFolder(_mwnd.printProcessor.TempFolderPath, "report", true) + @"\" + Path.GetFileNameWithoutExtension(sfd.FileName) + ".html";
                 LongFile.WriteAllText(fnHtml, _html, System.Text.Encoding.UTF8);
-                // Forces overwrite so a file already at the chosen path is replaced. This changes
-                // the shared setting on _pc, which stays set after the dialog closes.
+                // Forces overwrite so a file already at the chosen path is replaced. The shared
+                // setting is put back after this conversion.
+                ExistingFileMode existingFileActions = _mwnd.printProcessor.existingFileActions;
                 _mwnd.printProcessor.existingFileActions = ExistingFileMode.Overwrite;
                 // The output folder is the chosen file's directory. Only the directory is passed,
                 // and the message below builds the PDF path from the chosen base name.
                 ERetcode ret = _mwnd.printProcessor.ConvertFile(fnHtml, null, Path.GetDirectoryName(sfd.FileName), FileType.Pdf, out IniFile _, null);
+                _mwnd.printProcessor.existingFileActions = existingFileActions;
                 if (ret == ERetcode.rc_Ok)
                 {
                     fnPdf = Path.GetDirectoryName(sfd.FileName) + @"\" + Path.GetFileNameWithoutExtension(sfd.FileName) + ".pdf";
