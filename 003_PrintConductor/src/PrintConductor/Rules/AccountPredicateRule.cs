@@ -111,8 +111,8 @@ namespace PrintConductor.Rules
             {
                 var name = string.Format("{0}_{1}", section, level);
                 // The default passed for PJL_Variable is the section number, e.g. section "Acct_3"
-                // defaults to 3.
-                var numbered = DefineEvent(ini, name, state, level);
+                // defaults to 3; a section the file lacks gets -1 and is skipped.
+                var numbered = DefineEvent(ini, name, state, ini.SectionExists(name) ? level : -1);
                 
                 // Only add the struct if _something_ is set
                 if (numbered.m_Attribute != -1)
