@@ -354,6 +354,10 @@ namespace PrintConductor.Visitors
                 _mainWindow.m_Object.m_ItemComparator = true;
             T.Enabled = true;
 
+            // Only the visible tab still holds unsaved edits; every other tab was written to
+            // _settings when it was left. It is saved first, so the checks below read its edits.
+            SavePage(Tab_cnt.SelectedIndex);
+
             // A printer named in imported settings may not exist on this machine; if no entry in
             // the main window's printer list matches it, the current printer and its DEVMODE are
             // written back instead.
@@ -398,9 +402,6 @@ namespace PrintConductor.Visitors
                 }
             }
 
-            // Only the visible tab still holds unsaved edits; every other tab was written to
-            // _settings when it was left.
-            SavePage(Tab_cnt.SelectedIndex);
             // The order matters: the dialog copy replaces the main window's settings first, then
             // they are persisted, then the main window refreshes from them.
             _mainWindow.UpdateContainer(_settings.ToString());
