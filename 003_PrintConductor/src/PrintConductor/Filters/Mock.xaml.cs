@@ -83,6 +83,7 @@ namespace PrintConductor.Filters
 		{
             // The collection must exist before anything that could add rows to it runs.
             this.m_Definition = new System.Collections.ObjectModel.ObservableCollection<Filters.Mock.ClientValComp>();
+            this.InitializeComponent();
             this.stub = null;
             // The "as" cast yields null when mergeErrorProxy is not a RequestNavigateEventArgs, so
             // ResetProxy has to accept a null second argument.
