@@ -20,6 +20,7 @@ namespace TaskProcessor.Communicator
         /// SendCommand.
         /// </summary>
         protected volatile bool executorDoing = false;
+        private readonly object executorLock = new object();
 
         // internal
         internal volatile bool takeLogFromPlugin = false;
@@ -270,20 +271,27 @@ namespace TaskProcessor.Communicator
         public ERetcode SendCommand(IniFile cmd)
         {
             // Returns before connecting, so a call made while another command runs never touches
-            // the helper; executorDoing is only cleared in the finally below.
-            if (executorDoing)
-                return ERetcode.rc_ProcessBusy;
+            // the helper. The check and the set are one step under the lock, so of two calls at
+            // the same time only one goes on; executorDoing is cleared when the command ends.
+            lock (executorLock)
+            {
+                if (executorDoing)
+                    return ERetcode.rc_ProcessBusy;
+                executorDoing = true;
+            }
 
             // connect
             ERetcode ret;
             if ((ret = PrepareToWork()) != ERetcode.rc_Ok)
+            {
+                executorDoing = false;
                 return ret;
+            }
 
             // send command to plugin
             ret = ERetcode.rc_PluginTerminatedUnexpectedly;
             try
             {
-                executorDoing = true;
                 ret = base.Execute(cmd.ToString(), out string result);
 
                 // overwrite cmd
