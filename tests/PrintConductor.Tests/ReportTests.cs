@@ -75,5 +75,25 @@ namespace PrintConductor.Tests
       Assert.Equal(ERetcode.rc_HttpError, ZenbeZoReport.PostToHTTP(log, Address("localhost:" + FreePort()), "/PerformanceReport", 7, 0));
       File.Delete(log);
     }
+
+    [Fact]
+    public void WithUniqueLogOffTheNextSessionWritesOnInTheLogOfTheSameName()
+    {
+      // The UniqueLog setting off, as IniSettings hands it to the app log, and a next session's
+      // log of the same name. The log is opened as Setup opens it (its header reads Windows).
+      string name = "append-" + Guid.NewGuid().ToString("N") + ".log";
+      var log = new LogEx { UniqueContent = false, Filename = name };
+      Assert.True(log.Open(""));
+      string path = log.Path;
+      log.Info("first session");
+      log.Close();
+      Assert.True(log.Open(""));
+      log.Info("second session");
+      log.Close();
+      string text = File.ReadAllText(path);
+      File.Delete(path);
+      Assert.Contains("first session", text);
+      Assert.Contains("second session", text);
+    }
   }
 }
