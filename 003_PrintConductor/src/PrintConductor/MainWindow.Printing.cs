@@ -243,6 +243,7 @@ namespace PrintConductor
           {
             ResetFileStatuses();
           }
+          else return; // the run is declined
         }
         else if(PcStatus == GlobalStatus.Paused)
         {// resume
